@@ -299,6 +299,7 @@ Partial Public Class NTSGridView
         Return True
     End Function
 End Class
+Public Delegate Sub NTSRowColChangeEventHandler(ByVal sender As Object, ByVal e As NTSRowColChangeEventArgs)
 ''' <summary>
 ''' Carries the previous and current column names and row indexes of a focus change. The constructor
 ''' sets all four.

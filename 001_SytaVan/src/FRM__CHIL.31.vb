@@ -133,7 +133,7 @@ Partial Public Class FRM__CHIL
 
                 SetFocus(oForm.cmdOk.Handle)
                 SetFocus(oForm.cmdOk.Handle)
-            Case 0
+            Case 0, 1
                 oForm.cmdOk.Visible = True
                 oForm.cmdYes.Visible = False
                 oForm.cmdNo.Visible = False
@@ -144,7 +144,7 @@ Partial Public Class FRM__CHIL
 
                 SetFocus(oForm.cmdOk.Handle)
                 SetFocus(oForm.cmdOk.Handle)
-            Case 1
+            Case 2
                 oForm.cmdOk.Visible = False
                 oForm.cmdYes.Visible = True
                 oForm.cmdNo.Visible = True
@@ -157,7 +157,7 @@ Partial Public Class FRM__CHIL
 
                 SetFocus(oForm.cmdYes.Handle)
                 SetFocus(oForm.cmdYes.Handle)
-            Case 2
+            Case 3
                 oForm.cmdOk.Visible = False
                 oForm.cmdYes.Visible = True
                 oForm.cmdNo.Visible = True
@@ -170,20 +170,6 @@ Partial Public Class FRM__CHIL
 
                 SetFocus(oForm.cmdNo.Handle)
                 SetFocus(oForm.cmdNo.Handle)
-            Case 3
-                oForm.cmdOk.Visible = False
-                oForm.cmdYes.Visible = True
-                oForm.cmdNo.Visible = True
-                oForm.cmdCancel.Visible = True
-
-                oForm.cmdYes.Left = 100
-                oForm.cmdNo.Left = oForm.cmdYes.Left + oForm.cmdYes.Width + 50
-                oForm.cmdCancel.Left = oForm.cmdNo.Left + oForm.cmdNo.Width + 50
-
-                oForm.cmdYes.Focus()
-
-                SetFocus(oForm.cmdYes.Handle)
-                SetFocus(oForm.cmdYes.Handle)
             Case 4
                 oForm.cmdOk.Visible = False
                 oForm.cmdYes.Visible = True
@@ -194,11 +180,25 @@ Partial Public Class FRM__CHIL
                 oForm.cmdNo.Left = oForm.cmdYes.Left + oForm.cmdYes.Width + 50
                 oForm.cmdCancel.Left = oForm.cmdNo.Left + oForm.cmdNo.Width + 50
 
+                oForm.cmdYes.Focus()
+
+                SetFocus(oForm.cmdYes.Handle)
+                SetFocus(oForm.cmdYes.Handle)
+            Case 5
+                oForm.cmdOk.Visible = False
+                oForm.cmdYes.Visible = True
+                oForm.cmdNo.Visible = True
+                oForm.cmdCancel.Visible = True
+
+                oForm.cmdYes.Left = 100
+                oForm.cmdNo.Left = oForm.cmdYes.Left + oForm.cmdYes.Width + 50
+                oForm.cmdCancel.Left = oForm.cmdNo.Left + oForm.cmdNo.Width + 50
+
                 oForm.cmdNo.Focus()
 
                 SetFocus(oForm.cmdNo.Handle)
                 SetFocus(oForm.cmdNo.Handle)
-            Case 5
+            Case 6
                 oForm.cmdOk.Visible = False
                 oForm.cmdYes.Visible = True
                 oForm.cmdNo.Visible = True
@@ -212,7 +212,7 @@ Partial Public Class FRM__CHIL
 
                 SetFocus(oForm.cmdCancel.Handle)
                 SetFocus(oForm.cmdCancel.Handle)
-            Case 8
+            Case 7
                 oForm.cmdOk.Visible = True
                 oForm.cmdYes.Visible = False
                 oForm.cmdNo.Visible = False
@@ -225,7 +225,7 @@ Partial Public Class FRM__CHIL
 
                 SetFocus(oForm.cmdOk.Handle)
                 SetFocus(oForm.cmdOk.Handle)
-            Case 9
+            Case 8
                 oForm.cmdOk.Visible = True
                 oForm.cmdYes.Visible = False
                 oForm.cmdNo.Visible = False
@@ -238,6 +238,20 @@ Partial Public Class FRM__CHIL
 
                 SetFocus(oForm.cmdCancel.Handle)
                 SetFocus(oForm.cmdCancel.Handle)
+            Case 9
+                oForm.cmdOk.Visible = True
+                oForm.cmdYes.Visible = False
+                oForm.cmdNo.Visible = False
+                oForm.cmdCancel.Visible = True
+
+                oForm.cmdOk.Text = "RETRY"
+                oForm.cmdOk.Left = 100
+                oForm.cmdCancel.Left = oForm.cmdOk.Left + oForm.cmdOk.Width + 50
+
+                oForm.cmdOk.Focus()
+
+                SetFocus(oForm.cmdOk.Handle)
+                SetFocus(oForm.cmdOk.Handle)
             Case 10
                 oForm.cmdOk.Visible = True
                 oForm.cmdYes.Visible = False
@@ -248,24 +262,28 @@ Partial Public Class FRM__CHIL
                 oForm.cmdOk.Left = 100
                 oForm.cmdCancel.Left = oForm.cmdOk.Left + oForm.cmdOk.Width + 50
 
-                oForm.cmdOk.Focus()
-
-                SetFocus(oForm.cmdOk.Handle)
-                SetFocus(oForm.cmdOk.Handle)
-            Case 11
-                oForm.cmdOk.Visible = True
-                oForm.cmdYes.Visible = False
-                oForm.cmdNo.Visible = False
-                oForm.cmdCancel.Visible = True
-
-                oForm.cmdOk.Text = "RETRY"
-                oForm.cmdOk.Left = 100
-                oForm.cmdCancel.Left = oForm.cmdOk.Left + oForm.cmdOk.Width + 50
-
                 oForm.cmdCancel.Focus()
 
                 SetFocus(oForm.cmdCancel.Handle)
                 SetFocus(oForm.cmdCancel.Handle)
+            Case 11
+                oForm.cmdOk.Visible = False
+                oForm.cmdYes.Visible = True
+                oForm.cmdNo.Visible = True
+                oForm.cmdCancel.Visible = True
+
+                oForm.cmdYes.Text = "ABORT"
+                oForm.cmdNo.Text = "RETRY"
+                oForm.cmdCancel.Text = "IGNORE"
+
+                oForm.cmdYes.Left = 100
+                oForm.cmdNo.Left = oForm.cmdYes.Left + oForm.cmdYes.Width + 50
+                oForm.cmdCancel.Left = oForm.cmdNo.Left + oForm.cmdNo.Width + 50
+
+                oForm.cmdOk.Focus()
+
+                SetFocus(oForm.cmdOk.Handle)
+                SetFocus(oForm.cmdOk.Handle)
             Case 12
                 oForm.cmdOk.Visible = False
                 oForm.cmdYes.Visible = True
@@ -280,29 +298,11 @@ Partial Public Class FRM__CHIL
                 oForm.cmdNo.Left = oForm.cmdYes.Left + oForm.cmdYes.Width + 50
                 oForm.cmdCancel.Left = oForm.cmdNo.Left + oForm.cmdNo.Width + 50
 
-                oForm.cmdOk.Focus()
-
-                SetFocus(oForm.cmdOk.Handle)
-                SetFocus(oForm.cmdOk.Handle)
-            Case 13
-                oForm.cmdOk.Visible = False
-                oForm.cmdYes.Visible = True
-                oForm.cmdNo.Visible = True
-                oForm.cmdCancel.Visible = True
-
-                oForm.cmdYes.Text = "ABORT"
-                oForm.cmdNo.Text = "RETRY"
-                oForm.cmdCancel.Text = "IGNORE"
-
-                oForm.cmdYes.Left = 100
-                oForm.cmdNo.Left = oForm.cmdYes.Left + oForm.cmdYes.Width + 50
-                oForm.cmdCancel.Left = oForm.cmdNo.Left + oForm.cmdNo.Width + 50
-
                 oForm.cmdCancel.Focus()
 
                 SetFocus(oForm.cmdCancel.Handle)
                 SetFocus(oForm.cmdCancel.Handle)
-            Case 14
+            Case 13
                 oForm.cmdOk.Visible = False
                 oForm.cmdYes.Visible = True
                 oForm.cmdNo.Visible = True
@@ -322,7 +322,7 @@ Partial Public Class FRM__CHIL
                 SetFocus(oForm.cmdNo.Handle)
         End Select
 
-        oForm.edInput.SOLNONEXSetParam(oMenu, "", 0, True)
+        oForm.edInput.NTSSetParam(oMenu, "", 0, True)
         ' The input box is shown only for nTipo -1. With bMask, the typed text is shown as '*'.
         If nTipo = -1 Then
             oForm.edInput.Text = strDefault
@@ -343,11 +343,11 @@ Partial Public Class FRM__CHIL
         oApp.oMenu.oBusnet_IS.AddFormToDatatable(oForm, "", "", True)
 
         '<UPD>30-12-2010</UPD>
-        ctrlF = oForm.SOLNONEXFindControlFocused(oForm)
+        ctrlF = oForm.NTSFindControlFocused(oForm)
 
         oForm.IS_FORM_Shown(oForm)
 
-        oForm.IS_SOLNONEXPreparaForm(True)
+        oForm.IS_NTSPreparaForm(True)
 
         ' Focus is taken from the control found before IS_FORM_Shown and the form preparation ran,
         ' and is restored to it afterwards.
@@ -367,7 +367,7 @@ Partial Public Class FRM__CHIL
         While (True)
             str0 = IS_ChildRespondSBToString()
             IS_ChildRespondSBReset()
-            If Not oApp.oMenu.oBusnet_IS.SendMsgBoxOrModalFormClient(str0, strAck, True) Then
+            If Not oApp.oMenu.oBusnet_IS.SendMsgBoxOrModalFormClient(str0, strAck) Then
                 'SERVER QUI PER UN RAIN-BLUES (è saltato il collegamneto tra i PC)
                 If Not oForm Is Nothing Then oForm.Dispose()
                 oForm = Nothing
@@ -383,7 +383,7 @@ Partial Public Class FRM__CHIL
                 End If
 
                 str0 = ""
-                oApp.oMenu.oBusnet_IS.ProcessMessage(strAck, str0, True)
+                oApp.oMenu.oBusnet_IS.ProcessMessage(strAck, str0)
 
                 IS_ChildRespondSBAppend(Me, str0)
 
@@ -410,7 +410,7 @@ Partial Public Class FRM__CHIL
 
 
         ' If preparing this window fails, nothing is sent and the dialog is not shown.
-        If Not IS_SOLNONEXPreparaForm(False) Then
+        If Not IS_NTSPreparaForm(False) Then
             'SERVER
         Else
             oCtrlForm.bModal = True

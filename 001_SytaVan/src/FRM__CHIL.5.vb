@@ -15,20 +15,6 @@ Partial Public Class FRM__CHIL
   'Costanti
   Public Const WM_ACTIVATEAPP As Integer = &H1C
 
-  'COSTANTI PER GESTIONE MESSAGGI DI SISTEMA
-  Public Const SC_CLOSE As Int32 = &HF060
-  Public Const WM_SYSCOMMAND As Int32 = &H112
-  Public Const IDM_ARROTOLA As Int32 = 1000
-  Public Const IDM_GREG As Int32 = 1001
-  Public Const IDM_EDITING As Int32 = 1002
-  Public Const IDM_HELP As Int32 = 1003
-  Public Const IDM_UICF As Int32 = 1004
-  Public Const IDM_VERFILE As Int32 = 1005
-  Public Const IDM_SHOWDATATABLE As Int32 = 1006
-  Public Const IDM_SHOWQUERY As Int32 = 1007
-  Public Const IDM_SHOWMENU As Int32 = 1008
-  Public Const IDM_SHOWKEYBOARD As Int32 = 1009
-  Public Const WM_RUNCHILDVB6 As Int32 = 1021
 
   'Attributi Privati
 

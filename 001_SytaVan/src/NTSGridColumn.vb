@@ -12,7 +12,7 @@ Imports DevExpress.Utils
 ''' NTSSetParam* methods. It drives a hidden NTSTextBoxStr to open the search, new and open windows
 ''' for linked data. It expects its view to be an NTSGridView on an FRM__CHIL form.
 ''' </summary>
-Class NTSGridColumn
+Public Class NTSGridColumn
     Inherits DevExpress.XtraGrid.Columns.GridColumn
 
     Public Sub New()

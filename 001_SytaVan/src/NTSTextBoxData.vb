@@ -35,6 +35,22 @@ Public Class NTSTextBoxData
 
     Dim bInSetDate As Boolean
 
+    Public Sub New()
+        MyBase.New()
+        ci = New System.Globalization.CultureInfo("it-IT")
+        strTimeSep = ci.DateTimeFormat.TimeSeparator
+        strTimeFormat = "HH:mm:ss"
+        If System.Threading.Thread.CurrentThread.CurrentCulture.IetfLanguageTag = "it-IT" Then
+            strTimeFormat = "HH" & strTimeSep & "mm" & strTimeSep & "ss"
+        End If
+        strDateFormat = System.Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern
+        strDateTimeFormat = strDateFormat & " " & strTimeFormat
+        AddHandler MyBase.TextChanged, AddressOf Me.NTSTextBoxData_TextChanged
+        AddHandler MyBase.Validating, AddressOf Me.NTSTextBoxData_Validating
+        AddHandler MyBase.Validated, AddressOf Me.NTSTextBoxData_Validated
+        AddHandler MyBase.KeyDown, AddressOf Me.NTSTextBoxData_KeyDown
+    End Sub
+
     Public Sub NTSSetParam(ByRef Menu As CLE__MENU _
                             , ByVal NomeCampo As String _
                             , ByVal AccettaNull As Boolean)

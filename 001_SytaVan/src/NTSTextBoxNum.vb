@@ -7,6 +7,7 @@ Public Class NTSTextBoxNum
     Public dMin As Decimal = -9999999999999D
     Public dMax As Decimal = 9999999999999D
     Public Event ValidatedAndChanged As EventHandler
+    Private iRightToLeft As Integer
     Public Sub New()
         MyBase.New()
         iRightToLeft = Me.RightToLeft

@@ -1544,6 +1544,11 @@ Public Class SBS_MENU
         oFrm.IS_MSGBOX_P(strErrore, 1)
     End Sub
 
+    Public Sub MsgBoxExclamation(ByVal strErrore As String)
+        Dim oFrm As FRM__CHIL = CType(Me.dtrForm.Item("frm"), FRM__CHIL)
+        oFrm.IS_MSGBOX_P(strErrore, 1)
+    End Sub
+
     ''' <summary>
     ''' Each message box kind passes its own number to IS_MSGBOX_P (0 to 13, and -1 for input).
     ''' Any answer other than the listed words maps to the last result: No, Cancel or Ignore.

@@ -21,16 +21,16 @@ Imports SytaVan.CLE__CLASS
 Imports DevExpress.XtraGrid.Export
 Imports DevExpress.XtraPrinting
 
-Partial Public Class SOLNONEXGridView
+Partial Public Class NTSGridView
 	Inherits DevExpress.XtraGrid.Views.Grid.GridView
 
 	' *** Funzione per esportare
-	Public Overridable Function SOLNONEXExport(ByVal lTipo As Integer) As Boolean
+	Public Overridable Function NTSExport(ByVal lTipo As Integer) As Boolean
 		Dim nStampaPath As Integer
 		Dim strFileExport As String = oApp.DesktopDir & "\"
 
 		Try
-			RaiseEvent SOLNONEXBeforeGridConfig(Me, New SOLNONEXEventArgs("ExportGrid", CStr(lTipo)))
+			RaiseEvent NTSBeforeGridConfig(Me, New NTSEventArgs("ExportGrid", CStr(lTipo)))
 
 			If lTipo = 3 Then
 				' Excel export is refused above 65530 rows. The check runs before any setting
@@ -88,7 +88,7 @@ Partial Public Class SOLNONEXGridView
 
 			If nStampaPath = -1 Then
 
-				Dim sfd As New SOLNONEXSaveFileDialog
+				Dim sfd As New NTSSaveFileDialog
 				sfd.FileName = strFileExport
 				sfd.oMenu = oMenu
 
@@ -104,15 +104,15 @@ Partial Public Class SOLNONEXGridView
 
 			Select Case lTipo
 				Case 3
-					SOLNONEXExportXLS(strFileExport, True)
+					NTSExportXLS(strFileExport, True)
 				Case 4
-					SOLNONEXExportHTML(strFileExport, True)
+					NTSExportHTML(strFileExport, True)
 				Case 9
-					SOLNONEXExportRTF(strFileExport, True)
+					NTSExportRTF(strFileExport, True)
 				Case 10
-					SOLNONEXExportPDF(strFileExport, True)
+					NTSExportPDF(strFileExport, True)
 				Case 12
-					SOLNONEXExportCSV(strFileExport, True)
+					NTSExportCSV(strFileExport, True)
 			End Select
 
 			' Same two-level lookup as the save path. Only -1 opens the written file with its
@@ -133,12 +133,12 @@ Partial Public Class SOLNONEXGridView
 		Finally
 			' Raised on every exit, including early Returns and errors, so each Before handler
 			' always sees a matching After.
-			RaiseEvent SOLNONEXAfterGridConfig(Me, New SOLNONEXEventArgs("ExportGrid", CStr(lTipo)))
+			RaiseEvent NTSAfterGridConfig(Me, New NTSEventArgs("ExportGrid", CStr(lTipo)))
 		End Try
 	End Function
 
 	' *** Funzione per esportare su Excel
-	Public Overridable Sub SOLNONEXExportXLS(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
+	Public Overridable Sub NTSExportXLS(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
 		Dim expiClientes As GridViewExportLink = Nothing
 		Try
 			Dim strRitorno As String
@@ -182,7 +182,7 @@ Partial Public Class SOLNONEXGridView
 	End Sub
 
 	' *** Funzione per esportare su HTML
-	Public Overridable Sub SOLNONEXExportHTML(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
+	Public Overridable Sub NTSExportHTML(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
 		Dim efcClientes As GridViewExportLink = Nothing
 		Try
 			Dim strRitorno As String
@@ -211,7 +211,7 @@ Partial Public Class SOLNONEXGridView
 	End Sub
 
 	' *** Funzione per esportare su RTF
-	Public Overridable Sub SOLNONEXExportRTF(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
+	Public Overridable Sub NTSExportRTF(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
 		Try
 			Dim strRitorno As String
 			Me.GridControl.FindForm.Cursor = Cursors.WaitCursor
@@ -232,7 +232,7 @@ Partial Public Class SOLNONEXGridView
 	End Sub
 
 	' *** Funzione per esportare su PDF
-	Public Overridable Sub SOLNONEXExportPDF(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
+	Public Overridable Sub NTSExportPDF(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
 		Try
 			Dim strRitorno As String
 			Me.GridControl.FindForm.Cursor = Cursors.WaitCursor
@@ -252,7 +252,7 @@ Partial Public Class SOLNONEXGridView
 	End Sub
 
 	' *** Funzione per esportare su CSV
-	Public Overridable Sub SOLNONEXExportCSV(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
+	Public Overridable Sub NTSExportCSV(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
 		Dim nRow As Integer = 0
 		Dim nColumn As Integer = 0
 
@@ -311,11 +311,11 @@ Partial Public Class SOLNONEXGridView
 	End Sub
 
 	' *** Lancia l'anteprima della stampa
-	Public Overridable Sub SOLNONEXPrintPreview()
+	Public Overridable Sub NTSPrintPreview()
 		Try
 			' An empty header makes the overload below prompt for a title, with the form
 			' caption as the default.
-			Call SOLNONEXPrintPreview("", "")
+			Call NTSPrintPreview("", "")
 		Catch ex As Exception
 			Dim strRitorno As String
 			strRitorno = GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
@@ -325,10 +325,10 @@ Partial Public Class SOLNONEXGridView
 	End Sub
 
 	' *** Lancia l'anteprima della stampa
-	Public Overridable Sub SOLNONEXPrintPreview(ByVal strHeader As String, ByVal strFooter As String)
+	Public Overridable Sub NTSPrintPreview(ByVal strHeader As String, ByVal strFooter As String)
 		Dim strReport As String
 		Try
-			RaiseEvent SOLNONEXBeforeGridConfig(Me, New SOLNONEXEventArgs("PreviewPrint", ""))
+			RaiseEvent NTSBeforeGridConfig(Me, New NTSEventArgs("PreviewPrint", ""))
 
 			' Exit Sub still runs the Finally, so the cursor is restored and the After event
 			' is raised.
@@ -403,19 +403,19 @@ Partial Public Class SOLNONEXGridView
 		Finally
 			Me.GridControl.FindForm.Cursor = Cursors.Default
 
-			RaiseEvent SOLNONEXAfterGridConfig(Me, New SOLNONEXEventArgs("PreviewPrint", ""))
+			RaiseEvent NTSAfterGridConfig(Me, New NTSEventArgs("PreviewPrint", ""))
 		End Try
 	End Sub
 
 	' *** Lancia la stampa
-	Public Overridable Sub SOLNONEXPrint()
+	Public Overridable Sub NTSPrint()
 		Dim ps As DevExpress.XtraPrinting.PrintingSystem
 		Dim pcl As DevExpress.XtraPrinting.PrintableComponentLink
 		Dim prnDoc As System.Drawing.Printing.PrintDocument
 		Dim strReport As String
 
 		Try
-			RaiseEvent SOLNONEXBeforeGridConfig(Me, New SOLNONEXEventArgs("Print", ""))
+			RaiseEvent NTSBeforeGridConfig(Me, New NTSEventArgs("Print", ""))
 
 			If CLN__STD.IsBis Then
 				oApp.MsgBoxErr(oApp.Tr(Me, 130252709390878776, "Funzione non abilitata da SBC." & vbCrLf & "Utilizzare l'apposita funzione nel menu a sinistra della griglia"))
@@ -482,7 +482,7 @@ Partial Public Class SOLNONEXGridView
 		Finally
 			Me.GridControl.FindForm.Cursor = Cursors.Default
 
-			RaiseEvent SOLNONEXAfterGridConfig(Me, New SOLNONEXEventArgs("Print", ""))
+			RaiseEvent NTSAfterGridConfig(Me, New NTSEventArgs("Print", ""))
 		End Try
 	End Sub
 

@@ -21,7 +21,7 @@ Imports SytaVan.CLE__STD
 Imports SytaVan.CLE__CST
 Imports SytaVan.CLE__CLDP
 Imports SytaVan.CLS__CLDP
-Partial Public Class SOLNONEXGridView
+Partial Public Class NTSGridView
 	Inherits DevExpress.XtraGrid.Views.Grid.GridView
 
 
@@ -31,7 +31,7 @@ Partial Public Class SOLNONEXGridView
 		Dim cp As fmGriFind
 
 		'Evento before griglia
-		RaiseEvent SOLNONEXBeforeGridConfig(Me, New SOLNONEXEventArgs("ShowFind", IIf(bVisForm, "VisForm", "").ToString))
+		RaiseEvent NTSBeforeGridConfig(Me, New NTSEventArgs("ShowFind", IIf(bVisForm, "VisForm", "").ToString))
 
 		nCol = 0
 		strNomiColonne = ""
@@ -64,7 +64,7 @@ Partial Public Class SOLNONEXGridView
 					' Columns are matched by caption, so when captions repeat, the first visible
 					' match wins.
 					If Me.Columns(nCol).Visible And Me.Columns(nCol).Caption = cp.strNomiColonne Then
-						Me.FocusedColumn = SOLNONEXGetColumnByName(Me.Columns(nCol).Name)
+						Me.FocusedColumn = NTSGetColumnByName(Me.Columns(nCol).Name)
 						Me.GridControl.FindForm.Cursor = Cursors.Default
 						Me.Focus()
 						Exit Sub
@@ -107,7 +107,7 @@ Partial Public Class SOLNONEXGridView
 		Else
 			' AfterGridConfig is raised only when there is no search text. The search paths return
 			' without raising it.
-			RaiseEvent SOLNONEXAfterGridConfig(Me, New SOLNONEXEventArgs("ShowFind", IIf(bVisForm, "VisForm", "").ToString))
+			RaiseEvent NTSAfterGridConfig(Me, New NTSEventArgs("ShowFind", IIf(bVisForm, "VisForm", "").ToString))
 		End If
 	End Sub
 
@@ -117,14 +117,14 @@ Partial Public Class SOLNONEXGridView
 	'''   </summary>
 	''' <revisionHistory><revision date="11/02/2011"></revision></revisionHistory>
 	''' --------------------------------------------------------------------------------
-	Public Function SOLNONEXGetColumnByName(ByVal strName As String) As SOLNONEXGridColumn
+	Public Function NTSGetColumnByName(ByVal strName As String) As NTSGridColumn
 
 		strName = strName.ToUpper
 		For i As Integer = 0 To Me.Columns.Count - 1
 
 			' Names are compared case-insensitively. The result is Nothing when no column matches.
 			If Me.Columns(i).Name.ToUpper = strName Then
-				Return CType(Me.Columns(i), SOLNONEXGridColumn)
+				Return CType(Me.Columns(i), NTSGridColumn)
 			End If
 		Next
 		Return Nothing
@@ -136,13 +136,13 @@ Partial Public Class SOLNONEXGridView
 	'''   </summary>
 	''' <revisionHistory><revision date="11/02/2011"></revision></revisionHistory>
 	''' --------------------------------------------------------------------------------
-	Public Function SOLNONEXGetColumnByIndex(ByVal i As Integer) As SOLNONEXGridColumn
+	Public Function NTSGetColumnByIndex(ByVal i As Integer) As NTSGridColumn
 
 		' An out-of-range index returns Nothing instead of throwing.
 		If i < 0 Or i > Me.Columns.Count - 1 Then
 			Return Nothing
 		Else
-			Return CType(Me.Columns(i), SOLNONEXGridColumn)
+			Return CType(Me.Columns(i), NTSGridColumn)
 		End If
 	End Function
 
@@ -155,19 +155,17 @@ Partial Public Class SOLNONEXGridView
 		e.ExceptionMode = DevExpress.XtraEditors.Controls.ExceptionMode.Ignore
 	End Sub
 
-	Private NUOVA_RIGA As Integer
-	Private bRipristinoRigaInCorso As Boolean
 	''' -------------------------------------------------------------------------------
 	''' <summary> Vai nell'ultima riga della griglia e in inserisc.
 	''' </summary>
 	''' -------------------------------------------------------------------------------
-	Public Sub SOLNONEXNuovo(Optional ByVal strPrimaColonna As String = "")
+	Public Sub NTSNuovo(Optional ByVal strPrimaColonna As String = "")
 		Dim i As Integer = 0
 		Dim nColumn As Integer = 0
 		Try
 			'comunicare alla griglia che si stà inserendo un nuovo record
 			If Me.GridControl.Visible Then
-				If SOLNONEXAllowInsert Then
+				If NTSAllowInsert Then
 					Me.MoveLast()
 					Me.GridControl.Focus()
 					Me.FocusedRowHandle = NUOVA_RIGA
@@ -199,7 +197,7 @@ Partial Public Class SOLNONEXGridView
 			' This error is filtered by its message text, so it passes silently only while the
 			' text matches exactly. Any other message is shown to the user.
 			If exErrMessage.Message.ToString.IndexOf("cannot commit or quit a cell value change") = -1 Then
-				oApp.MsgBoxErr(oApp.Tr(Me, 127791222123750000, "Errore in SOLNONEXNuovo: |" + exErrMessage.Message + "|"))
+				oApp.MsgBoxErr(oApp.Tr(Me, 127791222123750000, "Errore in NTSNuovo: |" + exErrMessage.Message + "|"))
 			End If
 		End Try
 	End Sub
@@ -209,15 +207,15 @@ Partial Public Class SOLNONEXGridView
 	''' <summary> Metodo per il ripristino della riga corente dell'oggetto griglia.
 	'''   </summary>
 	''' -------------------------------------------------------------------------------
-	Public Function SOLNONEXRipristinaRigaCorrenteBefore(ByVal dcTable As System.Windows.Forms.BindingSource, ByVal bAsk As Boolean) As Boolean
+	Public Function NTSRipristinaRigaCorrenteBefore(ByVal dcTable As System.Windows.Forms.BindingSource, ByVal bAsk As Boolean) As Boolean
 		Try
 			' The pending cell edit is committed first, so RowState includes the value being
 			' typed.
-			SOLNONEXSalvaCella()
+			NTSSalvaCella()
 
-			If SOLNONEXGetCurrentDataRow() Is Nothing Then Return False
+			If NTSGetCurrentDataRow() Is Nothing Then Return False
 			' An Unchanged row has nothing to restore. This method only asks and sets the flag;
-			' SOLNONEXRipristinaRigaCorrenteAfter does the restore.
+			' NTSRipristinaRigaCorrenteAfter does the restore.
 			If DirectCast(dcTable.Current, DataRowView).Row.RowState = DataRowState.Unchanged Then
 				Return False
 			Else
@@ -234,7 +232,7 @@ Partial Public Class SOLNONEXGridView
 				Return True
 			End If
 		Catch exErrMessage As Exception
-			oApp.MsgBoxErr(oApp.Tr(Me, 127791222122343750, "Errore in SOLNONEXRipristinaRigaCorrenteBefore: |" + exErrMessage.Message + "|"))
+			oApp.MsgBoxErr(oApp.Tr(Me, 127791222122343750, "Errore in NTSRipristinaRigaCorrenteBefore: |" + exErrMessage.Message + "|"))
 			bRipristinoRigaInCorso = False
 		End Try
 
@@ -242,7 +240,7 @@ Partial Public Class SOLNONEXGridView
 	End Function
 
 
-	Public Sub SOLNONEXRipristinaRigaCorrenteAfter()
+	Public Sub NTSRipristinaRigaCorrenteAfter()
 		Try
 			' A negative handle is not a data row, so it is discarded. An Added row has no
 			' original values to go back to and is also deleted. Any other row is refreshed.
@@ -259,7 +257,7 @@ Partial Public Class SOLNONEXGridView
 			AggiornaEdMemoDx(False)
 		Catch exErrMessage As Exception
 			bRipristinoRigaInCorso = False
-			oApp.MsgBoxErr(oApp.Tr(Me, 127791222122500000, "Errore in SOLNONEXRipristinaRigaCorrenteAfter: |" + exErrMessage.Message + "|"))
+			oApp.MsgBoxErr(oApp.Tr(Me, 127791222122500000, "Errore in NTSRipristinaRigaCorrenteAfter: |" + exErrMessage.Message + "|"))
 		End Try
 	End Sub
 
@@ -268,12 +266,12 @@ Partial Public Class SOLNONEXGridView
 	''' <summary> Metodo per il salvataggio della riga corente dell'oggetto griglia.
 	'''   </summary>
 	''' -------------------------------------------------------------------------------
-	Public Function SOLNONEXSalvaRigaCorrente(ByVal dcTable As System.Windows.Forms.BindingSource, ByVal bDatarowHasChanges As Boolean, ByVal bAsk As Boolean) As DialogResult
+	Public Function NTSSalvaRigaCorrente(ByVal dcTable As System.Windows.Forms.BindingSource, ByVal bDatarowHasChanges As Boolean, ByVal bAsk As Boolean) As DialogResult
 		Dim result As DialogResult
 
 		Try
 			If dcTable.Current Is Nothing Then Return DialogResult.No
-			If SOLNONEXGetCurrentDataRow() Is Nothing Then Return DialogResult.Abort
+			If NTSGetCurrentDataRow() Is Nothing Then Return DialogResult.Abort
 			' Return codes: No when there is no current row, when update or delete is not allowed,
 			' or when the user declines. Abort when there is nothing to save. Cancel when insert
 			' is not allowed or on error. Yes means go ahead and save.
@@ -309,7 +307,7 @@ Partial Public Class SOLNONEXGridView
 			Return DialogResult.Abort
 
 		Catch exErrMessage As Exception
-			oApp.MsgBoxErr(oApp.Tr(Me, 127791222123125000, "Errore in SOLNONEXSalvaRigaCorrente: |" + exErrMessage.Message + "|"))
+			oApp.MsgBoxErr(oApp.Tr(Me, 127791222123125000, "Errore in NTSSalvaRigaCorrente: |" + exErrMessage.Message + "|"))
 			Return DialogResult.Cancel
 		End Try
 	End Function
@@ -321,7 +319,7 @@ Partial Public Class SOLNONEXGridView
 	'''   [Parametri: dcTable la DataCollection che contiene i dati mostrati nella griglia]
 	''' </history>
 	''' -------------------------------------------------------------------------------
-	Public Function SOLNONEXDeleteRigaCorrente(ByVal dcTable As System.Windows.Forms.BindingSource, ByVal bAsk As Boolean, Optional ByRef dtrRigaCancellata As DataRow = Nothing) As Boolean
+	Public Function NTSDeleteRigaCorrente(ByVal dcTable As System.Windows.Forms.BindingSource, ByVal bAsk As Boolean, Optional ByRef dtrRigaCancellata As DataRow = Nothing) As Boolean
 		Dim result As DialogResult
 		Dim nRowHandle As Integer
 		Try
@@ -329,7 +327,7 @@ Partial Public Class SOLNONEXGridView
 				oApp.MsgBoxErr(oApp.Tr(Me, 127791222121875000, "L'utente non è abilitato a cancellare righe nella griglia"))
 				Return False
 			End If
-			If SOLNONEXGetCurrentDataRow() Is Nothing Then
+			If NTSGetCurrentDataRow() Is Nothing Then
 				Return False
 			Else
 				If dcTable.Position < 0 Or dcTable.Position >= CType(dcTable.DataSource, System.Data.DataTable).Rows.Count Then
@@ -342,7 +340,7 @@ Partial Public Class SOLNONEXGridView
 						' This stops the delete when the grid's focused row and the binding
 						' source's current row differ, so the row the user sees is the row that
 						' gets removed.
-						If Not SOLNONEXGetCurrentDataRow.Equals(DirectCast(dcTable.Current, System.Data.DataRowView).Row) Then
+						If Not NTSGetCurrentDataRow.Equals(DirectCast(dcTable.Current, System.Data.DataRowView).Row) Then
 							oApp.MsgBoxErr(oApp.Tr(Me, 129792353956809109, "Attenzione: la riga corrente della griglia non corrisponde a quella che verrà effettivamente cancellata." & vbNewLine &
 							"Spostarsi con il mouse su un altra riga, quindi riposizionarsisu quella effettivamente da cancellare"))
 							Return False
@@ -384,7 +382,7 @@ Partial Public Class SOLNONEXGridView
 				End If
 			End If
 		Catch exErrMessage As Exception
-			oApp.MsgBoxErr(oApp.Tr(Me, 127791222122031250, "Errore in SOLNONEXDeleteRigaCorrente: |" + exErrMessage.Message + "|"))
+			oApp.MsgBoxErr(oApp.Tr(Me, 127791222122031250, "Errore in NTSDeleteRigaCorrente: |" + exErrMessage.Message + "|"))
 			Return False
 		End Try
 	End Function
@@ -394,7 +392,7 @@ Partial Public Class SOLNONEXGridView
 	''' <summary> Ritonra una stringa con le colonne ODERBY dell'oggetto griglia.
 	'''   </summary>
 	''' -------------------------------------------------------------------------------
-	Public Function SOLNONEXGetSortQuery() As String
+	Public Function NTSGetSortQuery() As String
 		Dim nIndex As Integer
 		Dim nOrder As Integer
 		Dim strSort As String = ""
@@ -429,7 +427,7 @@ Partial Public Class SOLNONEXGridView
 
 	End Function
 
-	Public Overridable Sub SOLNONEXMoveFirstRowColunn()
+	Public Overridable Sub NTSMoveFirstRowColunn()
 		Dim i As Integer = 0
 
 		If Me.RowCount > 0 Then Me.FocusedRowHandle = 0
@@ -454,7 +452,7 @@ Partial Public Class SOLNONEXGridView
 		Next
 	End Sub
 
-	Public Overridable Sub SOLNONEXMoveFirstColunn()
+	Public Overridable Sub NTSMoveFirstColunn()
 		Dim i As Integer = 0
 
 		For i = 0 To Me.Columns.Count - 1
@@ -470,7 +468,7 @@ Partial Public Class SOLNONEXGridView
 		Next
 	End Sub
 
-	Public Overridable Sub SOLNONEXMoveNextColunn()
+	Public Overridable Sub NTSMoveNextColunn()
 		Dim i As Integer = 0
 		Dim nCurrent As Integer
 		Dim nStep As Integer = 1
@@ -490,13 +488,13 @@ Partial Public Class SOLNONEXGridView
 
 		'sono nell'ultima colonna, lo faccio ricominciare
 		If nCurrent + nStep > Me.Columns.Count - 1 Then
-			Call SOLNONEXMoveFirstColunn()
+			Call NTSMoveFirstColunn()
 		Else
 			If Me.FocusedColumn.VisibleIndex = nCurrent Then nStep += 1
 		End If
 	End Sub
 
-	Public Overridable Sub SOLNONEXMovePreviousColunn()
+	Public Overridable Sub NTSMovePreviousColunn()
 		Dim i As Integer = 0
 		Dim nCurrent As Integer
 		Dim nStep As Integer = 1
@@ -517,58 +515,50 @@ Partial Public Class SOLNONEXGridView
 			End If
 		Next
 
-		' When the target is visible index 0, this falls back to SOLNONEXMoveFirstColunn, which also
+		' When the target is visible index 0, this falls back to NTSMoveFirstColunn, which also
 		' resets the horizontal scroll.
 		If (nCurrent - nStep) = 0 Then
-			Call SOLNONEXMoveFirstColunn()
+			Call NTSMoveFirstColunn()
 		Else
 			If Me.FocusedColumn.VisibleIndex = nCurrent Then nStep += 1
 		End If
 
 	End Sub
 
-	Public Overridable Sub SOLNONEXMoveLastRow()
+	Public Overridable Sub NTSMoveLastRow()
 		Me.MoveLast()
 		' DOWN from the last row moves into the new-item row, so it is sent only when inserts are
 		' allowed.
-		If SOLNONEXAllowInsert Then SOLNONEXSendKeys.Send(Me.GridControl.Handle, "{DOWN}")
+		If NTSAllowInsert Then NTSSendKeys.Send(Me.GridControl.Handle, "{DOWN}")
 	End Sub
 
-	Public strColEdited As String
-	Public nRowEditer As Integer
-	Public Sub SOLNONEXCurrentCellEdit(ByVal nRow As Integer, ByVal strColFieldName As String)
+	Public Sub NTSCurrentCellEdit(ByVal nRow As Integer, ByVal strColFieldName As String)
 		Me.strColEdited = strColFieldName
 		Me.nRowEditer = nRow
 	End Sub
 
 	Public Overrides Sub SetFocusedValue(ByVal value As Object)
 		' Disabled columns ignore programmatic value changes completely.
-		If Not CType(Me.FocusedColumn, SOLNONEXGridColumn).Enabled Then Exit Sub
+		If Not CType(Me.FocusedColumn, NTSGridColumn).Enabled Then Exit Sub
 
 		' On a non-data row, the editor's changing handler gets a single space first, or a space
 		' keystroke is sent for other editors, before the base call stores the value.
 		If Me.FocusedRowHandle < 0 Then
 			Me.Focus()
-			If TypeOf Me.FocusedColumn.ColumnEdit Is SOLNONEXRepositoryItemButtonEdit Then
-				DirectCast(Me.FocusedColumn.ColumnEdit, SOLNONEXRepositoryItemButtonEdit).Me_EditValueChanging(Me.FocusedColumn.ColumnEdit, New DevExpress.XtraEditors.Controls.ChangingEventArgs(" ", " "))
-			ElseIf TypeOf Me.FocusedColumn.ColumnEdit Is SOLNONEXRepositoryItemMemoEdit Then
-				DirectCast(Me.FocusedColumn.ColumnEdit, SOLNONEXRepositoryItemMemoEdit).Me_EditValueChanging(Me.FocusedColumn.ColumnEdit, New DevExpress.XtraEditors.Controls.ChangingEventArgs(" ", " "))
-			ElseIf TypeOf Me.FocusedColumn.ColumnEdit Is SOLNONEXRepositoryItemCheckEdit Then
-				DirectCast(Me.FocusedColumn.ColumnEdit, SOLNONEXRepositoryItemCheckEdit).Me_EditValueChanging(Me.FocusedColumn.ColumnEdit, New DevExpress.XtraEditors.Controls.ChangingEventArgs(" ", " "))
-			ElseIf TypeOf Me.FocusedColumn.ColumnEdit Is SOLNONEXRepositoryItemComboBox Then
-				DirectCast(Me.FocusedColumn.ColumnEdit, SOLNONEXRepositoryItemComboBox).Me_EditValueChanging(Me.FocusedColumn.ColumnEdit, New DevExpress.XtraEditors.Controls.ChangingEventArgs(" ", " "))
+			If TypeOf Me.FocusedColumn.ColumnEdit Is NTSRepositoryItemButtonEdit Then
+				DirectCast(Me.FocusedColumn.ColumnEdit, NTSRepositoryItemButtonEdit).Me_EditValueChanging(Me.FocusedColumn.ColumnEdit, New DevExpress.XtraEditors.Controls.ChangingEventArgs(" ", " "))
+			ElseIf TypeOf Me.FocusedColumn.ColumnEdit Is NTSRepositoryItemMemoEdit Then
+				DirectCast(Me.FocusedColumn.ColumnEdit, NTSRepositoryItemMemoEdit).Me_EditValueChanging(Me.FocusedColumn.ColumnEdit, New DevExpress.XtraEditors.Controls.ChangingEventArgs(" ", " "))
+			ElseIf TypeOf Me.FocusedColumn.ColumnEdit Is NTSRepositoryItemCheckEdit Then
+				DirectCast(Me.FocusedColumn.ColumnEdit, NTSRepositoryItemCheckEdit).Me_EditValueChanging(Me.FocusedColumn.ColumnEdit, New DevExpress.XtraEditors.Controls.ChangingEventArgs(" ", " "))
+			ElseIf TypeOf Me.FocusedColumn.ColumnEdit Is NTSRepositoryItemComboBox Then
+				DirectCast(Me.FocusedColumn.ColumnEdit, NTSRepositoryItemComboBox).Me_EditValueChanging(Me.FocusedColumn.ColumnEdit, New DevExpress.XtraEditors.Controls.ChangingEventArgs(" ", " "))
 			Else
-				SOLNONEXSendKeys.SendWait(Me.GridControl.Handle, " ")
+				NTSSendKeys.SendWait(Me.GridControl.Handle, " ")
 			End If
 		End If
 		MyBase.SetFocusedValue(value)
 		Me.GridControl.Focus()
 	End Sub
-
-	Private strFindText As String
-
-	Private bAllowInsert As Boolean
-	Private bAllowUpdate As Boolean
-	Private bAllowDelete As Boolean
 
 End Class

@@ -6,19 +6,8 @@ Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.BandedGrid
 
-Partial Public Class SOLNONEXGridView
+Partial Public Class NTSGridView
     Inherits DevExpress.XtraGrid.Views.Grid.GridView
-
-    Public Event SOLNONEXBeforeGridConfig As SOLNONEXEventHandler
-    Public Event SOLNONEXAfterGridConfig As SOLNONEXEventHandler
-
-    Protected Friend oMenu As CLE__MENU
-    Protected Friend oApp As CLE__APP
-    Private mnuPop As SOLNONEXPopupMenu
-
-    Friend bColumnfilter As Boolean
-
-    Private nPosColFixed As Integer
 
     ''' <summary>
     ''' In an editing form, a plain left press within 7 pixels of the bottom-right corner starts
@@ -62,7 +51,7 @@ Partial Public Class SOLNONEXGridView
                                 Exit For
                             End If
                         Next
-                        CType(Me.GridControl.FindForm, FRM__CHIL).GestControlProp(Me, CType(Me.GridControl, SOLNONEXGrid).EXT, Nothing, Nothing)
+                        CType(Me.GridControl.FindForm, FRM__CHIL).GestControlProp(Me, CType(Me.GridControl, NTSGrid).EXT, Nothing, Nothing)
                         If NTSCStr(Me.GridControl.Tag) = "DELETE" Then
                             oForm.grvTotal.RemoveAt(nCount)
                             oForm.DestroyGrid(Me.GridControl)
@@ -73,7 +62,7 @@ Partial Public Class SOLNONEXGridView
                         Me.GridControl.Tag = Nothing
                     Else
                         If Not Me.FocusedColumn Is Nothing Then
-                            CType(Me.GridControl.FindForm, FRM__CHIL).GestControlProp(Me.FocusedColumn, CType(Me.FocusedColumn, SOLNONEXGridColumn).EXT, Nothing, Nothing)
+                            CType(Me.GridControl.FindForm, FRM__CHIL).GestControlProp(Me.FocusedColumn, CType(Me.FocusedColumn, NTSGridColumn).EXT, Nothing, Nothing)
                         End If
                     End If
                 End If
@@ -82,7 +71,7 @@ Partial Public Class SOLNONEXGridView
                     ' Right clicks in the 20 by 20 pixel top-left corner open no menu, matching
                     ' the corner kept for the Ctrl gesture in editing mode.
                     If e.X > 20 And e.Y > 20 Then
-                        SOLNONEXShowContextMenu()
+                        NTSShowContextMenu()
                     End If
                 End If
             End If
@@ -96,7 +85,7 @@ Partial Public Class SOLNONEXGridView
     ''' The grid takes focus first so that the chosen command acts on this view. With no popup menu
     ''' assigned, nothing is shown.
     ''' </summary>
-    Public Sub SOLNONEXShowContextMenu()
+    Public Sub NTSShowContextMenu()
         If Not Me.GridControl.ContainsFocus Then
             Me.GridControl.Focus()
         End If
@@ -194,7 +183,7 @@ Partial Public Class SOLNONEXGridView
                 oly.strFocusedColumnName = Me.FocusedColumn.Caption
             End If
             oly.ShowDialog()
-            ' Codes 3, 4, 9, 10 and 12 are passed unchanged to SOLNONEXExport, which uses them to
+            ' Codes 3, 4, 9, 10 and 12 are passed unchanged to NTSExport, which uses them to
             ' pick the output.
             Select Case oly.nResult
                 Case 1
@@ -205,23 +194,23 @@ Partial Public Class SOLNONEXGridView
                 Case 2
                     VisualizzaFind(True)
                 Case 3
-                    SOLNONEXExport(oly.nResult)
+                    NTSExport(oly.nResult)
                 Case 4
-                    SOLNONEXExport(oly.nResult)
+                    NTSExport(oly.nResult)
                 Case 5
                     ' Codes 5 and 15 run the same toggle; the flag only adds "WithTotal" to the
                     ' event arguments.
                     AbilidaDisabilitaSortFilter(False)
                 Case 6
-                    SOLNONEXEsplodiCella()
+                    NTSEsplodiCella()
                 Case 7
                     GroupBoxSalva()
                 Case 8
                     GroupBoxCancella()
                 Case 9
-                    SOLNONEXExport(oly.nResult)
+                    NTSExport(oly.nResult)
                 Case 10
-                    SOLNONEXExport(oly.nResult)
+                    NTSExport(oly.nResult)
                 Case 11
                     If Not oMenu Is Nothing Then
                         ' Printing is refused when the GridDisableExport user option is set. The
@@ -231,9 +220,9 @@ Partial Public Class SOLNONEXGridView
                             Exit Sub
                         End If
                     End If
-                    SOLNONEXPrintPreview()
+                    NTSPrintPreview()
                 Case 12
-                    SOLNONEXExport(oly.nResult)
+                    NTSExport(oly.nResult)
                 Case 13
                     If Not oMenu Is Nothing Then
                         If CBool(oMenu.GetSettingBus("OPZIONIUT", ".", ".", "GridDisableExport", "0", " ", "0")) = True Then
@@ -241,7 +230,7 @@ Partial Public Class SOLNONEXGridView
                             Exit Sub
                         End If
                     End If
-                    SOLNONEXPrint()
+                    NTSPrint()
                 Case 15
                     AbilidaDisabilitaSortFilter(True)
                 Case 16
@@ -250,7 +239,7 @@ Partial Public Class SOLNONEXGridView
                     GeneraListaSelez()
                 Case 18
                     'chiudi tab
-                    SOLNONEXSendKeys.SendWait(CInt(Me.GridControl.Handle), "^\")
+                    NTSSendKeys.SendWait(CInt(Me.GridControl.Handle), "^\")
                 Case Else
                     ' Results 101 to 199 select a saved layout whose code equals the result minus
                     ' 100, so 103 applies layout 3. A non-numeric layout suffix makes CInt throw,
@@ -276,14 +265,14 @@ Partial Public Class SOLNONEXGridView
     Public Overridable Sub AbilidaDisabilitaSortFilter(ByVal bVisTot As Boolean)
         Dim strInfoError As String
         Try
-            RaiseEvent SOLNONEXBeforeGridConfig(Me, New SOLNONEXEventArgs("ColumnSortFilter", IIf(bVisTot, "WithTotal", "").ToString))
+            RaiseEvent NTSBeforeGridConfig(Me, New NTSEventArgs("ColumnSortFilter", IIf(bVisTot, "WithTotal", "").ToString))
             If bColumnfilter = False Then
                 EnableColumnSortFilter(True)
             Else
                 DisableColumnSortFilter()
             End If
 
-            RaiseEvent SOLNONEXAfterGridConfig(Me, New SOLNONEXEventArgs("ColumnSortFilter", IIf(bVisTot, "WithTotal", "").ToString))
+            RaiseEvent NTSAfterGridConfig(Me, New NTSEventArgs("ColumnSortFilter", IIf(bVisTot, "WithTotal", "").ToString))
         Catch ex As Exception
             strInfoError = CLN__STD.GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
         End Try
@@ -294,7 +283,7 @@ Partial Public Class SOLNONEXGridView
         Dim nCount As Integer
         Try
             'before grid config
-            RaiseEvent SOLNONEXBeforeGridConfig(Me, New SOLNONEXEventArgs("ColumnFreeze", ""))
+            RaiseEvent NTSBeforeGridConfig(Me, New NTSEventArgs("ColumnFreeze", ""))
 
             If Not Me.FocusedColumn Is Nothing Then
                 ' Only one column may be frozen at a time. nPosColFixed holds a single position,
@@ -323,7 +312,7 @@ Partial Public Class SOLNONEXGridView
         Finally
             ' Raised in Finally, so listeners get it even after the early Exit Sub and after
             ' errors.
-            RaiseEvent SOLNONEXAfterGridConfig(Me, New SOLNONEXEventArgs("ColumnFreeze", ""))
+            RaiseEvent NTSAfterGridConfig(Me, New NTSEventArgs("ColumnFreeze", ""))
         End Try
     End Sub
 
@@ -345,33 +334,33 @@ Partial Public Class SOLNONEXGridView
         Dim strCriterio As String = ""
         Dim DtbRigGrid As New DataTable
         Dim DtbArtiList As New DataTable
-        Dim oColonna As SOLNONEXGridColumn
-        Dim oColonnaNum As SOLNONEXGridColumn
+        Dim oColonna As NTSGridColumn
+        Dim oColonnaNum As NTSGridColumn
 
         Dim nCount As Integer
         Dim oDS As New DataSet
 
         Try
             'before grid config
-            RaiseEvent SOLNONEXBeforeGridConfig(Me, New SOLNONEXEventArgs("GenerateList", ""))
+            RaiseEvent NTSBeforeGridConfig(Me, New NTSEventArgs("GenerateList", ""))
 
             'recupero dataset griglia
-            If Me.SOLNONEXGetCurrentDataRow() Is Nothing Then
+            If Me.NTSGetCurrentDataRow() Is Nothing Then
                 oApp.MsgBoxErr(oApp.Tr(Me, 130347967503464262, "Posizionarsi prima su una riga della griglia contenente un conto cliente/fornitore o un articolo"))
                 Return False
             End If
-            DtbRigGrid = Me.SOLNONEXGetCurrentDataRow().Table
+            DtbRigGrid = Me.NTSGetCurrentDataRow().Table
 
             'se colonna contiene sottoconto o codice articolo
-            If CType(Me.FocusedColumn, SOLNONEXGridColumn).SOLNONEXProgZoom.StartsWith("ZOOMANAGRA") = True Then
+            If CType(Me.FocusedColumn, NTSGridColumn).NTSProgZoom.StartsWith("ZOOMANAGRA") = True Then
                 strKeyZoomCliFor = Me.FocusedColumn.Name
             End If
-            If CType(Me.FocusedColumn, SOLNONEXGridColumn).SOLNONEXProgZoom.StartsWith("ZOOMARTICO") = True Then
+            If CType(Me.FocusedColumn, NTSGridColumn).NTSProgZoom.StartsWith("ZOOMARTICO") = True Then
                 strKeyZoomArti = Me.FocusedColumn.Name
             End If
 
             If strKeyZoomCliFor = "" And strKeyZoomArti = "" Then
-                If CType(Me.FocusedColumn, SOLNONEXGridColumn).SOLNONEXTipoColonna = "S" Then
+                If CType(Me.FocusedColumn, NTSGridColumn).NTSTipoColonna = "S" Then
                     'Verifico se stringa si tratta di un codice articolo eventualmente formattato
                     drLoading = DtbRigGrid.Select(Me.FocusedColumn.Name & " <> ''")            'verifico se colonna testo contiene un codice articolo
                     If drLoading.Length > 0 Then
@@ -381,7 +370,7 @@ Partial Public Class SOLNONEXGridView
                         End If
                     End If
                 End If
-                If CType(Me.FocusedColumn, SOLNONEXGridColumn).SOLNONEXTipoColonna = "N" Then
+                If CType(Me.FocusedColumn, NTSGridColumn).NTSTipoColonna = "N" Then
                     drLoading = DtbRigGrid.Select(Me.FocusedColumn.Name & " <> 0")            'verifico se colonna numerica contiene un codice anagrafico
                     If drLoading.Length > 0 Then
                         oMenu.ValCodiceDb(CStr(drLoading(0).Item(Me.FocusedColumn.Name)), CType(Me.GridControl.FindForm, FRM__CHIL).DittaCorrente, "ANAGRA", "N", "", DtbArtiList, "", "", "")
@@ -405,7 +394,7 @@ Partial Public Class SOLNONEXGridView
                     If Not oColonna.ArtiPerFase Is Nothing AndAlso oColonna.ArtiPerFase.name = Me.FocusedColumn.Name Then
                         strKeyZoomFase = oColonna.Name
                         Exit For
-                    ElseIf oColonna.SOLNONEXProgZoom.StartsWith("ZOOMARTFASI") = True Then
+                    ElseIf oColonna.NTSProgZoom.StartsWith("ZOOMARTFASI") = True Then
                         strKeyZoomFase = oColonna.Name
                         Exit For
                     End If
@@ -415,7 +404,7 @@ Partial Public Class SOLNONEXGridView
                     For Each oColonnaNum In Me.Columns
                         ' Fallback phase column: numeric, name containing "fase", and a maximum
                         ' value of 9999.
-                        If oColonnaNum.Name.Contains("fase") = True And oColonnaNum.SOLNONEXTipoColonna = "N" And oColonnaNum.dValoreMax = 9999 Then
+                        If oColonnaNum.Name.Contains("fase") = True And oColonnaNum.NTSTipoColonna = "N" And oColonnaNum.dValoreMax = 9999 Then
                             strKeyZoomFase = oColonnaNum.Name
                             Exit For
                         End If
@@ -507,7 +496,7 @@ Partial Public Class SOLNONEXGridView
             DtbArtiList.Clear()
 
             'after grid config
-            RaiseEvent SOLNONEXAfterGridConfig(Me, New SOLNONEXEventArgs("GenerateList", ""))
+            RaiseEvent NTSAfterGridConfig(Me, New NTSEventArgs("GenerateList", ""))
         End Try
     End Function
 

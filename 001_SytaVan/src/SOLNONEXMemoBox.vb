@@ -6,7 +6,7 @@ Imports DevExpress.XtraEditors
 Imports DevExpress.Utils
 Imports System.Runtime.InteropServices
 
-Public Class SOLNONEXMemoBox
+Public Class NTSMemoBox
     Inherits DevExpress.XtraEditors.MemoEdit
 
 
@@ -61,11 +61,11 @@ Public Class SOLNONEXMemoBox
         End Get
     End Property
 
-    Public Sub SOLNONEXSetParam(ByRef Menu As CLE__MENU, ByVal NomeCampo As String, ByVal LunghezzaMassima As Integer)
-        SOLNONEXSetParam(Menu, NomeCampo, LunghezzaMassima, True)
+    Public Sub NTSSetParam(ByRef Menu As CLE__MENU, ByVal NomeCampo As String, ByVal LunghezzaMassima As Integer)
+        NTSSetParam(Menu, NomeCampo, LunghezzaMassima, True)
     End Sub
 
-    Public Sub SOLNONEXSetParam(ByRef Menu As CLE__MENU, ByVal NomeCampo As String, ByVal LunghezzaMassima As Integer, ByVal AccettaNull As Boolean)
+    Public Sub NTSSetParam(ByRef Menu As CLE__MENU, ByVal NomeCampo As String, ByVal LunghezzaMassima As Integer, ByVal AccettaNull As Boolean)
         ' The standard background is captured here, so BackColor must already have its designed
         ' value when this is called.
         ColoreSfondoStd = Me.BackColor
@@ -92,7 +92,7 @@ Public Class SOLNONEXMemoBox
         Me.RightToLeft = RightToLeft.No
 
     End Sub
-    Public Sub SOLNONEXTextBoxMemo_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+    Public Sub NTSTextBoxMemo_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If Not frmBase Is Nothing Then
             If Not frmBase.bInEditingForm Then Exit Sub
             frmBase.ResizeControlDragDrop()
@@ -112,7 +112,7 @@ Public Class SOLNONEXMemoBox
         End If
     End Sub
 
-    Public Sub SOLNONEXTextBoxMemo_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Public Sub NTSTextBoxMemo_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         If frmBase Is Nothing Then Exit Sub
         If Not frmBase.bInEditingForm Then Exit Sub
         If (Windows.Forms.Control.ModifierKeys And Keys.Control) <> Keys.Control And (Windows.Forms.Control.ModifierKeys And Keys.Alt) <> Keys.Alt Then
@@ -131,7 +131,7 @@ Public Class SOLNONEXMemoBox
         End If
     End Sub
 
-    Public Sub SOLNONEXTextBoxMemo_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+    Public Sub NTSTextBoxMemo_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         If frmBase Is Nothing Then Exit Sub
         If frmBase.bInEditingForm Then
             frmBase.StopDragDrop(Nothing, 0, 0)
@@ -174,7 +174,7 @@ Public Class SOLNONEXMemoBox
         End Set
     End Property
 
-    Public Sub SOLNONEXTextBoxMemo_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
+    Public Sub NTSTextBoxMemo_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
         strTextEnter = Me.Text
         strOldValue = Me.Text
         bKeydown = False
@@ -185,8 +185,8 @@ Public Class SOLNONEXMemoBox
         If Not frmBase Is Nothing Then
             ' Enter-as-Tab is switched off while this control has focus. Leave switches it back on
             ' only if it was on at entry.
-            IsSetEnterComeTab = frmBase.SOLNONEXIsSetEnterComeTab()
-            frmBase.SOLNONEXDisableEnterComeTab()
+            IsSetEnterComeTab = frmBase.NTSIsSetEnterComeTab()
+            frmBase.NTSDisableEnterComeTab()
 
             With frmBase
                 If Not .oApp Is Nothing Then
@@ -196,7 +196,7 @@ Public Class SOLNONEXMemoBox
         End If
     End Sub
 
-    Public Sub SOLNONEXTextBoxMemo_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.TextChanged
+    Public Sub NTSTextBoxMemo_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.TextChanged
         If bNonValidare Then
             Exit Sub
         End If
@@ -227,7 +227,7 @@ Public Class SOLNONEXMemoBox
                 If CheckControlloScollegatoXcheNonVisibile() Then Exit Sub
             End If
 
-            Me.SOLNONEXTextBoxMemo_Validating(Me, Nothing)
+            Me.NTSTextBoxMemo_Validating(Me, Nothing)
 
             If Me.Text <> strOldValue Then
                 Me.OnValidated(Nothing) ' era solo commentato originariamente
@@ -235,8 +235,8 @@ Public Class SOLNONEXMemoBox
         End If
     End Sub
 
-    Public Sub SOLNONEXTextBoxMemo_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Leave
-        If Not frmBase Is Nothing Then frmBase.SOLNONEXLastControlFocussed = Me
+    Public Sub NTSTextBoxMemo_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Leave
+        If Not frmBase Is Nothing Then frmBase.NTSLastControlFocussed = Me
         Me.BackColor = ColoreSfondo
         ' If the saved colour is itself the current-field colour, the required or standard colour
         ' is used so that the highlight does not stay.
@@ -252,19 +252,19 @@ Public Class SOLNONEXMemoBox
         bClickSelectAll = True
 
         If Not (frmBase Is Nothing) Then
-            If IsSetEnterComeTab Then frmBase.SOLNONEXEnableEnterComeTab()
+            If IsSetEnterComeTab Then frmBase.NTSEnableEnterComeTab()
         End If
     End Sub
 
-    Public Sub SOLNONEXTextBoxMemo_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+    Public Sub NTSTextBoxMemo_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
 
     End Sub
 
-    Public Sub SOLNONEXTextBoxMemo_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Public Sub NTSTextBoxMemo_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         bKeydown = True
     End Sub
 
-    Public Sub SOLNONEXSetRichiesto()
+    Public Sub NTSSetRichiesto()
         bRichiesto = True
         ColoreSfondo = rgbRichiesto
         ' The background is recoloured only when it shows the standard colour, so read-only and
@@ -273,20 +273,20 @@ Public Class SOLNONEXMemoBox
         If Me.BackColor = ColoreSfondoStd Then Me.BackColor = rgbRichiesto
     End Sub
 
-    Public Sub SOLNONEXResetRichiesto()
+    Public Sub NTSResetRichiesto()
         bRichiesto = False
         ColoreSfondo = ColoreSfondoStd
         ' The background reverts only if it shows the required colour.
         If Me.BackColor = rgbRichiesto Then Me.BackColor = ColoreSfondoStd
     End Sub
 
-    Private Sub SOLNONEXTextBoxMemo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click
+    Private Sub NTSTextBoxMemo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click
         If (Windows.Forms.Control.ModifierKeys And Keys.Alt) <> Keys.Alt And (Windows.Forms.Control.ModifierKeys And Keys.Control) = Keys.Control And (Windows.Forms.Control.ModifierKeys And Keys.Shift) = Keys.Shift Then 'ctrl + shift + click
             frmBase.GestConfig(Me)
         End If
     End Sub
 
-    Public Overridable Sub SOLNONEXGetCurrentRowColumn(ByRef lRow As Integer, ByRef lColumn As Integer)
+    Public Overridable Sub NTSGetCurrentRowColumn(ByRef lRow As Integer, ByRef lColumn As Integer)
         ' Reads the inner TextBoxMaskBox through the non-public _maskBox field of TextEdit. The
         ' field name must match the DevExpress build in use.
         Dim memberInfo As Reflection.FieldInfo = GetType(TextEdit).GetField("_maskBox", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
@@ -303,7 +303,7 @@ Public Class SOLNONEXMemoBox
         End If
     End Sub
 
-    Public WriteOnly Property SOLNONEXTextDB() As String
+    Public WriteOnly Property NTSTextDB() As String
         Set(ByVal Value As String)
             MyBase.Text = Value
             If Me.DataBindings.Count > 0 Then
@@ -347,7 +347,7 @@ Public Class SOLNONEXMemoBox
         End If
     End Function
 
-    Public Sub SOLNONEXTextBoxMemo_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Validating
+    Public Sub NTSTextBoxMemo_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Validating
         Dim strTesto As String = "@'°§"
         If strNomeCampo = "" Then Exit Sub
 
@@ -390,14 +390,14 @@ Public Class SOLNONEXMemoBox
         bIsInValidating = False
     End Sub
 
-    Public Sub SOLNONEXTextBoxMemo_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Validated
+    Public Sub NTSTextBoxMemo_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Validated
         ' After validation the current text becomes the new baseline and typing state is reset.
         strOldValue = Me.Text
         bKeydown = False
 
         If Not (frmBase Is Nothing) Then
             'esegue lo script; 
-            frmBase.SOLNONEXScriptExec(Me.Name.ToString & "_Validated", Me, Nothing)
+            frmBase.NTSScriptExec(Me.Name.ToString & "_Validated", Me, Nothing)
         End If
 
         ' The form script runs on every validation, but this event fires only when the text
@@ -405,13 +405,13 @@ Public Class SOLNONEXMemoBox
         If (Me.Text <> strTextEnter) Then RaiseEvent ValidatedAndChanged(sender, e) ' Esegue lo script di Validated solo se i testi sono diversi
     End Sub
 
-    Public ReadOnly Property SOLNONEXTextEnter() As String
+    Public ReadOnly Property NTSTextEnter() As String
         Get
             Return strTextEnter
         End Get
     End Property
 
-    Public Property SOLNONEXDbField() As String
+    Public Property NTSDbField() As String
         Get
             Return strDbField
         End Get
@@ -420,7 +420,7 @@ Public Class SOLNONEXMemoBox
         End Set
     End Property
 
-    Public Sub SOLNONEXBinding(ByVal objSource As Object)
+    Public Sub NTSBinding(ByVal objSource As Object)
         Dim BindField As String = CType(CType(objSource, System.Windows.Forms.BindingSource).DataSource, System.Data.DataTable).TableName + "."
         BindField = BindField.ToUpper
         ' strDbField must start with the table name and a dot, in any case, and be at least that
@@ -448,18 +448,18 @@ Public Class SOLNONEXMemoBox
 
             ' Handlers and references are released so that the form and menu are not kept alive by
             ' this control.
-            RemoveHandler Me.Enter, AddressOf SOLNONEXTextBoxMemo_Enter
-            RemoveHandler Me.KeyDown, AddressOf SOLNONEXTextBoxMemo_KeyDown
-            RemoveHandler Me.KeyPress, AddressOf SOLNONEXTextBoxMemo_KeyPress
-            RemoveHandler Me.Leave, AddressOf SOLNONEXTextBoxMemo_Leave
-            RemoveHandler Me.TextChanged, AddressOf SOLNONEXTextBoxMemo_TextChanged
-            RemoveHandler Me.Click, AddressOf SOLNONEXTextBoxMemo_Click
-            RemoveHandler Me.MouseDown, AddressOf SOLNONEXTextBoxMemo_MouseDown
-            RemoveHandler Me.MouseUp, AddressOf SOLNONEXTextBoxMemo_MouseUp
-            RemoveHandler Me.MouseMove, AddressOf SOLNONEXTextBoxMemo_MouseMove
-            RemoveHandler Me.Validating, AddressOf SOLNONEXTextBoxMemo_Validating
-            RemoveHandler Me.Validated, AddressOf SOLNONEXTextBoxMemo_Validated
-            RemoveHandler Me.ParentChanged, AddressOf SOLNONEXTextBoxMemo_ParentChanged
+            RemoveHandler Me.Enter, AddressOf NTSTextBoxMemo_Enter
+            RemoveHandler Me.KeyDown, AddressOf NTSTextBoxMemo_KeyDown
+            RemoveHandler Me.KeyPress, AddressOf NTSTextBoxMemo_KeyPress
+            RemoveHandler Me.Leave, AddressOf NTSTextBoxMemo_Leave
+            RemoveHandler Me.TextChanged, AddressOf NTSTextBoxMemo_TextChanged
+            RemoveHandler Me.Click, AddressOf NTSTextBoxMemo_Click
+            RemoveHandler Me.MouseDown, AddressOf NTSTextBoxMemo_MouseDown
+            RemoveHandler Me.MouseUp, AddressOf NTSTextBoxMemo_MouseUp
+            RemoveHandler Me.MouseMove, AddressOf NTSTextBoxMemo_MouseMove
+            RemoveHandler Me.Validating, AddressOf NTSTextBoxMemo_Validating
+            RemoveHandler Me.Validated, AddressOf NTSTextBoxMemo_Validated
+            RemoveHandler Me.ParentChanged, AddressOf NTSTextBoxMemo_ParentChanged
 
             oMenu = Nothing
             strNomeCampo = Nothing
@@ -476,7 +476,7 @@ Public Class SOLNONEXMemoBox
         ' Marks the text as typed, so the next TextChanged while focused waits for Validating.
         bKeydown = True
     End Sub
-    Public Sub IS_SOLNONEXClick()
+    Public Sub IS_NTSClick()
         Try
             ' Any exception from Click handlers is swallowed here.
             Me.OnClick(Nothing)
@@ -484,10 +484,10 @@ Public Class SOLNONEXMemoBox
 
         End Try
     End Sub
-    Public Sub IS_SOLNONEXEnter()
+    Public Sub IS_NTSEnter()
         MyBase.OnEnter(Nothing)
     End Sub
-    Public Sub IS_SOLNONEXLeave()
+    Public Sub IS_NTSLeave()
         MyBase.OnLeave(Nothing)
     End Sub
 
@@ -514,7 +514,7 @@ Public Class SOLNONEXMemoBox
         End If
     End Sub
 
-    Private Sub SOLNONEXTextBoxMemo_ParentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ParentChanged
+    Private Sub NTSTextBoxMemo_ParentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ParentChanged
         frmBase = CType(Me.FindForm, FRM__CHIL)
     End Sub
 

@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 
-Public Class SOLNONEXTabPage : Inherits DevExpress.XtraTab.XtraTabPage
+Public Class NTSTabPage : Inherits DevExpress.XtraTab.XtraTabPage
 
     Private Declare Function SetFocus Lib "user32.dll" (ByVal hwnd As IntPtr) As IntPtr
     Public EXT As Boolean = False
@@ -8,16 +8,16 @@ Public Class SOLNONEXTabPage : Inherits DevExpress.XtraTab.XtraTabPage
     Public Sub New()
         MyBase.New()
         Me.AllowDrop = True
-        AddHandler Me.Click, AddressOf SOLNONEXTabPage_Click
-        AddHandler Me.DragDrop, AddressOf SOLNONEXTabPage_DragDrop
-        AddHandler Me.DragEnter, AddressOf SOLNONEXTabPage_DragEnter
-        AddHandler Me.MouseUp, AddressOf SOLNONEXTabPage_MouseUp
-        AddHandler Me.MouseEnter, AddressOf SOLNONEXTabPage_MouseEnter
-        AddHandler Me.MouseLeave, AddressOf SOLNONEXTabPage_MouseLeave
+        AddHandler Me.Click, AddressOf NTSTabPage_Click
+        AddHandler Me.DragDrop, AddressOf NTSTabPage_DragDrop
+        AddHandler Me.DragEnter, AddressOf NTSTabPage_DragEnter
+        AddHandler Me.MouseUp, AddressOf NTSTabPage_MouseUp
+        AddHandler Me.MouseEnter, AddressOf NTSTabPage_MouseEnter
+        AddHandler Me.MouseLeave, AddressOf NTSTabPage_MouseLeave
         EXT = False
     End Sub
 
-    Private Sub SOLNONEXTabPage_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub NTSTabPage_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 
         ' Only Ctrl+Shift without Alt opens the configuration. The hosting form must be an
         ' FRM__CHIL, or the cast fails.
@@ -27,12 +27,12 @@ Public Class SOLNONEXTabPage : Inherits DevExpress.XtraTab.XtraTabPage
 
     End Sub
 
-    Private Sub SOLNONEXTabPage_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub NTSTabPage_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
         ' Accepts every drop and every effect.
         e.Effect = DragDropEffects.All
     End Sub
 
-    Private Sub SOLNONEXTabPage_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub NTSTabPage_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
         Dim cTmp As Control = Me
 
         ' Walks to the topmost control rather than using FindForm, and that root must be an
@@ -49,11 +49,11 @@ Public Class SOLNONEXTabPage : Inherits DevExpress.XtraTab.XtraTabPage
             ' Without a parent tab control the page reports visible, and the setter below stores
             ' nothing.
             If Me.Parent Is Nothing Then Return True
-            Return CType(Me.Parent, SOLNONEXTabControl).SOLNONEXVisible(Me.Name)
+            Return CType(Me.Parent, NTSTabControl).NTSVisible(Me.Name)
         End Get
         Set(ByVal Value As Boolean)
             If Me.Parent Is Nothing Then Exit Property
-            CType(Me.Parent, SOLNONEXTabControl).SOLNONEXVisible(Me.Name) = Value
+            CType(Me.Parent, NTSTabControl).NTSVisible(Me.Name) = Value
         End Set
     End Property
 
@@ -73,29 +73,29 @@ Public Class SOLNONEXTabPage : Inherits DevExpress.XtraTab.XtraTabPage
     Public Shadows Property Enabled() As Boolean
         Get
             If Me.Parent Is Nothing Then Return True
-            Return CType(Me.Parent, SOLNONEXTabControl).SOLNONEXEnable(Me.Name)
+            Return CType(Me.Parent, NTSTabControl).NTSEnable(Me.Name)
         End Get
         Set(ByVal Value As Boolean)
             If Me.Parent Is Nothing Then Exit Property
-            CType(Me.Parent, SOLNONEXTabControl).SOLNONEXEnable(Me.Name) = Value
+            CType(Me.Parent, NTSTabControl).NTSEnable(Me.Name) = Value
         End Set
     End Property
 
     Public bPageVisible As Boolean = True
-    Public Sub SOLNONEXTabPage_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub NTSTabPage_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If CType(Me.FindForm(), FRM__CHIL).bInEditingForm Then
             Me.BackColor = Color.Violet
         End If
     End Sub
-    Public Sub SOLNONEXTabPage_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub NTSTabPage_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If CType(Me.FindForm(), FRM__CHIL).bInEditingForm Then
             Me.BackColor = SystemColors.Control
         End If
     End Sub
 
-    Public Sub SOLNONEXTabPage_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Public Sub NTSTabPage_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If Me.FindForm Is Nothing Then Exit Sub
         ' Any mouse release on the page ends a pending drag with no target.
         CType(Me.FindForm, FRM__CHIL).StopDragDrop(Nothing, 0, 0)
@@ -116,12 +116,12 @@ Public Class SOLNONEXTabPage : Inherits DevExpress.XtraTab.XtraTabPage
     ''' </summary>
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
-            RemoveHandler Me.Click, AddressOf SOLNONEXTabPage_Click
-            RemoveHandler Me.DragDrop, AddressOf SOLNONEXTabPage_DragDrop
-            RemoveHandler Me.DragEnter, AddressOf SOLNONEXTabPage_DragEnter
-            RemoveHandler Me.MouseUp, AddressOf SOLNONEXTabPage_MouseUp
-            RemoveHandler Me.MouseEnter, AddressOf SOLNONEXTabPage_MouseEnter
-            RemoveHandler Me.MouseLeave, AddressOf SOLNONEXTabPage_MouseLeave
+            RemoveHandler Me.Click, AddressOf NTSTabPage_Click
+            RemoveHandler Me.DragDrop, AddressOf NTSTabPage_DragDrop
+            RemoveHandler Me.DragEnter, AddressOf NTSTabPage_DragEnter
+            RemoveHandler Me.MouseUp, AddressOf NTSTabPage_MouseUp
+            RemoveHandler Me.MouseEnter, AddressOf NTSTabPage_MouseEnter
+            RemoveHandler Me.MouseLeave, AddressOf NTSTabPage_MouseLeave
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -139,13 +139,13 @@ Public Class SOLNONEXTabPage : Inherits DevExpress.XtraTab.XtraTabPage
         End Set
     End Property
 
-    Private Sub SOLNONEXTabPage_ControlAdded(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlAdded
+    Private Sub NTSTabPage_ControlAdded(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlAdded
         If Not (Me.FindForm Is Nothing) Then
             CType(Me.FindForm, FRM__CHIL).IS_ControlAdded(e.Control)
         End If
     End Sub
 
-    Private Sub SOLNONEXTabPage_ControlRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlRemoved
+    Private Sub NTSTabPage_ControlRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlRemoved
         If Not (Me.FindForm Is Nothing) Then
             CType(Me.FindForm, FRM__CHIL).IS_ControlRemoved(e.Control, sender)
         End If

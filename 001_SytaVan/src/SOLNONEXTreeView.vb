@@ -1,4 +1,4 @@
-Public Class SOLNONEXTreeView
+Public Class NTSTreeView
     Inherits System.Windows.Forms.TreeView
 
 #Region "Variabili"
@@ -25,7 +25,7 @@ Public Class SOLNONEXTreeView
 #End Region
 
 #Region "Funzioni per Ridimensionamento.."
-    Public Sub SOLNONEXTreeView_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+    Public Sub NTSTreeView_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         ' This handler does nothing while the form is in editing mode.
         If Not Me.frmBase Is Nothing AndAlso Me.frmBase.bInEditingForm Then Exit Sub
         frmBase.ResizeControlDragDrop()
@@ -45,7 +45,7 @@ Public Class SOLNONEXTreeView
         End If
     End Sub
 
-    Public Sub SOLNONEXTreeView_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Public Sub NTSTreeView_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
 
         If Not Me.frmBase Is Nothing AndAlso Me.frmBase.bInEditingForm Then Exit Sub
 
@@ -65,7 +65,7 @@ Public Class SOLNONEXTreeView
         End If
     End Sub
 
-    Public Sub SOLNONEXTreeView_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+    Public Sub NTSTreeView_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
 
         ' A drag is stopped only while the form is in editing mode.
         If Not Me.frmBase Is Nothing AndAlso Me.frmBase.bInEditingForm Then
@@ -73,7 +73,7 @@ Public Class SOLNONEXTreeView
         End If
     End Sub
 
-    Private Sub SOLNONEXTreeView_ParentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ParentChanged
+    Private Sub NTSTreeView_ParentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ParentChanged
         Me.frmBase = Me.FindForm
     End Sub
 
@@ -87,10 +87,10 @@ Public Class SOLNONEXTreeView
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             ' These handlers are wired with Handles, so they are detached before the base dispose.
-            RemoveHandler Me.MouseDown, AddressOf SOLNONEXTreeView_MouseDown
-            RemoveHandler Me.MouseUp, AddressOf SOLNONEXTreeView_MouseUp
-            RemoveHandler Me.MouseMove, AddressOf SOLNONEXTreeView_MouseMove
-            RemoveHandler Me.ParentChanged, AddressOf SOLNONEXTreeView_ParentChanged
+            RemoveHandler Me.MouseDown, AddressOf NTSTreeView_MouseDown
+            RemoveHandler Me.MouseUp, AddressOf NTSTreeView_MouseUp
+            RemoveHandler Me.MouseMove, AddressOf NTSTreeView_MouseMove
+            RemoveHandler Me.ParentChanged, AddressOf NTSTreeView_ParentChanged
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -112,7 +112,7 @@ Public Class SOLNONEXTreeView
 
         If frmBase Is Nothing Then Exit Sub
         Try
-            If frmBase.SOLNONEXInFormLoad Then Exit Sub
+            If frmBase.NTSInFormLoad Then Exit Sub
             If Me.IS_SuspendEvent Then
                 ' When events are suspended, no events are raised and only the total counts are
                 ' compared. Two roots with three children each give 8 - (1+3) - (1+3) = 0, so
@@ -220,23 +220,23 @@ AggiornaNodi:
     End Function
     Public Function IS_GetNodeText(ByVal oNode As System.Windows.Forms.TreeNode) As String
         ' This keeps "?", the character IS_GetNodeName puts after the node name, out of the text.
-        Return oNode.Text.Replace("?", "*SOLNONEX9*")
+        Return oNode.Text.Replace("?", "*NTS9*")
     End Function
 
-    Public Sub IS_SOLNONEXClick()
+    Public Sub IS_NTSClick()
         Try
             ' OnClick gets Nothing as its args, and any exception is swallowed.
             Me.OnClick(Nothing)
         Catch ex As Exception
         End Try
     End Sub
-    Public Sub IS_SOLNONEXOnMouseClick(ByRef oNode As System.Windows.Forms.TreeNode, ByVal e As System.Windows.Forms.MouseButtons)
+    Public Sub IS_NTSOnMouseClick(ByRef oNode As System.Windows.Forms.TreeNode, ByVal e As System.Windows.Forms.MouseButtons)
         Me.OnNodeMouseClick(New System.Windows.Forms.TreeNodeMouseClickEventArgs(oNode, e, 0, 0, 0))
     End Sub
-    Public Sub IS_SOLNONEXEnter()
+    Public Sub IS_NTSEnter()
         Me.OnEnter(Nothing)
     End Sub
-    Public Sub IS_SOLNONEXLeave()
+    Public Sub IS_NTSLeave()
         Me.OnLeave(Nothing)
     End Sub
 #End Region
@@ -250,8 +250,8 @@ AggiornaNodi:
         'Se sono su TW sicuramente non può usare WinApi...
         'Faccio ben 2 chiamata visto e considerato che poi non ci sta il Fuoco sul Controllo...Bug M/S con questi controlli..
         If CLN__STD.IsBis() And Me.Visible Then
-            SOLNONEXTreeView.SetFocus(Me.Handle)
-            SOLNONEXTreeView.SetFocus(Me.Handle)
+            NTSTreeView.SetFocus(Me.Handle)
+            NTSTreeView.SetFocus(Me.Handle)
         End If
     End Sub
 

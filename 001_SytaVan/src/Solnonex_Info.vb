@@ -6,7 +6,7 @@ Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid
 
 
-Public Class SOLNONEXOpenFileDialog
+Public Class NTSOpenFileDialog
     Implements IDisposable
 
     Private disposed As Boolean = False
@@ -199,7 +199,7 @@ Public Class SOLNONEXOpenFileDialog
             objI = Nothing
             ' A failure here is only reported. The cast and Init below still run with whatever
             ' objI holds.
-            If Not CLN__STD.SOLNONEXIstanziaDll(oMenu.oApp.ServerDir, oMenu.oApp.NetDir, "BN__CHIL", "BE__CZOO", objI, str) Then
+            If Not CLN__STD.NTSIstanziaDll(oMenu.oApp.ServerDir, oMenu.oApp.NetDir, "BN__CHIL", "BE__CZOO", objI, str) Then
                 oMenu.oApp.MsgBoxErr(oMenu.oApp.Tr(Me, 130420421261579039, "ERRORE in fase di creazione CZOO:" & vbCrLf & "|" & str & "|"))
             End If
             oZoomFile = CType(objI, CLE__CZOO)
@@ -264,7 +264,7 @@ Public Class SOLNONEXOpenFileDialog
 
 End Class
 
-Public Class SOLNONEXSaveFileDialog
+Public Class NTSSaveFileDialog
     Implements IDisposable
 
     Private disposed As Boolean = False
@@ -441,7 +441,7 @@ Public Class SOLNONEXSaveFileDialog
             oZoomFile = Nothing
             str = ""
             objI = Nothing
-            If Not CLN__STD.SOLNONEXIstanziaDll(oMenu.oApp.ServerDir, oMenu.oApp.NetDir, "BN__CHIL", "BE__CZOO", objI, str) Then
+            If Not CLN__STD.NTSIstanziaDll(oMenu.oApp.ServerDir, oMenu.oApp.NetDir, "BN__CHIL", "BE__CZOO", objI, str) Then
                 oMenu.oApp.MsgBoxErr(oMenu.oApp.Tr(Me, 130420421304079311, "ERRORE in fase di creazione CZOO:" & vbCrLf & "|" & str & "|"))
             End If
             oZoomFile = CType(objI, CLE__CZOO)
@@ -497,7 +497,7 @@ Public Class SOLNONEXSaveFileDialog
 
 End Class
 
-Public Class SOLNONEXFolderBrowserDialog
+Public Class NTSFolderBrowserDialog
     Implements IDisposable
 
     Private disposed As Boolean = False
@@ -581,7 +581,7 @@ Public Class SOLNONEXFolderBrowserDialog
             oZoomFile = Nothing
             str = ""
             objI = Nothing
-            If Not CLN__STD.SOLNONEXIstanziaDll(oMenu.oApp.ServerDir, oMenu.oApp.NetDir, "BN__CHIL", "BE__CZOO", objI, str) Then
+            If Not CLN__STD.NTSIstanziaDll(oMenu.oApp.ServerDir, oMenu.oApp.NetDir, "BN__CHIL", "BE__CZOO", objI, str) Then
                 oMenu.oApp.MsgBoxErr(oMenu.oApp.Tr(Me, 130420421344548320, "ERRORE in fase di creazione CZOO:" & vbCrLf & "|" & str & "|"))
             End If
             oZoomFile = CType(objI, CLE__CZOO)
@@ -627,7 +627,7 @@ Public Class SOLNONEXFolderBrowserDialog
 
 End Class
 
-Public Class SOLNONEXFontDialog
+Public Class NTSFontDialog
     Inherits System.Windows.Forms.FontDialog
 
     ''' <summary>
@@ -653,7 +653,7 @@ Public Class SOLNONEXFontDialog
 
 End Class
 
-Public Class SOLNONEXColorDialog
+Public Class NTSColorDialog
     Inherits System.Windows.Forms.ColorDialog
 
     ''' <summary>
@@ -678,7 +678,7 @@ Public Class SOLNONEXColorDialog
 
 End Class
 
-Public Class SOLNONEXWebBrowser
+Public Class NTSWebBrowser
     Inherits System.Windows.Forms.WebBrowser
 
     Public Event DocumentTextChanged As System.EventHandler
@@ -759,7 +759,7 @@ Public Class SOLNONEXWebBrowser
 
     ''' <summary>
     ''' These sizes use Overloads, not Overrides. Layout, docking and base-typed references see raw
-    ''' pixels, and only calls through SOLNONEXWebBrowser are scaled. For example, with a multiplier
+    ''' pixels, and only calls through NTSWebBrowser are scaled. For example, with a multiplier
     ''' of 1.25, setting 101 stores 126 (126.25 rounded) and reading gives back 101 (100.8 rounded).
     ''' Convert.ToInt32 rounds halves to even. A zero multiplier makes the getter divide to Infinity
     ''' or NaN, and that throws OverflowException.

@@ -3,12 +3,12 @@ Option Explicit On
 Imports SytaVan.CLN__STD
 Imports DevExpress.XtraTab
 
-Public Class SOLNONEXBarMenuItem
+Public Class NTSBarMenuItem
 
     Inherits DevExpress.XtraBars.BarCheckItem
 
     Public EXT As Boolean = False  'Clone dell'item in modalità EXT
-    Private SOLNONEXIsCheck As Boolean = False
+    Private NTSIsCheck As Boolean = False
     Public Event VisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
     Public Event EnabledChanged(ByVal sender As Object, ByVal e As EventArgs)
 
@@ -17,7 +17,7 @@ Public Class SOLNONEXBarMenuItem
         MyBase.New()
 
         'Funzionalità comune rimasta possibile solo su checkbox 
-        If Not SOLNONEXIsCheck Then
+        If Not NTSIsCheck Then
             Checked = False
         End If
 
@@ -25,7 +25,7 @@ Public Class SOLNONEXBarMenuItem
 
     Private Sub Me_DownChanged(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles Me.DownChanged
         ' Resetting Checked after every press makes a non-checkbox item act like a plain button.
-        If Not SOLNONEXIsCheck Then
+        If Not NTSIsCheck Then
             Checked = False
         End If
     End Sub
@@ -36,7 +36,7 @@ Public Class SOLNONEXBarMenuItem
         Dim ctrFocused As Control
 
         'Funzionalità comune rimasta possibile solo su checkbox 
-        If Not SOLNONEXIsCheck Then
+        If Not NTSIsCheck Then
             Checked = False
         End If
 
@@ -44,35 +44,35 @@ Public Class SOLNONEXBarMenuItem
         ' shows control properties. Ctrl+Alt without Shift does neither.
         If (Control.ModifierKeys And Keys.Control) = Keys.Control And (Control.ModifierKeys And Keys.Shift) = Keys.Shift Then
             'Configurazione di gruppo
-            CType(Manager, SOLNONEXBarManager).FrmParent.GestConfig(Me)
+            CType(Manager, NTSBarManager).FrmParent.GestConfig(Me)
         End If
         If (Control.ModifierKeys And Keys.Control) = Keys.Control And (Control.ModifierKeys And Keys.Shift) <> Keys.Shift And (Control.ModifierKeys And Keys.Alt) <> Keys.Alt Then
             'Visualizzazione proprietà del controllo in modalità EXT 
-            CType(Manager, SOLNONEXBarManager).FrmParent.GestControlProp(Me, EXT, Nothing, Nothing)
+            CType(Manager, NTSBarManager).FrmParent.GestControlProp(Me, EXT, Nothing, Nothing)
         End If
 
         'Quando si preme su un toolbarItem, si forza il Leave del control che ha il focus
-        ctrFocused = CType(Manager, SOLNONEXBarManager).FrmParent.SOLNONEXFindControlFocused(CType(Manager, SOLNONEXBarManager).FrmParent)
+        ctrFocused = CType(Manager, NTSBarManager).FrmParent.NTSFindControlFocused(CType(Manager, NTSBarManager).FrmParent)
         If Not ctrFocused Is Nothing Then
 
             'Al momento gestito solo grid di anteprima stampa
-            If ctrFocused.GetType.ToString.IndexOf("SOLNONEXGrid") > -1 Then
-                If CType(ctrFocused, SOLNONEXGrid).Views.Count > 0 Then
-                    CType(CType(ctrFocused, SOLNONEXGrid).Views(0), SOLNONEXGridView).Me_Leave(CType(CType(ctrFocused, SOLNONEXGrid).Views(0), SOLNONEXGridView), Nothing)
+            If ctrFocused.GetType.ToString.IndexOf("NTSGrid") > -1 Then
+                If CType(ctrFocused, NTSGrid).Views.Count > 0 Then
+                    CType(CType(ctrFocused, NTSGrid).Views(0), NTSGridView).Me_Leave(CType(CType(ctrFocused, NTSGrid).Views(0), NTSGridView), Nothing)
                 End If
             End If
         End If
     End Sub
 
 
-    Public Property SOLNONEXIsCheckBox() As Boolean
+    Public Property NTSIsCheckBox() As Boolean
 
         Get
-            Return SOLNONEXIsCheck
+            Return NTSIsCheck
         End Get
         Set(ByVal Value As Boolean)
-            SOLNONEXIsCheck = Value
-            If Not SOLNONEXIsCheck Then
+            NTSIsCheck = Value
+            If Not NTSIsCheck Then
                 Checked = False
             End If
         End Set
@@ -155,7 +155,7 @@ Public Class SOLNONEXBarMenuItem
     ''' Click runs only when enabled and visible (visibility from Links(0)). Any exception raised by
     ''' the click handlers is swallowed and never reaches the caller.
     ''' </summary>
-    Public Sub IS_SOLNONEXClick()
+    Public Sub IS_NTSClick()
         Try
             If Enabled And Visible Then
                 MyBase.OnClick(Nothing)
@@ -167,7 +167,7 @@ Public Class SOLNONEXBarMenuItem
 
 End Class
 
-Public Class SOLNONEXBarSubItem
+Public Class NTSBarSubItem
     Inherits DevExpress.XtraBars.BarSubItem
     Public EXT As Boolean = False 'Clone dell'item in modalità EXT
     Public Event VisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -176,9 +176,9 @@ Public Class SOLNONEXBarSubItem
     Private Sub Me_LinkAdded(ByVal sender As Object, ByVal e As DevExpress.XtraBars.LinkEventArgs) Handles Me.LinkAdded
         ' The type name is compared case-insensitively, and the warning appears only at design
         ' time. The link is added anyway.
-        If CType(e.Link.Item, Object).GetType.ToString.ToUpper.IndexOf("SOLNONEX") = -1 And Me.DesignMode Then
+        If CType(e.Link.Item, Object).GetType.ToString.ToUpper.IndexOf("NTS") = -1 And Me.DesignMode Then
             MsgBox("ATTENZIONE: il nuovo item di toolbar (o menu) '" & CType(e.Link.Item, Object).GetType.ToString _
-                  & "' non è di tipo SOLNONEX: SOSTITUIRLO!!!!!!!!!!", MsgBoxStyle.Exclamation)
+                  & "' non è di tipo NTS: SOSTITUIRLO!!!!!!!!!!", MsgBoxStyle.Exclamation)
             Exit Sub
         End If
     End Sub
@@ -186,14 +186,14 @@ Public Class SOLNONEXBarSubItem
 
     Private Sub Me_ItemPress(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles Me.ItemPress
         If (Control.ModifierKeys And Keys.Control) = Keys.Control And (Control.ModifierKeys And Keys.Shift) = Keys.Shift Then
-            CType(Manager, SOLNONEXBarManager).FrmParent.GestConfig(Me)
+            CType(Manager, NTSBarManager).FrmParent.GestConfig(Me)
         End If
         If (Control.ModifierKeys And Keys.Control) = Keys.Control And (Control.ModifierKeys And Keys.Shift) <> Keys.Shift And (Control.ModifierKeys And Keys.Alt) <> Keys.Alt Then
-            CType(Manager, SOLNONEXBarManager).FrmParent.GestControlProp(Me, EXT, Nothing, Nothing)
+            CType(Manager, NTSBarManager).FrmParent.GestControlProp(Me, EXT, Nothing, Nothing)
         End If
         ' The script named "<Name>_Click" runs on every press after the modifier handling,
         ' whatever keys are held.
-        CType(Manager, SOLNONEXBarManager).FrmParent.SOLNONEXScriptExec(Me.Name.ToString & "_Click", Me, Nothing)
+        CType(Manager, NTSBarManager).FrmParent.NTSScriptExec(Me.Name.ToString & "_Click", Me, Nothing)
     End Sub
     Public Overrides Property Enabled() As Boolean
         Get
@@ -257,7 +257,7 @@ Public Class SOLNONEXBarSubItem
 
     End Property
 
-    Public Sub IS_SOLNONEXClick()
+    Public Sub IS_NTSClick()
         Try
             If Enabled And Visible Then
                 MyBase.OnClick(Nothing)
@@ -270,11 +270,11 @@ Public Class SOLNONEXBarSubItem
 
 End Class
 
-Public Class SOLNONEXCustomizationForm
+Public Class NTSCustomizationForm
 
     Inherits DevExpress.XtraBars.Customization.CustomizationForm
 
-    Private barMan As SOLNONEXBarManager
+    Private barMan As NTSBarManager
     Private pnMain As DevExpress.XtraEditors.PanelControl
     Private cmdAddToolbar As DevExpress.XtraEditors.SimpleButton
     Private cmdAddMenu As DevExpress.XtraEditors.SimpleButton
@@ -284,7 +284,7 @@ Public Class SOLNONEXCustomizationForm
     Private lbLabel As System.Windows.Forms.Label
     Private liToolbar As DevExpress.XtraEditors.ListBoxControl
 
-    Public Sub New(ByVal AManager As SOLNONEXBarManager)
+    Public Sub New(ByVal AManager As NTSBarManager)
         MyBase.New()
          
         Me.barMan = AManager
@@ -413,7 +413,7 @@ Public Class SOLNONEXCustomizationForm
             Exit Sub
         End If
 
-        Dim barNew As New SOLNONEXBar
+        Dim barNew As New NTSBar
         barNew.DockCol = 0
         barNew.DockRow = maxRow
         If bMenu Then
@@ -476,14 +476,14 @@ Public Class SOLNONEXCustomizationForm
 
             ' A menu item may go only on the main menu or inside a submenu entry.
             If nTipo = 1 And Not CType(barMan.Bars(nomeBarra), Object).Equals(barMan.MainMenu) And liToolbar.SelectedItem.ToString.IndexOf(" - Item: ") = -1 Then
-                MsgBox("SOLNONEXMenuItem possono essere inseriti solo sul menù principale o in subMenu", MsgBoxStyle.Exclamation)
+                MsgBox("NTSMenuItem possono essere inseriti solo sul menù principale o in subMenu", MsgBoxStyle.Exclamation)
                 Exit Sub
             End If
 
             If nTipo = 0 Then
-                btm = New SOLNONEXBarButtonItem
+                btm = New NTSBarButtonItem
             Else
-                btm = New SOLNONEXBarMenuItem
+                btm = New NTSBarMenuItem
             End If
 
             btm.Id = barMan.GetNewItemId
@@ -498,7 +498,7 @@ Public Class SOLNONEXCustomizationForm
                 ' This index is a link position captured when the list was loaded. It is valid
                 ' only if the bar's links have not changed since then.
                 nTrovaIndex = CInt(liToolbar.SelectedItem.ToString.Substring(intPos1, intPos2 - intPos1).Trim)
-                CType(CType(barMan.Bars(nomeBarra).ItemLinks(nTrovaIndex).Item, SOLNONEXBarSubItem), DevExpress.XtraBars.BarCustomContainerItem).ItemLinks.Add(btm)
+                CType(CType(barMan.Bars(nomeBarra).ItemLinks(nTrovaIndex).Item, NTSBarSubItem), DevExpress.XtraBars.BarCustomContainerItem).ItemLinks.Add(btm)
             Else
                 barMan.Bars(nomeBarra).ItemLinks.Add(btm)
             End If
@@ -507,7 +507,7 @@ Public Class SOLNONEXCustomizationForm
         End If
 
         If nTipo = 2 Then
-            Dim btSub As New SOLNONEXBarSubItem
+            Dim btSub As New NTSBarSubItem
             btSub.Id = barMan.GetNewItemId
             btSub.Name = strNome
             btSub.Caption = strNome
@@ -533,9 +533,9 @@ Public Class SOLNONEXCustomizationForm
         For nIndex = 0 To barMan.Bars.Count() - 1
             liToolbar.Items.Add(barMan.Bars(nIndex).BarName.ToString & " - " & CType(barMan.Bars(nIndex), Object).GetType.ToString)
             For intPos1 = 0 To barMan.Bars(nIndex).ItemLinks.Count - 1
-                ' Only links whose item type name contains "SOLNONEXBarSubItem" are listed as
+                ' Only links whose item type name contains "NTSBarSubItem" are listed as
                 ' targets. Their number is the link position used by AddItem.
-                If CType(barMan.Bars(nIndex).ItemLinks(intPos1).Item, Object).GetType.ToString.IndexOf("SOLNONEXBarSubItem") > -1 Then
+                If CType(barMan.Bars(nIndex).ItemLinks(intPos1).Item, Object).GetType.ToString.IndexOf("NTSBarSubItem") > -1 Then
                     liToolbar.Items.Add(barMan.Bars(nIndex).BarName.ToString & " - Item: " & intPos1.ToString & " - " & barMan.Bars(nIndex).ItemLinks(intPos1).Item.Caption)
                 End If
             Next
@@ -557,15 +557,15 @@ Public Class SOLNONEXCustomizationForm
 
 End Class
 
-Public Class SOLNONEXPopupMenu
+Public Class NTSPopupMenu
     Inherits DevExpress.XtraBars.PopupMenu
-    Private mnuParent As SOLNONEXBarSubItem
+    Private mnuParent As NTSBarSubItem
 
-    Public Property SOLNONEXSubMenuItem() As SOLNONEXBarSubItem
+    Public Property NTSSubMenuItem() As NTSBarSubItem
         Get
             Return mnuParent
         End Get
-        Set(ByVal Value As SOLNONEXBarSubItem)
+        Set(ByVal Value As NTSBarSubItem)
             mnuParent = Value
         End Set
     End Property
@@ -576,7 +576,7 @@ Public Class SOLNONEXPopupMenu
 
         ' Links are copied by position, so Me.ItemLinks(i) matches the parent's link i only
         ' because CloseUp empties this menu each time. If a popup opens without a prior CloseUp,
-        ' the indexes shift and state is copied onto the wrong links. SOLNONEXSubMenuItem must be
+        ' the indexes shift and state is copied onto the wrong links. NTSSubMenuItem must be
         ' set before the popup opens, otherwise mnuParent is Nothing and this loop throws.
         For i = 0 To CType(mnuParent, DevExpress.XtraBars.BarCustomContainerItem).ItemLinks.Count - 1
             ItemLinks.Add(CType(mnuParent, DevExpress.XtraBars.BarCustomContainerItem).ItemLinks(i).Item)

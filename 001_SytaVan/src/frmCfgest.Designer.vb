@@ -19,37 +19,37 @@ Partial Class frmCfgest
     'Non modificarla nell'editor del codice.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.SolnonexLabel1 = New SytaVan.SOLNONEXLabel
-        Me.SolnonexLabel2 = New SytaVan.SOLNONEXLabel
-        Me.SolnonexLabel3 = New SytaVan.SOLNONEXLabel
-        Me.SolnonexLabel4 = New SytaVan.SOLNONEXLabel
-        Me.SolnonexLabel5 = New SytaVan.SOLNONEXLabel
-        Me.SolnonexLabel6 = New SytaVan.SOLNONEXLabel
-        Me.SolnonexLabel7 = New SytaVan.SOLNONEXLabel
-        Me.ckAllowNull = New SytaVan.SOLNONEXCheckBox
-        Me.cmdCancel = New SytaVan.SOLNONEXButton
-        Me.cmdOk = New SytaVan.SOLNONEXButton
-        Me.edName = New SytaVan.SOLNONEXTextBoxStr
-        Me.edText = New SytaVan.SOLNONEXTextBoxStr
-        Me.edNomeCampo = New SytaVan.SOLNONEXTextBoxStr
-        Me.edMin = New SytaVan.SOLNONEXTextBoxStr
-        Me.edMax = New SytaVan.SOLNONEXTextBoxStr
-        Me.edFormat = New SytaVan.SOLNONEXTextBoxStr
-        Me.edValueCheck = New SytaVan.SOLNONEXTextBoxStr
-        Me.edValueUnCheck = New SytaVan.SOLNONEXTextBoxStr
-        Me.lbCtrlType = New SytaVan.SOLNONEXLabel
-        Me.cbGridColType = New SytaVan.SOLNONEXComboBox
-        Me.SolnonexPanel1 = New SytaVan.SOLNONEXPanel
-        Me.SolnonexLabel12 = New SytaVan.SOLNONEXLabel
-        Me.edCombo = New SytaVan.SOLNONEXMemoBox
-        Me.edDatabase = New SytaVan.SOLNONEXTextBoxStr
-        Me.edPrgZoom = New SytaVan.SOLNONEXTextBoxStr
-        Me.SolnonexLabel13 = New SytaVan.SOLNONEXLabel
-        Me.SolnonexLabel11 = New SytaVan.SOLNONEXLabel
-        Me.edMaxLen = New SytaVan.SOLNONEXTextBoxNum
-        Me.SOLNONEXLabel10 = New SytaVan.SOLNONEXLabel
-        Me.SolnonexLabel9 = New SytaVan.SOLNONEXLabel
-        Me.SolnonexLabel8 = New SytaVan.SOLNONEXLabel
+        Me.SolnonexLabel1 = New SytaVan.NTSLabel
+        Me.SolnonexLabel2 = New SytaVan.NTSLabel
+        Me.SolnonexLabel3 = New SytaVan.NTSLabel
+        Me.SolnonexLabel4 = New SytaVan.NTSLabel
+        Me.SolnonexLabel5 = New SytaVan.NTSLabel
+        Me.SolnonexLabel6 = New SytaVan.NTSLabel
+        Me.SolnonexLabel7 = New SytaVan.NTSLabel
+        Me.ckAllowNull = New SytaVan.NTSCheckBox
+        Me.cmdCancel = New SytaVan.NTSButton
+        Me.cmdOk = New SytaVan.NTSButton
+        Me.edName = New SytaVan.NTSTextBoxStr
+        Me.edText = New SytaVan.NTSTextBoxStr
+        Me.edNomeCampo = New SytaVan.NTSTextBoxStr
+        Me.edMin = New SytaVan.NTSTextBoxStr
+        Me.edMax = New SytaVan.NTSTextBoxStr
+        Me.edFormat = New SytaVan.NTSTextBoxStr
+        Me.edValueCheck = New SytaVan.NTSTextBoxStr
+        Me.edValueUnCheck = New SytaVan.NTSTextBoxStr
+        Me.lbCtrlType = New SytaVan.NTSLabel
+        Me.cbGridColType = New SytaVan.NTSComboBox
+        Me.SolnonexPanel1 = New SytaVan.NTSPanel
+        Me.SolnonexLabel12 = New SytaVan.NTSLabel
+        Me.edCombo = New SytaVan.NTSMemoBox
+        Me.edDatabase = New SytaVan.NTSTextBoxStr
+        Me.edPrgZoom = New SytaVan.NTSTextBoxStr
+        Me.SolnonexLabel13 = New SytaVan.NTSLabel
+        Me.SolnonexLabel11 = New SytaVan.NTSLabel
+        Me.edMaxLen = New SytaVan.NTSTextBoxNum
+        Me.NTSLabel10 = New SytaVan.NTSLabel
+        Me.SolnonexLabel9 = New SytaVan.NTSLabel
+        Me.SolnonexLabel8 = New SytaVan.NTSLabel
         CType(Me.ckAllowNull.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.edName.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.edText.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -82,7 +82,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel1.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.SolnonexLabel1.Location = New System.Drawing.Point(4, 6)
         Me.SolnonexLabel1.Name = "SolnonexLabel1"
-        Me.SolnonexLabel1.SOLNONEXDbField = ""
+        Me.SolnonexLabel1.NTSDbField = ""
         Me.SolnonexLabel1.Size = New System.Drawing.Size(92, 13)
         Me.SolnonexLabel1.TabIndex = 0
         Me.SolnonexLabel1.Text = "Nome controllo"
@@ -93,7 +93,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel2.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel2.Location = New System.Drawing.Point(262, 6)
         Me.SolnonexLabel2.Name = "SolnonexLabel2"
-        Me.SolnonexLabel2.SOLNONEXDbField = ""
+        Me.SolnonexLabel2.NTSDbField = ""
         Me.SolnonexLabel2.Size = New System.Drawing.Size(70, 13)
         Me.SolnonexLabel2.TabIndex = 1
         Me.SolnonexLabel2.Text = "Text/Caption"
@@ -104,7 +104,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel3.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel3.Location = New System.Drawing.Point(4, 33)
         Me.SolnonexLabel3.Name = "SolnonexLabel3"
-        Me.SolnonexLabel3.SOLNONEXDbField = ""
+        Me.SolnonexLabel3.NTSDbField = ""
         Me.SolnonexLabel3.Size = New System.Drawing.Size(169, 13)
         Me.SolnonexLabel3.TabIndex = 2
         Me.SolnonexLabel3.Text = "Nome campo per messaggi utente"
@@ -115,7 +115,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel4.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel4.Location = New System.Drawing.Point(4, 62)
         Me.SolnonexLabel4.Name = "SolnonexLabel4"
-        Me.SolnonexLabel4.SOLNONEXDbField = ""
+        Me.SolnonexLabel4.NTSDbField = ""
         Me.SolnonexLabel4.Size = New System.Drawing.Size(72, 13)
         Me.SolnonexLabel4.TabIndex = 3
         Me.SolnonexLabel4.Text = "Valore minimo"
@@ -126,7 +126,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel5.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel5.Location = New System.Drawing.Point(262, 65)
         Me.SolnonexLabel5.Name = "SolnonexLabel5"
-        Me.SolnonexLabel5.SOLNONEXDbField = ""
+        Me.SolnonexLabel5.NTSDbField = ""
         Me.SolnonexLabel5.Size = New System.Drawing.Size(80, 13)
         Me.SolnonexLabel5.TabIndex = 4
         Me.SolnonexLabel5.Text = "Valore massimo"
@@ -137,7 +137,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel6.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel6.Location = New System.Drawing.Point(4, 96)
         Me.SolnonexLabel6.Name = "SolnonexLabel6"
-        Me.SolnonexLabel6.SOLNONEXDbField = ""
+        Me.SolnonexLabel6.NTSDbField = ""
         Me.SolnonexLabel6.Size = New System.Drawing.Size(47, 13)
         Me.SolnonexLabel6.TabIndex = 5
         Me.SolnonexLabel6.Text = "Formato"
@@ -148,7 +148,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel7.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel7.Location = New System.Drawing.Point(4, 130)
         Me.SolnonexLabel7.Name = "SolnonexLabel7"
-        Me.SolnonexLabel7.SOLNONEXDbField = ""
+        Me.SolnonexLabel7.NTSDbField = ""
         Me.SolnonexLabel7.Size = New System.Drawing.Size(113, 13)
         Me.SolnonexLabel7.TabIndex = 6
         Me.SolnonexLabel7.Text = "Valore Check/Uncheck"
@@ -158,8 +158,8 @@ Partial Class frmCfgest
         Me.ckAllowNull.Cursor = System.Windows.Forms.Cursors.Default
         Me.ckAllowNull.Location = New System.Drawing.Point(264, 128)
         Me.ckAllowNull.Name = "ckAllowNull"
-        Me.ckAllowNull.SOLNONEXCheckValue = "S"
-        Me.ckAllowNull.SOLNONEXUnCheckValue = "N"
+        Me.ckAllowNull.NTSCheckValue = "S"
+        Me.ckAllowNull.NTSUnCheckValue = "N"
         Me.ckAllowNull.Properties.Appearance.BackColor = System.Drawing.Color.Transparent
         Me.ckAllowNull.Properties.Appearance.Options.UseBackColor = True
         Me.ckAllowNull.Properties.Caption = "Accetta campo vuoto"
@@ -187,9 +187,9 @@ Partial Class frmCfgest
         Me.edName.Cursor = System.Windows.Forms.Cursors.Default
         Me.edName.Location = New System.Drawing.Point(102, 3)
         Me.edName.Name = "edName"
-        Me.edName.SOLNONEXDbField = ""
-        Me.edName.SOLNONEXForzaVisZoom = False
-        Me.edName.SOLNONEXOldValue = ""
+        Me.edName.NTSDbField = ""
+        Me.edName.NTSForzaVisZoom = False
+        Me.edName.NTSOldValue = ""
         Me.edName.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edName.Properties.Appearance.Options.UseBackColor = True
         Me.edName.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -204,9 +204,9 @@ Partial Class frmCfgest
         Me.edText.EditValue = "."
         Me.edText.Location = New System.Drawing.Point(348, 3)
         Me.edText.Name = "edText"
-        Me.edText.SOLNONEXDbField = ""
-        Me.edText.SOLNONEXForzaVisZoom = False
-        Me.edText.SOLNONEXOldValue = "."
+        Me.edText.NTSDbField = ""
+        Me.edText.NTSForzaVisZoom = False
+        Me.edText.NTSOldValue = "."
         Me.edText.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edText.Properties.Appearance.Options.UseBackColor = True
         Me.edText.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -221,9 +221,9 @@ Partial Class frmCfgest
         Me.edNomeCampo.EditValue = "."
         Me.edNomeCampo.Location = New System.Drawing.Point(179, 30)
         Me.edNomeCampo.Name = "edNomeCampo"
-        Me.edNomeCampo.SOLNONEXDbField = ""
-        Me.edNomeCampo.SOLNONEXForzaVisZoom = False
-        Me.edNomeCampo.SOLNONEXOldValue = "."
+        Me.edNomeCampo.NTSDbField = ""
+        Me.edNomeCampo.NTSForzaVisZoom = False
+        Me.edNomeCampo.NTSOldValue = "."
         Me.edNomeCampo.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edNomeCampo.Properties.Appearance.Options.UseBackColor = True
         Me.edNomeCampo.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -238,9 +238,9 @@ Partial Class frmCfgest
         Me.edMin.EditValue = "0"
         Me.edMin.Location = New System.Drawing.Point(88, 62)
         Me.edMin.Name = "edMin"
-        Me.edMin.SOLNONEXDbField = ""
-        Me.edMin.SOLNONEXForzaVisZoom = False
-        Me.edMin.SOLNONEXOldValue = "0"
+        Me.edMin.NTSDbField = ""
+        Me.edMin.NTSForzaVisZoom = False
+        Me.edMin.NTSOldValue = "0"
         Me.edMin.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edMin.Properties.Appearance.Options.UseBackColor = True
         Me.edMin.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -255,9 +255,9 @@ Partial Class frmCfgest
         Me.edMax.EditValue = "999999999"
         Me.edMax.Location = New System.Drawing.Point(348, 59)
         Me.edMax.Name = "edMax"
-        Me.edMax.SOLNONEXDbField = ""
-        Me.edMax.SOLNONEXForzaVisZoom = False
-        Me.edMax.SOLNONEXOldValue = "999999999"
+        Me.edMax.NTSDbField = ""
+        Me.edMax.NTSForzaVisZoom = False
+        Me.edMax.NTSOldValue = "999999999"
         Me.edMax.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edMax.Properties.Appearance.Options.UseBackColor = True
         Me.edMax.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -272,9 +272,9 @@ Partial Class frmCfgest
         Me.edFormat.EditValue = "#,##0.00"
         Me.edFormat.Location = New System.Drawing.Point(88, 94)
         Me.edFormat.Name = "edFormat"
-        Me.edFormat.SOLNONEXDbField = ""
-        Me.edFormat.SOLNONEXForzaVisZoom = False
-        Me.edFormat.SOLNONEXOldValue = "#,##0.00"
+        Me.edFormat.NTSDbField = ""
+        Me.edFormat.NTSForzaVisZoom = False
+        Me.edFormat.NTSOldValue = "#,##0.00"
         Me.edFormat.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edFormat.Properties.Appearance.Options.UseBackColor = True
         Me.edFormat.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -289,9 +289,9 @@ Partial Class frmCfgest
         Me.edValueCheck.EditValue = "S"
         Me.edValueCheck.Location = New System.Drawing.Point(148, 127)
         Me.edValueCheck.Name = "edValueCheck"
-        Me.edValueCheck.SOLNONEXDbField = ""
-        Me.edValueCheck.SOLNONEXForzaVisZoom = False
-        Me.edValueCheck.SOLNONEXOldValue = "S"
+        Me.edValueCheck.NTSDbField = ""
+        Me.edValueCheck.NTSForzaVisZoom = False
+        Me.edValueCheck.NTSOldValue = "S"
         Me.edValueCheck.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edValueCheck.Properties.Appearance.Options.UseBackColor = True
         Me.edValueCheck.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -306,9 +306,9 @@ Partial Class frmCfgest
         Me.edValueUnCheck.EditValue = "N"
         Me.edValueUnCheck.Location = New System.Drawing.Point(202, 127)
         Me.edValueUnCheck.Name = "edValueUnCheck"
-        Me.edValueUnCheck.SOLNONEXDbField = ""
-        Me.edValueUnCheck.SOLNONEXForzaVisZoom = False
-        Me.edValueUnCheck.SOLNONEXOldValue = "N"
+        Me.edValueUnCheck.NTSDbField = ""
+        Me.edValueUnCheck.NTSForzaVisZoom = False
+        Me.edValueUnCheck.NTSOldValue = "N"
         Me.edValueUnCheck.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edValueUnCheck.Properties.Appearance.Options.UseBackColor = True
         Me.edValueUnCheck.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -324,7 +324,7 @@ Partial Class frmCfgest
         Me.lbCtrlType.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lbCtrlType.Location = New System.Drawing.Point(12, 9)
         Me.lbCtrlType.Name = "lbCtrlType"
-        Me.lbCtrlType.SOLNONEXDbField = ""
+        Me.lbCtrlType.NTSDbField = ""
         Me.lbCtrlType.Size = New System.Drawing.Size(236, 20)
         Me.lbCtrlType.TabIndex = 19
         '
@@ -335,7 +335,7 @@ Partial Class frmCfgest
         Me.cbGridColType.DisplayMember = ""
         Me.cbGridColType.Location = New System.Drawing.Point(273, 9)
         Me.cbGridColType.Name = "cbGridColType"
-        Me.cbGridColType.SOLNONEXDbField = ""
+        Me.cbGridColType.NTSDbField = ""
         Me.cbGridColType.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)})
         Me.cbGridColType.Properties.DropDownRows = 30
         Me.cbGridColType.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
@@ -357,7 +357,7 @@ Partial Class frmCfgest
         Me.SolnonexPanel1.Controls.Add(Me.SolnonexLabel13)
         Me.SolnonexPanel1.Controls.Add(Me.SolnonexLabel11)
         Me.SolnonexPanel1.Controls.Add(Me.edMaxLen)
-        Me.SolnonexPanel1.Controls.Add(Me.SOLNONEXLabel10)
+        Me.SolnonexPanel1.Controls.Add(Me.NTSLabel10)
         Me.SolnonexPanel1.Controls.Add(Me.edValueUnCheck)
         Me.SolnonexPanel1.Controls.Add(Me.edValueCheck)
         Me.SolnonexPanel1.Controls.Add(Me.edFormat)
@@ -387,7 +387,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel12.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel12.Location = New System.Drawing.Point(261, 164)
         Me.SolnonexLabel12.Name = "SolnonexLabel12"
-        Me.SolnonexLabel12.SOLNONEXDbField = ""
+        Me.SolnonexLabel12.NTSDbField = ""
         Me.SolnonexLabel12.Size = New System.Drawing.Size(78, 52)
         Me.SolnonexLabel12.TabIndex = 28
         Me.SolnonexLabel12.Text = "Valori combo" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "(uno per riga)" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "formato:" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "codice;descriz."
@@ -397,7 +397,7 @@ Partial Class frmCfgest
         Me.edCombo.Cursor = System.Windows.Forms.Cursors.Default
         Me.edCombo.Location = New System.Drawing.Point(348, 161)
         Me.edCombo.Name = "edCombo"
-        Me.edCombo.SOLNONEXDbField = ""
+        Me.edCombo.NTSDbField = ""
         Me.edCombo.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edCombo.Properties.Appearance.Options.UseBackColor = True
         Me.edCombo.RightToLeft = System.Windows.Forms.RightToLeft.No
@@ -409,9 +409,9 @@ Partial Class frmCfgest
         Me.edDatabase.Cursor = System.Windows.Forms.Cursors.Default
         Me.edDatabase.Location = New System.Drawing.Point(102, 193)
         Me.edDatabase.Name = "edDatabase"
-        Me.edDatabase.SOLNONEXDbField = ""
-        Me.edDatabase.SOLNONEXForzaVisZoom = False
-        Me.edDatabase.SOLNONEXOldValue = ""
+        Me.edDatabase.NTSDbField = ""
+        Me.edDatabase.NTSForzaVisZoom = False
+        Me.edDatabase.NTSOldValue = ""
         Me.edDatabase.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edDatabase.Properties.Appearance.Options.UseBackColor = True
         Me.edDatabase.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -425,9 +425,9 @@ Partial Class frmCfgest
         Me.edPrgZoom.Cursor = System.Windows.Forms.Cursors.Default
         Me.edPrgZoom.Location = New System.Drawing.Point(102, 161)
         Me.edPrgZoom.Name = "edPrgZoom"
-        Me.edPrgZoom.SOLNONEXDbField = ""
-        Me.edPrgZoom.SOLNONEXForzaVisZoom = False
-        Me.edPrgZoom.SOLNONEXOldValue = ""
+        Me.edPrgZoom.NTSDbField = ""
+        Me.edPrgZoom.NTSForzaVisZoom = False
+        Me.edPrgZoom.NTSOldValue = ""
         Me.edPrgZoom.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edPrgZoom.Properties.Appearance.Options.UseBackColor = True
         Me.edPrgZoom.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton})
@@ -442,7 +442,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel13.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel13.Location = New System.Drawing.Point(4, 187)
         Me.SolnonexLabel13.Name = "SolnonexLabel13"
-        Me.SolnonexLabel13.SOLNONEXDbField = ""
+        Me.SolnonexLabel13.NTSDbField = ""
         Me.SolnonexLabel13.Size = New System.Drawing.Size(97, 26)
         Me.SolnonexLabel13.TabIndex = 23
         Me.SolnonexLabel13.Text = """TABELLA.CAMPO""" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "del database (*)"
@@ -453,7 +453,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel11.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel11.Location = New System.Drawing.Point(3, 164)
         Me.SolnonexLabel11.Name = "SolnonexLabel11"
-        Me.SolnonexLabel11.SOLNONEXDbField = ""
+        Me.SolnonexLabel11.NTSDbField = ""
         Me.SolnonexLabel11.Size = New System.Drawing.Size(83, 13)
         Me.SolnonexLabel11.TabIndex = 21
         Me.SolnonexLabel11.Text = "Progr. Zoom (*)"
@@ -464,10 +464,10 @@ Partial Class frmCfgest
         Me.edMaxLen.EditValue = "0"
         Me.edMaxLen.Location = New System.Drawing.Point(348, 93)
         Me.edMaxLen.Name = "edMaxLen"
-        Me.edMaxLen.SOLNONEXDbField = ""
-        Me.edMaxLen.SOLNONEXFormat = "0"
-        Me.edMaxLen.SOLNONEXForzaVisZoom = False
-        Me.edMaxLen.SOLNONEXOldValue = ""
+        Me.edMaxLen.NTSDbField = ""
+        Me.edMaxLen.NTSFormat = "0"
+        Me.edMaxLen.NTSForzaVisZoom = False
+        Me.edMaxLen.NTSOldValue = ""
         Me.edMaxLen.Properties.Appearance.BackColor = System.Drawing.Color.White
         Me.edMaxLen.Properties.Appearance.Options.UseBackColor = True
         Me.edMaxLen.Properties.Appearance.Options.UseTextOptions = True
@@ -478,16 +478,16 @@ Partial Class frmCfgest
         Me.edMaxLen.Size = New System.Drawing.Size(152, 20)
         Me.edMaxLen.TabIndex = 20
         '
-        'SOLNONEXLabel10
+        'NTSLabel10
         '
-        Me.SOLNONEXLabel10.AutoSize = True
-        Me.SOLNONEXLabel10.BackColor = System.Drawing.Color.Transparent
-        Me.SOLNONEXLabel10.Location = New System.Drawing.Point(261, 97)
-        Me.SOLNONEXLabel10.Name = "SOLNONEXLabel10"
-        Me.SOLNONEXLabel10.SOLNONEXDbField = ""
-        Me.SOLNONEXLabel10.Size = New System.Drawing.Size(85, 13)
-        Me.SOLNONEXLabel10.TabIndex = 19
-        Me.SOLNONEXLabel10.Text = "Lunghezza max."
+        Me.NTSLabel10.AutoSize = True
+        Me.NTSLabel10.BackColor = System.Drawing.Color.Transparent
+        Me.NTSLabel10.Location = New System.Drawing.Point(261, 97)
+        Me.NTSLabel10.Name = "NTSLabel10"
+        Me.NTSLabel10.NTSDbField = ""
+        Me.NTSLabel10.Size = New System.Drawing.Size(85, 13)
+        Me.NTSLabel10.TabIndex = 19
+        Me.NTSLabel10.Text = "Lunghezza max."
         '
         'SolnonexLabel9
         '
@@ -495,7 +495,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel9.BackColor = System.Drawing.Color.Transparent
         Me.SolnonexLabel9.Location = New System.Drawing.Point(9, 269)
         Me.SolnonexLabel9.Name = "SolnonexLabel9"
-        Me.SolnonexLabel9.SOLNONEXDbField = ""
+        Me.SolnonexLabel9.NTSDbField = ""
         Me.SolnonexLabel9.Size = New System.Drawing.Size(203, 39)
         Me.SolnonexLabel9.TabIndex = 22
         Me.SolnonexLabel9.Text = "ATTENZIONE: per le colonne della griglia " & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "il 'nome controllo' deve essere uguale" & _
@@ -508,7 +508,7 @@ Partial Class frmCfgest
         Me.SolnonexLabel8.ForeColor = System.Drawing.Color.Red
         Me.SolnonexLabel8.Location = New System.Drawing.Point(276, 270)
         Me.SolnonexLabel8.Name = "SolnonexLabel8"
-        Me.SolnonexLabel8.SOLNONEXDbField = ""
+        Me.SolnonexLabel8.NTSDbField = ""
         Me.SolnonexLabel8.Size = New System.Drawing.Size(233, 13)
         Me.SolnonexLabel8.TabIndex = 23
         Me.SolnonexLabel8.Text = "TUTTI I CAMPI SENZA (*) SONO OBBLIGATORI"
@@ -549,35 +549,35 @@ Partial Class frmCfgest
         Me.PerformLayout()
 
     End Sub
-    Public WithEvents SolnonexLabel3 As SytaVan.SOLNONEXLabel
-    Public WithEvents SolnonexLabel4 As SytaVan.SOLNONEXLabel
-    Public WithEvents SolnonexLabel5 As SytaVan.SOLNONEXLabel
-    Public WithEvents SolnonexLabel6 As SytaVan.SOLNONEXLabel
-    Public WithEvents SolnonexLabel7 As SytaVan.SOLNONEXLabel
-    Public WithEvents ckAllowNull As SytaVan.SOLNONEXCheckBox
-    Public WithEvents cmdCancel As SytaVan.SOLNONEXButton
-    Public WithEvents cmdOk As SytaVan.SOLNONEXButton
-    Public WithEvents edName As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents edText As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents edNomeCampo As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents edMin As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents edMax As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents edFormat As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents edValueCheck As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents edValueUnCheck As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents lbCtrlType As SytaVan.SOLNONEXLabel
-    Public WithEvents cbGridColType As SytaVan.SOLNONEXComboBox
-    Public WithEvents SolnonexPanel1 As SytaVan.SOLNONEXPanel
-    Public WithEvents SolnonexLabel2 As SytaVan.SOLNONEXLabel
-    Public WithEvents SolnonexLabel1 As SytaVan.SOLNONEXLabel
-    Public WithEvents SolnonexLabel9 As SytaVan.SOLNONEXLabel
-    Public WithEvents edMaxLen As SytaVan.SOLNONEXTextBoxNum
-    Public WithEvents SOLNONEXLabel10 As SytaVan.SOLNONEXLabel
-    Public WithEvents SolnonexLabel8 As SytaVan.SOLNONEXLabel
-    Public WithEvents edDatabase As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents edPrgZoom As SytaVan.SOLNONEXTextBoxStr
-    Public WithEvents SolnonexLabel13 As SytaVan.SOLNONEXLabel
-    Public WithEvents SolnonexLabel11 As SytaVan.SOLNONEXLabel
-    Public WithEvents SolnonexLabel12 As SytaVan.SOLNONEXLabel
-    Public WithEvents edCombo As SytaVan.SOLNONEXMemoBox
+    Public WithEvents SolnonexLabel3 As SytaVan.NTSLabel
+    Public WithEvents SolnonexLabel4 As SytaVan.NTSLabel
+    Public WithEvents SolnonexLabel5 As SytaVan.NTSLabel
+    Public WithEvents SolnonexLabel6 As SytaVan.NTSLabel
+    Public WithEvents SolnonexLabel7 As SytaVan.NTSLabel
+    Public WithEvents ckAllowNull As SytaVan.NTSCheckBox
+    Public WithEvents cmdCancel As SytaVan.NTSButton
+    Public WithEvents cmdOk As SytaVan.NTSButton
+    Public WithEvents edName As SytaVan.NTSTextBoxStr
+    Public WithEvents edText As SytaVan.NTSTextBoxStr
+    Public WithEvents edNomeCampo As SytaVan.NTSTextBoxStr
+    Public WithEvents edMin As SytaVan.NTSTextBoxStr
+    Public WithEvents edMax As SytaVan.NTSTextBoxStr
+    Public WithEvents edFormat As SytaVan.NTSTextBoxStr
+    Public WithEvents edValueCheck As SytaVan.NTSTextBoxStr
+    Public WithEvents edValueUnCheck As SytaVan.NTSTextBoxStr
+    Public WithEvents lbCtrlType As SytaVan.NTSLabel
+    Public WithEvents cbGridColType As SytaVan.NTSComboBox
+    Public WithEvents SolnonexPanel1 As SytaVan.NTSPanel
+    Public WithEvents SolnonexLabel2 As SytaVan.NTSLabel
+    Public WithEvents SolnonexLabel1 As SytaVan.NTSLabel
+    Public WithEvents SolnonexLabel9 As SytaVan.NTSLabel
+    Public WithEvents edMaxLen As SytaVan.NTSTextBoxNum
+    Public WithEvents NTSLabel10 As SytaVan.NTSLabel
+    Public WithEvents SolnonexLabel8 As SytaVan.NTSLabel
+    Public WithEvents edDatabase As SytaVan.NTSTextBoxStr
+    Public WithEvents edPrgZoom As SytaVan.NTSTextBoxStr
+    Public WithEvents SolnonexLabel13 As SytaVan.NTSLabel
+    Public WithEvents SolnonexLabel11 As SytaVan.NTSLabel
+    Public WithEvents SolnonexLabel12 As SytaVan.NTSLabel
+    Public WithEvents edCombo As SytaVan.NTSMemoBox
 End Class

@@ -97,25 +97,25 @@ Public Class frmCfgest
 #End Region
     Private Sub InitControls()
         Try
-            Me.edValueUnCheck.SOLNONEXSetParam(oMenu, "Valore UnCheck", 2, False)
-            Me.edValueCheck.SOLNONEXSetParam(oMenu, "Valore Check", 2, False)
-            Me.edFormat.SOLNONEXSetParam(oMenu, "Formato numero (es #,##0.00, 0.00, 0, ...)", 0, False)
-            Me.edMax.SOLNONEXSetParam(oMenu, "Valore massimo", 20, False)
-            Me.edMin.SOLNONEXSetParam(oMenu, "Valore minimo", 20, False)
-            Me.edNomeCampo.SOLNONEXSetParam(oMenu, "Nome Campo per messaggi", 255, False)
-            Me.edText.SOLNONEXSetParam(oMenu, "Text/Caption", 255, False)
-            Me.edName.SOLNONEXSetParam(oMenu, "Nome nuovo controllo", 30, False)
-            Me.ckAllowNull.SOLNONEXSetParam(oMenu, "Accetta campo vuoto", "-1", "0")
-            Me.cbGridColType.SOLNONEXSetParam("Tipo colonna nella griglia")
-            Me.edMaxLen.SOLNONEXSetParam(oMenu, "Lunghezza massima", "#,##0", 20, 0D, 999999999999999D)
-            Me.edPrgZoom.SOLNONEXSetParam(oMenu, "Programma per lo zoom", 30, True)
-            Me.edDatabase.SOLNONEXSetParam(oMenu, "Collegamento con il database", 50, True)
-            Me.edCombo.SOLNONEXSetParam(oMenu, "Elementi per ComboBox/ListBox", 0)
+            Me.edValueUnCheck.NTSSetParam(oMenu, "Valore UnCheck", 2, False)
+            Me.edValueCheck.NTSSetParam(oMenu, "Valore Check", 2, False)
+            Me.edFormat.NTSSetParam(oMenu, "Formato numero (es #,##0.00, 0.00, 0, ...)", 0, False)
+            Me.edMax.NTSSetParam(oMenu, "Valore massimo", 20, False)
+            Me.edMin.NTSSetParam(oMenu, "Valore minimo", 20, False)
+            Me.edNomeCampo.NTSSetParam(oMenu, "Nome Campo per messaggi", 255, False)
+            Me.edText.NTSSetParam(oMenu, "Text/Caption", 255, False)
+            Me.edName.NTSSetParam(oMenu, "Nome nuovo controllo", 30, False)
+            Me.ckAllowNull.NTSSetParam(oMenu, "Accetta campo vuoto", "-1", "0")
+            Me.cbGridColType.NTSSetParam("Tipo colonna nella griglia")
+            Me.edMaxLen.NTSSetParam(oMenu, "Lunghezza massima", "#,##0", 20, 0D, 999999999999999D)
+            Me.edPrgZoom.NTSSetParam(oMenu, "Programma per lo zoom", 30, True)
+            Me.edDatabase.NTSSetParam(oMenu, "Collegamento con il database", 50, True)
+            Me.edCombo.NTSSetParam(oMenu, "Elementi per ComboBox/ListBox", 0)
 
 
             ' Called last, so whatever the "InitControls" script changes is not overwritten by the
             ' settings above.
-            Me.SOLNONEXScriptExec("InitControls", Me, Nothing)
+            Me.NTSScriptExec("InitControls", Me, Nothing)
         Catch ex As Exception
             Dim sTmp As String = CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, Me.oApp.ErrorLogFile, True)
         End Try
@@ -144,58 +144,58 @@ Public Class frmCfgest
             Select Case strTipoControllo
                 ' Each prefix check is a single-line If, so the ": Return" after the message
                 ' belongs to the If. The dialog stays open only when the prefix does not match.
-                Case "SOLNONEXTextBoxNum"
+                Case "NTSTextBoxNum"
                     If edName.Text.Trim().Substring(0, 2) <> "ed" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 128933553302627349, "Il nome del controllo deve iniziare per 'ed'")) : Return
-                Case "SOLNONEXTextBoxStr"
+                Case "NTSTextBoxStr"
                     If edName.Text.Trim().Substring(0, 2) <> "ed" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 128933553397318485, "Il nome del controllo deve iniziare per 'ed'")) : Return
-                Case "SOLNONEXTextBoxData"
+                Case "NTSTextBoxData"
                     If edName.Text.Trim().Substring(0, 2) <> "ed" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 128933553442476469, "Il nome del controllo deve iniziare per 'ed'")) : Return
-                Case "SOLNONEXMemoBox"
+                Case "NTSMemoBox"
                     If edName.Text.Trim().Substring(0, 2) <> "ed" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 128933553488259477, "Il nome del controllo deve iniziare per 'ed'")) : Return
-                Case "SOLNONEXLabel"
+                Case "NTSLabel"
                     If edName.Text.Trim().Substring(0, 2) <> "lb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135156250, "Il nome del controllo deve iniziare per 'lb'")) : Return
-                Case "SOLNONEXComboBox"
+                Case "NTSComboBox"
                     If edName.Text.Trim().Substring(0, 2) <> "cb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135312500, "Il nome del controllo deve iniziare per 'cb'")) : Return
-                Case "SOLNONEXListBox"
+                Case "NTSListBox"
                     If edName.Text.Trim().Substring(0, 2) <> "li" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135468750, "Il nome del controllo deve iniziare per 'li'")) : Return
-                Case "SOLNONEXCheckBox"
+                Case "NTSCheckBox"
                     If edName.Text.Trim().Substring(0, 2) <> "ck" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135625000, "Il nome del controllo deve iniziare per 'ck'")) : Return
-                Case "SOLNONEXRadioButton"
+                Case "NTSRadioButton"
                     If edName.Text.Trim().Substring(0, 3) <> "opt" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135781250, "Il nome del controllo deve iniziare per 'opt'")) : Return
-                Case "SOLNONEXButton"
+                Case "NTSButton"
                     If edName.Text.Trim().Substring(0, 3) <> "cmd" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135937500, "Il nome del controllo deve iniziare per 'cmd'")) : Return
-                Case "SOLNONEXPanel"
+                Case "NTSPanel"
                     If edName.Text.Trim().Substring(0, 2) <> "pn" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136093750, "Il nome del controllo deve iniziare per 'pn'")) : Return
-                Case "SOLNONEXPictureBox"
+                Case "NTSPictureBox"
                     If edName.Text.Trim().Substring(0, 2) <> "pc" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136250000, "Il nome del controllo deve iniziare per 'pc'")) : Return
-                Case "SOLNONEXGroupBox"
+                Case "NTSGroupBox"
                     If edName.Text.Trim().Substring(0, 2) <> "fm" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136406250, "Il nome del controllo deve iniziare per 'fm'")) : Return
-                Case "SOLNONEXBarButtonItem"
+                Case "NTSBarButtonItem"
                     If edName.Text.Trim().Substring(0, 3) <> "tlb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136562500, "Il nome del controllo deve iniziare per 'tlb'")) : Return
-                Case "SOLNONEXBarMenuItem"
+                Case "NTSBarMenuItem"
                     If edName.Text.Trim().Substring(0, 3) <> "tlb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136718750, "Il nome del controllo deve iniziare per 'tlb'")) : Return
-                Case "SOLNONEXBarSubItem"
+                Case "NTSBarSubItem"
                     If edName.Text.Trim().Substring(0, 3) <> "tlb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127874085889513544, "Il nome del controllo deve iniziare per 'tlb'")) : Return
-                Case "SOLNONEXTabPage"
+                Case "NTSTabPage"
                     If edName.Text.Trim().Substring(0, 3) <> "tbp" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136875000, "Il nome del controllo deve iniziare per 'tbp'")) : Return
-                Case "SOLNONEXGrid"
+                Case "NTSGrid"
                     If edName.Text.Trim().Substring(0, 2) <> "gr" Then _
                     oApp.MsgBoxErr(oApp.Tr(Me, 130519643382675007, "Il nome del controllo deve iniziare per 'gr'")) : Return
                     ' A grid binds to a whole table, so any dot (TABELLA.CAMPO form) is refused.
@@ -203,7 +203,7 @@ Public Class frmCfgest
                         oApp.MsgBoxErr(oApp.Tr(Me, 130519646914041935, "Nella creazione di griglie il nome della tabella NON deve contenere il nome di nessun campo")) : Return
                 ' No prefix is checked here, since the column name has to match the database
                 ' column name.
-                Case "SOLNONEXGridColumn"
+                Case "NTSGridColumn"
                     ' niente da fare! è il controllo base
                 Case Else
                     oApp.MsgBoxErr(oApp.Tr(Me, 127791222137031250, "Per il controllo di tipo '|" + strTipoControllo + "|' non è stato specificato il prefisso"))
@@ -240,7 +240,7 @@ Public Class frmCfgest
                                 "|VMAX:" & Me.edMax.Text.Trim & _
                                 "|MLEN:" & Me.edMaxLen.Text.Trim & _
                                 "|FORM:" & Me.edFormat.Text.Trim & _
-                                "|NULL:" & Me.ckAllowNull.SOLNONEXText.Text & _
+                                "|NULL:" & Me.ckAllowNull.NTSText.Text & _
                                 "|CHEC:" & Me.edValueCheck.Text.Trim & _
                                 "|UNCH:" & Me.edValueUnCheck.Text.Trim & _
                                 "|DBAS:" & IIf(Me.cbGridColType.SelectedValue.ToString() = "0", Me.edDatabase.Text.Trim, Me.edName.Text.Trim).ToString() & _
@@ -275,7 +275,7 @@ Public Class frmCfgest
             Me.cbGridColType.ValueMember = "cod"
             Me.cbGridColType.DisplayMember = "val"
 
-            ' Runs after the combo is bound, so its SOLNONEXSetParam call applies to the bound list.
+            ' Runs after the combo is bound, so its NTSSetParam call applies to the bound list.
             Me.InitControls()
 
         Catch exc As Exception
@@ -292,7 +292,7 @@ Public Class frmCfgest
     Private Sub frmCfgest_ActivatedFirst(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ActivatedFirst
         Try
             Me.lbCtrlType.Text = strTipoControllo
-            If strTipoControllo = "SOLNONEXGridColumn" Then
+            If strTipoControllo = "NTSGridColumn" Then
                 Me.cbGridColType.Enabled = True
                 Me.SolnonexPanel1.Enabled = False
             Else
@@ -317,7 +317,7 @@ Public Class frmCfgest
         Try
             'SWITCH di controllo
             Select Case strTipoControllo
-                Case "SOLNONEXGridColumn"
+                Case "NTSGridColumn"
                     ' These texts must match the "val" strings added in frmCfgest_Load. A renamed
                     ' entry there falls through here and leaves every field enabled. "--------"
                     ' matches no case on purpose.
@@ -376,7 +376,7 @@ Public Class frmCfgest
                             Me.edPrgZoom.Enabled = False
                     End Select
 
-                Case "SOLNONEXTextBoxNum"
+                Case "NTSTextBoxNum"
                     Me.edText.Enabled = False
                     Me.ckAllowNull.Enabled = False
                     Me.edValueCheck.Enabled = False
@@ -385,7 +385,7 @@ Public Class frmCfgest
                     Me.edMax.Text = CStr(999999999999999999L)
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXTextBoxStr"
+                Case "NTSTextBoxStr"
                     Me.edText.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -394,7 +394,7 @@ Public Class frmCfgest
                     Me.edValueUnCheck.Enabled = False
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXTextBoxData"
+                Case "NTSTextBoxData"
                     Me.edText.Enabled = False
                     Me.edValueCheck.Enabled = False
                     Me.edValueUnCheck.Enabled = False
@@ -405,7 +405,7 @@ Public Class frmCfgest
                     Me.edMax.Text = CLN__STD.IntSetDate("31/12/2099")
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXMemoBox"
+                Case "NTSMemoBox"
                     Me.edText.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -416,7 +416,7 @@ Public Class frmCfgest
                     Me.edCombo.Enabled = False
 
 
-                Case "SOLNONEXLabel"
+                Case "NTSLabel"
                     Me.edNomeCampo.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -429,7 +429,7 @@ Public Class frmCfgest
                     Me.edCombo.Enabled = False
 
 
-                Case "SOLNONEXComboBox"
+                Case "NTSComboBox"
                     Me.edText.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -441,7 +441,7 @@ Public Class frmCfgest
                     Me.edPrgZoom.Enabled = False
 
 
-                Case "SOLNONEXListBox"
+                Case "NTSListBox"
                     Me.edText.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -453,7 +453,7 @@ Public Class frmCfgest
                     Me.edPrgZoom.Enabled = False
 
 
-                Case "SOLNONEXCheckBox"
+                Case "NTSCheckBox"
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
                     Me.edFormat.Enabled = False
@@ -462,7 +462,7 @@ Public Class frmCfgest
                     Me.edPrgZoom.Enabled = False
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXRadioButton"
+                Case "NTSRadioButton"
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
                     Me.edFormat.Enabled = False
@@ -472,22 +472,7 @@ Public Class frmCfgest
                     Me.edPrgZoom.Enabled = False
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXButton"
-                    Me.edNomeCampo.Enabled = False
-                    Me.edMin.Enabled = False
-                    Me.edMax.Enabled = False
-                    Me.edFormat.Enabled = False
-                    Me.edMaxLen.Enabled = False
-                    Me.edValueCheck.Enabled = False
-                    Me.edValueUnCheck.Enabled = False
-                    Me.ckAllowNull.Enabled = False
-                    Me.edPrgZoom.Enabled = False
-                    Me.edDatabase.Enabled = False
-                    Me.edCombo.Enabled = False
-
-
-                Case "SOLNONEXPanel"
-                    Me.edText.Enabled = False
+                Case "NTSButton"
                     Me.edNomeCampo.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -500,7 +485,8 @@ Public Class frmCfgest
                     Me.edDatabase.Enabled = False
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXPictureBox"
+
+                Case "NTSPanel"
                     Me.edText.Enabled = False
                     Me.edNomeCampo.Enabled = False
                     Me.edMin.Enabled = False
@@ -514,7 +500,8 @@ Public Class frmCfgest
                     Me.edDatabase.Enabled = False
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXGroupBox"
+                Case "NTSPictureBox"
+                    Me.edText.Enabled = False
                     Me.edNomeCampo.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -527,7 +514,20 @@ Public Class frmCfgest
                     Me.edDatabase.Enabled = False
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXBarButtonItem"
+                Case "NTSGroupBox"
+                    Me.edNomeCampo.Enabled = False
+                    Me.edMin.Enabled = False
+                    Me.edMax.Enabled = False
+                    Me.edFormat.Enabled = False
+                    Me.edMaxLen.Enabled = False
+                    Me.edValueCheck.Enabled = False
+                    Me.edValueUnCheck.Enabled = False
+                    Me.ckAllowNull.Enabled = False
+                    Me.edPrgZoom.Enabled = False
+                    Me.edDatabase.Enabled = False
+                    Me.edCombo.Enabled = False
+
+                Case "NTSBarButtonItem"
                     Me.edNomeCampo.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -542,7 +542,7 @@ Public Class frmCfgest
                     ' Shown every time SettaControlli runs for this type.
                     oMenu.App.MsgBoxInfo("Per assegnare una icona salvare il file .gif nella subdir 'BNImages' con nome file uguale al nome del nuovo controllo")
 
-                Case "SOLNONEXBarMenuItem"
+                Case "NTSBarMenuItem"
                     Me.edNomeCampo.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -555,7 +555,7 @@ Public Class frmCfgest
                     Me.edDatabase.Enabled = False
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXBarSubItem"
+                Case "NTSBarSubItem"
                     Me.edNomeCampo.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -568,7 +568,7 @@ Public Class frmCfgest
                     Me.edDatabase.Enabled = False
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXTabPage"
+                Case "NTSTabPage"
                     Me.edNomeCampo.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False
@@ -581,7 +581,7 @@ Public Class frmCfgest
                     Me.edDatabase.Enabled = False
                     Me.edCombo.Enabled = False
 
-                Case "SOLNONEXGrid"
+                Case "NTSGrid"
                     Me.edText.Enabled = False
                     Me.edMin.Enabled = False
                     Me.edMax.Enabled = False

@@ -169,7 +169,7 @@ ConfermaUnicode:
                      "   AND em_tipork = " & CLN__STD.CStrSQL(strTipoRk) & _
                      "   AND em_serie IN ('*', " & CLN__STD.CStrSQL(strSerie) & ") " & _
                      "ORDER BY CASE WHEN em_serie = '*' THEN 1 ELSE 0 END, CASE WHEN em_tipo = 'E' THEN 1 ELSE 0 END "
-            Return Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+            Return Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
         Catch ex As Exception
             Throw New NTSException(CLN__STD.GestError(ex, Me, strSQL, oApp.InfoError, "", False))
         End Try

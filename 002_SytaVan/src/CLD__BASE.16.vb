@@ -22,7 +22,7 @@ Partial Public Class CLD__BASE
             ' bEsaurite defaults to False.
             Return GetDichint(strDitta, lConto, strTipo, bChiuse, bRevocate, bValide, strDatVal, dsHldi, False)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -52,10 +52,10 @@ Partial Public Class CLD__BASE
             End If
 
             ' oLbBase is typed Object, so this call is bound at run time. A member missing on it
-            ' only fails when called, and is raised as SOLNONEXException.
+            ' only fails when called, and is raised as NTSException.
             Return oLbBase.GetDichint(strDitta, lConto, strTipo, bChiuse, bRevocate, bValide, strDatVal, dsHldi, bEsaurite)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -67,7 +67,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.CollegaMGDI(strDitta)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -77,7 +77,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.TipoCollegamentoMGDI(strDitta)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -90,7 +90,7 @@ Partial Public Class CLD__BASE
             ' With run-time binding, VB still copies bNoPlafondDic and ds back to the caller.
             Return oLbBase.LeggiDatiPlafondDich(strDitta, strTipo, nAnno, nNumero, bCollega_MG_DI, bNoPlafondDic, ds)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -101,7 +101,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.TestDichintNew(strDitta, strTipo, nAnno, lNumdoc, lConto)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -114,7 +114,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.GetScenarioContoFatt(strDitta)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
     End Function
 #End Region
@@ -126,7 +126,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.GetDataCGDich(strDitta, strTipo, nAnno, nNumero, dttCG)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
     End Function
 
@@ -135,7 +135,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.GetDataMGDich(strDitta, strTipo, nAnno, nNumero, dttMG)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
     End Function
 
@@ -147,7 +147,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.CheckCausaleSplitPaymentFromTpbf(strDitta, nCodtpbf)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
         End Try
     End Function
 #End Region
@@ -160,7 +160,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.CheckCoerenzaTaglieQtaTCO(strDitta, strErr)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp_P.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp_P.InfoError, "", False))
         End Try
     End Function
 
@@ -168,7 +168,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.CheckCoerenzaTaglieQtaTCOPeriodo(strDitta, dtInizio, dtFine, strErr)
         Catch ex As System.Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp_P.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp_P.InfoError, "", False))
         End Try
     End Function
 
@@ -189,7 +189,7 @@ Partial Public Class CLD__BASE
         Try
 
             ValCodiceDb("1", "", "TABINSG", "N", "", dttCLDDati, "", "", "")
-            ' Rows(0) throws if TABINSG returns no row. The error is raised as SOLNONEXException,
+            ' Rows(0) throws if TABINSG returns no row. The error is raised as NTSException,
             ' not as a False result.
             lConto = NTSCInt(dttCLDDati.Rows(0).Item("tb_destdomf"))
             lSede = NTSCInt(dttCLDDati.Rows(0).Item("tb_destsedel"))
@@ -207,7 +207,7 @@ Partial Public Class CLD__BASE
             ' Any open transaction is rolled back before the error is raised, so the caller never
             ' continues inside a half-done transaction.
             If Me.IsInTrans Then AnnullaTrans()
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strErr, Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, strErr, Me.oApp.InfoError, "", False))
 
         Finally
 
@@ -237,12 +237,12 @@ Partial Public Class CLD__BASE
                     "   INNER JOIN INFORMATION_SCHEMA.KEY_COLUMN_USAGE AS KU ON TC.CONSTRAINT_TYPE = 'PRIMARY KEY' AND TC.CONSTRAINT_NAME = KU.CONSTRAINT_NAME " & _
                     " WHERE KU.table_name = " & CStrSQL(strTableName)
 
-                ' bArcproc picks the connection the schema query runs on: TDBO when True, TDBI
+                ' bArcproc picks the connection the schema query runs on: DBPRC when True, DBAZI
                 ' otherwise.
                 If bArcproc = True Then
-                    Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.TDBO, strTableName, dsPrimaryKeys, Nothing)
+                    Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, strTableName, dsPrimaryKeys, Nothing)
                 Else
-                    Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.TDBI, strTableName, dsPrimaryKeys, Nothing)
+                    Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, strTableName, dsPrimaryKeys, Nothing)
                 End If
 
             End If
@@ -263,7 +263,7 @@ Partial Public Class CLD__BASE
 
         Catch ex As System.Exception
 
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strSQL, Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, strSQL, Me.oApp.InfoError, "", False))
 
         End Try
 
@@ -304,7 +304,7 @@ Partial Public Class CLD__BASE
 
         Catch ex As System.Exception
 
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
 
         End Try
 

@@ -7,7 +7,7 @@ Partial Public Class CLD__BASE
     ''' <summary>
     ''' Fills dttInsg with one "val"/"cod" row per installation field and per module flag of company
     ''' strcodditt. Returns False with strError set when there is no company at all, the company is
-    ''' missing or it is not fully initialised. Any other error is rethrown as SOLNONEXException,
+    ''' missing or it is not fully initialised. Any other error is rethrown as NTSException,
     ''' never turned into False.
     ''' </summary>
     Public Function LegInstDitt(ByVal strcodditt As String, ByRef dttInsg As DataTable, ByRef strError As String) As Boolean
@@ -462,7 +462,7 @@ Partial Public Class CLD__BASE
         Catch ex As Exception
             ' Every failure other than the validation checks above surfaces as an exception. A
             ' False return therefore always comes with a filled strError.
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
@@ -487,7 +487,7 @@ Partial Public Class CLD__BASE
                 Return True
             End If
         Catch ex As Exception
-            Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", oApp_P.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp_P.InfoError, "", False))
         End Try
     End Function
 

@@ -17,7 +17,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.GetSettingBusDitt(strDitta, strLiv1, strLiv2, strLiv3, strTipoDoc, dttOut)
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, "", oApp_P.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, "", oApp_P.InfoError, "", False))
         End Try
     End Function
 
@@ -27,7 +27,7 @@ Partial Public Class CLD__BASE
         Try
             Return SaveSettingBusDitt(oApp_P.Ditta, strLiv1, strLiv2, strLiv3, strNomProp, strIn, strTipoDoc, strDipNomOp, strDipAz, strDipTipDoc)
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, "", oApp_P.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, "", oApp_P.InfoError, "", False))
         End Try
     End Function
 
@@ -37,7 +37,7 @@ Partial Public Class CLD__BASE
         Try
             Return oLbBase.SaveSettingBusDitt(strDitta, strLiv1, strLiv2, strLiv3, strNomProp, strIn, strTipoDoc, strDipNomOp, strDipAz, strDipTipDoc)
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, "", oApp_P.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, "", oApp_P.InfoError, "", False))
         End Try
     End Function
 
@@ -72,7 +72,7 @@ Partial Public Class CLD__BASE
                        "AND sys.extended_properties.name = 'MS_Description' " & _
                        "WHERE sys.objects.type = 'U' AND is_ms_shipped = 0 AND sys.objects.name = 'release'"
 
-            dttOut = OpenRecordset(strQuery, tipoDb, Nothing)
+            dttOut = OpenRecordset(strQuery, tipoDb)
             If dttOut.Rows.Count > 0 Then
                 If NTSCStr(dttOut.Rows(0).Item("value")).Trim = "Release" Then strDescr = "Desint."
             End If
@@ -83,11 +83,11 @@ Partial Public Class CLD__BASE
             End If
             Return True
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
-    Public Overridable Function ApriDB(ByVal tipoDb As CLE__APP.DBTIPO) As DbConnection
+    Public Overridable Function ApriDB(Optional ByVal tipoDb As CLE__APP.DBTIPO = CLE__APP.DBTIPO.DBAZI) As DbConnection
         Try
             Return ApriDB_P(tipoDb)
         Catch e As Exception
@@ -116,7 +116,7 @@ Partial Public Class CLD__BASE
                 'Qui verifico se la connessione e' aperta...perche' se non e' aperta non la ritorno
                 'cosi' da costringere ad aprire una nuova connessione...
                 Select Case tipoDb
-                    Case CLE__APP.DBTIPO.db
+                    Case CLE__APP.DBTIPO.DBAZI
                         If Not DirectCast(oApp_P.Db, CLA__DBAS).dbConn Is Nothing Then
                             If Not DirectCast(oApp_P.Db, CLA__DBAS).dbConn.State = ConnectionState.Closed Then
                                 dbConn = DirectCast(oApp_P.Db, CLA__DBAS).dbConn
@@ -125,7 +125,7 @@ Partial Public Class CLD__BASE
                                 DirectCast(oApp_P.Db, CLA__DBAS).dbConn = Nothing
                             End If
                         End If
-                    Case CLE__APP.DBTIPO.dbAp
+                    Case CLE__APP.DBTIPO.DBPRC
                         If Not DirectCast(oApp_P.DbAp, CLA__DBAS).dbConn Is Nothing Then
                             If Not DirectCast(oApp_P.DbAp, CLA__DBAS).dbConn.State = ConnectionState.Closed Then
                                 dbConn = DirectCast(oApp_P.DbAp, CLA__DBAS).dbConn
@@ -137,7 +137,7 @@ Partial Public Class CLD__BASE
                 End Select
             End If
 
-            If tipoDb = CLE__APP.DBTIPO.db Then  'Db principale
+            If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
                 strTipo = DirectCast(oApp_P.Db, CLA__DBAS).Tipo
             Else                                 'Db applicativo
                 strTipo = DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo
@@ -153,7 +153,7 @@ Partial Public Class CLD__BASE
                 End If
             End If
 
-            If tipoDb = CLE__APP.DBTIPO.db Then  'Apro connessione db principale
+            If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Apro connessione db principale
                 dbConn.ConnectionString = DirectCast(oApp_P.Db, CLA__DBAS).Connect
             Else                                 'Apro connessione db applicativo
                 dbConn.ConnectionString = DirectCast(oApp_P.DbAp, CLA__DBAS).Connect
@@ -169,16 +169,16 @@ Partial Public Class CLD__BASE
             'Memorizzo la connessione...
             If oApp.DBKeepAlive Then
                 Select Case tipoDb
-                    Case CLE__APP.DBTIPO.db
+                    Case CLE__APP.DBTIPO.DBAZI
                         DirectCast(oApp_P.Db, CLA__DBAS).dbConn = dbConn
-                    Case CLE__APP.DBTIPO.dbAp
+                    Case CLE__APP.DBTIPO.DBPRC
                         DirectCast(oApp_P.DbAp, CLA__DBAS).dbConn = dbConn
                 End Select
             End If
 
             Return dbConn
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, "", oApp_P.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, "", oApp_P.InfoError, "", False))
         End Try
     End Function
 
@@ -195,14 +195,14 @@ Partial Public Class CLD__BASE
         DirectCast(oApp.Db, CLA__DBAS).dbConn = Nothing
     End Sub
 
-    Public Overridable Function OpenRecordset(ByVal strQuery As String, ByVal tipoDb As CLE__APP.DBTIPO, Optional ByVal dbConn As DbConnection = Nothing) As DataTable
+    Public Overridable Function OpenRecordset(ByVal strQuery As String, Optional ByVal tipoDb As CLE__APP.DBTIPO = CLE__APP.DBTIPO.DBAZI, Optional ByVal dbConn As DbConnection = Nothing) As DataTable
         Dim dsOut As New DataSet
 
         Try
             OpenRecordset_P(strQuery, tipoDb, "Tab1", dsOut, dbConn)
             Return dsOut.Tables(0)
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
         Finally
             dsOut.Dispose()
         End Try
@@ -215,7 +215,7 @@ Partial Public Class CLD__BASE
         Try
             Return OpenRecordset_P(strQuery, tipoDb, strNomeTabella, dsOut, dbConn)
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
         End Try
     End Function
 
@@ -256,7 +256,7 @@ Partial Public Class CLD__BASE
             'Se stringa nulla esco...
             If strQuery = "" Then Exit Function
 
-            If tipoDb = CLE__APP.DBTIPO.db Then  'Db principale
+            If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
                 strTipo = DirectCast(oApp_P.Db, CLA__DBAS).Tipo
             Else                                 'Db applicativo
                 strTipo = DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo
@@ -264,7 +264,7 @@ Partial Public Class CLD__BASE
 
             If strTipo = "SQLServer" Then
                 'Sostituisce i caratteri accentati in solo ANSI (problema del default_language  sql server)
-                strQuery = ParseSqlUnicode(strQuery, tipoDb = CLE__APP.DBTIPO.dbAp)
+                strQuery = ParseSqlUnicode(strQuery, tipoDb = CLE__APP.DBTIPO.DBPRC)
                 sqlComando = New SqlCommand()
             Else
                 If IOS Or ANDROID Then
@@ -279,7 +279,7 @@ Partial Public Class CLD__BASE
             'Imposto Transazione
             If IsInTrans And bChiudiConnesione Then sqlComando.Transaction = traDb
 
-            If tipoDb = CLE__APP.DBTIPO.db Then  'Db principale
+            If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
                 sqlComando.CommandTimeout = DirectCast(oApp.Db, CLA__DBAS).QueryTimeOut
             Else                                 'Db applicativo
                 sqlComando.CommandTimeout = DirectCast(oApp.DbAp, CLA__DBAS).QueryTimeOut
@@ -345,7 +345,7 @@ Partial Public Class CLD__BASE
 
             Return dsOut
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
         Finally
             If bChiudiConnesione Then bChiudiConnesione = False
             dbProvFactory = Nothing
@@ -391,7 +391,7 @@ Partial Public Class CLD__BASE
         End Try
     End Sub
 
-    Public Overridable Function Execute(ByVal strQuery As String, ByVal tipoDb As CLE__APP.DBTIPO, Optional ByVal dbConn As DbConnection = Nothing) As Integer
+    Public Overridable Function Execute(ByVal strQuery As String, Optional ByVal tipoDb As CLE__APP.DBTIPO = CLE__APP.DBTIPO.DBAZI, Optional ByVal dbConn As DbConnection = Nothing) As Integer
         Dim iRet As Integer = 0
 
         Try
@@ -404,7 +404,7 @@ Partial Public Class CLD__BASE
             End If
             Return iRet
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
         End Try
     End Function
 
@@ -432,7 +432,7 @@ Partial Public Class CLD__BASE
 
             End If
 
-            If tipoDb = CLE__APP.DBTIPO.db Then  'Db principale
+            If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
                 strTipo = DirectCast(oApp_P.Db, CLA__DBAS).Tipo
             Else                                 'Db applicativo
                 strTipo = DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo
@@ -440,7 +440,7 @@ Partial Public Class CLD__BASE
 
             If strTipo = "SQLServer" Then
                 'Sostituisce i caratteri accentati in solo ANSI (problema del default_language  sql server)
-                strQuery = ParseSqlUnicode(strQuery, tipoDb = CLE__APP.DBTIPO.dbAp)
+                strQuery = ParseSqlUnicode(strQuery, tipoDb = CLE__APP.DBTIPO.DBPRC)
                 sqlComando = New SqlCommand()
             Else
                 If IOS Or ANDROID Then
@@ -458,9 +458,9 @@ Partial Public Class CLD__BASE
             End If
 
             Select Case tipoDb
-                Case CLE__APP.DBTIPO.db         'Db principale
+                Case CLE__APP.DBTIPO.DBAZI         'Db principale
                     sqlComando.CommandTimeout = DirectCast(oApp.Db, CLA__DBAS).QueryTimeOut
-                Case CLE__APP.DBTIPO.dbAp       'Db applicativo
+                Case CLE__APP.DBTIPO.DBPRC       'Db applicativo
                     sqlComando.CommandTimeout = DirectCast(oApp.DbAp, CLA__DBAS).QueryTimeOut
             End Select
 
@@ -488,7 +488,7 @@ Partial Public Class CLD__BASE
 
             Return iRet
         Catch e As Exception
-            Throw New SOLNONEXException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
+            Throw New NTSException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
         Finally
             If bChiudiConnesione Then bChiudiConnesione = False
             dbProvFactory = Nothing

@@ -98,8 +98,8 @@ Partial Public Class CLD__BASE
             ' Only the company and own-archive databases get their configured timeout. Any other
             ' DBTIPO keeps the timeout the command already has.
             Select Case tipoDb
-                Case DBTIPO.DBAZIENDA : sqlCmd.CommandTimeout = CType(oApp.Db, CLA__DBAS).QueryTimeOut
-                Case DBTIPO.DBARCHPRO : sqlCmd.CommandTimeout = CType(oApp.DbAp, CLA__DBAS).QueryTimeOut
+                Case DBTIPO.DBAZI : sqlCmd.CommandTimeout = CType(oApp.Db, CLA__DBAS).QueryTimeOut
+                Case DBTIPO.DBPRC : sqlCmd.CommandTimeout = CType(oApp.DbAp, CLA__DBAS).QueryTimeOut
             End Select
 
             nRetRows = sqlCmd.ExecuteNonQuery()
@@ -247,12 +247,12 @@ Partial Public Class CLD__BASE
 
             'apro il db azienda/archivio proprio
             If bArcproc = False Then
-                dbConn = ApriDB(DBAZIENDA, factory)
+                dbConn = ApriDB(DBAZI, factory)
                 ' The provider type is read from the same database the connection was opened on,
                 ' so the command class matches the connection.
                 ParseType = CType(oApp_P.Db, CLA__DBAS).Tipo
             Else
-                dbConn = ApriDB(DBARCHPRO, factory)
+                dbConn = ApriDB(DBPRC, factory)
                 ParseType = CType(oApp_P.DbAp, CLA__DBAS).Tipo
             End If
 

@@ -13,9 +13,9 @@ Partial Public Class CLD__BASE
             TrovaContoDaCodcontr = oLbBase.TrovaContoDaCodcontr(strCodditt, nCodcovg)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            ' Every exception is passed to GestError and rethrown as SOLNONEXException, so callers
+            ' Every exception is passed to GestError and rethrown as NTSException, so callers
             ' never get a false or zero result in place of a failure.
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp_P.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp_P.InfoError))
         End Try
     End Function
 
@@ -25,7 +25,7 @@ Partial Public Class CLD__BASE
             TrovaContoDaContrEConto = oLbBase.TrovaContoDaContrEConto(strCodditt, nCodcovg, lConto)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp_P.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp_P.InfoError))
         End Try
     End Function
 
@@ -51,7 +51,7 @@ Partial Public Class CLD__BASE
             Return oLbBase.LegAggRegcDitt(strCodditt, strData, dbConn)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp_P.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp_P.InfoError))
         End Try
     End Function
 
@@ -64,7 +64,7 @@ Partial Public Class CLD__BASE
             LegAngeDataRkAll = oLbBase.LegAngeDataRkAll(nValuein, dtDataval, dttOut)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp_P.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp_P.InfoError))
         End Try
     End Function
 
@@ -75,7 +75,7 @@ Partial Public Class CLD__BASE
             GetTblInstId = oLbBase.GetTblInstId(strNomtab, bArcproc, Nothing)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -91,7 +91,7 @@ Partial Public Class CLD__BASE
             Return oLbBase.GetTblInstId(strNomtab, bArcproc, dbConn)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -103,7 +103,7 @@ Partial Public Class CLD__BASE
             ResetTblInstId = oLbBase.ResetTblInstId(strNomtab, bArcproc, instid)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -115,7 +115,7 @@ Partial Public Class CLD__BASE
             InvalidaLiqIVA = oLbBase.InvalidaLiqIVA(strDitta, strDatreg, dbConn)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -127,7 +127,7 @@ Partial Public Class CLD__BASE
             EsisteBudget = oLbBase.EsisteBudget(strCodditt, strTipork, lConto, nCodcena, strCodcfam, lCommeca, strSubcommeca, nEscomp, bTestBudget)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -136,7 +136,7 @@ Partial Public Class CLD__BASE
             RitornaTipoConto = oLbBase.RitornaTipoConto(lConto, strDitta)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -150,7 +150,7 @@ Partial Public Class CLD__BASE
             DataInEsercizio = oLbBase.DataInEsercizio(strDitta, dtData, nAnno)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -167,7 +167,7 @@ Partial Public Class CLD__BASE
             AggiornaAnagen = oLbBase.AggiornaAnagen(strDitta, strOrigine, lCodanag, lConto, dbConn)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -180,7 +180,7 @@ Partial Public Class CLD__BASE
             AggiornaAnagraDaAnagen = oLbBase.AggiornaAnagraDaAnagen(strOrigine, lCodanag, strDitta, lConto, dbConn)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -192,7 +192,7 @@ Partial Public Class CLD__BASE
             AggiornaTabanazDaAnagen = oLbBase.AggiornaTabanazDaAnagen(strOrigine, lCodanag, strDitta, dbConn)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 
@@ -202,7 +202,7 @@ Partial Public Class CLD__BASE
             AggiornaLeadsDaAnagen = oLbBase.AggiornaLeadsDaAnagen(lCodanag, dbConn)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
     ''' <summary>
@@ -221,7 +221,7 @@ Partial Public Class CLD__BASE
             RiempiTtanconf = oLbBase.RiempiTtanconf(INSTID, strFiltrodittegruppo)
         Catch ex As Exception
             Dim TmpERR As Object = Me
-            Throw New SOLNONEXException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
         End Try
     End Function
 

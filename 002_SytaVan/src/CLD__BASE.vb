@@ -94,10 +94,10 @@ Partial Public Class CLD__BASE
     ''' </summary>
     Public Overridable Function GetFactory(ByVal tipoDb As CLE__APP.DBTIPO) As System.Data.Common.DbProviderFactory
         Select Case tipoDb
-            Case CLE__APP.DBTIPO.DB_PRINCIPALE
+            Case CLE__APP.DBTIPO.DBAZI
                 If DirectCast(oApp_P.Db, CLA__DBAS).Tipo = "SQLServer" Then Return System.Data.Common.DbProviderFactories.GetFactory("System.Data.SqlClient")
                 Return System.Data.Common.DbProviderFactories.GetFactory(DirectCast(oApp_P.Db, CLA__DBAS).Tipo)
-            Case CLE__APP.DBTIPO.DB_APPOGGIO
+            Case CLE__APP.DBTIPO.DBPRC
                 If DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo = "SQLServer" Then Return System.Data.Common.DbProviderFactories.GetFactory("System.Data.SqlClient")
                 Return System.Data.Common.DbProviderFactories.GetFactory(DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo)
             Case Else

@@ -18,7 +18,7 @@ Partial Public Class CLD__MENU
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
     End Try
 
 
@@ -61,7 +61,7 @@ Partial Public Class CLD__MENU
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
     End Try
 
 
@@ -74,7 +74,7 @@ Partial Public Class CLD__MENU
       ' This overload always passes True for bAgenda.
       Return SocialGetDataAgenda(strDitta, strDataStart, strDataEnd, strBusUser, bDaeseguire, bEseguito, bAnnullato, dttOut, True)
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError))
     End Try
 
   End Function
@@ -103,7 +103,7 @@ Partial Public Class CLD__MENU
                               bEseguito, bAnnullato, dttOut)
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError))
     End Try
 
   End Function
@@ -126,7 +126,7 @@ Partial Public Class CLD__MENU
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError))
     End Try
 
   End Function
@@ -172,7 +172,7 @@ Partial Public Class CLD__MENU
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
     End Try
 
   End Function
@@ -182,17 +182,17 @@ Partial Public Class CLD__MENU
 
     Try
 
-      ' The row must contain opNome, which selects the operat record in the DBOSITE database.
+      ' The row must contain opNome, which selects the operat record in the DBPRC database.
       strQuery = "UPDATE operat SET " & _
                   GetQueryUpdate(dtrRow.Table, dtrRow, "Op") & _
                  " WHERE opNome = " & CLN__STD.CStrSQL(dtrRow("opNome"))
 
-      Execute(strQuery, CLE__APP.DBTIPO.DBOSITE)
+      Execute(strQuery, CLE__APP.DBTIPO.DBPRC)
 
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
     End Try
 
 
@@ -207,12 +207,12 @@ Partial Public Class CLD__MENU
       strQuery = "UPDATE operat SET opSutipouser = 'N' " & _
                  " WHERE opNome = " & CLN__STD.CStrSQL(strUser)
 
-      Execute(strQuery, CLE__APP.DBTIPO.DBOSITE)
+      Execute(strQuery, CLE__APP.DBTIPO.DBPRC)
 
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
     End Try
 
 
@@ -229,12 +229,12 @@ Partial Public Class CLD__MENU
       strQuery = "UPDATE operat SET opAbil = 'N' " & _
                  " WHERE opNome = " & CLN__STD.CStrSQL(strUser)
 
-      Execute(strQuery, CLE__APP.DBTIPO.DBOSITE)
+      Execute(strQuery, CLE__APP.DBTIPO.DBPRC)
 
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
     End Try
 
   End Function
@@ -258,7 +258,7 @@ Partial Public Class CLD__MENU
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
     End Try
 
   End Function
@@ -290,19 +290,19 @@ Partial Public Class CLD__MENU
         strQuery = "SELECT operat.* FROM operat " & _
                    " WHERE opNome IN (" & strFilter & ")" & _
                    " AND opAbil = 'S'"
-        dttOut = OpenRecordset(strQuery, CLE__APP.DBTIPO.DBOSITE)
+        dttOut = OpenRecordset(strQuery, CLE__APP.DBTIPO.DBPRC)
       Else
         ' An IN () with no items is not valid SQL, so this separate query keeps dttOut a table
         ' with the operat columns.
         strQuery = "SELECT operat.* FROM operat " & _
                    " WHERE opNome = ''"
-        dttOut = OpenRecordset(strQuery, CLE__APP.DBTIPO.DBOSITE)
+        dttOut = OpenRecordset(strQuery, CLE__APP.DBTIPO.DBPRC)
       End If
 
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
     End Try
 
   End Function
@@ -372,7 +372,7 @@ Partial Public Class CLD__MENU
       ' ApriTrans.
       If IsInTrans Then AnnullaTrans()
 
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
     End Try
 
   End Function
@@ -385,7 +385,7 @@ Partial Public Class CLD__MENU
       Return SocialGetMessaggi(dttOut, 0, Nothing, False)
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, "", oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError))
     End Try
 
   End Function
@@ -516,7 +516,7 @@ Partial Public Class CLD__MENU
       Return True
 
     Catch ex As Exception
-      Throw New SOLNONEXException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
+      Throw New NTSException(CLN__STD.GestError(ex, Me, strQuery, oApp.InfoError))
 
     Finally
       ' Runs on both success and failure, emptying the work tables.
@@ -536,7 +536,7 @@ Partial Public Class CLD__MENU
                  " WHERE OpSutipouser = 'I' " & _
                  " AND opAbil = 'S'"
 
-      dttOut = OpenRecordset(strQuery, CLE__APP.DBTIPO.DBOSITE)
+      dttOut = OpenRecordset(strQuery, CLE__APP.DBTIPO.DBPRC)
 
       Return True
 

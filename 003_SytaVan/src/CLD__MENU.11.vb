@@ -19,19 +19,19 @@ Partial Public Class CLD__MENU
                 strUO = "''"
             End If
             sSQL = "SELECT opNome FROM operat  WHERE opNome NOT IN (" & strUO & ") AND OpSutipouser = 'I'  AND opAbil = 'S'"
-            recO = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBSBS, Nothing)
+            recO = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBPRC)
             If recO.Rows.Count > 0 Then
                 sSQL = "SELECT codditt FROM tabanaz"
-                recA = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                recA = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZI)
 
                 sSQL = "SELECT tb_codruaz FROM tabruaz  WHERE tb_codruaz = 'PEOP'"
-                rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZI)
                 If rec.Rows.Count = 0 Then
                     sSQL = "INSERT INTO tabruaz (tb_codruaz, tb_desruaz) VALUES ('PEOP', 'Utente Social')"
-                    Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                    Execute(sSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
                 End If
 
-                cnLocal = ApriDB(CLE__APP.DBTIPO.DBAZIEN)
+                cnLocal = ApriDB(CLE__APP.DBTIPO.DBAZI)
                 ApriTrans(cnLocal)
                 For ir0 As Integer = 0 To recO.Rows.Count - 1
                     rowO = recO.Rows(ir0)
@@ -41,23 +41,23 @@ Partial Public Class CLD__MENU
                     For ir1 As Integer = 0 To recA.Rows.Count - 1
                         rowA = recA.Rows(ir1)
                         sSQL = "SELECT 1 FROM organig  WHERE og_coperat = " & CStrSQL(rowO("opNome")) & " AND codditt = " & CStrSQL(rowA("codditt"))
-                        rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZIEN, cnLocal)
+                        rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZI, cnLocal)
                         If rec.Rows.Count = 0 Then
                             Dim lngProgr As Integer = LegNuma(NTSCStr(rowA("codditt")), "OG", " ", 0, True, cnLocal)
                             sSQL = "SELECT 1 FROM organig " &
                                 " WHERE og_progr = " & lngProgr & "" &
                                 "   AND codditt = " & CStrSQL(rowA("codditt"))
-                            If OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZIEN, cnLocal).Rows.Count > 0 Then
+                            If OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZI, cnLocal).Rows.Count > 0 Then
                                 sSQL = "SELECT MAX(og_progr) AS og_progr FROM organig " &
                                     " WHERE codditt = " & CStrSQL(rowA("codditt"))
-                                rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZIEN, cnLocal)
+                                rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZI, cnLocal)
                                 lngProgr = NTSCInt(rec.Rows(0)("og_progr")) + 1
                             End If
 
                             lngProgr = AggNuma(NTSCStr(rowA("codditt")), "OG", " ", 0, lngProgr, True, True, "", cnLocal)
                             sSQL = "INSERT INTO organig (codditt, og_tipork, og_progr, og_codruaz, og_coperat) " &
                                " VALUES (" & CStrSQL(rowA("codditt")) & ", 'I', " & lngProgr & ", 'PEOP', " & CStrSQL(rowO("opNome")) & ")"
-                            Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, cnLocal)
+                            Execute(sSQL, CLE__APP.DBTIPO.DBAZI, cnLocal)
 
                         End If
 
@@ -66,11 +66,11 @@ Partial Public Class CLD__MENU
                     sSQL = "SELECT sur_relid FROM surelaz " &
                         " WHERE sur_opnome2 = " & CStrSQL(rowO("opNome")) &
                         " AND sur_opnome = " & CStrSQL(oApp.User.Nome)
-                    rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZIEN, cnLocal)
+                    rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZI, cnLocal)
                     If rec.Rows.Count > 0 Then Continue For
 
                     sSQL = "SELECT MAX(sur_relid) AS sur_relid FROM surelaz"
-                    rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZIEN, cnLocal)
+                    rec = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZI, cnLocal)
                     If rec.Rows.Count = 0 Then
                         lngRecRelaz = 1
                     Else
@@ -79,11 +79,11 @@ Partial Public Class CLD__MENU
 
                     sSQL = "INSERT INTO surelaz (sur_relid, sur_opnome, sur_opnome2) " &
                         " VALUES (" & lngRecRelaz & ", " & CStrSQL(oApp.User.Nome) & ", " & CStrSQL(rowO("opNome")) & ")"
-                    Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, cnLocal)
+                    Execute(sSQL, CLE__APP.DBTIPO.DBAZI, cnLocal)
 
                     sSQL = "INSERT INTO surelaz (sur_relid, sur_opnome, sur_opnome2) " &
                         " VALUES (" & lngRecRelaz + 1 & ", " & CStrSQL(rowO("opNome")) & ", " & CStrSQL(oApp.User.Nome) & ")"
-                    Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, cnLocal)
+                    Execute(sSQL, CLE__APP.DBTIPO.DBAZI, cnLocal)
                 Next
 
                 ChiudiTrans()
@@ -129,9 +129,9 @@ Partial Public Class CLD__MENU
                     If Not groupby.NTSGroupBy(dttIn, rec, strCampoCod, strCampoCod & " <> 0", strCampoCod) Then Return False
 
                     sSQL = "DELETE FROM listsel WHERE codditt = " & CStrSQL(strDitta) & " AND lse_codlsel = " & nLista
-                    Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                    Execute(sSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
                     sSQL = "DELETE FROM tablsel WHERE codditt = " & CStrSQL(strDitta) & " AND tb_codlsel = " & nLista
-                    Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                    Execute(sSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
 
                     If rec.Rows.Count = 0 Then
                         Return True
@@ -145,14 +145,14 @@ Partial Public Class CLD__MENU
                         CStrSQL(oApp.User.Nome) &
                         ") "
 
-                    Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                    Execute(sSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
 
                     For Each rowA In rec.Rows
                         sSQL = " INSERT INTO listsel (codditt, lse_conto, lse_codlsel) VALUES (" &
                             CStrSQL(strDitta) & ", " &
                             NTSCInt(rowA(strCampoCod)).ToString & ", " &
                             nLista & ")"
-                        Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                        Execute(sSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
                     Next
 
                 Case "A"
@@ -166,9 +166,9 @@ Partial Public Class CLD__MENU
                     If Not groupby.NTSGroupBy(dttIn, rec, strCampiGby, "", strCampiGby) Then Return False
 
                     sSQL = "DELETE FROM listsar WHERE codditt = " & CStrSQL(strDitta) & " AND lsa_codlsar = " & nLista
-                    Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                    Execute(sSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
                     sSQL = "DELETE FROM tablsar WHERE codditt = " & CStrSQL(strDitta) & " AND tb_codlsar = " & nLista
-                    Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                    Execute(sSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
 
                     If rec.Rows.Count = 0 Then
                         Return True
@@ -181,7 +181,7 @@ Partial Public Class CLD__MENU
                         CDataSQL(Date.Now.ToShortDateString) &
                         ") "
 
-                    Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                    Execute(sSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
 
                     For Each rowT In rec.Rows
                         nRiga += 1
@@ -201,7 +201,7 @@ Partial Public Class CLD__MENU
                                     " AND ar_codart = " & CStrSQL(rowT(strCampoCod))
 
                         End If
-                        Execute(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                        Execute(sSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
                     Next
 
             End Select
@@ -221,7 +221,7 @@ Partial Public Class CLD__MENU
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT getdate() AS curr_date"
-            Return NTSCDate(OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing).Rows(0)("curr_date"))
+            Return NTSCDate(OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI).Rows(0)("curr_date"))
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError, "", False))
         End Try
@@ -240,7 +240,7 @@ Partial Public Class CLD__MENU
             If strPrg = "" Then strPrg = " "
             If Date.Now.Day < 4 Then
                 cmd = "DELETE FROM sbslog WHERE sb_ultagg < " & CDataSQL(Date.Now.AddMonths(-3))
-                Execute(cmd, CLE__APP.DBTIPO.DBSBS, Nothing)
+                Execute(cmd, CLE__APP.DBTIPO.DBPRC, Nothing)
             End If
 
             cmd = "INSERT INTO sbslog (sb_porta, sb_idsession, sb_ultagg, sb_profilo, sb_device, sb_devicename, sb_db, sb_ditta, sb_user, sb_evento, sb_child, sb_actkey)" &
@@ -253,7 +253,7 @@ Partial Public Class CLD__MENU
                 CStrSQL(strEvento) & ", " &
                 CStrSQL(strPrg) & ", " &
                 CStrSQL(oApp.ActKey.Matricola) & ")"
-            Execute(cmd, CLE__APP.DBTIPO.DBSBS, Nothing)
+            Execute(cmd, CLE__APP.DBTIPO.DBPRC, Nothing)
 
         Catch ex As Exception
 
@@ -293,7 +293,7 @@ Partial Public Class CLD__MENU
                             " AND sb_evento = 'C'"
             End If
 
-            OpenRecordset(strSQL, CLE__APP.DBTIPO.DBSBS, "SBSLOG", ds, Nothing)
+            OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "SBSLOG", ds, Nothing)
 
             Return True
 
@@ -308,7 +308,7 @@ Partial Public Class CLD__MENU
         Try
 
             strSQL = "SELECT azcodaz, azdescr, az_adoconnect FROM aziende"
-            OpenRecordset(strSQL, CLE__APP.DBTIPO.DBSBS, "AZIENDE", ds, Nothing)
+            OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "AZIENDE", ds, Nothing)
 
             Return True
 
@@ -378,11 +378,11 @@ Partial Public Class CLD__MENU
             End If
             dttOut = New DataTable
             If strSQL.ToUpper.StartsWith("SELECT") Then
-                dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
                 nRec = dttOut.Rows.Count
             Else
                 dttOut = Nothing
-                nRec = Execute(strSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+                nRec = Execute(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
             End If
             Return True
         Catch ex As Exception
@@ -410,7 +410,7 @@ Partial Public Class CLD__MENU
                 " AND ol_codart = " & CStrSQL(strCodart) &
                 " AND ol_fase = " & nFase &
                 " ORDER BY ol_datcons"
-            dttOut = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZIEN, Nothing)
+            dttOut = OpenRecordset(sSQL, CLE__APP.DBTIPO.DBAZI)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, sSQL, oApp.InfoError, "", False))

@@ -29,7 +29,7 @@ Partial Public Class CLD__MENU
                            "  FROM artpro INNER JOIN tabmaga ON artpro.codditt = tabmaga.codditt AND artpro.ap_magaz = tabmaga.tb_codmaga " &
                            "WHERE artpro.codditt = " & CLN__STD.CStrSQL(strDitta) & " AND ap_codart = " & CLN__STD.CStrSQL(strCodart) & " AND ap_fase = " & nFase
 
-            dttOut = OpenRecordset(strSQLSelect, DBTIPO.DBAZIENDA)
+            dttOut = OpenRecordset(strSQLSelect, CLE__APP.DBTIPO.DBAZI)
 
             Return True
 
@@ -46,7 +46,7 @@ Partial Public Class CLD__MENU
 
         Try
             strSQL = "UPDATE conness SET cn_gpscoord = " & CLN__STD.CStrSQL(strPosition) & " WHERE cn_pc = " & CLN__STD.CStrSQL(strPcName)
-            Execute(strSQL, DBTIPO.DBANAG)
+            Execute(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             Return True
         Catch Excp As Exception
@@ -66,7 +66,7 @@ Partial Public Class CLD__MENU
                      "   AND (rp_nomprop LIKE 'CHILD_%' " & _
                      "     OR rp_nomprop LIKE 'ZOOM%')"
 
-            Return OpenRecordset(strSQL, DBTIPO.DBANAG).Rows.Count > 0
+            Return OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC).Rows.Count > 0
 
         Catch Excp As Exception
             Throw New NTSException(CLN__STD.GestError(Excp, Me, strSQL, oApp.InfoError))
@@ -82,7 +82,7 @@ Partial Public Class CLD__MENU
         Try
 
             strSQL = "SELECT MAX(LEN(ar_codart)) AS lunghezza FROM artico"
-            dt = OpenRecordset(strSQL, DBTIPO.DBAZIENDA)
+            dt = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
             If dt.Rows.Count > 0 AndAlso CLN__STD.NTSCInt(dt.Rows(0)("lunghezza")) > 0 Then
                 Return CLN__STD.NTSCInt(dt.Rows(0)("lunghezza"))
@@ -103,7 +103,7 @@ Partial Public Class CLD__MENU
         'CRIPTAGGIO ABILITATO SE ESISTE PROPRIETA' LIV1='BN__GESP' E LIV2='FRM__GESP' CON NOME 'CRI'
         Try
             strSQL = "SELECT rp_idaz FROM REGPROP WHERE rp_idaz = 'N' AND rp_idtdoc = 'N' AND rp_idut = 'N' AND UPPER(rp_liv1) = 'BN__GESP' AND UPPER(rp_liv2) = 'FRM__GESP' AND rp_liv3 = '.' AND LOWER(rp_nomprop) = 'cri' AND rp_valprop = '-1'"
-            Dim dt As DataTable = OpenRecordset(strSQL, DBTIPO.DBANAG)
+            Dim dt As DataTable = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             If dt.Rows.Count > 0 Then
                 Return True
@@ -160,10 +160,10 @@ Partial Public Class CLD__MENU
                 blnQryOK = strQuery.StartsWith("SELECT")
                 If blnQryOK Then
                     dttTmp = New DataTable
-                    dttTmp = OpenRecordset(strQuery, DBTIPO.DBAZIENDA)
+                    dttTmp = OpenRecordset(strQuery, CLE__APP.DBTIPO.DBAZI)
                     nRecAffected = -1
                 Else
-                    nRecAffected = Execute(strQuery, DBTIPO.DBAZIENDA)
+                    nRecAffected = Execute(strQuery, CLE__APP.DBTIPO.DBAZI)
                 End If
             End If
 
@@ -182,7 +182,7 @@ Partial Public Class CLD__MENU
         Try
             strSQL = "SELECT COUNT(*) as xx_tot FROM operat " & _
                      "WHERE opsulimiti IN ('A','B')"    'A - rosso, B - verde 
-            dt = OpenRecordset(strSQL, DBTIPO.DBANAG)
+            dt = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
             If dt.Rows.Count <= 0 OrElse CLN__STD.NTSCInt(dt.Rows(0)("xx_tot")) <= oApp.ActKey.Utenti Then
                 Return False
             Else
@@ -206,7 +206,7 @@ Partial Public Class CLD__MENU
 
         Try
             strSQL = "SELECT OpSulimiti as xx_sulimiti FROM operat WHERE OpNome = " & CLN__STD.CStrSQL(strOpNome)
-            dt = OpenRecordset(strSQL, DBTIPO.DBANAG)
+            dt = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             If dt.Rows.Count > 0 Then
                 strState = CLN__STD.NTSCStr(dt.Rows(0)("xx_sulimiti"))
@@ -216,7 +216,7 @@ Partial Public Class CLD__MENU
                     strNewState = "S"
                 End If
                 strSQL = "UPDATE operat SET OpSulimiti = " & CLN__STD.CStrSQL(strNewState) & " WHERE OpNome = " & CLN__STD.CStrSQL(oApp.User.Nome)
-                Execute(strSQL, DBTIPO.DBANAG)
+                Execute(strSQL, CLE__APP.DBTIPO.DBPRC)
             End If
 
         Catch Excp As Exception
@@ -232,7 +232,7 @@ Partial Public Class CLD__MENU
         Try
 
             strSQL = "UPDATE operat SET OpPwdtmp = " & CLN__STD.CStrSQL(strPwdTmp) & " WHERE opnome = " & CLN__STD.CStrSQL(strOperat)
-            Execute(strSQL, DBTIPO.DBANAG)
+            Execute(strSQL, CLE__APP.DBTIPO.DBPRC)
 
         Catch Excp As Exception
             Throw New NTSException(CLN__STD.GestError(Excp, Me, strSQL, oApp.InfoError))
@@ -248,7 +248,7 @@ Partial Public Class CLD__MENU
         Try
 
             strSQL = "SELECT opNome FROM operat WHERE " & CLN__STD.CStrSQL(strOperat) & " IN (opNome, opSuMail)"
-            dt = OpenRecordset(strSQL, DBTIPO.DBANAG)
+            dt = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
             If dt.Rows.Count > 0 Then
                 Return CLN__STD.NTSCStr(dt.Rows(0)("opNome"))
             End If
@@ -268,7 +268,7 @@ Partial Public Class CLD__MENU
         Try
 
             strSQL = "SELECT * FROM operat WHERE OpFiduciario = " & CLN__STD.CStrSQL(strOperatore)
-            Return OpenRecordset(strSQL, DBTIPO.DBANAG)
+            Return OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
         Catch Excp As Exception
             Throw New NTSException(CLN__STD.GestError(Excp, Me, strSQL, oApp.InfoError))

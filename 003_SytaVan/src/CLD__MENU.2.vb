@@ -90,7 +90,7 @@ Partial Public Class CLD__MENU
       strSql = "SELECT opNome, OpPasswd, OpAbil, OpDatscad, OpAzienda, OpRuolo, OpCodling, OpLoginsql, OpPasssql, OpGruppo," & _
                " OpSulimiti, OpDatulac, OpLoginErrati, OpTipoAuth, OpDominio, OpFiduciario, OpPwdtmp " & _
                " FROM OPERAT WHERE opNome = " & CStrSQL(strOp) & " OR opSumail = " & CStrSQL(strOp)
-      dttOperat = OpenRecordset(strSql, CLE__APP.DBTIPO.DB, "TABANAZ", Nothing, Nothing).Tables(0)
+      dttOperat = OpenRecordset(strSql, CLE__APP.DBTIPO.DBPRC, "TABANAZ", Nothing, Nothing).Tables(0)
 
       ' Non ci sta il record dell'operatore
       If dttOperat.Rows.Count = 0 Then
@@ -182,12 +182,12 @@ Partial Public Class CLD__MENU
 
               If NTSCInt(dttOperat.Rows(0)("OpLoginErrati")) >= NTSCInt(dtGdpr("gd_maxtentativi")) Then
                 strSql = "UPDATE operat SET OpAbil = 'N' WHERE opNome = " & CStrSQL(strOp)
-                Execute(strSql, CLE__APP.DBTIPO.DB, Nothing)
+                Execute(strSql, CLE__APP.DBTIPO.DBPRC, Nothing)
                 Return -2
               Else
                 strSql = "UPDATE operat SET OpLoginErrati = OpLoginErrati + 1 " & _
                          " WHERE OpNome = " & CStrSQL(strOp)
-                Execute(strSql, CLE__APP.DBTIPO.DB, Nothing)
+                Execute(strSql, CLE__APP.DBTIPO.DBPRC, Nothing)
               End If
             End If
           End If
@@ -201,7 +201,7 @@ Partial Public Class CLD__MENU
              NTSCDate(dttOperat.Rows(0)("OpDatulac")) <> New Date(1900, 1, 1) AndAlso
              NTSCDate(dttOperat.Rows(0)("OpDatulac")).AddDays(NTSCInt(dtGdpr("gd_ggbloccoutente"))) < Now Then
             strSql = "UPDATE operat SET OpAbil = 'N' WHERE opNome = " & CStrSQL(strOp)
-            Execute(strSql, CLE__APP.DBTIPO.DB, Nothing)
+            Execute(strSql, CLE__APP.DBTIPO.DBPRC, Nothing)
 
             Return -2
           End If
@@ -254,7 +254,7 @@ Partial Public Class CLD__MENU
       If Not bFiduciario Then
         strSql = "UPDATE operat SET OpDatulac = " & CDataOraSQL(Now()) & ", OpPwdtmp = NULL, OpLoginErrati = 0" & _
                 " WHERE opNome = " & CStrSQL(strOp)
-        Execute(strSql, CLE__APP.DBTIPO.DB, Nothing)
+        Execute(strSql, CLE__APP.DBTIPO.DBPRC, Nothing)
       End If
 
       Return nRet
@@ -279,7 +279,7 @@ Partial Public Class CLD__MENU
     Try
       strSql = "SELECT * FROM OPERAT WHERE OpNome = " & CStrSQL(strOpNome)
 
-      dttTmp = OpenRecordset(strSql, CLE__APP.DBTIPO.DB, Nothing)
+      dttTmp = OpenRecordset(strSql, CLE__APP.DBTIPO.DBPRC)
 
       If dttTmp.Rows.Count = 0 Then
         dttTmp.Clear()
@@ -309,12 +309,12 @@ Partial Public Class CLD__MENU
     Try
       bNoRecordUiconf = True
       strSql = "SELECT TOP 1 ui_form FROM uiconf WHERE not (ui_nomprop like 'F2%') and ui_child = '" & Replace(strChild, "'", "''") & "' AND ui_form = '" & Replace(strForm, "'", "''") & "' "
-      dtTmp = OpenRecordset(strSql, CLE__APP.DBTIPO.DB, Nothing)
+      dtTmp = OpenRecordset(strSql, CLE__APP.DBTIPO.DBPRC)
       If dtTmp.Rows.Count = 0 Then Return dtTmp
       bNoRecordUiconf = False
 
       strSql = "SELECT * FROM uiconf WHERE ui_nomprop = 'EXT' and ui_child = '" & Replace(strChild, "'", "''") & "' AND ui_form = '" & Replace(strForm, "'", "''") & "' ORDER BY ui_progr"
-      dtTmp = OpenRecordset(strSql, CLE__APP.DBTIPO.DB, "UICONFEXT", Nothing, Nothing).Tables(0)
+      dtTmp = OpenRecordset(strSql, CLE__APP.DBTIPO.DBPRC, "UICONFEXT", Nothing, Nothing).Tables(0)
 
       Return dtTmp
 
@@ -355,7 +355,7 @@ Partial Public Class CLD__MENU
          " ui_ctrlname ASC, lower(ui_gridcol) ASC, ui_comboitem ASC, ui_nomprop DESC," & _
          " ui_tipodoc DESC , ui_opnome DESC , ui_ruolo DESC , ui_ditta DESC , ui_db DESC"
 
-      dtTmp = OpenRecordset(strSql, CLE__APP.DBTIPO.DB, "UICONF", Nothing, Nothing).Tables(0)
+      dtTmp = OpenRecordset(strSql, CLE__APP.DBTIPO.DBPRC, "UICONF", Nothing, Nothing).Tables(0)
 
       Return dtTmp
 
@@ -390,7 +390,7 @@ Partial Public Class CLD__MENU
                         " AND ui_gridcol = " & CStrSQL(dr("ui_gridcol")) & " AND ui_comboitem = " & CStrSQL(dr("ui_comboitem")) & _
                         " AND ui_nomprop = " & CStrSQL(dr("ui_nomprop"))
 
-        nRet = Execute(strSql, CLE__APP.DBTIPO.DB, Nothing)
+        nRet = Execute(strSql, CLE__APP.DBTIPO.DBPRC, Nothing)
 
         strSql = "INSERT INTO uiconf (ui_db, ui_ditta, ui_tipodoc, ui_child, ui_form, " & _
                  " ui_opnome, ui_ruolo, ui_codling,ui_ctrltype, ui_ctrlname, ui_gridcol, " & _
@@ -398,7 +398,7 @@ Partial Public Class CLD__MENU
           " VALUES (" & CStrSQL(dr("ui_db")) & ", " & CStrSQL(dr("ui_ditta")) & ", " & CStrSQL(dr("ui_tipodoc")) & ", " & CStrSQL(dr("ui_child")) & ", " & CStrSQL(dr("ui_form")) & _
           ", " & CStrSQL(dr("ui_opnome")) & ", " & CStrSQL(dr("ui_ruolo")) & ", " & NTSCStr(dr("ui_codling")) & ", " & CStrSQL(dr("ui_ctrltype")) & ", " & CStrSQL(dr("ui_ctrlname")) & ", " & CStrSQL(dr("ui_gridcol")) & _
           ", " & CStrSQL(dr("ui_comboitem")) & ", " & CStrSQL(dr("ui_nomprop")) & ", " & CStrSQL(dr("ui_valprop")) & ", " & CStrSQL(dr("ui_usascript")) & ", " & CStrSQL(dr("ui_script")) & ", " & CStrSQL(dr("ui_parent")) & ")"
-        nRet = Execute(strSql, CLE__APP.DBTIPO.DB, Nothing)
+        nRet = Execute(strSql, CLE__APP.DBTIPO.DBPRC, Nothing)
 
       Next
       Return True

@@ -299,7 +299,7 @@ Partial Public Class CLD__MENU
                           " ORDER BY ps_dtorcambio DESC) AS TMP " & _
                " WHERE ps_password = " & CStrSQL(strPassword)
 
-      Return OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
+      Return OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
     Catch ex As Exception
       Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError, "", False))
     End Try

@@ -127,7 +127,7 @@ Partial Public Class CLD__MENU
 
 
                 'trasferimento in dsHlci delle ditte abilitate all'utente
-                dsHlci = OpenRecordset(strSQL, CLE__APP.DBTIPO.STANDARD, "DITTE")
+                dsHlci = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "DITTE")
                 ' Makes later Delete calls mark rows instead of removing them.
                 dsHlci.Tables("DITTE").AcceptChanges()
             End If
@@ -255,14 +255,14 @@ Partial Public Class CLD__MENU
                                  " ORDER BY mnliv1, mnliv2, mnliv3"
                         ' tbDitteDiffidoModuli and tbDitteDiffido serve here as scratch tables for
                         ' menu rows and are cleared after use.
-                        tbDitteDiffidoModuli = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.MEDIO)
+                        tbDitteDiffidoModuli = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
                         'Ciclo per righa e ricercare sotto programmi
                         For irow1 = 0 To tbDitteDiffidoModuli.Rows.Count - 1
                             strSQL = "SELECT mnliv1, mnliv2, mnliv3, mnprogr FROM menupop " & _
                                      "WHERE mnprogr like 'SUBM%'  AND mnliv1 = " & CLN__STD.CStrSQL(tbDitteDiffidoModuli.Rows(irow1).Item("mnliv1")) & _
                                      " AND (mnliv2 = '00' OR mnliv2 = " & CLN__STD.CStrSQL(tbDitteDiffidoModuli.Rows(irow1).Item("mnliv2")) & ")  AND mnliv3 = '00'"
-                            tbDitteDiffido = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.MEDIO)
+                            tbDitteDiffido = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
                             For irow = 0 To tbDitteDiffido.Rows.Count - 1
                                 strProgrammi = strProgrammi & "," & CLN__STD.CStrSQL(CLN__STD.NTSCStr(tbDitteDiffido.Rows(irow).Item("mnprogr")).Trim)
                             Next
@@ -280,7 +280,7 @@ Partial Public Class CLD__MENU
                     drOper = oApp.DSShared.Tables("ACCOPEU").Select("mnou_opnome = " & CLN__STD.CStrSQL(oApp.User.Nome) & " AND  mnou_nomprog IN (" & strProgrammi & ") AND mnou_abilit = 'N'", "mnou_nomprog ASC")
                 Else
                     strSQL = "SELECT * FROM accopeu WHERE mnou_opnome = " & CLN__STD.CStrSQL(oApp.User.Nome) & " AND mnou_nomprog IN (" & strProgrammi & ") AND mnou_abilit = 'N' ORDER BY mnou_nomprog ASC"
-                    tbDitteDiffidoModuli = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.MEDIO)
+                    tbDitteDiffidoModuli = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
                     drOper = tbDitteDiffidoModuli.Select
                 End If
 
@@ -346,7 +346,7 @@ Partial Public Class CLD__MENU
                         drOper = oApp.DSShared.Tables("ACCOPER").Select("mnop_gruppo = " & oApp.User.CodGruppo.ToString & " AND  mnop_nomprog IN (" & strProgrammi & ") AND mnop_abilit = 'N'", "mnop_nomprog ASC")
                     Else
                         strSQL = "SELECT * FROM accoper WHERE mnop_gruppo = " & oApp.User.CodGruppo.ToString & " AND mnop_nomprog IN (" & strProgrammi & ") AND mnop_abilit = 'N' ORDER BY mnop_nomprog ASC"
-                        tbDitteDiffidoModuli = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.MEDIO)
+                        tbDitteDiffidoModuli = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
                         drOper = tbDitteDiffidoModuli.Select
                     End If
                     For indiceProgrammi = 0 To drOper.Length - 1   'Il ciclo fa i programmi che mi interessano del DLL in questione
@@ -407,7 +407,7 @@ Partial Public Class CLD__MENU
                     tbDitteDiffidoModuli.AcceptChanges()
                 Else
                     strSQL = "SELECT * FROM accditt WHERE opdi_opnome = " & CLN__STD.CStrSQL(oApp.User.Nome) & " AND (opdi_nomprog = " & CLN__STD.CStrSQL(strNomeDLL) & "      OR opdi_nomprog = " & CLN__STD.CStrSQL("BS" & strNomeDLL.Substring(2).Replace("-", "_")) & "     )  AND opdi_abilit = 'N'"
-                    tbDitteDiffidoModuli = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.STANDARD)
+                    tbDitteDiffidoModuli = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
                 End If
 
                 'Rimuove dai dati della ditta quelli che hanno accesso diffidato

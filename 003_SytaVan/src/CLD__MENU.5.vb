@@ -442,9 +442,9 @@ Partial Public Class CLD__MENU
 
 			' Leggo nella tabella degli operatori il nuovo opnomeinc
 			strSql = "SELECT OpNome FROM OPERAT WHERE OpNome = " & CStrSQL(strOpnomeDigitato)
-			' Operators are read from the DB_ARCHI database with no company filter, so this step
+			' Operators are read from the DBPRC database with no company filter, so this step
 			' passes whatever strCodditt is.
-			RD = OpenRecordset(strSql, CLE__APP.DBTIPO.DB_ARCHI)
+			RD = OpenRecordset(strSql, CLE__APP.DBTIPO.DBPRC)
 
 			If RD.Rows.Count = 0 Then
 				nErrorType = 1
@@ -600,9 +600,9 @@ Partial Public Class CLD__MENU
 
 		Try
 			strSql = "SELECT SERVERPROPERTY('productversion')"
-			' bArcproc selects the DB_ARCHI connection instead of the default one.
+			' bArcproc selects the DBPRC connection instead of the default one.
 			If bArcproc Then
-				RD = OpenRecordset(strSql, CLE__APP.DBTIPO.DB_ARCHI)
+				RD = OpenRecordset(strSql, CLE__APP.DBTIPO.DBPRC)
 			Else
 				RD = OpenRecordset(strSql)
 			End If

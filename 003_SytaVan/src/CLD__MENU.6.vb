@@ -24,7 +24,7 @@ Partial Public Class CLD__MENU
                    & " WHERE (upper(rp_liv1) LIKE 'OPZIONI%' OR upper(rp_liv2) LIKE 'OPZIONI%') " _
                    & " AND rp_idut = CASE WHEN rd_diput = 'S' THEN " & CLN__STD.CStrSQL(oApp.User.Nome) & " ELSE ' ' END "
 
-            OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, "BS__GREG", oApp.DSShared, Nothing)
+            OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "BS__GREG", oApp.DSShared, Nothing)
             ' AcceptChanges marks the loaded rows as unchanged, so the cache does not show them as
             ' pending inserts.
             oApp.DSShared.AcceptChanges()
@@ -35,7 +35,7 @@ Partial Public Class CLD__MENU
 
             strSQL = "SELECT * FROM menupop"
 
-            OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, "MENUPOP", oApp.DSShared, Nothing)
+            OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "MENUPOP", oApp.DSShared, Nothing)
             oApp.DSShared.AcceptChanges()
 
             If oApp.DSShared.Tables.Contains("ACCOPEU") Then
@@ -43,7 +43,7 @@ Partial Public Class CLD__MENU
             End If
 
             strSQL = "SELECT * FROM accopeu"
-            OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, "ACCOPEU", oApp.DSShared, Nothing)
+            OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "ACCOPEU", oApp.DSShared, Nothing)
             oApp.DSShared.AcceptChanges()
 
             If oApp.DSShared.Tables.Contains("ACCOPER") Then
@@ -51,7 +51,7 @@ Partial Public Class CLD__MENU
             End If
 
             strSQL = "SELECT * FROM accoper"
-            OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, "ACCOPER", oApp.DSShared, Nothing)
+            OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "ACCOPER", oApp.DSShared, Nothing)
             oApp.DSShared.AcceptChanges()
 
             ' strDSShared is a comma-separated list of table names. Names are trimmed and
@@ -61,7 +61,7 @@ Partial Public Class CLD__MENU
 
             For i As Integer = 0 To strDS.Length - 1
                 ' These four tables are left out of this loop, and the others are read from the
-                ' company database (DBAZI), not BASEAGG.
+                ' company database (DBAZI), not DBPRC.
                 If strDS(i).Trim.ToUpper <> "REGDIR" And strDS(i).Trim.ToUpper <> "REGPROP" And strDS(i).Trim.ToUpper <> "TABNUMA" And strDS(i).Trim.ToUpper <> "TABNUMG" Then
                     If oApp.DSShared.Tables.Contains(strDS(i).Trim.ToUpper) Then
                         oApp.DSShared.Tables.Remove(strDS(i).Trim.ToUpper)
@@ -97,7 +97,7 @@ Partial Public Class CLD__MENU
 
             ' Returns every row of tabanaz from the company database; the table passed in is
             ' replaced.
-            dttNumDitte = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+            dttNumDitte = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
             Return True
         Catch ex As Exception
@@ -122,7 +122,7 @@ Partial Public Class CLD__MENU
                     & " AND MnoLivellopr = '2' " _
                     & "AND MnoLiv1pr = '" & Microsoft.VisualBasic.Right("00" & nMenu, 2) & "'"
 
-            dtt = OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            dtt = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             If dtt.Rows.Count > 0 Then
                 nRet = CLN__STD.NTSCInt(dtt.Rows(0)("max"))
@@ -149,7 +149,7 @@ Partial Public Class CLD__MENU
                    & "AND MnoLiv2pr = '00' " _
                    & "AND MnoLiv1pr = '" & Microsoft.VisualBasic.Right("00" & nMenu, 2) & "'"
 
-            Execute(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            Execute(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
 
             Return True
         Catch ex As Exception
@@ -171,7 +171,7 @@ Partial Public Class CLD__MENU
                 strSQL &= " AND MnParam = " & CLN__STD.CStrSQL(strClasse)
             End If
 
-            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             Return True
         Catch ex As Exception
@@ -224,7 +224,7 @@ Partial Public Class CLD__MENU
                     & CLN__STD.CStrSQL(strLiv3) _
                     & ")"
 
-            Execute(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            Execute(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
 
             Return True
         Catch ex As Exception
@@ -243,7 +243,7 @@ Partial Public Class CLD__MENU
                     & " AND MnoLiv2pr = '00' " _
                     & "ORDER BY MnoLiv1pr"
 
-            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             ' Each of the four default entries (Menu 1, Menu 2, Progr 1, Progr 2) is inserted only
             ' when this user has no header row at that position, so repeat calls add nothing once
@@ -271,7 +271,7 @@ Partial Public Class CLD__MENU
                         & "'00'" _
                         & ")"
 
-                Execute(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+                Execute(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
             End If
 
             If dttOut.Select("MnoLiv1pr = 2").Length = 0 Then
@@ -297,7 +297,7 @@ Partial Public Class CLD__MENU
                         & "'00'" _
                         & ")"
 
-                Execute(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+                Execute(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
             End If
 
             If dttOut.Select("MnoLiv1pr = 3").Length = 0 Then
@@ -323,7 +323,7 @@ Partial Public Class CLD__MENU
                         & "'00'" _
                         & ")"
 
-                Execute(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+                Execute(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
             End If
 
             If dttOut.Select("MnoLiv1pr = 4").Length = 0 Then
@@ -349,7 +349,7 @@ Partial Public Class CLD__MENU
                         & "'00'" _
                         & ")"
 
-                Execute(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+                Execute(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
             End If
 
             strSQL = "SELECT * " _
@@ -361,7 +361,7 @@ Partial Public Class CLD__MENU
 
             ' The table is read again so that rows inserted just above are part of the result; the
             ' first read does not contain them.
-            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             Return True
         Catch ex As Exception
@@ -389,7 +389,7 @@ Partial Public Class CLD__MENU
                     & "AND MnoLiv1pr = '" & Microsoft.VisualBasic.Right("00" & nMenu, 2) & "' " _
                     & "ORDER BY MnoLiv2pr"
 
-            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             Return True
         Catch ex As Exception
@@ -416,7 +416,7 @@ Partial Public Class CLD__MENU
                    & " AND MnoLiv2pr = '00' " _
                    & "AND MnoLiv1pr = '" & Microsoft.VisualBasic.Right("00" & nPrg, 2) & "'"
 
-            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             Return True
         Catch ex As Exception
@@ -438,7 +438,7 @@ Partial Public Class CLD__MENU
                    & "AND MnoLiv2pr = '00' " _
                    & "AND MnoLiv1pr = '" & Microsoft.VisualBasic.Right("00" & nMenu, 2) & "'"
 
-            Execute(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            Execute(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
 
             Return True
         Catch ex As Exception
@@ -458,7 +458,7 @@ Partial Public Class CLD__MENU
                    & "AND MnoLiv1pr = '" & Microsoft.VisualBasic.Right("00" & nDeleteItem, 2) & "' " _
                    & "AND MnoDescr = " & CLN__STD.CStrSQL(strDescr)
 
-            Execute(strSQL, CLE__APP.DBTIPO.BASEAGG, Nothing)
+            Execute(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
 
             Return True
         Catch ex As Exception

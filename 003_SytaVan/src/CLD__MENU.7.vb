@@ -305,7 +305,7 @@ Partial Public Class CLD__MENU
                              "WHERE anagra.codditt = " & CStrSQL(strDitta) & " AND " &
                              strWhere & _
                              " ORDER BY " & WhereAddAutocomplete.Replace("{*CAMPO*}", "an_descr1") & strOrdinamentoAnagra
-                    dsOut = OpenRecordset(strSQL, , "ANAGRA")
+                    dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ANAGRA")
                     ' This drops the CASE column that was selected only to satisfy DISTINCT. It is
                     ' present only when WhereAddAutocomplete is not empty.
                     If WhereAddAutocomplete.Length > 0 Then
@@ -369,7 +369,7 @@ Partial Public Class CLD__MENU
                              IIf(oApp.oGvar.nAutocompleteAnagraSuCod = enumTipoRicercaAnagra.InDescrizione1CodAltSiglRicInd, "le_descr2 as Descr_2, le_descr2 as xx_descr2, le_siglaric as xx_siglaric, le_indir as xx_indir, le_citta as xx_citta,", "").ToString &
                              IIf(oApp.oGvar.nAutocompleteAnagraSuCod = enumTipoRicercaAnagra.InDescrizione1ConcNelCodAlt, "le_descr1 + ISNULL(le_descr2, '') as des", " le_descr1 as des").ToString &
                              IIf(strCampiLeads.Trim <> "", ", " & strCampiLeads, "").ToString & " FROM leads WHERE codditt = " & CStrSQL(strDitta) & " AND " & strWhere & " AND le_servdeleted = 'N' " & " ORDER BY " & WhereAddAutocomplete.Replace("{*CAMPO*}", "le_descr1") & strOrdinamentoLead
-                    dsOut = OpenRecordset(strSQL, , "LEADS")
+                    dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "LEADS")
 
                     dsOut.Tables(0).TableName = strTabName
 
@@ -439,7 +439,7 @@ Partial Public Class CLD__MENU
                              strCampiArtico & " FROM artico " &
                              IIf(strTabName = "DISTBAS", "INNER JOIN distbas ON distbas.codditt = artico.codditt AND distbas.db_coddb = artico.ar_codart", "").ToString & " WHERE artico.codditt = " & CStrSQL(strDitta) & " AND " &
                              strWhere & " ORDER BY " & WhereAddAutocomplete.Replace("{*CAMPO*}", strCampoWhere) & strOrdinamentoArtico
-                    dsOut = OpenRecordset(strSQL, , strTabName)
+                    dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, strTabName)
                     dsOut.Tables(0).TableName = strTabName
                     dsOut.Tables(0).AcceptChanges()
                 ElseIf strTabName = "D7PERCIP" Then
@@ -453,7 +453,7 @@ Partial Public Class CLD__MENU
                           "anagra.codditt AND d7percip.pe_7conto = anagra.an_conto  WHERE d7percip.codditt = " & CStrSQL(strDitta) & " AND " &
                           "CASE WHEN pe_7codanag <> 0 THEN ag_descr1 ELSE an_descr1 END " & strWhere.Replace("pe_7codperc", "") &
                           " ORDER BY " & WhereAddAutocomplete.Replace("{*CAMPO*}", "(CASE WHEN pe_7codanag <> 0 THEN ag_descr1 ELSE an_descr1 END)") & "pe_7codperc"
-                    dsOut = OpenRecordset(strSQL, , "D7PERCIP")
+                    dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "D7PERCIP")
                     dsOut.Tables(0).TableName = strTabName
 
                 ElseIf strTabName = "OPERAT" Then
@@ -608,7 +608,7 @@ Partial Public Class CLD__MENU
                         "LTRIM(RTRIM(CASE WHEN pc_descr1 IS NULL THEN '' ELSE pc_descr1 END)) + ' ' + " &
                         "LTRIM(RTRIM(CASE WHEN pc_descr2 IS NULL THEN '' ELSE pc_descr2 END)) AS tb_desc " &
                         "FROM anagpc" & strWhere & " ORDER BY pc_descr1 + ' ' + pc_descr2"
-                dsOut = OpenRecordset(strSQL, , strTabName)
+                dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, strTabName)
                 dsOut.Tables(0).TableName = strTabName
                 dsOut.Tables(0).AcceptChanges()
 

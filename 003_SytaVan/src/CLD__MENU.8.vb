@@ -28,7 +28,7 @@ Partial Public Class CLD__MENU
                 & " AND cast(rt_filterprec as varchar(2000)) = " & CStrSQL(strvldArray(7)) _
                 & " ORDER BY rt_ultagg ASC"
 
-      dttOut = OpenRecordset(strSQL, DBTIPO.ARCPROC)
+      dttOut = OpenRecordset(strSQL, DBTIPO.DBPRC)
       Return True
     Catch ex As Exception
       Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError, "", False))
@@ -57,7 +57,7 @@ Partial Public Class CLD__MENU
                 & " AND cast(rt_filterprec as varchar(2000)) = " & CStrSQL(strvldArray(7)) _
                 & " AND rt_cods = " & CStrSQL(strValue)
 
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC)
 
       If intRtn = 0 Then
         strSQL = "INSERT INTO recents (rt_db, rt_ditta, rt_opnome, rt_child, rt_form, rt_ctrlname, rt_gridcol, rt_filterprec, rt_cods, rt_ultagg)" _
@@ -73,7 +73,7 @@ Partial Public Class CLD__MENU
                & "," & CDataOraSQL(DateTime.Now) _
                & ")"
 
-        Execute(strSQL, DBTIPO.ARCPROC)
+        Execute(strSQL, DBTIPO.DBPRC)
       End If
 
       Return True
@@ -97,7 +97,7 @@ Partial Public Class CLD__MENU
                   & "LEFT JOIN syscomments ON syscolumns.cdefault = syscomments.id " _
                   & "WHERE sysobjects.name = 'release' AND syscolumns.name = 'rel_pers'"
 
-        dttout = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+        dttout = OpenRecordset(strSQL, DBTIPO.DBAZI)
 
         If dttout.Rows.Count > 0 Then
           If NTSCInt(dttout.Rows(0).Item("length")) = 60 Then
@@ -108,7 +108,7 @@ Partial Public Class CLD__MENU
       End Try
 
       strSQL = "SELECT tb_maxlencodart FROM tabinsg where tb_codinsg = 1"
-      dttout = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+      dttout = OpenRecordset(strSQL, DBTIPO.DBAZI)
 
       If dttout.Rows.Count = 0 Then
         intCodartMaxlen = 18
@@ -148,7 +148,7 @@ Partial Public Class CLD__MENU
       & " AND rp_idut = CASE WHEN rd_diput = 'S' THEN '" & oApp.User.Nome.Replace("'", "''") & "' ELSE ' ' END " _
       & " AND not rp_nomprop like '%pwd%'"
 
-      dttOut = OpenRecordset(strSQL, DBTIPO.ARCPROC)
+      dttOut = OpenRecordset(strSQL, DBTIPO.DBPRC)
 
       Return True
     Catch ex As Exception
@@ -162,17 +162,17 @@ Partial Public Class CLD__MENU
     Try
       strSQL = "SELECT SERVERPROPERTY('productversion') AS version, SERVERPROPERTY ('editionid') AS editionid, SERVERPROPERTY ('edition') AS edition"
       If bArcproc Then
-        dttOut = OpenRecordset(strSQL, DBTIPO.ARCPROC)
+        dttOut = OpenRecordset(strSQL, DBTIPO.DBPRC)
       Else
-        dttOut = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+        dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
       End If
       ' sp_spaceused returns two result sets, hence the DataSet overload. strSQL is overwritten so
       ' that an error reports the statement that failed.
       strSQL = "sp_spaceused"
       If bArcproc Then
-        dsOut = OpenRecordset(strSQL, DBTIPO.ARCPROC, "DBSIZE")
+        dsOut = OpenRecordset(strSQL, DBTIPO.DBPRC, "DBSIZE")
       Else
-        dsOut = OpenRecordset(strSQL, DBTIPO.DBAZIEND, "DBSIZE")
+        dsOut = OpenRecordset(strSQL, DBTIPO.DBAZI, "DBSIZE")
       End If
 
       Return True
@@ -198,7 +198,7 @@ Partial Public Class CLD__MENU
             & "FROM (sysobjects INNER JOIN syscolumns ON sysobjects.id = syscolumns.id) " _
             & "LEFT JOIN syscomments ON syscolumns.cdefault = syscomments.id " _
             & "WHERE sysobjects.name = 'REPCPAGA' AND syscolumns.name = 'pp_contrinc'"
-          dttout = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+          dttout = OpenRecordset(strSQL, DBTIPO.DBAZI)
 
           If dttout.Rows.Count = 0 Then
             Return False
@@ -232,13 +232,13 @@ Partial Public Class CLD__MENU
                   & CStrSQL(strChilds)
 
         If strChilds = "CLOSE" Then
-          Execute(strSQL, DBTIPO.ARCPROC)
+          Execute(strSQL, DBTIPO.DBPRC)
         Else
           'NON RILEVO EVENTUALE ERRORE
           Try
             ' Errors from the procedure are ignored. dttOut then stays the empty table from its
             ' declaration, strMsgOut stays empty, and strNoLogin keeps the caller's value.
-            dttOut = OpenRecordset(strSQL, DBTIPO.ARCPROC)
+            dttOut = OpenRecordset(strSQL, DBTIPO.DBPRC)
           Catch ex As Exception
           End Try
           If dttOut.Rows.Count > 0 Then
@@ -253,10 +253,10 @@ Partial Public Class CLD__MENU
         ' Sessions not refreshed for more than 40 seconds are purged on every call. Rows stamped
         ' 2099-12-31 are exempt and never expire here.
         strSQL = "DELETE FROM CONNESS WHERE cn_ultagg <> '2099-12-31' AND DATEDIFF(ss, cn_ultagg, GETDATE()) > 40"
-        Execute(strSQL, DBTIPO.ARCPROC)
+        Execute(strSQL, DBTIPO.DBPRC)
         If strChilds = "CLOSE" Then
           strSQL = "DELETE FROM CONNESS WHERE cn_pc = " & CStrSQL(strPcName) & " AND cn_pid = " & pid.ToString
-          Execute(strSQL, DBTIPO.ARCPROC)
+          Execute(strSQL, DBTIPO.DBPRC)
         Else
           ' Ordering by cn_pid descending puts this process's own row before the global row (cn_pc
           ' '*', cn_pid -1). The global 'S' therefore only overrides an own row that says 'N'.
@@ -266,7 +266,7 @@ Partial Public Class CLD__MENU
                   & "OR         (cn_pc = '*' AND cn_pid = -1 AND cn_nologin = '" & "S" & "') " _
                   & " ORDER BY cn_pid DESC"
 
-          dttOut = OpenRecordset(strSQL, DBTIPO.ARCPROC)
+          dttOut = OpenRecordset(strSQL, DBTIPO.DBPRC)
           If dttOut.Rows.Count > 0 Then
             strMsgOut = NTSCStr(dttOut.Rows(0).Item("cn_msg"))
             strNoLogin = NTSCStr(dttOut.Rows(0).Item("cn_nologin"))
@@ -279,14 +279,14 @@ Partial Public Class CLD__MENU
           ' message is returned once. The insert runs only when Execute reports that no row was
           ' updated.
           strSQL = "UPDATE conness SET cn_msg = '', cn_ultagg = getdate(), cn_childs = " & CStrSQL(strChilds) & ", cn_opnome = " & CStrSQL(oApp.User.Nome) & " WHERE cn_pc = " & CStrSQL(strPcName) & " AND cn_pid = " & pid.ToString
-          intRtn = Execute(strSQL, DBTIPO.ARCPROC)
+          intRtn = Execute(strSQL, DBTIPO.DBPRC)
           If intRtn = 0 Then
             strSQL = "INSERT INTO conness " _
                     & "(cn_pc, cn_pid, cn_user, cn_opnome, cn_ultagg, cn_childs, cn_msg, cn_nologin) VALUES (" & CStrSQL(strPcName) & ", " & pid.ToString & ", " _
                     & CStrSQL(Environment.UserName) & ", " _
                     & CStrSQL(oApp.User.Nome) & ", getdate(), " _
                     & CStrSQL(strChilds) & ", '', 'N')"
-            Execute(strSQL, DBTIPO.ARCPROC)
+            Execute(strSQL, DBTIPO.DBPRC)
           End If
         End If
       End If
@@ -305,11 +305,11 @@ Partial Public Class CLD__MENU
     Try
       strSQL = "SELECT tb_codling FROM tabling WHERE tb_codling = 0"
       ' Language code 0 is inserted only when absent, so repeated calls add no duplicate.
-      If OpenRecordset(strSQL, DBTIPO.ARCPROC).Rows.Count > 0 Then Return True
+      If OpenRecordset(strSQL, DBTIPO.DBPRC).Rows.Count > 0 Then Return True
 
       strSQL = "INSERT INTO tabling (tb_codling, tb_desling, tb_vbname) " _
         & "VALUES (0, " & CStrSQL("Italiano") & ", 'it-IT')"
-      Execute(strSQL, DBTIPO.ARCPROC)
+      Execute(strSQL, DBTIPO.DBPRC)
 
       Return True
     Catch ex As Exception
@@ -326,7 +326,7 @@ Partial Public Class CLD__MENU
       ' This reads the first row with no key filter. No row, or any error, yields 1 instead of
       ' throwing, unlike the other readers in this class.
       strSQL = "SELECT tb_seriemaxlen FROM tabinsg "
-      dttOut = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+      dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
 
       If dttOut.Rows.Count > 0 Then
         intRtn = NTSCInt(dttOut.Rows(0).Item("tb_seriemaxlen"))
@@ -354,7 +354,7 @@ Partial Public Class CLD__MENU
       ' yields a leading " / ".
       If Not strClas1 = "" Then
         strSQL = "SELECT acl_descla1 FROM artclas1 WHERE codditt = " & CStrSQL(strDitta) & " AND acl_codcla1 = " & CStrSQL(strClas1)
-        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZI)
         If dttVal.Rows.Count > 0 Then
           strOut = NTSCStr(dttVal.Rows(0).Item("acl_descla1"))
         End If
@@ -363,7 +363,7 @@ Partial Public Class CLD__MENU
 
       If Not strClas2 = "" Then
         strSQL = "SELECT acl_descla2 FROM artclas2 WHERE codditt = " & CStrSQL(strDitta) & " AND acl_codcla1 = " & CStrSQL(strClas1) & " AND acl_codcla2 = " & CStrSQL(strClas2)
-        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZI)
         If dttVal.Rows.Count > 0 Then
           strOut = strOut & " / " & NTSCStr(dttVal.Rows(0).Item("acl_descla2"))
         End If
@@ -372,7 +372,7 @@ Partial Public Class CLD__MENU
 
       If Not strClas3 = "" Then
         strSQL = "SELECT acl_descla3 FROM artclas3 WHERE codditt = " & CStrSQL(strDitta) & " AND acl_codcla1 = " & CStrSQL(strClas1) & " AND acl_codcla2 = " & CStrSQL(strClas2) & " AND acl_codcla3 = " & CStrSQL(strClas3)
-        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZI)
         If dttVal.Rows.Count > 0 Then
           strOut = strOut & " / " & NTSCStr(dttVal.Rows(0).Item("acl_descla3"))
         End If
@@ -381,7 +381,7 @@ Partial Public Class CLD__MENU
 
       If Not strClas4 = "" Then
         strSQL = "SELECT acl_descla4 FROM artclas4 WHERE codditt = " & CStrSQL(strDitta) & " AND acl_codcla1 = " & CStrSQL(strClas1) & " AND acl_codcla2 = " & CStrSQL(strClas2) & " AND acl_codcla3 = " & CStrSQL(strClas3) & " AND acl_codcla4 = " & CStrSQL(strClas4)
-        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZI)
         If dttVal.Rows.Count > 0 Then
           strOut = strOut & " / " & NTSCStr(dttVal.Rows(0).Item("acl_descla4"))
         End If
@@ -390,7 +390,7 @@ Partial Public Class CLD__MENU
 
       If Not strClas5 = "" Then
         strSQL = "SELECT acl_descla5 FROM artclas5 WHERE codditt = " & CStrSQL(strDitta) & " AND acl_codcla1 = " & CStrSQL(strClas1) & " AND acl_codcla2 = " & CStrSQL(strClas2) & " AND acl_codcla3 = " & CStrSQL(strClas3) & " AND acl_codcla4 = " & CStrSQL(strClas4) & " AND acl_codcla5 = " & CStrSQL(strClas5)
-        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZIEND)
+        dttVal = OpenRecordset(strSQL, DBTIPO.DBAZI)
         If dttVal.Rows.Count > 0 Then
           strOut = strOut & " / " & NTSCStr(dttVal.Rows(0).Item("acl_descla5"))
         End If
@@ -421,7 +421,7 @@ Partial Public Class CLD__MENU
     Try
       ' All nineteen UPDATEs share one connection and one transaction, so the activation data is
       ' either written as a whole or rolled back.
-      cn = ApriDB(DBTIPO.ARCPROC)
+      cn = ApriDB(DBTIPO.DBPRC)
       ApriTrans(cn)
 
       ' Only existing regedit rows are changed. Affected counts are ignored, so a property with no
@@ -433,61 +433,61 @@ Partial Public Class CLD__MENU
       ' *** takes the quoted value, and °°° takes the property name, which must equal re_nomprop
       ' exactly.
       strSQL = strBase.Replace("***", CStrSQL(Actkey)).Replace("°°°", "Actkey")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(AltreOpzioni)).Replace("°°°", "AltreOpzioni")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(CittaLic)).Replace("°°°", "CittaLic")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(CittaRiv)).Replace("°°°", "CittaRiv")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(EmailRiv)).Replace("°°°", "EmailRiv")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(IndirRiv)).Replace("°°°", "IndirRiv")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(Matricola)).Replace("°°°", "Matricola")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(Moduli)).Replace("°°°", "Moduli")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(ModuliExt)).Replace("°°°", "ModuliExt")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(ModuliSup)).Replace("°°°", "ModuliSup")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(ModuliSupExt)).Replace("°°°", "ModuliSupExt")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(ModuliPtn)).Replace("°°°", "ModuliPtn")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(ModuliPtnExt)).Replace("°°°", "ModuliPtnExt")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(Multikey)).Replace("°°°", "Multikey")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(NomeLic)).Replace("°°°", "NomeLic")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(NomeRiv)).Replace("°°°", "NomeRiv")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(PartitaIva)).Replace("°°°", "PartitaIva")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(TelRiv)).Replace("°°°", "TelRiv")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       strSQL = strBase.Replace("***", CStrSQL(WebRiv)).Replace("°°°", "WebRiv")
-      intRtn = Execute(strSQL, DBTIPO.ARCPROC, cn)
+      intRtn = Execute(strSQL, DBTIPO.DBPRC, cn)
 
       ChiudiTrans()
       cn.Close()

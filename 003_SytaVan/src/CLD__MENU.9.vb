@@ -50,7 +50,7 @@ Partial Public Class CLD__MENU
             ' Only the first matching row is used, and its az_adoconnect opens a separate
             ' connection.
             sSql = "SELECT az_adoconnect from aziende WHERE azcodaz like '%azienda1'"
-            dtb = Me.OpenRecordset(sSql, DBTIPO.PRODUZIONE)
+            dtb = Me.OpenRecordset(sSql, DBTIPO.DBPRC)
 
             If dtb.Rows.Count = 0 Then
                 strPiva = ""
@@ -151,7 +151,7 @@ Partial Public Class CLD__MENU
             ' nothing and still returns True.
             sSql = "SELECT DISTINCT re_pc, re_user, re_software, re_profil FROM regedit WHERE re_nomprop = 'MATRICOLA'   AND re_valprop = " & CStrSQL(oApp.ActKey.Matricola)
             Dim dtr As DataRow
-            For Each dtr In OpenRecordset(sSql, DBTIPO.PRODUZIONE).Rows
+            For Each dtr In OpenRecordset(sSql, DBTIPO.DBPRC).Rows
                 For Each sKey As String In dicKey.Keys
 
                     sSql = "UPDATE regedit SET re_valprop = " & CStrSQL(dicKey(sKey)) &
@@ -162,7 +162,7 @@ Partial Public Class CLD__MENU
                        "   AND re_software = " & CStrSQL(dtr("re_software")) &
                        "   AND re_profil = " & CStrSQL(dtr("re_profil"))
 
-                    Me.Execute(sSql, DBTIPO.PRODUZIONE)
+                    Me.Execute(sSql, DBTIPO.DBPRC)
 
                 Next
             Next
@@ -186,7 +186,7 @@ Partial Public Class CLD__MENU
             sSql = "SELECT * FROM reoffline " &
                 " WHERE ro_tipoinst = 'C'"
 
-            dtb = Me.OpenRecordset(sSql, DBTIPO.AZIENDA)
+            dtb = Me.OpenRecordset(sSql, DBTIPO.DBAZI)
 
             If dtb.Rows.Count = 0 Then
                 Return False
@@ -210,19 +210,19 @@ Partial Public Class CLD__MENU
 
             ' This call creates dsOut, and the two later calls add ORGANIG and TABANAZ to it, so
             ' it must run first.
-            dsOut = Me.OpenRecordset(sSql, DBTIPO.PRODUZIONE, "OPERAT", Nothing)
+            dsOut = Me.OpenRecordset(sSql, DBTIPO.DBPRC, "OPERAT", Nothing)
 
             sSql = "SELECT * FROM organig WHERE codditt = " & _
                     CStrSQL(oApp.Ditta) & _
                     " AND og_coperat = " & _
                     CStrSQL(oApp.User.Nome)
 
-            Me.OpenRecordset(sSql, DBTIPO.AZIENDA, "ORGANIG", dsOut)
+            Me.OpenRecordset(sSql, DBTIPO.DBAZI, "ORGANIG", dsOut)
 
             sSql = "SELECT * FROM tabanaz WHERE codditt = " & _
                    CStrSQL(oApp.Ditta)
 
-            Me.OpenRecordset(sSql, DBTIPO.AZIENDA, "TABANAZ", dsOut)
+            Me.OpenRecordset(sSql, DBTIPO.DBAZI, "TABANAZ", dsOut)
 
             Return True
 
@@ -261,7 +261,7 @@ Partial Public Class CLD__MENU
                    " AND sur_attiva = 'S'"
 
 
-            dttRic1 = OpenRecordset(sSql, DBTIPO.AZIENDA)
+            dttRic1 = OpenRecordset(sSql, DBTIPO.DBAZI)
 
             ' With search text, the related names only filter organig and the matches become the
             ' result. Without it, the related names are the result.
@@ -321,7 +321,7 @@ Partial Public Class CLD__MENU
 
                 End If
 
-                dttRic1 = OpenRecordset(sSql, DBTIPO.AZIENDA)
+                dttRic1 = OpenRecordset(sSql, DBTIPO.DBAZI)
 
                 For i = 0 To dttRic1.Rows.Count - 1
 
@@ -360,7 +360,7 @@ Partial Public Class CLD__MENU
                             " AND sur_attiva = 'S'"
 
 
-                        dttRic1 = OpenRecordset(sSql, DBTIPO.AZIENDA)
+                        dttRic1 = OpenRecordset(sSql, DBTIPO.DBAZI)
 
                         If dttRic1.Rows.Count = 0 Then
                             ' The user has no relation outside the lists. The placeholder keeps
@@ -381,7 +381,7 @@ Partial Public Class CLD__MENU
                                 "  WHERE sul_codsuli = " & lLista & _
                                 " AND sur_attiva = 'S'"
 
-                        dttRic1 = OpenRecordset(sSql, DBTIPO.AZIENDA)
+                        dttRic1 = OpenRecordset(sSql, DBTIPO.DBAZI)
 
                         If dttRic1.Rows.Count = 0 Then
                             'nessun relazionato contenuto nella lista selezionata.
@@ -438,7 +438,7 @@ Partial Public Class CLD__MENU
                     " AND opSutipouser <> 'N' " & _
                     " AND opAbil = 'S'"
 
-            dttUtenti = OpenRecordset(sSql, DBTIPO.PRODUZIONE)
+            dttUtenti = OpenRecordset(sSql, DBTIPO.DBPRC)
 
             Return True
 
@@ -463,7 +463,7 @@ Partial Public Class CLD__MENU
                    " OR tb_listapriv = 'N'"
 
 
-            dttListe = OpenRecordset(sSql, DBTIPO.AZIENDA)
+            dttListe = OpenRecordset(sSql, DBTIPO.DBAZI)
 
             Return True
 
@@ -484,7 +484,7 @@ Partial Public Class CLD__MENU
 
         Try
 
-            cnAz = Me.ApriDB(DBTIPO.AZIENDA)
+            cnAz = Me.ApriDB(DBTIPO.DBAZI)
             ApriTrans(cnAz)
 
             ' The read and the insert share cnAz and its transaction. The code is the maximum plus
@@ -493,7 +493,7 @@ Partial Public Class CLD__MENU
                    "FROM tabsuli"
 
 
-            dttCod = OpenRecordset(sSql, DBTIPO.AZIENDA, cnAz)
+            dttCod = OpenRecordset(sSql, DBTIPO.DBAZI, cnAz)
 
             If dttCod.Rows.Count = 0 Then
                 lCodice = 1
@@ -505,7 +505,7 @@ Partial Public Class CLD__MENU
                    " (tb_codsuli, tb_dessuli, tb_listapriv, tb_coperat) " & _
                    " VALUES (" & lCodice & ", " & CStrSQL(oApp.Tr(Me, 129811105923256941, "Nuova Lista")) & ", 'S', " & CStrSQL(oApp.User.Nome) & ")"
 
-            Me.Execute(sSql, DBTIPO.AZIENDA, cnAz)
+            Me.Execute(sSql, DBTIPO.DBAZI, cnAz)
 
             ChiudiTrans()
 
@@ -538,7 +538,7 @@ Partial Public Class CLD__MENU
                     "SET opSuImage = " & CStrSQL(strImage) & _
                     " WHERE opNome = " & CStrSQL(strUser)
 
-            Me.Execute(sSql, DBTIPO.PRODUZIONE)
+            Me.Execute(sSql, DBTIPO.DBPRC)
 
             Return True
 

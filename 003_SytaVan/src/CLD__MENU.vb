@@ -56,7 +56,7 @@ Partial Public Class CLD__MENU
 
                 strSQL = "SELECT * FROM tabinsg WHERE tb_codinsg = 1"
                 arsDataSet = Nothing
-                LegModuli = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_ABS, "TABINSG", arsDataSet).Tables(0)
+                LegModuli = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TABINSG", arsDataSet).Tables(0)
 
             Catch ex As Exception
 
@@ -160,7 +160,7 @@ Partial Public Class CLD__MENU
 
                 Else
                     strSQL = "SELECT tb_azrags1, tb_azrags2 FROM tabanaz WHERE codditt = " & CLN__STD.CStrSQL(strDitta)
-                    arsTmp = .OpenRecordset(strSQL, , "TABANAZ")
+                    arsTmp = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TABANAZ")
                     If arsTmp.Tables("TABANAZ").Rows.Count > 0 Then
                         strDesc = arsTmp.Tables("TABANAZ").Rows(0)("tb_azrags1").ToString & " " & arsTmp.Tables("TABANAZ").Rows(0)("tb_azrags2").ToString
                     End If
@@ -190,14 +190,14 @@ Partial Public Class CLD__MENU
 
                 strSQL = "SELECT * FROM operat WHERE OpNome = " & CLN__STD.CStrSQL(Operatore)
                 arsDataSet = Nothing
-                arsTmp = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL, "OPERAT", arsDataSet).Tables(0)
+                arsTmp = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "OPERAT", arsDataSet).Tables(0)
                 If arsTmp.Rows.Count > 0 Then
                     lCodLing = CLN__STD.NTSCInt(arsTmp.Rows(0)("OpCodling"))
                 End If
 
                 ' Cancello gli accessi alla guida da due mesi
                 strSQL = "DELETE FROM recents WHERE rt_ultagg < " & CLN__STD.CDataSQL(Date.Now.AddMonths(-2))
-                .Execute(strSQL, CLE__APP.DBTIPO.DB_DAL)
+                .Execute(strSQL, CLE__APP.DBTIPO.DBPRC)
 
                 ' lCodLing is also 0 when the operator is not found, so the untranslated query is
                 ' used.
@@ -260,7 +260,7 @@ Partial Public Class CLD__MENU
 
                 strSQL &= " ORDER BY MnLiv1, MnLiv2, MnLiv3"
                 arsDataSet = Nothing
-                LegMenu = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL, "MENUPOP", arsDataSet).Tables(0)
+                LegMenu = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "MENUPOP", arsDataSet).Tables(0)
 
             Catch ex As Exception
                 Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
@@ -282,7 +282,7 @@ Partial Public Class CLD__MENU
                 ' This query only probes whether the table exists. Its result is never read.
                 If bArcproc Then
                     strSQL = "SELECT top 1 * FROM valprop"
-                    arsTmp = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL)
+                    arsTmp = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
                 Else
                     strSQL = "SELECT top 1 * FROM tabciva"
                     arsTmp = .OpenRecordset(strSQL)
@@ -310,7 +310,7 @@ Partial Public Class CLD__MENU
                         ' Reuses the catalog query still held in strSQL, this time against the
                         ' procedures database. Rows from both databases end up merged in the
                         ' shared table.
-                        arsDT = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL)
+                        arsDT = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
                         For Each arsDR In arsDT.Rows
                             oApp.DTTNvarchar.ImportRow(arsDR)
                         Next
@@ -390,7 +390,7 @@ Partial Public Class CLD__MENU
             lMinor = 0
 
             strSQL = "SELECT rel_maior, rel_minor FROM release WHERE rel_sw = 'Business'"
-            arsTmp = Me.OpenRecordset(strSQL, CType(IIf(bArcproc, CLE__APP.DBTIPO.DB_DAL, CLE__APP.DBTIPO.DB_ABS), CLE__APP.DBTIPO))
+            arsTmp = Me.OpenRecordset(strSQL, CType(IIf(bArcproc, CLE__APP.DBTIPO.DBPRC, CLE__APP.DBTIPO.DBAZI), CLE__APP.DBTIPO))
 
             If arsTmp.Rows.Count > 0 Then
                 lMaior = CLN__STD.NTSCInt(arsTmp.Rows(0)("rel_maior"))
@@ -405,7 +405,7 @@ Partial Public Class CLD__MENU
                     CType(oApp.DbAp, CLA__DBAS).SQLUnicode = False
                     strSQL = "SELECT syscolumns.* FROM (sysobjects INNER JOIN syscolumns ON sysobjects.id = syscolumns.id) LEFT JOIN syscomments ON syscolumns.cdefault = syscomments.id " & _
                         "WHERE sysobjects.name = 'release' AND syscolumns.name = 'rel_pers'"
-                    arsTmp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL)
+                    arsTmp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
                     If arsTmp.Rows.Count > 0 Then
                         If CLN__STD.NTSCInt(arsTmp.Rows(0)("length")) = 60 Then
                             CType(oApp.DbAp, CLA__DBAS).SQLUnicode = True
@@ -432,7 +432,7 @@ Partial Public Class CLD__MENU
         Try
 
             strSQL = "SELECT rel_dbpers FROM release WHERE rel_sw = 'Business'"
-            arsTmp = Me.OpenRecordset(strSQL, CType(IIf(bArcproc, CLE__APP.DBTIPO.DB_DAL, CLE__APP.DBTIPO.DB_ABS), CLE__APP.DBTIPO))
+            arsTmp = Me.OpenRecordset(strSQL, CType(IIf(bArcproc, CLE__APP.DBTIPO.DBPRC, CLE__APP.DBTIPO.DBAZI), CLE__APP.DBTIPO))
 
             If arsTmp.Rows.Count > 0 Then
                 ' True only for exactly "S"; a missing release row gives False.
@@ -458,7 +458,7 @@ Partial Public Class CLD__MENU
             'Copio i metadati dalconf in locale
             dttIn.Clear()
             strSQL = "SELECT dl_nome, dl_nometab, dl_perditta, dl_prefisso, dl_campichiave, dl_tipocampichiave, dl_descampo, dl_db FROM dalconf"
-            dttIn = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL)
+            dttIn = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
             GetDalConf = True
 
@@ -501,7 +501,7 @@ Partial Public Class CLD__MENU
                 strSQL = "SELECT * FROM aziende WHERE azCodaz = " & CLN__STD.CStrSQL(strNomeDB) & " AND AzCodaz NOT IN " & _
                             "(SELECT opaz_codazi FROM accazi WHERE opaz_opnome = " & CLN__STD.CStrSQL(strOperat) & " AND opaz_abilit = 'N')"
                 arsDataSet = Nothing
-                LegDbParam = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL, "AZIENDE", arsDataSet).Tables(0)
+                LegDbParam = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "AZIENDE", arsDataSet).Tables(0)
 
             Catch ex As Exception
                 Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
@@ -523,7 +523,7 @@ Partial Public Class CLD__MENU
                 ' The operator is matched by name or by OpSumail. When several rows match, the
                 ' first one's OpAzienda is used as the default company.
                 strSQL = "SELECT * FROM operat WHERE OpNome = " & CLN__STD.CStrSQL(strOperatore) & " OR OpSumail = " & CLN__STD.CStrSQL(strOperatore)
-                them = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL, "AZIENDE")
+                them = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "AZIENDE")
 
                 ' L'operatore non lavora su nessuna azienda
                 If them.Tables(0).Rows.Count = 0 Then Return them
@@ -536,7 +536,7 @@ Partial Public Class CLD__MENU
                          "(SELECT opaz_codazi FROM accazi " & _
                          "WHERE opaz_opnome = " & CLN__STD.CStrSQL(strOperatore) & " AND opaz_abilit = 'N')"
 
-                them = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL, "AZIENDE")
+                them = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "AZIENDE")
                 For lCont = 0 To them.Tables("AZIENDE").Rows.Count - 1
                     ' Every company row gets the same AzDefault, the operator's main company.
                     them.Tables("AZIENDE").Rows(lCont).Item("AzDefault") = strAzPrinc
@@ -560,14 +560,14 @@ Partial Public Class CLD__MENU
             Try
                 ' Controllo se l'azienda esiste
                 strSQL = "SELECT codditt FROM tabanaz WHERE codditt = " & CLN__STD.CStrSQL(strDitta)
-                arsTmp = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_ABS, "TABANAZ").Tables(0)
+                arsTmp = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TABANAZ").Tables(0)
 
                 ' When the company does not exist, this falls back to the lowest codditt. It
                 ' returns "" only when tabanaz is empty.
                 If arsTmp.Rows.Count = 0 Then
                     arsTmp.Clear()
                     strSQL = "SELECT TOP 1 codditt FROM tabanaz ORDER BY codditt"
-                    arsTmp = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_ABS, "TABANAZ").Tables(0)
+                    arsTmp = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TABANAZ").Tables(0)
 
                     If arsTmp.Rows.Count = 0 Then
                         strDitt = ""
@@ -613,7 +613,7 @@ Partial Public Class CLD__MENU
                     End If
                 End If
 
-                arsTmp = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL)
+                arsTmp = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
                 If arsTmp.Rows.Count > 0 Then
                     strDescr = arsTmp.Rows(0)("mndescr").ToString
@@ -629,7 +629,7 @@ Partial Public Class CLD__MENU
                                 "mnlliv3 = " & arsTmp.Rows(0)("mnliv3").ToString & " AND " & _
                                 "mnlcodling = " & oApp.User.Lingua.ToString
 
-                        arsTmp = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DB_DAL)
+                        arsTmp = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
                         If arsTmp.Rows.Count > 0 Then
                             strDescr = arsTmp.Rows(0)("mnldescr").ToString
                         End If

@@ -137,7 +137,7 @@ Partial Public Class CLDLBMENU
                 ' and opening balances from artdefx/artdef cover the rest. If tabanaz has no row,
                 ' dtUltAgg keeps Date's default value.
                 sqlstr = "SELECT tb_dtulap FROM tabanaz WHERE codditt = " & CStrSQL(strDitta)
-                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.PRINCIPALE, "TABANAZ")
+                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.DBAZI, "TABANAZ")
                 If dsTemp.Tables("TABANAZ").Rows.Count > 0 Then dtUltAgg = NTSCDate(dsTemp.Tables("TABANAZ").Rows(0)("tb_dtulap"))
                 dsTemp.Tables.Clear()
             Else
@@ -183,7 +183,7 @@ Partial Public Class CLDLBMENU
                     strSottoTitolo = oApp.Tr(Me, 131203226658379252, "sul magazzino |" & nCodmaga & "|,")
                     sqlstr = sqlstr & " and artpro.ap_magaz = " & nCodmaga
                 End If
-                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.PRINCIPALE, "MAGAPRO")
+                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.DBAZI, "MAGAPRO")
                 If dsTemp.Tables("MAGAPRO").Rows.Count > 0 Then
                     If IsNumeric(dsTemp.Tables("MAGAPRO").Rows(0)("somma")) Then dtTotAttuale = ArrDbl(NTSCDec(dsTemp.Tables("MAGAPRO").Rows(0)("somma")), oApp.NDecQta)
                 End If
@@ -199,7 +199,7 @@ Partial Public Class CLDLBMENU
                         "WHERE codditt = " & CStrSQL(strDitta) & _
                         " AND apx_codart = " & CStrSQL(strCodart) & _
                         " AND apx_fase = " & nFase
-                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.PRINCIPALE, "ARTPROX")
+                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.DBAZI, "ARTPROX")
                 If dsTemp.Tables("ARTPROX").Rows.Count > 0 Then
                     ' Verifica se c'è l'ultimo costo
                     With dsTemp.Tables("ARTPROX").Rows(0)
@@ -252,7 +252,7 @@ Partial Public Class CLDLBMENU
                 sqlstr = sqlstr & " GROUP BY keymag.km_codart, keymag.km_fase, keymag.km_aammgg  "
                 sqlstr = sqlstr & " ORDER BY keymag.km_aammgg DESC "
 
-                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.PRINCIPALE, "ARTPROX")
+                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.DBAZI, "ARTPROX")
                 rsTemp = dsTemp.Tables("ARTPROX").Select
             End If
 
@@ -295,7 +295,7 @@ Partial Public Class CLDLBMENU
                             " AND adx_codart = " & CStrSQL(strCodart) & _
                             " AND adx_fase = " & nFase
                 End If
-                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.PRINCIPALE, "ARTDE")
+                dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.DBAZI, "ARTDE")
                 If dsTemp.Tables("ARTDE").Rows.Count > 0 Then
                     With dsTemp.Tables("ARTDE").Rows(0)
                         ' Same consumption rule as the movement loop, applied once to the opening

@@ -188,7 +188,7 @@ Partial Public Class CLDLBMENU
 
 			Return True
 		Catch ex As Exception
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		Finally
 			rsData.Clear()
 		End Try
@@ -211,7 +211,7 @@ Partial Public Class CLDLBMENU
 
 			Return True
 		Catch ex As Exception
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 	
@@ -235,7 +235,7 @@ Partial Public Class CLDLBMENU
 			Return True
 
 		Catch ex As Exception
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 
@@ -266,7 +266,7 @@ Partial Public Class CLDLBMENU
 			Return True
 
 		Catch ex As Exception
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 
@@ -292,7 +292,7 @@ Partial Public Class CLDLBMENU
 			Return True
 
 		Catch ex As Exception
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 
@@ -313,7 +313,7 @@ Partial Public Class CLDLBMENU
 			Return True
 
 		Catch ex As Exception
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 
@@ -333,7 +333,7 @@ Partial Public Class CLDLBMENU
 			Return True
 
 		Catch ex As Exception
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 
@@ -368,7 +368,7 @@ Partial Public Class CLDLBMENU
 			Return True
 
 		Catch ex As Exception
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 	
@@ -384,7 +384,7 @@ Partial Public Class CLDLBMENU
 			Return True
 
 		Catch ex As Exception
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 
@@ -413,7 +413,7 @@ Partial Public Class CLDLBMENU
 		Catch ex As Exception
 			' Rolls back only if a transaction was actually opened before the error.
 			If IsInTrans Then AnnullaTrans()
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 
@@ -481,7 +481,7 @@ Partial Public Class CLDLBMENU
 
 		Catch ex As Exception
 			If IsInTrans Then AnnullaTrans()
-			Throw New SOLNONEXException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
+			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
 

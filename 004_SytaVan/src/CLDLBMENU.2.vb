@@ -86,7 +86,7 @@ Partial Public Class CLDLBMENU
                 'Leggo Unità di misura / confezione 2 / Quantità confezione / unità di misura 2 /
                 'conversione / formula / unità di misura 4
                 strSQL = "SELECT ar_unmis, ar_confez2, ar_qtacon2, ar_unmis2, ar_conver, ar_formula, ar_um4 FROM artico WHERE codditt = " & CStrSQL(strDitta) & " AND ar_codart = " & CStrSQL(strCodart)
-                ds = OpenRecordset(strSQL, DBTIPO.DBDITTE, "snaArti")
+                ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "snaArti")
                 ' A missing article is reported through strError and a False result, not by an
                 ' exception.
                 If ds.Tables(0).Rows.Count = 0 Then
@@ -325,7 +325,7 @@ Partial Public Class CLDLBMENU
             strSQL = "SELECT ar_unmis, ar_confez2, ar_qtacon2, ar_unmis2, ar_conver, ar_umintra2, ar_formula, ar_um4 FROM artico " & _
                  " WHERE codditt = " & CStrSQL(strDitta) & _
                  " AND ar_codart = " & CStrSQL(strCodart)
-            oDS = OpenRecordset(strSQL, DBTIPO.DBDITTE)
+            oDS = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
             If oDS.Rows.Count = 0 Then
                 Throw New NTSException(oApp.Tr(Me, 128678681191250000, "Funzione ConvQuantUMIntra2: articolo '|" & strCodart & "|' inesistente."))
             Else
@@ -425,7 +425,7 @@ Partial Public Class CLDLBMENU
             strSQL = " SELECT ar_confez2, ar_qtacon2, ar_unmis2, ar_conver " & _
                                 " FROM artico WHERE codditt = " & CStrSQL(strDitta) & " AND ar_codart = " & CStrSQL(strCodart)
 
-            oDS = OpenRecordset(strSQL, DBTIPO.DBDITTE, "ARTICO")
+            oDS = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTICO")
 
             If oDS.Tables("ARTICO").Rows.Count > 0 Then
                 ' Unlike ConvQuantUM, this comparison is case-sensitive. If the package and second

@@ -341,7 +341,7 @@ Partial Public Class CLDLBMENU
 
             ' The DataTable is named "TABDIME", and callers look the table up by this name. Rows
             ' come back sorted by dimension code.
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "TABDIME")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TABDIME")
 
             Return True
 
@@ -385,7 +385,7 @@ Partial Public Class CLDLBMENU
                 strSQL += " AND tb_dwscenario = " & nTipoScenario
             End If
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "TABDWIM")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TABDWIM")
 
             Return True
 
@@ -410,7 +410,7 @@ Partial Public Class CLDLBMENU
                      "WHERE codditt = " & CStrSQL(strDitta) & " AND " + _
                             "ds_coddwim = " & lCoddwim
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "DWSELECT")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "DWSELECT")
 
             Return True
 
@@ -438,7 +438,7 @@ Partial Public Class CLDLBMENU
                             "fi_coddwim = " & lCoddwim & _
                      " ORDER BY fi_coddimd, fi_progr"
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "DWFILT")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "DWFILT")
 
             Return True
 
@@ -465,7 +465,7 @@ Partial Public Class CLDLBMENU
                             "cc_coddwim = " & lCoddwim & _
                      " ORDER BY cc_coddwim"
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "DWCAMCAL")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "DWCAMCAL")
 
             Return True
 
@@ -491,7 +491,7 @@ Partial Public Class CLDLBMENU
                             "dsv_coddwim = " & lCoddwim & _
                      " ORDER BY dsv_coddimd"
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "DWSELVIS")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "DWSELVIS")
 
             Return True
 
@@ -521,7 +521,7 @@ Partial Public Class CLDLBMENU
             If Not bNonApplicaFiltro Then strSQL += " AND dd_coddwim = " & CStrSQL(NTSCStr(lCoddwim))
             strSQL += " ORDER BY dwcrus.codditt, dd_coddwim, dd_alias"
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "DWCRUS")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "DWCRUS")
 
             Return True
 
@@ -545,7 +545,7 @@ Partial Public Class CLDLBMENU
                      " WHERE codditt = " & CStrSQL(strDitta) & _
                         " AND dl_coddwim = " & lCoddwim
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "DWLAYOUTE")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "DWLAYOUTE")
 
             Return True
 
@@ -574,7 +574,7 @@ Partial Public Class CLDLBMENU
                      " WHERE codditt = " & CStrSQL(strDitta) & _
                         " AND tb_tipork = " & CStrSQL(strTipo)
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "TABAEXT")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TABAEXT")
 
             Return True
 
@@ -604,7 +604,7 @@ Partial Public Class CLDLBMENU
                      " AND tb_coddwim = " & lCoddwim & _
                      " AND tb_dataora = " & CDataOraSQL(strDataoraStoricoCarica)
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "DWIMSTO")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "DWIMSTO")
 
             Return True
 
@@ -633,7 +633,7 @@ Partial Public Class CLDLBMENU
                      " AND ds_coddwim = " & lCoddwim & _
                      " AND ds_dataora = " & CDataOraSQL(strDataoraStoricoCarica)
 
-            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZIENDA, "DWSELSTO")
+            ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "DWSELSTO")
 
             Return True
 

@@ -32,7 +32,7 @@ Partial Public Class CLDLBMENU
             '----------------------------------------------
             RitornaOrganizzazioneDaProgressivo(strDitta, lOrganig, myTableOrg)
             '----------------------------------------------
-            DBORead = ApriDB(CLE__APP.DBTIPO.GEN)
+            DBORead = ApriDB(CLE__APP.DBTIPO.DBAZI)
             '----------------------------------------------
             ApriTrans(DBORead)
             '----------------------------------------------
@@ -243,12 +243,12 @@ Partial Public Class CLDLBMENU
             strSQL = "SELECT * FROM contatti WHERE co_progr = " & lContatto
             ' Reading through the caller's connection means that, inside the caller's transaction,
             ' this sees the contact row just written by AggiornaContattoDaOrganizzazione.
-            myTableContatti = OpenRecordset(strSQL, CLE__APP.DBTIPO.GEN, dbConn)
+            myTableContatti = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, dbConn)
             '------------------------------------------------------------
             strSQL = "SELECT * FROM organig WHERE og_contatto = " & lContatto
             ' The organisations are read after the placeholder delete, so rows removed there are
             ' neither updated nor written back.
-            myTableOrganig = OpenRecordset(strSQL, CLE__APP.DBTIPO.GEN, dbConn)
+            myTableOrganig = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, dbConn)
             '-----------------------------------------------------------
             dim myROIn as DataRow
             '------------------------------------------------------------

@@ -15,7 +15,7 @@ Partial Public Class CLDLBMENU
     Public Overridable Function FormulaVal(ByVal strFormula As String, ByVal dMisura1 As Decimal, ByVal dMisura2 As Decimal, ByVal dMisura3 As Decimal, ByVal dNpezzi As Decimal, ByVal dConver As Decimal) As Decimal
         Dim bError As Boolean = False
         Dim dRes As Decimal = 0
-        Dim ScriptFormula As ScriptControl = Nothing
+        Dim ScriptFormula As Object = Nothing
         Dim strInfo As String
         Dim ret As Object = Nothing
         strInfo = ""
@@ -28,7 +28,7 @@ Partial Public Class CLDLBMENU
                 Exit Function
             End If
 
-            ScriptFormula = New ScriptControl
+            ScriptFormula = CreateObject("MSScriptControl.ScriptControl")
             With ScriptFormula
                 .AllowUI = True
                 .Language = "VBScript"

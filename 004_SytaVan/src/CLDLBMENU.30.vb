@@ -162,7 +162,7 @@ Partial Public Class CLDLBMENU
             strSQL = "DELETE FROM REGPROP  WHERE rp_liv1 IN ('BSEMGMAI', 'BSXXWMAI') " & _
                          "   AND rp_liv2 = 'OPZIONIUT' " & _
                          "   AND rp_nomprop IN ('AUTHSECURE', 'AUTH', 'LOG', 'PWD') "
-            Execute(strSQL, DBTIPO.DBAPPO)
+            Execute(strSQL, DBTIPO.DBPRC)
 
             Return True
 
@@ -321,7 +321,7 @@ Partial Public Class CLDLBMENU
                         "   AND OpSuTipoUser <> 'N'"
             ' This check reads DBAPPO before the transaction on DBAZI is opened, so it is not part
             ' of that transaction.
-            If OpenRecordset(strSQL, DBTIPO.DBAPPO).Rows.Count <> 2 Then
+            If OpenRecordset(strSQL, DBTIPO.DBPRC).Rows.Count <> 2 Then
                 Return False
             End If
 

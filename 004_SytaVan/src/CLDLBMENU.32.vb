@@ -57,9 +57,9 @@ Partial Public Class CLDLBMENU
 
         Catch Err As Exception
 
-            ' Every failure is rethrown as SOLNONEXException built by GestError, which also receives
+            ' Every failure is rethrown as NTSException built by GestError, which also receives
             ' the SQL text.
-            Throw New SOLNONEXException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
 
         End Try
 
@@ -112,7 +112,7 @@ Partial Public Class CLDLBMENU
 
         Catch Err As Exception
 
-            Throw New SOLNONEXException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
 
         End Try
 
@@ -134,7 +134,7 @@ Partial Public Class CLDLBMENU
 
         Catch Err As Exception
 
-            Throw New SOLNONEXException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
 
         End Try
 
@@ -175,7 +175,7 @@ Partial Public Class CLDLBMENU
 
         Catch Err As Exception
 
-            Throw New SOLNONEXException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
 
         End Try
 
@@ -196,7 +196,7 @@ Partial Public Class CLDLBMENU
 
         Catch Err As Exception
 
-            Throw New SOLNONEXException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
 
         End Try
 
@@ -221,7 +221,7 @@ Partial Public Class CLDLBMENU
 
         Catch Err As Exception
 
-            Throw New SOLNONEXException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))
 
         End Try
 

@@ -59,3 +59,9 @@ End Class
     ''' </summary>
     Public dttDalconf As New DataTable
 End Class
+'***********************************************************************************************************************
+<Serializable(), _
+ System.Security.Permissions.SecurityPermissionAttribute(System.Security.Permissions.SecurityAction.Demand, Flags:=System.Security.Permissions.SecurityPermissionFlag.AllFlags), _
+ System.Security.Permissions.PermissionSetAttribute(System.Security.Permissions.SecurityAction.Deny)> Public Class CLE__DBCMB
+    Inherits CLA__DBAS
+End Class

@@ -6,7 +6,7 @@ Imports System.Windows.Forms
 ''' ZoomHandled are writable, so handlers can pass results back to the raiser after the event
 ''' returns.
 ''' </summary>
-Public Class SOLNONEXEventArgs
+Public Class NTSEventArgs
     Inherits EventArgs
     Private strMessage As String = ""
     Private strEventType As String = ""
@@ -25,7 +25,7 @@ Public Class SOLNONEXEventArgs
     ''' Il messaggio fornito verrà successivamente localizzato a cura del client che intercetta l'evento,
     ''' non utilizzare quindi caratteri riservati per segnalare ad esempio cambiamenti di contesto (es. CR, TAB, ...).
     ''' </remarks>
-    Public Sub New(ByVal strTipoEvento As String, ByVal strMessaggio As String)
+    Public Sub New(Optional ByVal strTipoEvento As String = "", Optional ByVal strMessaggio As String = "")
         strEventType = strTipoEvento
         strMessage = strMessaggio
     End Sub

@@ -169,4 +169,42 @@ Public Class MsgBoxResp
 
         End Try
     End Function
+    ''' <summary>
+    ''' Posts a prompt for a client, replacing any earlier one; DTACCESS holds the posting time until
+    ''' ProcessRequest stores the answer.
+    ''' </summary>
+    Public Shared Sub AddMessage(ByVal strIDClient As String, ByVal dTime As Date, ByVal strType As String, ByVal strMsg As String, ByVal strDefault As String)
+        With dttMessage
+            If .Columns.Count = 0 Then
+                .Columns.Add("SESSIONID", GetType(String))
+                .Columns.Add("MSG", GetType(String))
+                .Columns.Add("TYPE", GetType(String))
+                .Columns.Add("DEFAULT", GetType(String))
+                .Columns.Add("RETVALUE", GetType(String))
+                .Columns.Add("DTACCESS", GetType(DateTime))
+            End If
+            For Each dtr As DataRow In .Select("SESSIONID='" & Replace(strIDClient, "'", "''") & "'")
+                dtr.Delete()
+            Next
+            .Rows.Add(strIDClient, strMsg, strType, strDefault, "", dTime)
+            .AcceptChanges()
+        End With
+    End Sub
+
+    Public Shared Function GetTimeMessage(ByVal strIDClient As String) As Date
+        Dim Rows As DataRow() = dttMessage.Select("SESSIONID='" & Replace(strIDClient, "'", "''") & "'")
+        If Rows.Length = 0 Then Return Date.MinValue
+        Return CDate(Rows(0)("DTACCESS"))
+    End Function
+
+    ''' <summary>
+    ''' Returns the client's answer and removes the answered prompt.
+    ''' </summary>
+    Public Shared Function GetMessage(ByVal strIDClient As String) As String
+        Dim Rows As DataRow() = dttMessage.Select("SESSIONID='" & Replace(strIDClient, "'", "''") & "'")
+        If Rows.Length = 0 Then Return ""
+        GetMessage = Rows(0)("RETVALUE").ToString
+        Rows(0).Delete()
+        dttMessage.AcceptChanges()
+    End Function
 End Class

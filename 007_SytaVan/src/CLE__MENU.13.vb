@@ -4,11 +4,6 @@ Imports System.Threading
 Imports System.Text
 
 Partial Public Class CLE__MENU
-    Public oApp As CLE__APP
-
-    Private oCldMenu As CLD__MENU
-
-    Private strActKey As String
 
     Private Function CheckActKey(ByVal lRelMajor As Integer, ByVal lRelMinor As Integer, ByVal strProfilo As String, ByRef strErr As String, ByRef nError As Short) As Boolean
         Dim strDtscadenza As String = ""

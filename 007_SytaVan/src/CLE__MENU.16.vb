@@ -418,7 +418,7 @@ Partial Public Class CLE__MENU
                     '... ultima ditta
                     'FIX 14437
 
-                    strRec = oCldMenu.GetSettingBus("BS--MENU", "RECENT", ".", "UltDitta" & oApp.Db.Nome, "", " ")
+                    strRec = oCldMenu.GetSettingBus("BS--MENU", "RECENT", ".", "UltDitta" & oApp.Db.Nome, "", " ", "")
 
                     ' The last company saved for this database name (see 515) replaces the
                     ' strDitta passed in. It becomes the zoom's starting value and the "before"
@@ -443,7 +443,7 @@ Partial Public Class CLE__MENU
                         ' Settings are compared to True through implicit conversion: the default
                         ' "0" is False and any other number is True. An ActivatedFirst caller can
                         ' skip the zoom only when this option is on and strDitta is not blank.
-                        If GetSettingBus("BS--HLDI", "OPZIONI", ".", "DisableOnActivatedFirst", "0", " ") = True Then
+                        If GetSettingBus("BS--HLDI", "OPZIONI", ".", "DisableOnActivatedFirst", "0", " ", "0") = True Then
 
                             Dim tr As New StackTrace
                             Dim n As Integer
@@ -473,7 +473,7 @@ Partial Public Class CLE__MENU
                                         ' strDitta is returned. Either way the zoom is skipped,
                                         ' nothing is saved or logged, and the discount globals
                                         ' keep their previous values.
-                                        If GetSettingBus("BS--HLDI", "OPZIONI", ".", "DisableOnActivatedFirst_UsaDittaMenu", "0", " ") = True Then
+                                        If GetSettingBus("BS--HLDI", "OPZIONI", ".", "DisableOnActivatedFirst_UsaDittaMenu", "0", " ", "0") = True Then
 
                                             Dim dst As DataSet
 
@@ -498,7 +498,7 @@ Partial Public Class CLE__MENU
 
                                         End If
 
-                                        strdtSetting = GetSettingBus("BN__HLDI", "RECENT", ".", "LastParentAndDitta", "", " ")
+                                        strdtSetting = GetSettingBus("BN__HLDI", "RECENT", ".", "LastParentAndDitta", "", " ", "")
 
                                         If strdtSetting <> "" Then
 
@@ -597,7 +597,7 @@ Partial Public Class CLE__MENU
 
                             Else
 
-                                strTesto = oApp.Tr(Me, 131699018364251947, "Cambio ditta sul programma |" & DescrizioneProgrammaPerLog("", strPrg) & "| da '|" & _
+                                strTesto = oApp.Tr(Me, 131699018364251947, "Cambio ditta sul programma |" & DescrizioneProgrammaPerLog("", strPrg, "", 0, "") & "| da '|" & _
                                                    oApp.Ditta & "|' a '|" & strRet & "|'")
 
                             End If
@@ -609,27 +609,27 @@ Partial Public Class CLE__MENU
                     End If
 
                     'carico qui le due variabili globali che erano lette nel menu e clienti
-                    oApp.oGvar.strGestioneSconti = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "GestioneSconti", "S", " ")
+                    oApp.oGvar.strGestioneSconti = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "GestioneSconti", "S", " ", "S")
                     ' Together with GestioneSconti on the line above, these discount globals are
                     ' refreshed only here, after a zoom choice; every earlier Return leaves the
                     ' previous company's values. The defaults are "S" for each TrattaSc flag,
                     ' "ABCDEF" for PriorSconti and "N" for the last three.
-                    oApp.oGvar.strTrattaSc1 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc1", "S", " ")
-                    oApp.oGvar.strTrattaSc2 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc2", "S", " ")
-                    oApp.oGvar.strTrattaSc3 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc3", "S", " ")
-                    oApp.oGvar.strTrattaSc4 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc4", "S", " ")
-                    oApp.oGvar.strTrattaSc5 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc5", "S", " ")
-                    oApp.oGvar.strTrattaSc6 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc6", "S", " ")
-                    oApp.oGvar.strPriorSconti = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "PriorSconti", "ABCDEF", " ")
-                    oApp.oGvar.strTrattaScA = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScA", "S", " ")
-                    oApp.oGvar.strTrattaScB = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScB", "S", " ")
-                    oApp.oGvar.strTrattaScC = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScC", "S", " ")
-                    oApp.oGvar.strTrattaScD = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScD", "S", " ")
-                    oApp.oGvar.strTrattaScE = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScE", "S", " ")
-                    oApp.oGvar.strTrattaScF = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScF", "S", " ")
-                    oApp.oGvar.strSconGenex = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "SconGenex", "N", " ")
-                    oApp.oGvar.strSconSpecNoCum = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "SconSpecNoCum", "N", " ")
-                    oApp.oGvar.strSconClCliDaList = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "SconClCliDaList", "N", " ")
+                    oApp.oGvar.strTrattaSc1 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc1", "S", " ", "S")
+                    oApp.oGvar.strTrattaSc2 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc2", "S", " ", "S")
+                    oApp.oGvar.strTrattaSc3 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc3", "S", " ", "S")
+                    oApp.oGvar.strTrattaSc4 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc4", "S", " ", "S")
+                    oApp.oGvar.strTrattaSc5 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc5", "S", " ", "S")
+                    oApp.oGvar.strTrattaSc6 = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaSc6", "S", " ", "S")
+                    oApp.oGvar.strPriorSconti = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "PriorSconti", "ABCDEF", " ", "ABCDEF")
+                    oApp.oGvar.strTrattaScA = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScA", "S", " ", "S")
+                    oApp.oGvar.strTrattaScB = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScB", "S", " ", "S")
+                    oApp.oGvar.strTrattaScC = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScC", "S", " ", "S")
+                    oApp.oGvar.strTrattaScD = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScD", "S", " ", "S")
+                    oApp.oGvar.strTrattaScE = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScE", "S", " ", "S")
+                    oApp.oGvar.strTrattaScF = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "TrattaScF", "S", " ", "S")
+                    oApp.oGvar.strSconGenex = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "SconGenex", "N", " ", "N")
+                    oApp.oGvar.strSconSpecNoCum = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "SconSpecNoCum", "N", " ", "N")
+                    oApp.oGvar.strSconClCliDaList = oCldMenu.GetSettingBusDitt(strRet, "OPZIONI", ".", ".", "SconClCliDaList", "N", " ", "N")
 
                     Return strRet
 
@@ -730,12 +730,12 @@ Partial Public Class CLE__MENU
         nRet = 0
         Try
             If bArcproc Then
-                If Not oCldMenu.TestConnessione(CLE__APP.DBTIPO.ARCPROC, nRet, strDescrTabe) Then
+                If Not oCldMenu.TestConnessione(CLE__APP.DBTIPO.DBPRC, nRet, strDescrTabe) Then
                     strResult = False
                     Return strResult
                 End If
             Else
-                If Not oCldMenu.TestConnessione(CLE__APP.DBTIPO.DITTA, nRet, strDescrTabe) Then
+                If Not oCldMenu.TestConnessione(CLE__APP.DBTIPO.DBAZI, nRet, strDescrTabe) Then
                     strResult = False
                     Return strResult
                 End If

@@ -340,13 +340,13 @@ Partial Public Class CLE__MENU
 			If Not oCldMenu.SocialNoSocialUser(strUser) Then Return False
 
 			' Salvo in win style che sono a menu vecchio
-			strWinStyleSave = GetSettingBus("WinStyle", ".", ".", "WinStyle", "", " ")
+			strWinStyleSave = GetSettingBus("WinStyle", ".", ".", "WinStyle", "", " ", "")
 			' Only the -3 menu value is reset to 0, but the setting is written back even when
 			' nothing was replaced.
 			If strWinStyleSave.Contains("MENU_OLD=-3") Then
 				strWinStyleSave = strWinStyleSave.Replace("MENU_OLD=-3", "MENU_OLD=0")
 			End If
-			SaveSettingBus("WinStyle", ".", ".", "WinStyle", strWinStyleSave, " ", "SSS", "NNN")
+			SaveSettingBus("WinStyle", ".", ".", "WinStyle", strWinStyleSave, " ", "SSS", "NNN", "NNN")
 
 			' Relations are blocked after the user is unlinked, and the result of blocking them
 			' does not change the return value.

@@ -44,37 +44,6 @@ Partial Public Class CLE__MENU
 #End Region
 
 
-#Region " testConnToTerminalServer, classe enumerata con informazioni sulla connessione terminal server"
-    ''' <summary>
-    ''' Values are implicit positions starting at 0 and follow the Windows WTS_INFO_CLASS numbering,
-    ''' so inserting or reordering members shifts every later value.
-    ''' </summary>
-    Enum WTS_INFO_CLASS
-        WTSInitialProgram
-        WTSApplicationName
-        WTSWorkingDirectory
-        WTSOEMIdWTSOEMIdNot
-        WTSSessionId
-        WTSUserName
-        WTSWinStationName
-        WTSDomainName
-        WTSConnectState
-        WTSClientBuildNumber
-        WTSClientName
-        WTSClientDirectory
-        WTSClientProductId
-        WTSClientHardwareId
-        WTSClientAddress
-        WTSClientDisplay
-        WTSClientProtocolType
-        WTSIdleTime
-        WTSLogonTime
-        WTSIncomingBytes
-        WTSOutgoingBytes
-        WTSIncomingFrames
-        WTSOutgoingFrames
-    End Enum
-#End Region
 
 
 End Class

@@ -4,7 +4,7 @@ Imports System.Security.Cryptography
 Imports System.IO.SearchOption
 
 Partial Public Class CLE__MENU
-    Inherits CLE__LOGIC
+    Inherits CLE__BASE
 
 #Region "WebService LiveUpdate"
     Public Function CallWebService_LiveUpdate(ByVal nMatricola As Integer, _

@@ -194,9 +194,9 @@ Partial Public Class CLE__MENU
             nTmpNumDecimQta = CLN__STD.NTSCInt(Me.oCldMenu.GetSettingBus("OPZIONI", ".", ".", "nDecSuQta", "3", " ", "3"))
             nTmpNumDecimDiba = CLN__STD.NTSCInt(Me.oCldMenu.GetSettingBus("OPZIONI", ".", ".", "nDecSuTempiDiba", "4", " ", "4"))
 
-            oApp.oGvar.bIgnoraLimiteNumeroMassimoDecimali = Me.GetSettingBus("OPZIONI", ".", ".", "IgnoraLimiteNumeroMassimoDecimali", "0")
-            oApp.oGvar.bSpesePiedeIvateDocScorporo = Me.GetSettingBus("OPZIONI", ".", ".", "SpesePiedeIvateDocScorporo", "0")
-            oApp.oGvar.bIvaSpeseIncassoDaImponibMaggiore = Me.GetSettingBus("OPZIONI", ".", ".", "SpeincaUsaMaxCodiva", "0")
+            oApp.oGvar.bIgnoraLimiteNumeroMassimoDecimali = Me.GetSettingBus("OPZIONI", ".", ".", "IgnoraLimiteNumeroMassimoDecimali", "0", " ", "0")
+            oApp.oGvar.bSpesePiedeIvateDocScorporo = Me.GetSettingBus("OPZIONI", ".", ".", "SpesePiedeIvateDocScorporo", "0", " ", "0")
+            oApp.oGvar.bIvaSpeseIncassoDaImponibMaggiore = Me.GetSettingBus("OPZIONI", ".", ".", "SpeincaUsaMaxCodiva", "0", " ", "0")
 
             oApp.oGvar.bPrimaPrezzoGenerico = Me.GetSettingBus("OPZIONI", ".", ".", "PrimaPrezzoGenerico", "0", ".", "0")
 
@@ -301,7 +301,7 @@ Partial Public Class CLE__MENU
             ' Default "-1": True unless set to 0.
             oApp.oGvar.bUm4UsaMSScriptControl = CLN__STD.NTSCInt(Me.GetSettingBus("OPZIONI", ".", ".", "Um4UsaMSScriptControl", "-1", "", "-1")) <> 0
 
-            oApp.oGvar.bDisabilitaRicercaSenzaSpaziPunti = Me.GetSettingBus("OPZIONI", ".", ".", "DisabilitaRicercaSenzaSpaziPunti", "0")
+            oApp.oGvar.bDisabilitaRicercaSenzaSpaziPunti = Me.GetSettingBus("OPZIONI", ".", ".", "DisabilitaRicercaSenzaSpaziPunti", "0", " ", "0")
 
             ' MODIFICARE ANCHE IN CLD__MENU!
             oApp.oGvar.nMaxLunghezzaUsataArtico = Me.oCldMenu.DimensioneMassimaArticoloUsata()
@@ -342,8 +342,8 @@ Partial Public Class CLE__MENU
         If oApp.Db.Tipo = "SQLServer" Then
             ' strErr holds only one message. Each later warning overwrites the previous one, and
             ' the last assigned wins.
-            strErr = Me.TestConnessioneDb()
-            oApp.Db.SQLServerVersion = Me.oCldMenu.GetSQLServerVersion()
+            strErr = Me.TestConnessioneDb(False)
+            oApp.Db.SQLServerVersion = Me.oCldMenu.GetSQLServerVersion(False)
             ' The major version is the text before the first '.'. For "10.50.1600" that is 10, and
             ' anything below 9 is refused.
             If CLN__STD.NTSCInt(oApp.Db.SQLServerVersion.Substring(0, oApp.Db.SQLServerVersion.IndexOf("."))) < 9 Then
@@ -355,7 +355,7 @@ Partial Public Class CLE__MENU
 
         ' An invalid database stops here with False. The session already points to it, since it
         ' was initialised above.
-        If Not Me.oCldMenu.IsDbValid() Then
+        If Not Me.oCldMenu.IsDbValid(False) Then
             strErr = oApp.Tr(Me, 128957550594282171, "ERRORE: il database azienda selezionato (|" & oApp.Db.Nome & "|) non è un database azienda di Business")
             Return False
         End If
@@ -395,7 +395,7 @@ Partial Public Class CLE__MENU
 
         ' Version warnings do not stop the switch: the function still returns True, so callers
         ' must check strErr even on success.
-        If oCldMenu.GetVerDB() <> oApp.BUSNET_VERSIONDB Then
+        If oCldMenu.GetVerDB(False) <> oApp.BUSNET_VERSIONDB Then
             strErr = oApp.Tr(Me, 128351356650130000, "ATTENZIONE: Database |" & strNomeDB & "| non è di versione |" & _
                                                 oApp.BUSNET_VERSIONDB.ToString & "|. E' consigliato non proseguire.")
         ElseIf nMainVer = 21 And nReleaseVer < 26 Then

@@ -470,7 +470,7 @@ Partial Public Class CLE__MENU
                 ' Parameters are reloaded only for interactive sessions. In batch mode only the
                 ' two flags change.
                 If Not oApp.Batch Then
-                    oApp.InitParametri(oApp.User.Nome, oApp.User.Pwd, oApp.Db.Nome, oApp.Profilo, "BNREMENU", True)
+                    oApp.InitParametri(oApp.User.Nome, oApp.User.Pwd, oApp.Db.Nome, oApp.Profilo, "BNREMENU", True, "", False)
                 End If
             End If
             ' This returns True whether or not the disconnected state was found. The result means

@@ -39,7 +39,7 @@ Partial Public Class CLEXXWMAI
 
             'Carico gli allegati su un datatable
             If Not GeneraAllegati(arAllegati, dt) Then
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", oApp.Tr(Me, 129018905136271861, _
+                ThrowRemoteEvent(New NTSEventArgs("", oApp.Tr(Me, 129018905136271861, _
                          "Errore durante l'aggiunta degli allegati. Impossibile continuare")))
                 Return False
             End If
@@ -79,7 +79,7 @@ Partial Public Class CLEXXWMAI
             ' Row 0 of the organization table gives the sender name used below, so the send stops
             ' when the user has none.
             If dtOrganizzazione.Rows.Count = 0 Then
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", oApp.Tr(Me, 130828227318276365, _
+                ThrowRemoteEvent(New NTSEventArgs("", oApp.Tr(Me, 130828227318276365, _
                          "L'utente corrente non è codificato nell'organizzazione aziendale. Invio e-mail non possibile.")))
                 Return False
             End If
@@ -405,9 +405,9 @@ Partial Public Class CLEXXWMAI
 
         Catch exClient As Exception
             If GestErrorCallThrow() Then
-                Throw New SOLNONEXException(GestError(exClient, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(GestError(exClient, Me, "", oApp.InfoError, "", False))
             Else
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", GestError(exClient, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", GestError(exClient, Me, "", oApp.InfoError, "", False)))
                 Return False
             End If
         Finally

@@ -10,7 +10,7 @@ Imports System.Drawing.Printing
 
 Partial Public Class CLN__STD
 
-    Public Shared Function NTSIstanziaDll(ByVal strServerDir As String, ByVal strNetDir As String, ByVal strNomeChiamante As String, ByVal strNomeDllStandard As String, ByRef oDll As Object, ByRef strErrorOut As String, ByVal bRemoting As Boolean, ByVal strRemoteServer As String, ByVal strRemotePort As String) As Boolean
+    Public Shared Function NTSIstanziaDll(ByVal strServerDir As String, ByVal strNetDir As String, ByVal strNomeChiamante As String, ByVal strNomeDllStandard As String, ByRef oDll As Object, ByRef strErrorOut As String, Optional ByVal bRemoting As Boolean = False, Optional ByVal strRemoteServer As String = "", Optional ByVal strRemotePort As String = "") As Boolean
         Dim strRiga As String = ""
         Dim aplicant As System.Reflection.Assembly
         Dim t(0) As System.Type

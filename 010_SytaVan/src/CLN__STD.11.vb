@@ -560,7 +560,7 @@ Partial Public Class CLN__STD
         Next
 
         For i = 1 To lLen Step 2
-            sChr = Chr$(CInt("&H" & Mid$(sText, i, 2)))
+            sChr = Chr(CInt("&H" & Mid$(sText, i, 2)))
             sTmp = sTmp & sChr
         Next
 

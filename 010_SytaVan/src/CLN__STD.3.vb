@@ -138,7 +138,7 @@ Partial Public Class CLN__STD
                     ' The Y coordinate is flipped as 829 minus the annotation's Y. For example, an
                     ' annotation at Y = 100 is drawn with its top at 729.
                     Dim dyPdf As Integer = 829
-                    Dim fontPDF As Object = New PdfSharp.Drawing.XFont("Courier New", sizeFont, PdfSharp.Drawing.XFontStyle.Bold)
+                    Dim fontPDF As Object = New PdfSharp.Drawing.XFont("Courier New", sizeFont, PdfSharp.Drawing.XFontStyleEx.Bold)
                     Dim formatterPDF As Object = New PdfSharp.Drawing.Layout.XTextFormatter(xgr)
 
                     Dim pdfXRec As Object = New PdfSharp.Drawing.XRect(page.Annotations(i).Rectangle.Location.X, _

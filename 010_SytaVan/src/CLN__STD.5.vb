@@ -3,19 +3,7 @@ Imports System.Windows.Forms
 
 Partial Public Class CLN__STD
 
-    'Selezione elenchi comm. interno
-    Public Const [tabcommess] As Integer = 10
-    Public Const [tabsubcomm] As Integer = 11
-    Public Const [tabanagca] As Integer = 12
-    Public Const [tabtask] As Integer = 13
-    Public Const [tableads] As Integer = 14
-    Public Const [tabanazul] As Integer = 15
-
-    'Gestione CRD (Catalogo Risorse Digitali)
-    Public Const [tabcatc] As Integer = 80
-    Public Const [tabcbol] As Integer = 89
-
-    Public Shared Function GestError(ByVal Errore As Exception, ByRef objClasse As Object, ByVal strMoreInformation As String, ByVal strAppInformation As String, ByVal strNomeFileLog As String, ByVal bVisMsgBox As Boolean) As String
+    Public Shared Function GestError(ByVal Errore As Exception, ByRef objClasse As Object, Optional ByVal strMoreInformation As String = "", Optional ByVal strAppInformation As String = "", Optional ByVal strNomeFileLog As String = "", Optional ByVal bVisMsgBox As Boolean = False) As String
         Dim strOut As String = ""
         Dim strPrgVer As String = ""
         Dim i As Integer

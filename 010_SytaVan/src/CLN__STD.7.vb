@@ -295,13 +295,6 @@ Partial Public Class CLN__STD
 #End Region
 
 #Region " Generazione password temporanee "
-    Public Const tableads As Int32 = 14
-    Public Const tababi As Int32 = 48
-    Public Const tabappr As Int32 = 57
-    Public Const tabcaaf As Int32 = 65
-    Public Const tabccag As Int32 = 90
-    Public Const tabcena As Int32 = 97
-    Public Const tabconc As Int32 = 122
     Public Shared Function GeneraPasswordTemporanea(ByVal lLunghezza As Int32) As String
         GeneraPasswordTemporanea = ""
         Dim nNumeroCasuale As Integer

@@ -91,3 +91,16 @@ Public Class Win32_Printer
         Return Nothing
     End Function
 End Class
+
+''' <summary>
+''' Printer state as WMI reports it (Win32_Printer.PrinterStatus).
+''' </summary>
+Public Enum PrinterStatus
+    Other = 1
+    Unknown = 2
+    Idle = 3
+    Printing = 4
+    Warmup = 5
+    StoppedPrinting = 6
+    Offline = 7
+End Enum
