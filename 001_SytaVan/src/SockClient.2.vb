@@ -299,7 +299,7 @@ Partial Public Class SockClient
                                     Case "2"
                                         strTmpFile = sckListen.ScriviLogSuFile()
                                         SendMsg = "§FRM__MENU_X." & nSessionID & "|FRM__MENU_X|SHOWFILE|" &
-                                            System.IO.Path.GetFileName(strTmpFile) & "*" & IS_PdfToString(strTmpFile)
+                                            System.IO.Path.GetFileName(strTmpFile) & "*" & FileToString(strTmpFile)
                                     Case "3"
                                         If sckListen.nConnMax > 0 Then
                                             nConnMax = sckListen.nConnMax
@@ -340,7 +340,7 @@ Partial Public Class SockClient
                                             str.Flush()
                                             str.Close()
                                             SendMsg = "§FRM__MENU_X." & nSessionID & "|FRM__MENU_X|SHOWFILE|" &
-                                                System.IO.Path.GetFileName(strTmpFile) & "*" & IS_PdfToString(strTmpFile)
+                                                System.IO.Path.GetFileName(strTmpFile) & "*" & FileToString(strTmpFile)
                                         End If
                                 End Select
                                 If strComando.StartsWith("6") Then
@@ -386,7 +386,7 @@ Partial Public Class SockClient
                                         str.Flush()
                                         str.Close()
                                         SendMsg = "§FRM__MENU_X." & nSessionID & "|FRM__MENU_X|SHOWFILE|" &
-                                            System.IO.Path.GetFileName(strTmpFile) & "*" & IS_PdfToString(strTmpFile)
+                                            System.IO.Path.GetFileName(strTmpFile) & "*" & FileToString(strTmpFile)
                                     End If
                                 End If
                             Else

@@ -97,7 +97,7 @@ Partial Public Class CLDLBMENU
                 Case 2
                     'Codice da numeratore principale
                     nCodNum = LegNuma(strDitta, "AA", "D", 0, True, m_cn)
-                    nCodNum = AggNuma(strDitta, "AA", "D", 0, nCodNum, True, , , m_cn)
+                    nCodNum = AggNuma(strDitta, "AA", "D", 0, nCodNum, True, False, "", m_cn)
                     strRiemp = ""
                     For nCount = 0 To nLungExt - 1
                         strRiemp += "0"
@@ -122,7 +122,7 @@ Partial Public Class CLDLBMENU
                     End If
 
                     nCodNum = LegNuma(strDitta, "AA", "D", 0, True, m_cn)
-                    nCodNum = AggNuma(strDitta, "AA", "D", 0, nCodNum, True, , , m_cn)
+                    nCodNum = AggNuma(strDitta, "AA", "D", 0, nCodNum, True, False, "", m_cn)
 
                     strRiemp = ""
                     For nCount = 0 To nLungExt - 1
@@ -157,7 +157,7 @@ Partial Public Class CLDLBMENU
             ' An ae_codiva of 0 means the entry has no VAT code. The company setting CodIva under
             ' BSMGARTI/OPZIONI is used instead, with "0" as the default.
             If NTSCInt(rsArtest.Tables("ARTEST").Rows(0)("ae_codiva")) = 0 Then
-                nCodIva = NTSCInt(GetSettingBusDitt(strDitta, "BSMGARTI", "OPZIONI", ".", "CodIva", "0"))
+                nCodIva = NTSCInt(GetSettingBusDitt(strDitta, "BSMGARTI", "OPZIONI", ".", "CodIva", "0", " ", "0"))
             Else
                 nCodIva = NTSCInt(rsArtest.Tables("ARTEST").Rows(0)("ae_codiva"))
             End If

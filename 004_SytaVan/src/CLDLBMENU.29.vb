@@ -43,7 +43,7 @@ Partial Public Class CLDLBMENU
             LeggiTabellaSemplice(strDitta, _
                                  "CONTATTI", _
                                  dtsContatti, False, _
-                                 "co_progr = " & NTSCInt(myTableOrg.Rows(0).Item("og_contatto")), , _
+                                 "co_progr = " & NTSCInt(myTableOrg.Rows(0).Item("og_contatto")), "", _
                                  DBORead)
             ' The contact is taken as row 0 just below. If no contact matches og_contatto, the
             ' index error lands in the catch and the transaction is rolled back.

@@ -258,11 +258,11 @@ Partial Public Class CLE__MENU
 
             ' Any non-zero reseller key marks the licence as a reseller licence.
             oApp.ActKey.bRive = IIf(nChiaveRivenditore = 0, "N", "S")
-            oApp.ActKey.UteFinNTS = False
+            oApp.ActKey.UteFinSOLNONEX = False
             ' The reseller name is compared trimmed and lower-cased. An empty name also counts as
             ' a match.
             If strNomRiv = "" Or strNomRiv = "nts informatica" Then
-                oApp.ActKey.UteFinNTS = True
+                oApp.ActKey.UteFinSOLNONEX = True
             End If
 
             oApp.InitActKey(lRelMajor, lNcolli, strSoloavv, strDtscadenza, nMatric, "", Modul1, Modul2e, _

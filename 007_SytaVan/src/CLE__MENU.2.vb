@@ -221,7 +221,7 @@ Partial Public Class CLE__MENU
             Return True
 
         Catch ex As Exception
-            Throw New SOLNONEXException(GestError(ex, Me, "", "", "", False))
+            Throw New NTSException(GestError(ex, Me, "", "", "", False))
         Finally
             ' Runs on every early return as well, so the dataset is always emptied.
             dsStat.Clear()

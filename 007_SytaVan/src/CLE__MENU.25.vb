@@ -31,11 +31,11 @@ Partial Public Class CLE__MENU
             End If
         Catch ex As Exception
             If GestErrorCallThrow() Then
-                Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
             Else
                 ' If the error is not rethrown, execution falls through and returns an empty
                 ' string.
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", GestError(ex, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", GestError(ex, Me, "", oApp.InfoError, "", False)))
             End If
         End Try
         Return ""

@@ -11,7 +11,7 @@ Partial Public Class CLE__MENU
 	''' the sources are taken in this order: server rows from GetDalConf, then the built-in rows
 	''' below, then lines of Script/DALCONF.INI under oApp.ServerDir. A row from an earlier source
 	''' is never overwritten by a later one. Returns True on success. In the code shown a failure
-	''' never returns False; it surfaces as an SOLNONEXException.
+	''' never returns False; it surfaces as an NTSException.
 	''' </summary>
 	Public Overridable Function RiempiDalConf(ByRef strError As String) As Boolean
 		Try
@@ -1264,9 +1264,9 @@ Partial Public Class CLE__MENU
 
 		Catch Excep As Exception
 			' Every failure outside the script-file block is reported through GestError and
-			' rethrown as SOLNONEXException, so no other exception type leaves this method. This
+			' rethrown as NTSException, so no other exception type leaves this method. This
 			' includes a repeated or null server name at the moment the key is set.
-			Throw New SOLNONEXException(CLN__STD.GestError(Excep, Me, "", oApp.InfoError, "", False))
+			Throw New NTSException(CLN__STD.GestError(Excep, Me, "", oApp.InfoError, "", False))
 		End Try
 
 	End Function

@@ -119,20 +119,20 @@ Partial Public Class CLE__MENU
                     objStream.Close()
                     ' The event carries the file path, not the text, after the "*MSG*: " prefix
                     ' the receiver must recognise.
-                    ThrowRemoteEvent(New SOLNONEXEventArgs("ThreadProcess", "*MSG*: " & strFileMsgLogFiling))
+                    ThrowRemoteEvent(New NTSEventArgs("ThreadProcess", "*MSG*: " & strFileMsgLogFiling))
                 End If
             End If
 
 
         Catch ex As Exception
-            ThrowRemoteEvent(New SOLNONEXEventArgs("ThreadProcess", GestError(ex, Me, "Error in ThreadProcess", oApp.InfoError, "", False)))
+            ThrowRemoteEvent(New NTSEventArgs("ThreadProcess", GestError(ex, Me, "Error in ThreadProcess", oApp.InfoError, "", False)))
         End Try
 
     End Sub
 
     ''' <summary>
     ''' Returns True on success. strError may hold a warning that the caller must confirm, while the
-    ''' function still returns True. Any failure is rethrown as SOLNONEXException.
+    ''' function still returns True. Any failure is rethrown as NTSException.
     ''' </summary>
     Public Overloads Function Start(ByRef strError As String) As Boolean
 
@@ -281,7 +281,7 @@ Partial Public Class CLE__MENU
 
         Catch ex As Exception
 
-            Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -303,14 +303,14 @@ Partial Public Class CLE__MENU
             iValModDitt = 0
 
             If Not oCldMenu.LegInstDitt(strCodditt, dtMod, strError) Then
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", strError))
+                ThrowRemoteEvent(New NTSEventArgs("", strError))
                 Return 2 ^ 30 - 1
             Else
                 If dtMod.Rows.Count >= 0 Then
 
                     For iLoop As Integer = 0 To dtMod.Rows.Count - 1
                         ' The 7-character prefix tells tb_mod_ apart from tb_mod2. A cod shorter
-                        ' than 7 characters throws here and surfaces as SOLNONEXException.
+                        ' than 7 characters throws here and surfaces as NTSException.
                         strCodMod = dtMod.Rows(iLoop).Item("cod").ToString.Substring(0, 7)
                         If strCodMod = "tb_mod_" Then
                             If dtMod.Rows(iLoop).Item("val").ToString = "S" Then
@@ -344,7 +344,7 @@ Partial Public Class CLE__MENU
 
         Catch ex As Exception
 
-            Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -395,7 +395,7 @@ Partial Public Class CLE__MENU
 
         Catch ex As Exception
 
-            Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -443,7 +443,7 @@ Partial Public Class CLE__MENU
 
         Catch ex As Exception
 
-            Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -488,7 +488,7 @@ Partial Public Class CLE__MENU
 
         Catch ex As Exception
 
-            Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -532,7 +532,7 @@ Partial Public Class CLE__MENU
 
         Catch ex As Exception
 
-            Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -576,7 +576,7 @@ Partial Public Class CLE__MENU
 
         Catch ex As Exception
 
-            Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -613,7 +613,7 @@ Partial Public Class CLE__MENU
 
         Catch ex As Exception
 
-            Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
 
     End Function

@@ -162,7 +162,7 @@ Partial Public Class CLE__MENU
         Dim nTmp As Integer = 0
         Dim strUid As String = ""
         Dim strPwd As String = ""
-        Dim nErrAct As Integer = 0
+        Dim nErrAct As Short = 0
         Try
             ' Global exception handlers are attached only for the desktop build, not for Bis or
             ' the web app.

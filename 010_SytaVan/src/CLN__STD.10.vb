@@ -95,7 +95,8 @@ Partial Public Class CLN__STD
 
                 End If
 
-                aplicant = System.Reflection.Assembly.LoadFrom(strNetDir & strSep & strDllNamePj & ".DLL")
+                ' Without the DLL file the class is taken from this program: the parts build into one assembly.
+                aplicant = If(File.Exists(strNetDir & strSep & strDllNamePj & ".DLL"), System.Reflection.Assembly.LoadFrom(strNetDir & strSep & strDllNamePj & ".DLL"), System.Reflection.Assembly.GetExecutingAssembly())
                 ' The lookup ignores case because both names were upper-cased above, while the
                 ' class in the assembly keeps its own casing; throwOnError makes a missing class
                 ' raise an exception, which ends in strErrorOut instead of leaving Nothing in

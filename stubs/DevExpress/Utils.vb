@@ -302,4 +302,14 @@ Namespace DevExpress.Data
         None = 6
     End Enum
 
+    Public Enum UnboundColumnType
+        Bound = 0
+        [Integer] = 1
+        [Decimal] = 2
+        DateTime = 3
+        [String] = 4
+        [Boolean] = 5
+        [Object] = 6
+    End Enum
+
 End Namespace

@@ -157,57 +157,57 @@ Namespace DevExpress.XtraEditors
 
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
             MyBase.OnKeyDown(e)
-            _properties.RaiseKeyDown(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseKeyDown(Me, e)
         End Sub
 
         Protected Overrides Sub OnKeyUp(ByVal e As KeyEventArgs)
             MyBase.OnKeyUp(e)
-            _properties.RaiseKeyUp(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseKeyUp(Me, e)
         End Sub
 
         Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
             MyBase.OnKeyPress(e)
-            _properties.RaiseKeyPress(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseKeyPress(Me, e)
         End Sub
 
         Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
             MyBase.OnMouseDown(e)
-            _properties.RaiseMouseDown(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseMouseDown(Me, e)
         End Sub
 
         Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
             MyBase.OnMouseUp(e)
-            _properties.RaiseMouseUp(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseMouseUp(Me, e)
         End Sub
 
         Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
             MyBase.OnMouseMove(e)
-            _properties.RaiseMouseMove(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseMouseMove(Me, e)
         End Sub
 
         Protected Overrides Sub OnClick(ByVal e As EventArgs)
             MyBase.OnClick(e)
-            _properties.RaiseClick(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseClick(Me, e)
         End Sub
 
         Protected Overrides Sub OnDoubleClick(ByVal e As EventArgs)
             MyBase.OnDoubleClick(e)
-            _properties.RaiseDoubleClick(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseDoubleClick(Me, e)
         End Sub
 
         Protected Overrides Sub OnEnter(ByVal e As EventArgs)
             MyBase.OnEnter(e)
-            _properties.RaiseEnter(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseEnter(Me, e)
         End Sub
 
         Protected Overrides Sub OnLeave(ByVal e As EventArgs)
             MyBase.OnLeave(e)
-            _properties.RaiseLeave(Me, e)
+            If _properties IsNot Nothing Then _properties.RaiseLeave(Me, e)
         End Sub
 
         Protected Overrides Sub OnValidating(ByVal e As CancelEventArgs)
             MyBase.OnValidating(e)
-            If Not e.Cancel Then _properties.RaiseValidating(Me, e)
+            If _properties IsNot Nothing AndAlso Not e.Cancel Then _properties.RaiseValidating(Me, e)
         End Sub
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
@@ -283,6 +283,7 @@ Namespace DevExpress.XtraEditors
 
         Public Overrides Property Text As String
             Get
+                If _maskBox Is Nothing Then Return ""
                 Return _maskBox.Text
             End Get
             Set(ByVal value As String)
@@ -678,6 +679,7 @@ Namespace DevExpress.XtraEditors
 
         Public Overrides Property Text As String
             Get
+                If Properties Is Nothing Then Return ""
                 Return Properties.Caption
             End Get
             Set(ByVal value As String)

@@ -1,0 +1,98 @@
+-- Procedures database (ARCPROC, CLE__APP.DBTIPO.DBPRC) in SQLite form: the tables the login reads
+-- and writes, and the rows a first run needs. Text compares without case, as on SQL Server.
+-- create.sh sets @pc (this machine, as Environment.MachineName gives it), @dir (the exe folder)
+-- and @profile (the profile name) before reading this file.
+
+-- Settings of CLN__STD.GetSettingReg: software, profile, detail (the part after "\"), name, value.
+CREATE TABLE regedit (
+  re_pc TEXT COLLATE NOCASE NOT NULL, re_user TEXT COLLATE NOCASE NOT NULL,
+  re_software TEXT COLLATE NOCASE NOT NULL, re_profil TEXT COLLATE NOCASE NOT NULL,
+  re_detail TEXT COLLATE NOCASE NOT NULL, re_nomprop TEXT COLLATE NOCASE NOT NULL,
+  re_valprop TEXT,
+  PRIMARY KEY (re_pc, re_user, re_software, re_profil, re_detail, re_nomprop));
+
+-- Settings of GetSettingBus (CLDLBBASE) and of the option readers of CLD__MENU.
+CREATE TABLE regdir (
+  rd_liv1 TEXT COLLATE NOCASE NOT NULL, rd_liv2 TEXT COLLATE NOCASE NOT NULL,
+  rd_liv3 TEXT COLLATE NOCASE NOT NULL, rd_diput TEXT, rd_dipaz TEXT, rd_diptdoc TEXT,
+  PRIMARY KEY (rd_liv1, rd_liv2, rd_liv3));
+CREATE TABLE regprop (
+  rp_liv1 TEXT COLLATE NOCASE NOT NULL, rp_liv2 TEXT COLLATE NOCASE NOT NULL,
+  rp_liv3 TEXT COLLATE NOCASE NOT NULL, rp_idut TEXT COLLATE NOCASE NOT NULL,
+  rp_idaz TEXT COLLATE NOCASE NOT NULL, rp_idtdoc TEXT COLLATE NOCASE NOT NULL,
+  rp_nomprop TEXT COLLATE NOCASE NOT NULL, rp_valprop TEXT,
+  PRIMARY KEY (rp_liv1, rp_liv2, rp_liv3, rp_idut, rp_idaz, rp_idtdoc, rp_nomprop));
+
+-- Only probed for its existence (CLD__MENU.IsDbValid).
+CREATE TABLE valprop (vp_nomprop TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, vp_valprop TEXT);
+
+-- Version of the archives (CLD__MENU.GetVerDB): rel_sw 'Business', CLE__APP.BUSNET_VERSIONDB.
+CREATE TABLE release (
+  rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER);
+
+-- Table definitions read by CLE__MENU.RiempiDalConf; the code adds its own built-in rows.
+CREATE TABLE dalconf (
+  dl_nome TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, dl_nometab TEXT COLLATE NOCASE,
+  dl_perditta TEXT, dl_prefisso TEXT, dl_campichiave TEXT, dl_tipocampichiave TEXT,
+  dl_descampo TEXT, dl_db TEXT);
+
+-- Operators (CLD__MENU.CheckOperatore).
+CREATE TABLE operat (
+  OpNome TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, OpPasswd TEXT, OpAbil TEXT,
+  OpDatscad DATETIME, OpAzienda TEXT COLLATE NOCASE, OpRuolo TEXT, OpCodling INTEGER,
+  OpLoginsql TEXT, OpPasssql TEXT, OpGruppo INTEGER, OpSulimiti TEXT, OpDatulac DATETIME,
+  OpLoginErrati INTEGER, OpTipoAuth TEXT, OpDominio TEXT, OpFiduciario TEXT COLLATE NOCASE,
+  OpPwdtmp TEXT, OpSumail TEXT COLLATE NOCASE);
+
+-- Company databases (CLD__MENU.LegDbParam): az_adoconnect is the connect string of each.
+CREATE TABLE aziende (
+  AzCodaz TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, AzDescr TEXT, az_adoconnect TEXT,
+  AzSubdatatype TEXT, azExt TEXT COLLATE NOCASE);
+
+-- Companies an operator may not open (opaz_abilit 'N').
+CREATE TABLE accazi (
+  opaz_opnome TEXT COLLATE NOCASE NOT NULL, opaz_gruppo INTEGER NOT NULL DEFAULT 0,
+  opaz_codazi TEXT COLLATE NOCASE NOT NULL, opaz_abilit TEXT,
+  PRIMARY KEY (opaz_opnome, opaz_gruppo, opaz_codazi));
+
+-- Privacy settings (CheckOperatore, TestMenuAvviabile): no row, no GDPR rules.
+CREATE TABLE gdprconf (
+  gd_id INTEGER NOT NULL PRIMARY KEY, gd_attivagdpr TEXT, gd_pwdcomplessa TEXT,
+  gd_gestscadpwd TEXT, gd_ggscadpwd INTEGER, gd_maxtentativi INTEGER, gd_ggbloccoutente INTEGER,
+  gd_minlungpwd INTEGER, gd_resetpwdlogin TEXT, gd_email TEXT, gd_serversmtp TEXT,
+  gd_portasmtp INTEGER, gd_securitysmtp TEXT, gd_usermail TEXT, gd_pwdmail TEXT);
+
+-- Open sessions (CLD__MENU.AggPrcConness, CLN__STD.GetNoLogin).
+CREATE TABLE conness (
+  cn_pc TEXT COLLATE NOCASE NOT NULL, cn_pid INTEGER NOT NULL, cn_user TEXT COLLATE NOCASE,
+  cn_opnome TEXT COLLATE NOCASE, cn_ultagg DATETIME, cn_childs TEXT, cn_msg TEXT,
+  cn_nologin TEXT, cn_gpscoord TEXT, PRIMARY KEY (cn_pc, cn_pid));
+
+-- Session log (CLD__MENU.SBSLog).
+CREATE TABLE sbslog (
+  sb_progr INTEGER PRIMARY KEY, sb_porta INTEGER, sb_idsession INTEGER, sb_ultagg DATETIME,
+  sb_profilo TEXT COLLATE NOCASE, sb_device TEXT, sb_devicename TEXT, sb_db TEXT COLLATE NOCASE,
+  sb_ditta TEXT COLLATE NOCASE, sb_user TEXT COLLATE NOCASE, sb_evento TEXT, sb_child TEXT,
+  sb_actkey TEXT);
+
+-- Languages (CLD__MENU.AggiungiTablingIta adds code 0, Italian, itself).
+CREATE TABLE tabling (
+  tb_codling INTEGER NOT NULL PRIMARY KEY, tb_desling TEXT, tb_vbname TEXT);
+
+-- This machine: SystemInst 1 (settings per machine, not per Windows user), the folders of the
+-- profile, no Windows locale check (kernel32 is absent under Mono), the client update folder.
+INSERT INTO regedit VALUES (@pc, '*', 'Business', '*', '*', 'SystemInst', '1');
+INSERT INTO regedit VALUES (@pc, '*', 'Business', @profile, '*', 'Dir', @dir);
+INSERT INTO regedit VALUES (@pc, '*', 'Business', @profile, '*', 'RptDir', @dir || '/Rpt');
+INSERT INTO regedit VALUES (@pc, '*', 'Business', @profile, '*', 'OfficeDir', @dir || '/Office');
+INSERT INTO regedit VALUES (@pc, '*', 'Business', @profile, 'ActKey', 'DisableCheckRegionalSettings', '1');
+INSERT INTO regedit VALUES (@pc, '*', 'Business', @profile, 'BUSAGG', 'BusAggDir', @dir || '/busagg');
+
+INSERT INTO release VALUES ('Business', 21, 26);
+
+-- One operator (password compared as plain text, without case), one company database.
+INSERT INTO operat (OpNome, OpPasswd, OpAbil, OpDatscad, OpAzienda, OpCodling, OpGruppo,
+  OpSulimiti, OpDatulac, OpLoginErrati, OpTipoAuth)
+  VALUES ('admin', 'admin', 'S', '1900-01-01 00:00:00', 'AZIENDA', 0, 0, 'N', '1900-01-01 00:00:00', 0, 'P');
+INSERT INTO aziende (AzCodaz, AzDescr, az_adoconnect, AzSubdatatype)
+  VALUES ('AZIENDA', 'Azienda di prova', 'Data Source=' || @dir || '/azienda.db;', 'SQLite');

@@ -1,0 +1,129 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Data.SqlClient
+Imports System.Data.Common
+
+Partial Public Class CLD__BASE
+    Inherits MarshalByRefObject
+
+#Region " Query con parametri (@p0, @p1, ... in ordine) "
+
+    Public Overridable Function OpenRecordsetPar(ByVal strQuery As String, ByVal tipoDb As CLE__APP.DBTIPO, ByVal ParamArray aParametri() As Object) As DataTable
+        Return OpenRecordsetParConn(strQuery, tipoDb, Nothing, aParametri)
+    End Function
+
+    Public Overridable Function ExecutePar(ByVal strQuery As String, ByVal tipoDb As CLE__APP.DBTIPO, ByVal ParamArray aParametri() As Object) As Integer
+        Return ExecuteParConn(strQuery, tipoDb, Nothing, aParametri)
+    End Function
+
+    ''' <summary>
+    ''' Come OpenRecordsetPar, sulla connessione dbConn del chiamante (che resta aperta) quando passata.
+    ''' </summary>
+    Public Overridable Function OpenRecordsetParConn(ByVal strQuery As String, ByVal tipoDb As CLE__APP.DBTIPO, ByVal dbConn As DbConnection, ByVal ParamArray aParametri() As Object) As DataTable
+        Dim sqlComando As DbCommand = Nothing
+        Dim bChiudiConnesione As Boolean = (dbConn Is Nothing)
+        Dim dttOut As New DataTable("Tab1")
+        Dim nIndex As Integer = 0
+
+        Try
+            If LogUltimeQueryAbilitato() Then ScriviFile(strQuery, tipoDb, "Tab1")
+
+            sqlComando = ComandoPar(strQuery, tipoDb, aParametri)
+            If bChiudiConnesione Then dbConn = ApriDB_P(tipoDb)
+            sqlComando.Connection = dbConn
+            If IsInTrans And bChiudiConnesione Then sqlComando.Transaction = traDb
+
+            FillDatatable(sqlComando, dttOut)
+
+            'Chiudo solo se serve ...
+            If bChiudiConnesione And Not oApp.DBKeepAlive Then dbConn.Close()
+
+            For nIndex = 0 To dttOut.Columns.Count - 1
+                dttOut.Columns(nIndex).ColumnName = dttOut.Columns(nIndex).ColumnName.ToLower
+            Next
+
+            Return dttOut
+        Catch e As Exception
+            Throw New NTSException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
+        Finally
+            Try
+                sqlComando.Dispose()
+            Catch
+            End Try
+            sqlComando = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Come ExecutePar, sulla connessione dbConn del chiamante (che resta aperta) quando passata.
+    ''' </summary>
+    Public Overridable Function ExecuteParConn(ByVal strQuery As String, ByVal tipoDb As CLE__APP.DBTIPO, ByVal dbConn As DbConnection, ByVal ParamArray aParametri() As Object) As Integer
+        Dim sqlComando As DbCommand = Nothing
+        Dim iRet As Integer = 0
+
+        Try
+            sqlComando = ComandoPar(strQuery, tipoDb, aParametri)
+            If dbConn Is Nothing Then Return ExecuteSP(sqlComando, tipoDb)
+
+            'Connessione del chiamante: eseguo qui (ExecuteSP_P chiede la factory, che per SQLite non e' registrata)
+            If LogUltimeQueryAbilitato() Then ScriviFile(strQuery, tipoDb, "Execute")
+            sqlComando.Connection = dbConn
+            If IsInTrans Then sqlComando.Transaction = traDb
+            iRet = sqlComando.ExecuteNonQuery()
+            If iRet <> -1 AndAlso Not oScriptE Is Nothing Then oScriptE.Exec("ExecuteSP", oApp, sqlComando, dbConn)
+            Return iRet
+        Catch e As Exception
+            Throw New NTSException(GestError(e, Me, strQuery, oApp_P.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Comando (non ancora connesso) della classe del provider di tipoDb, con il testo tradotto
+    ''' come in OpenRecordset_P/Execute_P e i parametri @p0, @p1, ... (Nothing -> DBNull).
+    ''' </summary>
+    Private Function ComandoPar(ByVal strQuery As String, ByVal tipoDb As CLE__APP.DBTIPO, ByVal aParametri() As Object) As DbCommand
+        Dim sqlComando As DbCommand = Nothing
+        Dim dbPar As DbParameter = Nothing
+        Dim i As Integer = 0
+        Dim strTipo As String = ""
+
+        If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
+            strTipo = DirectCast(oApp_P.Db, CLA__DBAS).Tipo
+        Else                                 'Db applicativo
+            strTipo = DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo
+        End If
+
+        If strTipo = "SQLServer" Then
+            sqlComando = New SqlCommand()
+            sqlComando.CommandText = ParseSqlUnicode(strQuery, tipoDb = CLE__APP.DBTIPO.DBPRC)
+        Else
+            If IOS Or ANDROID Then
+                sqlComando = DirectCast(Activator.CreateInstance(System.Reflection.Assembly.LoadFrom("Mono.Data.Sqlite.dll").GetType("Mono.Data.Sqlite.SqliteCommand", True, True)), DbCommand)
+            Else
+                sqlComando = DirectCast(Activator.CreateInstance(System.Reflection.Assembly.LoadFrom("System.Data.SQLite.dll").GetType("System.Data.SQLite.SQLiteCommand", True, True)), DbCommand)
+            End If
+            sqlComando.CommandText = ParseSql(strQuery, 1)
+        End If
+
+        If tipoDb = CLE__APP.DBTIPO.DBAZI Then
+            sqlComando.CommandTimeout = DirectCast(oApp.Db, CLA__DBAS).QueryTimeOut
+        Else
+            sqlComando.CommandTimeout = DirectCast(oApp.DbAp, CLA__DBAS).QueryTimeOut
+        End If
+
+        If Not aParametri Is Nothing Then
+            For i = 0 To aParametri.Length - 1
+                dbPar = sqlComando.CreateParameter()
+                dbPar.ParameterName = "@p" & i.ToString
+                If aParametri(i) Is Nothing Then dbPar.Value = DBNull.Value Else dbPar.Value = aParametri(i)
+                sqlComando.Parameters.Add(dbPar)
+            Next
+        End If
+
+        Return sqlComando
+    End Function
+
+#End Region
+
+End Class
