@@ -5,7 +5,7 @@
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 out=$(cd "${1:?usage: create.sh <outdir> [profile]}" && pwd)
-profile=${2:-DEMO}
+profile=${2:-DEMO}; profile=${profile^^}  # SBS upper-cases it to find <profile>.cfg for updates
 pc=$(uname -n); pc=${pc%%.*}            # as Mono's Environment.MachineName gives it
 q() { printf "'%s'" "${1//\'/\'\'}"; }  # an SQL string literal
 

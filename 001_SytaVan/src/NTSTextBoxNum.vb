@@ -182,7 +182,7 @@ Public Class NTSTextBoxNum
                             Catch ex As Exception
                             End Try
                             strTextZoom = ""
-                            If Right(strOldValue, 1) = "," AndAlso IsNumeric(strOldValue.Substring(0, strOldValue.Length - 1)) Then
+                            If Microsoft.VisualBasic.Right(strOldValue, 1) = "," AndAlso IsNumeric(strOldValue.Substring(0, strOldValue.Length - 1)) Then
                                 strOldValue = strOldValue.Substring(0, strOldValue.Length - 1)
                             End If
                             Me.Text = strOldValue

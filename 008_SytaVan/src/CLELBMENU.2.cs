@@ -271,7 +271,7 @@ namespace SytaVan
 					case "37":
 						// Il parametro di tabella opzioni "UsaDivisoreBarcodeGS1(02)" (POSTAZIONE = '.' e USERNAME = '.', valore 1 o 0)
 						// decide se il valore letto va diviso per il divisore del barcode
-						if (strPrimoMarcatoreEan128 != "01" && Conversions.ToBoolean(ocldBase.GetSettingBus("OPZIONI", ".", ".", "UsaDivisoreBarcodeGS1(02)", "0", ".", "0")))
+						if (strPrimoMarcatoreEan128 != "01" && Conversions.ToBoolean(oCldComm.GetSettingBus("OPZIONI", ".", ".", "UsaDivisoreBarcodeGS1(02)", "0", ".", "0")))
 						{
 							// Needs a "Divisore" row already in dttDati, as written by
 							// IdentificaBarcode. Without one, [0] throws. A divisor of zero throws

@@ -11,7 +11,7 @@ namespace SytaVan
 		/// <summary>
 		/// Calcola le promozioni per le righe del documento in base alle promozioni caricate 
 		/// </summary>
-		public virtual bool CalcolaPromozioni(SOLNONEXPromozioni oPromozioni)
+		public virtual bool CalcolaPromozioni(NTSPromozioni oPromozioni)
 		{
 			try {
 				decimal[] nTotSco;
@@ -57,7 +57,7 @@ namespace SytaVan
 							strTipoPr != "Y" && strTipoPr != "Z" && strTipoPr != "P" && strTipoPr != "L") {
 							// Totals are recalculated first so et_totdoc reflects the current
 							// lines before it is compared with tb_valmin.
-							SOLNONEXEventArgs oArgsTotali = new SOLNONEXEventArgs("CalcolaTotali", "");
+							NTSEventArgs oArgsTotali = new NTSEventArgs("CalcolaTotali", "");
 							ThrowRemoteEvent(ref oArgsTotali);
 							if (CLN__STD.NTSCDec(dtrPromo["tb_valmin"]) > CalcolaPromozioni_PromoTotaleDoc(oPromozioni)) {
 								continue;
@@ -149,15 +149,15 @@ namespace SytaVan
 
 			} catch (Exception e) {
 				object oThis = this;
-				// Depending on configuration, the error is either rethrown as SOLNONEXException or
+				// Depending on configuration, the error is either rethrown as NTSException or
 				// sent as an event, and the method then returns false.
 				if (CLN__STD.GestErrorCallThrow())
 				{
-					throw new SOLNONEXException(CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
+					throw new NTSException(CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
 				}
 				else
 				{
-					SOLNONEXEventArgs oArgs = new SOLNONEXEventArgs("", CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
+					NTSEventArgs oArgs = new NTSEventArgs("", CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
 					ThrowRemoteEvent(ref oArgs);
 					return(false);
 				}
@@ -167,7 +167,7 @@ namespace SytaVan
 		/// <summary>
 		/// Totalizza il valore delle righe
 		/// </summary>
-		public virtual decimal CalcolaPromozioni_PromoTotaleDoc(SOLNONEXPromozioni oPromozioni)
+		public virtual decimal CalcolaPromozioni_PromoTotaleDoc(NTSPromozioni oPromozioni)
 		{
 			try {
 				decimal nTotale;
@@ -204,11 +204,11 @@ namespace SytaVan
 				object oThis = this;
 				if (CLN__STD.GestErrorCallThrow())
 				{
-					throw new SOLNONEXException(CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
+					throw new NTSException(CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
 				}
 				else
 				{
-					SOLNONEXEventArgs oArgs = new SOLNONEXEventArgs("", CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
+					NTSEventArgs oArgs = new NTSEventArgs("", CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
 					ThrowRemoteEvent(ref oArgs);
 					return(0);
 				}
@@ -218,7 +218,7 @@ namespace SytaVan
 		/// <summary>
 		/// Calcola la select da utilizzare per farmi passare solo i record che mi interessano
 		/// </summary>
-        public virtual bool CalcolaPromozioni_FiltroPromozione(DataRow dtrRow, ref string strSelect, SOLNONEXPromozioni oPromozioni)
+        public virtual bool CalcolaPromozioni_FiltroPromozione(DataRow dtrRow, ref string strSelect, NTSPromozioni oPromozioni)
 		{
 			try {
 				DataRow dtrPromo = dtrRow;
@@ -317,11 +317,11 @@ namespace SytaVan
 				object oThis = this;
 				if (CLN__STD.GestErrorCallThrow())
 				{
-					throw new SOLNONEXException(CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
+					throw new NTSException(CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
 				}
 				else
 				{
-					SOLNONEXEventArgs oArgs = new SOLNONEXEventArgs("", CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
+					NTSEventArgs oArgs = new NTSEventArgs("", CLN__STD.GestError(e, ref oThis, "", oApp.InfoError, "", false));
 					ThrowRemoteEvent(ref oArgs);
 					return(false);
 				}
