@@ -1413,7 +1413,9 @@ Public Class SBS_MENU
                                 If strVal.EndsWith("_RECENTS") Then
                                 End If
                                 If strVal.Contains("_MENU:") Then
-                                    oFrmSource.RunSmartArt(CType(CType(objV, NTSGrid).DefaultView, NTSGridView).FocusedColumn, CLN__STD.NTSCInt(strVal.Substring(strVal.IndexOf("_MENU:") + 13)))
+                                    With oFrmSource.dttSmartArt.Rows(CLN__STD.NTSCInt(strVal.Substring(strVal.IndexOf("_MENU:") + 13)))
+                                        oFrmSource.SmartArtRun(CType(CType(objV, NTSGrid).DefaultView, NTSGridView).FocusedColumn, CLN__STD.NTSCStr(CType(CType(objV, NTSGrid).DefaultView, NTSGridView).EditingValue), .Item("Program").ToString, .Item("Name").ToString, .Item("Param").ToString, "")
+                                    End With
                                 End If
                             Else
                                 Select Case strVal
@@ -1424,7 +1426,9 @@ Public Class SBS_MENU
                                     Case "_RECENTS"
                                 End Select
                                 If strVal.Contains("_MENU:") Then
-                                    oFrmSource.RunSmartArt(objV, CLN__STD.NTSCInt(strVal.Substring(strVal.IndexOf("_MENU:") + 13)))
+                                    With oFrmSource.dttSmartArt.Rows(CLN__STD.NTSCInt(strVal.Substring(strVal.IndexOf("_MENU:") + 13)))
+                                        oFrmSource.SmartArtRun(objV, CType(objV, NTSTextBox).Text, .Item("Program").ToString, .Item("Name").ToString, .Item("Param").ToString, "")
+                                    End With
                                 End If
                             End If
 
@@ -1531,8 +1535,8 @@ Public Class SBS_MENU
     End Sub
 
     ''' <summary>
-    ''' MsgBoxErr, MsgBoxInfo and InputBoxNew read the current row directly and need a current
-    ''' form. The question variants go through GetCurrentForm and its fallback.
+    ''' MsgBoxErr, MsgBoxInfo, MsgBoxExclamation and InputBoxNew read the current row directly
+    ''' and need a current form. The question variants go through GetCurrentForm and its fallback.
     ''' </summary>
     Public Sub MsgBoxErr(ByVal strErrore As String)
         Dim oFrm As FRM__CHIL = CType(Me.dtrForm.Item("frm"), FRM__CHIL)

@@ -160,6 +160,13 @@ Namespace DevExpress.XtraBars
             End Set
         End Property
 
+        ''' <summary>The caption shown for the link.</summary>
+        Public ReadOnly Property DisplayCaption As String
+            Get
+                Return Caption
+            End Get
+        End Property
+
         Public ReadOnly Property Glyph As Image
             Get
                 Return _item.Glyph

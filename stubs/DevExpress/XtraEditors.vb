@@ -126,6 +126,10 @@ Namespace DevExpress.XtraEditors
         Protected Overridable Sub OnEditValueRejected()
         End Sub
 
+        ''' <summary>Selects the editor's whole text (editors without text do nothing).</summary>
+        Public Overridable Sub SelectAll()
+        End Sub
+
         Public ReadOnly Property IsEditorActive As Boolean
             Get
                 Return ContainsFocus
@@ -347,7 +351,7 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
-        Public Sub SelectAll()
+        Public Overrides Sub SelectAll()
             _maskBox.SelectAll()
         End Sub
 
@@ -828,9 +832,39 @@ Namespace DevExpress.XtraEditors
 
     Public Delegate Sub ListBoxDrawItemEventHandler(ByVal sender As Object, ByVal e As ListBoxDrawItemEventArgs)
 
+    ''' <summary>The items of a list box; BeginUpdate/EndUpdate suspend its drawing while it is filled.</summary>
+    Public Class ListBoxItemCollection
+        Inherits ListBox.ObjectCollection
+
+        Private ReadOnly _owner As ListBox
+
+        Public Sub New(ByVal owner As ListBox)
+            MyBase.New(owner)
+            _owner = owner
+        End Sub
+
+        Public Sub BeginUpdate()
+            _owner.BeginUpdate()
+        End Sub
+
+        Public Sub EndUpdate()
+            _owner.EndUpdate()
+        End Sub
+    End Class
+
     ''' <summary>A list box (items, data source, selection) on the WinForms ListBox.</summary>
     Public Class ListBoxControl
         Inherits ListBox
+
+        Protected Overrides Function CreateItemCollection() As ListBox.ObjectCollection
+            Return New ListBoxItemCollection(Me)
+        End Function
+
+        Public Shadows ReadOnly Property Items As ListBoxItemCollection
+            Get
+                Return CType(MyBase.Items, ListBoxItemCollection)
+            End Get
+        End Property
 
         Private ReadOnly _appearance As New AppearanceObject()
 

@@ -1991,10 +1991,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Inherits EventArgs
 
         Private ReadOnly _column As GridColumn
-        Private ReadOnly _info As DevExpress.XtraGrid.Drawing.FooterCellInfoArgs
+        Private ReadOnly _info As FooterCellInfoArgs
         Private ReadOnly _rowHandle As Integer
 
-        Public Sub New(ByVal rowHandle As Integer, ByVal column As GridColumn, ByVal info As DevExpress.XtraGrid.Drawing.FooterCellInfoArgs)
+        Public Sub New(ByVal rowHandle As Integer, ByVal column As GridColumn, ByVal info As FooterCellInfoArgs)
             _rowHandle = rowHandle
             _column = column
             _info = info
@@ -2012,13 +2012,19 @@ Namespace DevExpress.XtraGrid.Views.Grid
             End Get
         End Property
 
-        Public ReadOnly Property Info As DevExpress.XtraGrid.Drawing.FooterCellInfoArgs
+        Public ReadOnly Property Info As FooterCellInfoArgs
             Get
                 Return _info
             End Get
         End Property
 
         Public Property Handled As Boolean
+    End Class
+
+    ''' <summary>The text and value of a footer cell.</summary>
+    Public Class FooterCellInfoArgs
+        Public Property DisplayText As String = ""
+        Public Property Value As Object
     End Class
 
     Public Delegate Sub FooterCellCustomDrawEventHandler(ByVal sender As Object, ByVal e As FooterCellCustomDrawEventArgs)
@@ -2263,15 +2269,6 @@ Namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
                 Return InRow AndAlso Column IsNot Nothing
             End Get
         End Property
-    End Class
-
-End Namespace
-
-Namespace DevExpress.XtraGrid.Drawing
-
-    Public Class FooterCellInfoArgs
-        Public Property DisplayText As String = ""
-        Public Property Value As Object
     End Class
 
 End Namespace

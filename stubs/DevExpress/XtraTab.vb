@@ -190,6 +190,12 @@ Namespace DevExpress.XtraTab
             End Get
         End Property
 
+        Public ReadOnly Property Item(ByVal index As Integer) As XtraTabPage
+            Get
+                Return _pages(index)
+            End Get
+        End Property
+
         Public ReadOnly Property AppearancePage As TabControlAppearance
             Get
                 Return _appearancePage

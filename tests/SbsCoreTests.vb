@@ -1,0 +1,84 @@
+Imports System.IO
+
+''' <summary>SBS_CORE as the gateway runs it: a process, framed requests on its input.</summary>
+Public Class SbsCoreTests
+
+    <Fact>
+    Public Sub SenzaArgomentiEsce()
+        Using s As New SbsProcess(False)
+            Assert.Equal(0, s.Termina())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub KillERichiesteSenzaLoginRispondonoVuoto()
+        Using s As New SbsProcess
+            ' a request split over two reads is put together by its length
+            s.Scrivi("4.KI")
+            Threading.Thread.Sleep(300)
+            s.Scrivi("LL")
+            Assert.Equal("", s.Leggi())
+            Assert.Equal("", s.Richiesta("UI:BNMGARTI.FRMMGARTI"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoginSenzaTuttiICampi()
+        Using s As New SbsProcess
+            Assert.StartsWith("9|Impostare prima tutti i parametri", s.Richiesta(SbsProcess.Login("WIN-TEST", "DEMO")))
+            Assert.Equal(0, s.Termina())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoginProfiloInesistente()
+        Using s As New SbsProcess
+            Assert.Equal("9|Profilo 'NESSUNO.cfg' di accesso INESISTENTE", s.Richiesta(SbsProcess.Login("WIN-TEST", "NESSUNO|AZIENDA|DITTA1")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoginVersioneMaggioreDiversa()
+        Using s As New SbsProcess
+            Assert.StartsWith("9|Versione MAJOR di SBC (2016.1)", s.Richiesta(SbsProcess.Login("WIN-TEST", "DEMO|AZIENDA|DITTA1", "2016.1")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoginVersioneMinoreVecchia()
+        Using s As New SbsProcess
+            Assert.StartsWith("9|Versione di SBC (2017.0)", s.Richiesta(SbsProcess.Login("WIN-TEST", "DEMO|AZIENDA|DITTA1", "2017.0")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoginSulProfiloSiFermaAlControlloLicenza()
+        Using s As New SbsProcess
+            Dim strRisp As String = s.Richiesta(SbsProcess.Login("WIN-TEST", "DEMO|AZIENDA|DITTA1"))
+            Assert.StartsWith("9|", strRisp)
+            Assert.Contains("non abilitato", strRisp)
+            Assert.Equal(0, s.Termina())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AggiornamentoClientEDownload()
+        Dim strWin As String = Path.Combine(SbsProcess.Dir, "busagg/SBC/Windows")
+        Directory.CreateDirectory(strWin)
+        File.WriteAllText(Path.Combine(strWin, "p.cs"), "[assembly: System.Reflection.AssemblyFileVersion(""2017.1.0.9"")] class P { static void Main() {} }")
+        SbsProcess.Esegui("mcs", "-nologo -out:""" & Path.Combine(strWin, "SBCUPGRADE.EXE") & """ """ & Path.Combine(strWin, "p.cs") & """")
+        File.WriteAllBytes(Path.Combine(strWin, "DATIUPGRADE.EXE"), New Byte() {65, 0, 124, 167, 66})
+        Using s As New SbsProcess
+            ' a newer package answers 8| before any database work, and the session goes on
+            Assert.Equal("8|2017.1.0.9", s.Richiesta(SbsProcess.Login("SBC.EXE:2017.1.0.0§§§§§WIN-TEST", "DEMO|AZIENDA|DITTA1")))
+            ' the download escapes the protocol's separators
+            Assert.Equal("A*NTS0**NTS1**NTS2*B", s.Richiesta("GET_SBC_AGG:DEMO:DATI.EXE"))
+            ' no file outside the package folder
+            Assert.Equal("", s.Richiesta("GET_SBC_AGG:DEMO:../../../DEMO.cfg"))
+        End Using
+        Using s As New SbsProcess
+            ' the same version gets no update: the LOGIN goes on to the licence check
+            Assert.StartsWith("9|", s.Richiesta(SbsProcess.Login("SBC.EXE:2017.1.0.9§§§§§WIN-TEST", "DEMO|AZIENDA|DITTA1")))
+        End Using
+    End Sub
+End Class
