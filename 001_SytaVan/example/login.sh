@@ -18,6 +18,7 @@ send() {    # one request and its reply
   local len reply=""
   printf '%s.%s' "${#1}" "$1" >&"${SBS[1]}"
   IFS= read -r -t 120 -d . -u "${SBS[0]}" len || { echo "  (no reply)"; return; }
+  len=${len//[^0-9]/}   # Mono starts SBS's output with a byte-order mark
   if (( len > 0 )); then IFS= read -r -t 120 -N "$len" -u "${SBS[0]}" reply; fi
   echo "> $1"
   if (( len > 200 )); then echo "< $len characters: $(printf '%s' "${reply:0:40}" | cat -v) ..."

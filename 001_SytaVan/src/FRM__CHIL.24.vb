@@ -9,7 +9,7 @@ Partial Public Class FRM__CHIL
 #Region "NTS CAPTION RICHIAMO COMPONENTI UI"
 #End Region
 
-    Public Sub IS_ChildRespondSBAppend(ByRef oForm As FRM__CHIL, ByVal strValue As String)
+    Public Sub IS_ChildRespondSBAppend(Optional ByRef oForm As FRM__CHIL = Nothing, Optional ByVal strValue As String = "")
         Dim nOpeType As Integer = 0
         Dim nPosIniTrova As Integer = 0, nPosFinTrova As Integer = 0
         Dim strTrova As String = ""

@@ -19,7 +19,6 @@ Partial Public Class SockClient
                     pBusnet.Kill()
                 Catch ex As Exception
                 End Try
-                pBusnet = Nothing
             End If
             ForceClose()
         End If

@@ -9,7 +9,7 @@ Imports SytaVan.CLE__APP
 ''' CLD__BASE.Init come "BDLBBASE" e chiamata late-bound. Le query passano per la CLD__BASE ricevuta
 ''' in Init, con i valori come parametri (@p0, @p1, ...).
 ''' </summary>
-Public Class CLDLBBASE
+Partial Public Class CLDLBBASE
     Inherits MarshalByRefObject
 
 #Region " Variabili "

@@ -32,9 +32,11 @@ Partial Public Class CLD__BASE
             sqlComando = ComandoPar(strQuery, tipoDb, aParametri)
             If bChiudiConnesione Then dbConn = ApriDB_P(tipoDb)
             sqlComando.Connection = dbConn
-            If IsInTrans And bChiudiConnesione Then sqlComando.Transaction = traDb
+            'La transazione aperta vale per i comandi sulla sua connessione
+            If IsInTrans AndAlso traDb.Connection Is dbConn Then sqlComando.Transaction = traDb
 
             FillDatatable(sqlComando, dttOut)
+            dttOut.AcceptChanges()  'righe lette come da Fill: Unchanged
 
             'Chiudo solo se serve ...
             If bChiudiConnesione And Not oApp.DBKeepAlive Then dbConn.Close()
@@ -69,7 +71,7 @@ Partial Public Class CLD__BASE
             'Connessione del chiamante: eseguo qui (ExecuteSP_P chiede la factory, che per SQLite non e' registrata)
             If LogUltimeQueryAbilitato() Then ScriviFile(strQuery, tipoDb, "Execute")
             sqlComando.Connection = dbConn
-            If IsInTrans Then sqlComando.Transaction = traDb
+            If IsInTrans AndAlso traDb.Connection Is dbConn Then sqlComando.Transaction = traDb
             iRet = sqlComando.ExecuteNonQuery()
             If iRet <> -1 AndAlso Not oScriptE Is Nothing Then oScriptE.Exec("ExecuteSP", oApp, sqlComando, dbConn)
             Return iRet

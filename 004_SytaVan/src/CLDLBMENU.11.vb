@@ -209,7 +209,7 @@ Partial Public Class CLDLBMENU
 
                 strSQL = strSQL & " AND codditt = " & CStrSQL(.Input.strDitta)
 
-                tabscpr = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+                tabscpr = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
                 If tabscpr.Rows.Count > 0 Then
                     lLisScpr = NTSCInt(tabscpr.Rows(0).Item("tb_lisscpr"))
@@ -251,7 +251,7 @@ Partial Public Class CLDLBMENU
                             ' used.
                             strSQL = strSQL & " ORDER BY lc_datagg DESC"
 
-                            tabLis = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+                            tabLis = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
                             If tabLis.Rows.Count > 0 Then
                                 dPrezroven = NTSCDec(tabLis.Rows(0).Item("lc_prezzo"))
                             Else
@@ -272,7 +272,7 @@ Partial Public Class CLDLBMENU
                                                 " FROM ARTPROX " & _
                                                 " WHERE apx_codart = " & CStrSQL(oCondCommerciali.Input.strCodart) & _
                                                 "   AND codditt = " & CStrSQL(oCondCommerciali.Input.strDitta)
-                                tabLis = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+                                tabLis = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
                                 If tabLis.Rows.Count > 0 Then
                                     dPrezroven = NTSCDec(tabLis.Rows(0).Item("apx_ultcos"))
                                 Else
@@ -420,7 +420,7 @@ Partial Public Class CLDLBMENU
 
             End With
 
-            Return OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+            Return OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
         Catch Err As Exception
             Throw New NTSException(GestError(Err, Me, strSQL, oApp.InfoError, "", False))

@@ -36,7 +36,7 @@ Partial Public Class CLDLBMENU
                " And pa2_datreg = " & CDataSQL(strDatreg) & _
                " And pa2_numreg = " & lNumreg.ToString
 
-      dttTemp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+      dttTemp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
       ' No analytical lines for this entry, so there is nothing to delete and it counts as
       ' success.
@@ -83,7 +83,7 @@ Partial Public Class CLDLBMENU
                           " And pa2_mmserie = ", CStrSQL(rec("pa2_mmserie")), _
                           " And pa2_mmnumdoc = ", rec("pa2_mmnumdoc").ToString)
 
-    dttCesp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+    dttCesp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
     For Each recTempo In dttCesp.Rows
      strProgr &= CDblSQL(NTSCDec(recTempo("pa2_progr"))) & ", "
@@ -140,7 +140,7 @@ Partial Public Class CLDLBMENU
            " AND pn_integr  = " & CStrSQL(strPnInt) & _
            " AND pn_fllg = 'S'"
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -176,7 +176,7 @@ Partial Public Class CLDLBMENU
            " AND mi_integr = " & CStrSQL(strPnInt) & _
            " AND mi_prodef = 'D'"
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -207,7 +207,7 @@ Partial Public Class CLDLBMENU
            " AND rt_datreg = " & CDataSQL(strDatreg) & _
            " AND rt_numreg = " & lNumreg.ToString
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -238,7 +238,7 @@ Partial Public Class CLDLBMENU
            " AND rtp_datreg = " & CDataSQL(strDatreg) & _
            " AND rtp_numreg = " & lNumreg.ToString
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -269,7 +269,7 @@ Partial Public Class CLDLBMENU
            " AND me_datregpn = " & CDataSQL(strDatreg) & _
            " AND me_numregpn = " & lNumreg.ToString
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -300,7 +300,7 @@ Partial Public Class CLDLBMENU
            " AND rx_datreg = " & CDataSQL(strDatreg) & _
            " AND rx_numreg = " & lNumreg.ToString
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -331,7 +331,7 @@ Partial Public Class CLDLBMENU
            " AND rxp_datreg = " & CDataSQL(strDatreg) & _
            " AND rxp_numreg = " & lNumreg.ToString
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -362,7 +362,7 @@ Partial Public Class CLDLBMENU
            " AND mu_datregr = " & CDataSQL(strDatreg) & _
            " AND mu_numregr = " & lNumreg.ToString
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -395,7 +395,7 @@ Partial Public Class CLDLBMENU
                         " AND pa_numreg = " & lNumreg.ToString & _
                         " AND pa_pmtaskid <> 0 "
 
-            dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+            dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
             If dttTest.Rows.Count > 0 Then
                'la registrazione rientra negli ultimi aggiornamenti 
                dttTest.Clear()
@@ -410,7 +410,7 @@ Partial Public Class CLDLBMENU
                         " AND pa2_numreg = " & lNumreg.ToString & _
                         " AND pa2_idwbs <> 0 "
 
-            dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+            dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
             If dttTest.Rows.Count > 0 Then
                'la registrazione rientra negli ultimi aggiornamenti 
                dttTest.Clear()
@@ -446,7 +446,7 @@ Partial Public Class CLDLBMENU
            " AND pa2_datreg <= tb_dtulaca " & _
            " AND pa2_datreg <> 0"
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -480,7 +480,7 @@ Partial Public Class CLDLBMENU
            " AND sc_flsaldato = 'N'" & _
            " AND sc_codincdiff <> 0"                'pd abp
 
-  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+  dttTest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
   If dttTest.Rows.Count > 0 Then
    'la registrazione rientra negli ultimi aggiornamenti 
    dttTest.Clear()
@@ -554,7 +554,7 @@ Partial Public Class CLDLBMENU
       ' on the debit side, with sc_tippaga 1 or 2; or having a non-zero sc_codincdiff. Items
       ' settled by this same entry (same date and number in sc_dtsaldato and sc_rgsaldato) are
       ' excluded. The matching rows stay in dttOut for the caller.
-      dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+      dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
       If dttOut.Rows.Count > 0 Then
         Return True
       End If
@@ -586,7 +586,7 @@ Partial Public Class CLDLBMENU
                   " AND mm_numdoc = " & lNumdoc.ToString & _
                   " ORDER BY mm_tipork, mm_anno, mm_serie, mm_numdoc, mm_riga"
 
-      dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+      dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
       Return True
     Catch oExc As Exception
       Throw New NTSException(GestError(oExc, Me, strSQL, oApp.InfoError, "", False))
@@ -608,7 +608,7 @@ Partial Public Class CLDLBMENU
 
       strSQL = "SELECT AbcSwift FROM abicab WHERE abcabi = " & lAbi.ToString & " AND abccab = " & lCab.ToString
 
-      dttAbiBIC = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
+      dttAbiBIC = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
       ' Only the first row is used.
       If dttAbiBIC.Rows.Count > 0 Then
@@ -618,7 +618,7 @@ Partial Public Class CLDLBMENU
       ' The fallback ignores CAB, so every branch of the bank gets the same code.
       strSQL = "SELECT AbiCodalf FROM ABI WHERE AbiAbi = " & lAbi.ToString
 
-      dttAbiBIC = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, Nothing)
+      dttAbiBIC = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
 
       If dttAbiBIC.Rows.Count > 0 Then
         Return NTSCStr(dttAbiBIC.Rows(0).Item("AbiCodalf"))
@@ -649,7 +649,7 @@ Partial Public Class CLDLBMENU
                 " AND an_conto = " & lConto.ToString & _
                 " AND tb_cod770 <> 0"
 
-      dttDatiParamPNT = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+      dttDatiParamPNT = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
       If dttDatiParamPNT.Rows.Count > 0 Then
         Return NTSCInt(dttDatiParamPNT.Rows(0).Item("tb_cod770"))
@@ -717,7 +717,7 @@ Partial Public Class CLDLBMENU
       End If
 
       ' strTipPaga was already turned into an integer by NTSCInt while the query was built.
-      dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+      dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
       Return True
     Catch oExc As Exception
       Throw New NTSException(GestError(oExc, Me, strSQL, oApp.InfoError, "", False))

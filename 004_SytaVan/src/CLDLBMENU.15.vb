@@ -388,7 +388,7 @@ Partial Public Class CLDLBMENU
 						" WHERE organig.codditt = " & CStrSQL(strDitta) & " And og_progr = " & CLng(Val(strValuein)).ToString
 
 			' The result is loaded into ds under the table name "ORGANIG".
-			ds = OpenRecordset(strSQL, , "ORGANIG")
+			ds = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ORGANIG")
 
 			Return True
 		Catch ex As Exception

@@ -196,7 +196,7 @@ Partial Public Class CLDLBMENU
       strSQL = "SELECT pb_riga, pb_subcommeca, pb_conto, " & _
                "pb_origine, pb_darave, pb_unmis FROM probudget WHERE pb_tipork = 'C' AND codditt = " & CStrSQL(strDitta) & " " & _
                "ORDER BY codditt, pb_tipork, pb_riga"
-      dtbTmp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+      dtbTmp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
       If dtbTmp.Rows.Count > 0 Then
         i = 0
@@ -230,7 +230,7 @@ Partial Public Class CLDLBMENU
 
       'CREO IL BUDGET DI DETTAGLIO
       strSQL = "SELECT * FROM probudgetd WHERE pbd_tipork = 'C' AND codditt = " & CStrSQL(strDitta)
-      dtbTmp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+      dtbTmp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
       If dtbTmp.Rows.Count > 0 Then
         i = 0
         With dtbTmp

@@ -63,7 +63,7 @@ Partial Public Class CLDLBMENU
             ' This lookup runs before any connection or transaction is open, and OpenRecordset
             ' gets no connection. Only Rows(0) is used afterwards, so if several rows match, the
             ' first one returned wins.
-            rsArtest = OpenRecordset(strSQL, , "ARTEST")
+            rsArtest = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTEST")
             If rsArtest.Tables("ARTEST").Rows.Count = 0 Then
                 Return False
             End If
@@ -549,7 +549,7 @@ Partial Public Class CLDLBMENU
                 ' The existence check goes through OpenRecordset without m_cn, like the first
                 ' lookup.
                 strSQL = "SELECT bc_code FROM barcode WHERE bc_code = " + CStrSQL(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeump"))) + " AND codditt = " + CStrSQL(strDitta)
-                rsBarcode = OpenRecordset(strSQL, , "BARCODE")
+                rsBarcode = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "BARCODE")
                 If rsBarcode.Tables("BARCODE").Rows.Count > 0 Then
                     strError = "Codice barcode: |" + NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeump")) + "| già presente per la ditta |" + strDitta + vbCrLf + _
                         "|Generazione articolo non possibile!"
@@ -592,7 +592,7 @@ Partial Public Class CLDLBMENU
 
             If (Trim(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeconf"))) <> "") Then
                 strSQL = "SELECT bc_code FROM barcode WHERE bc_code = " + CStrSQL(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeconf"))) + " AND codditt = " + CStrSQL(strDitta)
-                rsBarcode = OpenRecordset(strSQL, , "BARCODE")
+                rsBarcode = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "BARCODE")
                 If rsBarcode.Tables("BARCODE").Rows.Count > 0 Then
                     strError = "Codice barcode: |" + NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeconf")) + "| già presente per la ditta |" + strDitta + vbCrLf + _
                         "|Generazione articolo non possibile!"

@@ -211,7 +211,7 @@ Partial Public Class CLDLBMENU
                                 " AND instid = " & lSTMIITTStMats & _
                                 " ORDER BY tt_codart, tt_fase, tt_magaz, tt_matric"
 
-            M_RS = Me.OpenRecordset(strStringaSQL, , "TEMP")
+            M_RS = Me.OpenRecordset(strStringaSQL, CLE__APP.DBTIPO.DBAZI, "TEMP")
 
             If M_RS.Tables("TEMP").Rows.Count = 0 Then
                 strError = "Non esistono dati con queste caratteristiche."
@@ -251,7 +251,7 @@ Partial Public Class CLDLBMENU
         Try
             SQL = "SELECT DISTINCT tabdime.tb_scenario as scenario " & _
                   "FROM tabdime ORDER BY tb_scenario"
-            ds = OpenRecordset(SQL, , "TABDIME")
+            ds = OpenRecordset(SQL, CLE__APP.DBTIPO.DBAZI, "TABDIME")
             Return True
         Catch ex As Exception
             Throw New NTSException(CLN__STD.GestError(ex, Me, SQL, oApp.InfoError, "", False))

@@ -232,7 +232,7 @@ ExecFunc:
                      " WHERE barcode.codditt = " & CStrSQL(strDitta) & " AND bc_code = " & CStrSQL(strBarcode)
 
 
-            dsBarcode = OpenRecordset(strSQL, , "BARCODE")
+            dsBarcode = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "BARCODE")
 
             If dsBarcode.Tables("BARCODE").Rows.Count = 0 Then
                 strError = oApp.Tr(Me, 127792188743750000, "Codice a barre inserito non presente o articolo associato al codice a barre inesistente")
@@ -306,7 +306,7 @@ ExecFunc:
                      "   AND bc_code LIKE " & CStrSQL(strBarcode)
 
 
-            dsBarcode = OpenRecordset(strSQL, , "BARCODE")
+            dsBarcode = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "BARCODE")
 
             Return True
         Catch e As Exception
@@ -326,7 +326,7 @@ ExecFunc:
                      " WHERE codarfo.codditt = " & CStrSQL(strDitta) & _
                      " AND caf_codarfo = " & CStrSQL(strCodarfo) & " and caf_conto = " & lContoCli
 
-            dsCodarfo = OpenRecordset(strSQL, , "CODARFO")
+            dsCodarfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "CODARFO")
 
             If dsCodarfo.Tables("CODARFO").Rows.Count = 0 Then
                 strError = oApp.Tr(Me, 127792189506250000, "Codice art. del cliente/forn. inserito non presente o articolo associato al codice cliente inesistente ")
@@ -354,7 +354,7 @@ ExecFunc:
                      " AND ax_codart = " & CStrSQL(strCodart) & "" & _
                      " AND ax_codvalu = " & nLingua
 
-            dsArt = OpenRecordset(strSQL, , "ARTVAL")
+            dsArt = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTVAL")
 
             If dsArt.Tables("ARTVAL").Rows.Count = 0 Then
                 Return False
@@ -390,7 +390,7 @@ ExecFunc:
             End If
 
 
-            dsCodarfo = OpenRecordset(strSQL, , "CODARFO")
+            dsCodarfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "CODARFO")
 
             If dsCodarfo.Tables("CODARFO").Rows.Count > 0 Then
                 strCodarfo = dsCodarfo.Tables("CODARFO").Rows(0).Item("caf_codarfo").ToString

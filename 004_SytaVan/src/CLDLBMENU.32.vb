@@ -43,7 +43,7 @@ Partial Public Class CLDLBMENU
                                 IIf(strTipork = "!", " AND td_vers = " & lVers, "").ToString
             End Select
 
-            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
             ' When nothing matches, the table is cleared and disposed before returning False, so
             ' callers must not read dttOut after a False result.
@@ -100,7 +100,7 @@ Partial Public Class CLDLBMENU
                                 IIf(strTipork = "!", " AND td_vers = " & lVers, "").ToString
             End Select
 
-            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
             If dttOut.Rows.Count = 0 Then
                 dttOut.Clear()
@@ -126,7 +126,7 @@ Partial Public Class CLDLBMENU
 
             strSQL = "SELECT * FROM TABAEXT WHERE codditt = " & CStrSQL(strDitta) & " AND tb_tipork = 'A'"
 
-            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+            dttOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
             ' Returns True even when no rows match. Callers must check dttOut.Rows.Count
             ' themselves.
@@ -163,7 +163,7 @@ Partial Public Class CLDLBMENU
             Else
                 strSQL = "SELECT tb_codpercf FROM tabstat WHERE tb_codstat = " & CStrSQL(strStato)
             End If
-            dttComune = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+            dttComune = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
             ' If no row matches, strOut keeps whatever value the caller passed in, and the method
             ' still returns True.
             If dttComune.Rows.Count > 0 Then

@@ -66,7 +66,7 @@ Partial Public Class CLDLBMENU
     ''' scrive in "strTmpAnaext" il CASE che decodifica la combo con le descrizioni di tabaext.
     ''' </summary>
     Public Overridable Function ComponiCaseAnaext(ByRef dttPar As DataTable, ByVal strCombo As String, ByVal strAlias As String) As Boolean
-        Dim rstr As DataSet = Nothing
+        Dim dttTabaext As DataTable
         Dim Sql As String = ""
         Dim strLettere As String = ""
         Dim strNumCombo As String = ""
@@ -81,10 +81,10 @@ Partial Public Class CLDLBMENU
                 Case Else : Return True
             End Select
 
-            Sql = "SELECT * FROM tabaext WHERE codditt = " & CStrSQL(LeggidttPar(dttPar, "strDitta")) & " AND tb_tipork = 'C'"
-            rstr = OpenRecordset(Sql, CLE__APP.DBTIPO.DBAZI, "TABAEXT", Nothing, Nothing)
-            If rstr.Tables("TABAEXT").Rows.Count <> 0 Then
-                Dim rCp As DataRow = rstr.Tables("TABAEXT").Rows(0)
+            Sql = "SELECT * FROM tabaext WHERE codditt = @p0 AND tb_tipork = 'C'"
+            dttTabaext = OpenRecordsetPar(Sql, CLE__APP.DBTIPO.DBAZI, LeggidttPar(dttPar, "strDitta"))
+            If dttTabaext.Rows.Count <> 0 Then
+                Dim rCp As DataRow = dttTabaext.Rows(0)
                 strCase = "CASE"
                 For i = 0 To strLettere.Length - 1
                     strCase &= " WHEN " & strCombo & " = '" & strLettere.Chars(i) & "' THEN " & _

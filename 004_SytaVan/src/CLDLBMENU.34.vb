@@ -80,6 +80,9 @@ Partial Public Class CLDLBMENU
         Dim strWhereArt As String = "km_codart = " & CStrSQL(strCodart) & " AND km_fase = " & nFase
         Dim strFiltroMaga As String = ""
         Dim strMsg As String
+        Dim lstPar As New List(Of Object)(New Object() {strDitta, strCodart, nFase})
+        Dim lstParData As New List(Of Object)
+        Dim strParData As String
         Dim dttTmp As DataTable
         Dim rsTemp() As DataRow
         Dim lstQta As New List(Of Decimal)
@@ -99,13 +102,18 @@ Partial Public Class CLDLBMENU
             End If
 
             dValoretot = 0
+            ' Parametri delle query: @p0 ditta, @p1 articolo, @p2 fase, poi il magazzino (se > 0) e la data
             If nCodmaga = -1 Then
                 strFiltroMaga = " AND (tabmaga.tb_flclavo = ' ' OR tabmaga.tb_flclavo = 'F')"
             ElseIf nCodmaga = -2 Then
                 strFiltroMaga = " AND (tabmaga.tb_flclavo = 'C' OR tabmaga.tb_flclavo = 'X')"
             ElseIf nCodmaga > 0 Then
-                strFiltroMaga = " AND tabmaga.tb_codmaga = " & nCodmaga
+                strFiltroMaga = " AND tabmaga.tb_codmaga = @p3"
+                lstPar.Add(nCodmaga)
             End If
+            strParData = "@p" & lstPar.Count
+            lstParData.AddRange(lstPar)
+            If dtData <> "" Then lstParData.Add(NTSCDate(dtData))
 
             ' Esistenza attuale, poi riportata alla data togliendo i movimenti successivi
             If Not dsTableInMem Is Nothing AndAlso dsTableInMem.Tables.Contains("ARTPRO") Then
@@ -113,8 +121,8 @@ Partial Public Class CLDLBMENU
                 If rsTemp.Length > 0 Then dEsist = NTSCDec(rsTemp(0)("somma"))
             Else
                 sqlstr = "SELECT Sum(artpro.ap_esist) AS somma FROM tabmaga INNER JOIN artpro ON tabmaga.codditt = artpro.codditt AND tabmaga.tb_codmaga = artpro.ap_magaz" & _
-                         " WHERE artpro.codditt = " & CStrSQL(strDitta) & " AND artpro.ap_codart = " & CStrSQL(strCodart) & " AND artpro.ap_fase = " & nFase & strFiltroMaga
-                dttTmp = OpenRecordset(sqlstr, CLE__APP.DBTIPO.DBAZI)
+                         " WHERE artpro.codditt = @p0 AND artpro.ap_codart = @p1 AND artpro.ap_fase = @p2" & strFiltroMaga
+                dttTmp = OpenRecordsetPar(sqlstr, CLE__APP.DBTIPO.DBAZI, lstPar.ToArray)
                 If dttTmp.Rows.Count > 0 Then dEsist = NTSCDec(dttTmp.Rows(0)("somma"))
             End If
             If dtData <> "" Then
@@ -126,8 +134,8 @@ Partial Public Class CLDLBMENU
                              " FROM tabmaga INNER JOIN (movmag INNER JOIN keymag ON movmag.codditt = keymag.codditt AND movmag.mm_tipork = keymag.km_tipork" & _
                              " AND movmag.mm_anno = keymag.km_anno AND movmag.mm_serie = keymag.km_serie AND movmag.mm_numdoc = keymag.km_numdoc AND movmag.mm_riga = keymag.km_riga)" & _
                              " ON tabmaga.codditt = keymag.codditt AND tabmaga.tb_codmaga = keymag.km_magaz" & _
-                             " WHERE keymag.codditt = " & CStrSQL(strDitta) & " AND " & strWhereArt & " AND keymag.km_aammgg > " & CDataSQL(dtData) & strFiltroMaga
-                    dttTmp = OpenRecordset(sqlstr, CLE__APP.DBTIPO.DBAZI)
+                             " WHERE keymag.codditt = @p0 AND keymag.km_codart = @p1 AND keymag.km_fase = @p2 AND keymag.km_aammgg > " & strParData & strFiltroMaga
+                    dttTmp = OpenRecordsetPar(sqlstr, CLE__APP.DBTIPO.DBAZI, lstParData.ToArray)
                     If dttTmp.Rows.Count > 0 Then dEsist -= NTSCDec(dttTmp.Rows(0)("diff"))
                 End If
             End If
@@ -147,11 +155,11 @@ Partial Public Class CLDLBMENU
                 sqlstr &= " FROM tabmaga INNER JOIN ((movmag INNER JOIN keymag ON movmag.codditt = keymag.codditt AND movmag.mm_tipork = keymag.km_tipork" & _
                           " AND movmag.mm_anno = keymag.km_anno AND movmag.mm_serie = keymag.km_serie AND movmag.mm_numdoc = keymag.km_numdoc AND movmag.mm_riga = keymag.km_riga)" & _
                           " INNER JOIN tabcaum ON keymag.km_causale = tabcaum.tb_codcaum) ON tabmaga.codditt = keymag.codditt AND tabmaga.tb_codmaga = keymag.km_magaz" & _
-                          " WHERE tabcaum.tb_valoriz <> 0 AND tabcaum.tb_vvaloriz <> 0 AND keymag.codditt = " & CStrSQL(strDitta) & _
-                          " AND " & strWhereArt & " AND keymag.km_carscar > 0" & strFiltroMaga
-                If dtData <> "" Then sqlstr &= " AND keymag.km_aammgg <= " & CDataSQL(dtData)
+                          " WHERE tabcaum.tb_valoriz <> 0 AND tabcaum.tb_vvaloriz <> 0 AND keymag.codditt = @p0" & _
+                          " AND keymag.km_codart = @p1 AND keymag.km_fase = @p2 AND keymag.km_carscar > 0" & strFiltroMaga
+                If dtData <> "" Then sqlstr &= " AND keymag.km_aammgg <= " & strParData
                 sqlstr &= " ORDER BY keymag.km_aammgg DESC, keymag.km_numdoc DESC, keymag.km_riga DESC"
-                rsTemp = OpenRecordset(sqlstr, CLE__APP.DBTIPO.DBAZI).Select
+                rsTemp = OpenRecordsetPar(sqlstr, CLE__APP.DBTIPO.DBAZI, lstParData.ToArray).Select
             End If
 
             ' Senza esistenza: costo dell'ultimo carico
@@ -217,34 +225,31 @@ Partial Public Class CLDLBMENU
                                              ByVal dScont1 As Decimal, ByVal dScont2 As Decimal, ByVal dScont3 As Decimal, ByVal dScont4 As Decimal, ByVal dScont5 As Decimal, _
                                              ByVal dScont6 As Decimal, ByVal bUpdateexistingrk As Boolean, ByVal lCoddest As Integer, Optional ByVal dbConn As DbConnection = Nothing) As Boolean
         Dim rsData As New DataTable
-        Dim strDatscad As String = ""
+        Dim dtDatscad As Date
         Dim strQuery As String = ""
         Dim strChiave As String
+        Dim aChiave() As Object
         Try
             Dim oRet As Object = Nothing
             If CheckInvokeCustomFunction(CustomClass, Me, MethodBase.GetCurrentMethod, New ArrayList(New Object() {strDitta, strCodart, nFase, lConto, nClscan, nClscar, nCodtpro, dDaQuant, dAquant, dtDatAgg, dtDatscadPromo, strUnmis, dScont1, dScont2, dScont3, dScont4, dScont5, dScont6, bUpdateexistingrk, lCoddest, dbConn}), oRet) Then Return CBool(oRet)
 
             If lConto = 0 Then lCoddest = 0
 
-            ' La fase non fa parte della chiave degli sconti (la tabella non la registra)
-            strChiave = " WHERE codditt = " & CStrSQL(strDitta) _
-                      & " AND so_codart = " & CStrSQL(strCodart) _
-                      & " AND so_conto = " & lConto _
-                      & " AND so_coddest = " & lCoddest _
-                      & " AND so_clscan = " & nClscan _
-                      & " AND so_clscar = " & nClscar _
-                      & " AND so_codtpro = " & nCodtpro _
-                      & " AND so_daquant = " & CDblSQL(dDaQuant)
+            ' La fase non fa parte della chiave degli sconti (la tabella non la registra).
+            ' Chiave: @p0-@p7, data inizio @p8; i valori seguono da @p9.
+            aChiave = New Object() {strDitta, strCodart, lConto, lCoddest, nClscan, nClscar, nCodtpro, dDaQuant, dtDatAgg}
+            strChiave = " WHERE codditt = @p0 AND so_codart = @p1 AND so_conto = @p2 AND so_coddest = @p3" _
+                      & " AND so_clscan = @p4 AND so_clscar = @p5 AND so_codtpro = @p6 AND so_daquant = @p7"
 
-            strQuery = "SELECT so_scont1 FROM sconti" & strChiave & " AND so_datagg = " & CDataSQL(dtDatAgg)
-            rsData = OpenRecordset(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn)
+            strQuery = "SELECT so_scont1 FROM sconti" & strChiave & " AND so_datagg = @p8"
+            rsData = OpenRecordsetParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, aChiave)
             If rsData.Rows.Count > 0 Then
                 rsData.Clear()
                 If Not bUpdateexistingrk Then Return True
-                strQuery = "UPDATE sconti SET so_scont1 = " & CDblSQL(dScont1) & ", so_scont2 = " & CDblSQL(dScont2) & ", so_scont3 = " & CDblSQL(dScont3) _
-                         & ", so_scont4 = " & CDblSQL(dScont4) & ", so_scont5 = " & CDblSQL(dScont5) & ", so_scont6 = " & CDblSQL(dScont6) _
-                         & strChiave & " AND so_datagg = " & CDataSQL(dtDatAgg)
-                Execute(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn)
+                strQuery = "UPDATE sconti SET so_scont1 = @p9, so_scont2 = @p10, so_scont3 = @p11, so_scont4 = @p12, so_scont5 = @p13, so_scont6 = @p14" _
+                         & strChiave & " AND so_datagg = @p8"
+                ExecuteParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, strDitta, strCodart, lConto, lCoddest, nClscan, nClscar, nCodtpro, dDaQuant, dtDatAgg, _
+                               dScont1, dScont2, dScont3, dScont4, dScont5, dScont6)
                 If lConto > 0 Then UpdateTimeStampConto(strDitta, lConto, dbConn)
                 Return True
             End If
@@ -252,27 +257,26 @@ Partial Public Class CLDLBMENU
 
             If lConto > 0 Then UpdateTimeStampConto(strDitta, lConto, dbConn)
 
-            strQuery = "SELECT TOP 1 so_datagg FROM sconti" & strChiave & " AND so_datagg > " & CDataSQL(dtDatAgg) & " ORDER BY so_datagg ASC"
-            rsData = OpenRecordset(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn)
+            strQuery = "SELECT TOP 1 so_datagg FROM sconti" & strChiave & " AND so_datagg > @p8 ORDER BY so_datagg ASC"
+            rsData = OpenRecordsetParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, aChiave)
             If rsData.Rows.Count > 0 Then
-                strDatscad = DateAdd("d", -1, NTSCDate(rsData.Rows(0).Item("so_datagg"))).ToShortDateString
+                dtDatscad = DateAdd("d", -1, NTSCDate(rsData.Rows(0).Item("so_datagg")))
             Else
-                strDatscad = IntSetDate("31/12/2099")
+                dtDatscad = NTSCDate(IntSetDate("31/12/2099"))
             End If
-            If nCodtpro > 0 Then strDatscad = dtDatscadPromo.ToShortDateString
+            If nCodtpro > 0 Then dtDatscad = dtDatscadPromo
             rsData.Clear()
 
-            strQuery = "INSERT INTO sconti (codditt, so_codart, so_conto, so_coddest, so_clscan, so_clscar, so_codtpro, so_datagg, so_datscad, " _
-                     & "so_daquant, so_aquant, so_unmis, so_scont1, so_scont2, so_scont3, so_scont4, so_scont5, so_scont6) VALUES (" _
-                     & CStrSQL(strDitta) & ", " & CStrSQL(strCodart) & ", " & lConto & ", " & lCoddest & ", " & nClscan & ", " & nClscar & ", " & nCodtpro _
-                     & ", " & CDataSQL(dtDatAgg) & ", " & CDataSQL(strDatscad) & ", " & CDblSQL(dDaQuant) & ", " & CDblSQL(dAquant) & ", " & CStrSQL(strUnmis) _
-                     & ", " & CDblSQL(dScont1) & ", " & CDblSQL(dScont2) & ", " & CDblSQL(dScont3) & ", " & CDblSQL(dScont4) & ", " & CDblSQL(dScont5) & ", " & CDblSQL(dScont6) & ")"
-            Execute(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn)
+            strQuery = "INSERT INTO sconti (codditt, so_codart, so_conto, so_coddest, so_clscan, so_clscar, so_codtpro, so_daquant, so_datagg, so_datscad, " _
+                     & "so_aquant, so_unmis, so_scont1, so_scont2, so_scont3, so_scont4, so_scont5, so_scont6) VALUES " _
+                     & "(@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13, @p14, @p15, @p16, @p17)"
+            ExecuteParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, strDitta, strCodart, lConto, lCoddest, nClscan, nClscar, nCodtpro, dDaQuant, dtDatAgg, _
+                           dtDatscad, dAquant, strUnmis, dScont1, dScont2, dScont3, dScont4, dScont5, dScont6)
 
-            strDatscad = DateAdd("d", -1, NTSCDate(dtDatAgg)).ToShortDateString
-            strQuery = "UPDATE sconti SET so_datscad = " & CDataSQL(strDatscad) & strChiave _
-                     & " AND so_datagg < " & CDataSQL(NTSCDate(dtDatAgg)) & " AND so_datscad >= " & CDataSQL(NTSCDate(dtDatAgg))
-            Execute(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn)
+            ' Gli sconti precedenti ancora validi alla data scadono il giorno prima
+            strQuery = "UPDATE sconti SET so_datscad = @p9" & strChiave & " AND so_datagg < @p8 AND so_datscad >= @p8"
+            ExecuteParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, strDitta, strCodart, lConto, lCoddest, nClscan, nClscar, nCodtpro, dDaQuant, dtDatAgg, _
+                           DateAdd("d", -1, dtDatAgg))
 
             Return True
         Catch ex As Exception

@@ -28,7 +28,7 @@ Partial Public Class CLDLBMENU
             strSQL = "SELECT ar_unmis, ar_unmis2, ar_confez2, ar_um4  " & _
                      "FROM artico " & _
                      "WHERE codditt = " & CStrSQL(strDitta) & " AND ar_codart = " & CStrSQL(strCodart)
-            Dim dtrArtico As DataSet = Me.OpenRecordset(strSQL, , "CODARFO")
+            Dim dtrArtico As DataSet = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "CODARFO")
             ' This exception passes through the Catch below and is wrapped again by GestError.
             If dtrArtico.Tables("CODARFO").Rows.Count = 0 Then
                 Throw New NTSException(oApp.Tr(Me, 127791221367343750, "Codice articolo '|" & strCodart & "|' non presente nella ditta '|" & strDitta & "|'"))
@@ -78,7 +78,7 @@ Partial Public Class CLDLBMENU
                         "WHERE codditt = " & CStrSQL(strDitta) & _
                         " AND ctp_conto = " & lConto.ToString & _
                         " AND ctp_codtpbf = " & nTpbf.ToString
-            dttCltipb = Me.OpenRecordset(strSQL, , "CLITPBF")
+            dttCltipb = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "CLITPBF")
             ' With no matching row control reaches End Function and the Integer result stays 0.
             ' Only the first row is used.
             If dttCltipb.Tables("CLITPBF").Rows.Count > 0 Then
@@ -251,7 +251,7 @@ Partial Public Class CLDLBMENU
             strSQL = " SELECT apx_ultcos FROM artprox" _
                    & " WHERE codditt = " & CStrSQL(strDitta) _
                    & " AND apx_codart = " & CStrSQL(strCodart)
-            dtrArtico = Me.OpenRecordset(strSQL, , "ARTPROX")
+            dtrArtico = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTPROX")
             If dtrArtico.Tables("ARTPROX").Rows.Count > 0 Then
                 dUltCost = NTSCDec(dtrArtico.Tables("ARTPROX").Rows(0)("apx_ultcos"))
             End If
@@ -263,7 +263,7 @@ Partial Public Class CLDLBMENU
                 strSQL = " SELECT ar_gescomm FROM artico" _
                        & " WHERE codditt = " & CStrSQL(strDitta) _
                        & " AND ar_codart = " & CStrSQL(strCodart)
-                dtrArtico = Me.OpenRecordset(strSQL, , "ARTICO")
+                dtrArtico = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                 If dtrArtico.Tables("ARTICO").Rows.Count > 0 Then
                     strGescomm = dtrArtico.Tables("ARTICO").Rows(0)("ar_gescomm").ToString
                 End If
@@ -371,7 +371,7 @@ Partial Public Class CLDLBMENU
                        & " AND ap_magaz IN (" & strElencoMag & ")"
             End If
 
-            dttArtPro = Me.OpenRecordset(strSQL, , "ARTPRO").Tables(0)
+            dttArtPro = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTPRO").Tables(0)
 
             ' A SUM without GROUP BY always returns one row, so False can only come from the
             ' single-warehouse query.
@@ -405,7 +405,7 @@ Partial Public Class CLDLBMENU
                    & " AND apx_fase = " & nFase.ToString
 
             ' Tables(0) is used, so the table name passed to OpenRecordset does not matter.
-            dttArtProx = Me.OpenRecordset(strSQL, , "ARTPRO").Tables(0)
+            dttArtProx = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTPRO").Tables(0)
             If dttArtProx.Rows.Count = 0 Then Return False
 
             Return True
@@ -479,7 +479,7 @@ Partial Public Class CLDLBMENU
                 End If
             End If
 
-            dsDatiXproArt = Me.OpenRecordset(strSQL, , "ARTPRO")
+            dsDatiXproArt = Me.OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTPRO")
 
             ' The SUM query always returns a row; only the ARTPRO query can leave dEsist at 0.
             If dsDatiXproArt.Tables("ARTPRO").Rows.Count > 0 Then

@@ -75,7 +75,7 @@ Partial Public Class CLDLBMENU
             End If
 
 
-            oDs = OpenRecordset(sSql, , "ARTPRO")
+            oDs = OpenRecordset(sSql, CLE__APP.DBTIPO.DBAZI, "ARTPRO")
             ' If no row comes back, all four values stay at zero.
             If oDs.Tables("ARTPRO").Rows.Count > 0 Then
                 dcEsist = ArrDbl(NTSCDec(oDs.Tables("ARTPRO").Rows(0)("Esist")), oApp.NDecQta)
@@ -205,7 +205,7 @@ Partial Public Class CLDLBMENU
             ' artico.artico.ar_codart, and this line turns it back into artico.ar_codart.
             sSql = sSql.Replace("artico.artico.", "artico.")
 
-            dsTableInMem = OpenRecordset(sSql, , "LISTINI")
+            dsTableInMem = OpenRecordset(sSql, CLE__APP.DBTIPO.DBAZI, "LISTINI")
 
             With dsTableInMem.Tables("LISTINI")
                 .PrimaryKey = New DataColumn() {.Columns("lc_progr"), _
@@ -242,7 +242,7 @@ Partial Public Class CLDLBMENU
             ' strWhereArtico is appended directly and must begin with " AND".
             sSql &= " WHERE artprox.codditt = " & CStrSQL(strDitta) & strWhereArtico
 
-            OpenRecordset(sSql, , "ARTPROX", dsTableInMem)
+            OpenRecordset(sSql, CLE__APP.DBTIPO.DBAZI, "ARTPROX", dsTableInMem)
 
             Return True
 
@@ -271,7 +271,7 @@ Partial Public Class CLDLBMENU
             ' a way that keeps the SQL valid.
             sSql &= " WHERE artpro.codditt = " & CStrSQL(strDitta) & strWhereArtico & "GROUP BY ap_codart, ap_fase"
 
-            dsTableInMem = OpenRecordset(sSql, , "ARTPRO")
+            dsTableInMem = OpenRecordset(sSql, CLE__APP.DBTIPO.DBAZI, "ARTPRO")
 
             ' Only with a reference date: mm_quant * km_carscar gives the net quantity moved per
             ' article and phase after dtData. This is the amount separating current stock from
@@ -288,7 +288,7 @@ Partial Public Class CLDLBMENU
                 sSql &= " WHERE km_aammgg > " & CDataSQL(dtData.ToString) & _
                         " AND keymag.codditt = " & CStrSQL(strDitta) & strWhereArtico & "GROUP BY km_codart, km_fase"
 
-                dsTableInMem = OpenRecordset(sSql, , "snaMovm")
+                dsTableInMem = OpenRecordset(sSql, CLE__APP.DBTIPO.DBAZI, "snaMovm")
             End If
 
 
@@ -332,7 +332,7 @@ Partial Public Class CLDLBMENU
             ' matched against the most recent loads before older ones.
             sSql &= " ORDER BY keymag.km_aammgg DESC, keymag.km_numdoc DESC, keymag.km_riga DESC "
 
-            dsTableInMem = OpenRecordset(sSql, , "snaFifo")
+            dsTableInMem = OpenRecordset(sSql, CLE__APP.DBTIPO.DBAZI, "snaFifo")
 
             Return True
 

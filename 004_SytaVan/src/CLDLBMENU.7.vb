@@ -47,7 +47,7 @@ Partial Public Class CLDLBMENU
             Else
                 Sql = "SELECT apx_ultcos, apx_peucos, apx_qtalif, apx_vqtalif, apx_giaini, apx_vgiaini FROM artprox " _
                                           & "WHERE " & strWhere
-                Dim iDs As DataSet = OpenRecordset(Sql, , "LISTINI")
+                Dim iDs As DataSet = OpenRecordset(Sql, CLE__APP.DBTIPO.DBAZI, "LISTINI")
                 If iDs.Tables("LISTINI").Rows.Count > 0 Then rwPrezzo = iDs.Tables("LISTINI").Rows(0)
             End If
 
@@ -226,7 +226,7 @@ Partial Public Class CLDLBMENU
                 ' Replace.
                 strSql = strSql.Replace("artico.artico.", "artico.")
 
-                dsTableInMem = OpenRecordset(strSql, , "LISTINI")
+                dsTableInMem = OpenRecordset(strSql, CLE__APP.DBTIPO.DBAZI, "LISTINI")
 
                 'aggiunto la chiave primaria nella datatable LISTINI
                 With dsTableInMem.Tables("LISTINI")
@@ -270,7 +270,7 @@ Partial Public Class CLDLBMENU
 
                 ' This fills the ARTPROX table that CercaPrezzo_ArtProx filters in its in-memory
                 ' path.
-                OpenRecordset(strSql, , "ARTPROX", dsTableInMem)
+                OpenRecordset(strSql, CLE__APP.DBTIPO.DBAZI, "ARTPROX", dsTableInMem)
                 Return True
 
             End With
@@ -303,7 +303,7 @@ Partial Public Class CLDLBMENU
                          & .Input.strWhereArtico _
                          & "GROUP BY ap_codart, ap_fase"
 
-                dsTableInMem = OpenRecordset(strSql, , "ARTPRO")
+                dsTableInMem = OpenRecordset(strSql, CLE__APP.DBTIPO.DBAZI, "ARTPRO")
 
                 'se mi trovo ad una data precedente all'ultimo inventario 
                 'devo togliere al totale esistenze le movimentazioni effetuate rispetto a 
@@ -330,7 +330,7 @@ Partial Public Class CLDLBMENU
                             & .Input.strWhereArtico _
                             & "GROUP BY km_codart, km_fase"
 
-                    dsTableInMem = OpenRecordset(strSql, , "snaMovm")
+                    dsTableInMem = OpenRecordset(strSql, CLE__APP.DBTIPO.DBAZI, "snaMovm")
 
                 End If
 
@@ -383,7 +383,7 @@ Partial Public Class CLDLBMENU
                 strSql = strSql _
                        & " ORDER BY keymag.km_aammgg DESC, keymag.km_numdoc DESC, keymag.km_riga DESC "
 
-                dsTableInMem = OpenRecordset(strSql, , "snaFifo")
+                dsTableInMem = OpenRecordset(strSql, CLE__APP.DBTIPO.DBAZI, "snaFifo")
 
                 Return True
 
@@ -449,7 +449,7 @@ Partial Public Class CLDLBMENU
                 strSql = strSql _
                            & " GROUP BY ap_codart, ap_fase"
 
-                dsTableInMem = OpenRecordset(strSql, , "MAGAPRO")
+                dsTableInMem = OpenRecordset(strSql, CLE__APP.DBTIPO.DBAZI, "MAGAPRO")
 
                 'questa query mi serve per calcolare il costo medio ponderato
                 strSql = "SELECT km_codart, km_fase, keymag.km_aammgg, Sum(movmag.mm_quant * tabcaum.tb_valoriz) AS Quant, " &
@@ -497,7 +497,7 @@ Partial Public Class CLDLBMENU
                 strSql = strSql & " GROUP BY keymag.km_codart, keymag.km_fase, keymag.km_aammgg " _
                                 & " ORDER BY keymag.km_aammgg DESC "
 
-                dsTableInMem = OpenRecordset(strSql, , "ARTPROX")
+                dsTableInMem = OpenRecordset(strSql, CLE__APP.DBTIPO.DBAZI, "ARTPROX")
 
                 Return True
 

@@ -163,7 +163,7 @@ Partial Public Class CLDLBMENU
                                 " AND lc_codlavo = " & .Input.nCodlavo & _
                                 " ORDER BY " & strOrder
 
-                        dtListini = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, Nothing)
+                        dtListini = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
                     End If
 
                     'FINE LETTURA PREZZI DA ARTICOLO

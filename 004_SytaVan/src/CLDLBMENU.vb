@@ -47,7 +47,7 @@ Partial Public Class CLDLBMENU
                         ' Flag values map as follows: "C" is the second package unit, "S" is the
                         ' second unit of measure, and "Q" is the fourth unit.
                         Case "$", "O"
-                            ds = OpenRecordset(cmd, , "ARTICO")
+                            ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                             If ds.Tables("ARTICO").Rows.Count > 0 Then
                                 Select Case ds.Tables("ARTICO").Rows(0)("ar_umpdapra").ToString
                                     Case "C"
@@ -69,7 +69,7 @@ Partial Public Class CLDLBMENU
                             ds.Dispose()
                         ' These document types read ar_umpdapr instead of ar_umpdapra.
                         Case "#", "R", "Q", "V"
-                            ds = OpenRecordset(cmd, , "ARTICO")
+                            ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                             If ds.Tables("ARTICO").Rows.Count > 0 Then
                                 Select Case ds.Tables("ARTICO").Rows(0)("ar_umpdapr").ToString
                                     Case "C"
@@ -92,7 +92,7 @@ Partial Public Class CLDLBMENU
                         ' This branch has no "Q" case, so a fourth-unit flag returns False.
                         Case "H"
                             If bTerzista Then
-                                ds = OpenRecordset(cmd, , "ARTICO")
+                                ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                                 If ds.Tables("ARTICO").Rows.Count > 0 Then
                                     Select Case ds.Tables("ARTICO").Rows(0)("ar_umpdapra").ToString
                                         Case "C"
@@ -116,7 +116,7 @@ Partial Public Class CLDLBMENU
                 Case "BSORGSOL"
                     Select Case strTipork
                         Case "O"
-                            ds = OpenRecordset(cmd, , "ARTICO")
+                            ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                             If ds.Tables("ARTICO").Rows.Count > 0 Then
                                 Select Case ds.Tables("ARTICO").Rows(0)("ar_umpdapra").ToString
                                     Case "C"
@@ -137,7 +137,7 @@ Partial Public Class CLDLBMENU
                             ds.Dispose()
                         Case "H"
                             If bTerzista Then
-                                ds = OpenRecordset(cmd, , "ARTICO")
+                                ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                                 If ds.Tables("ARTICO").Rows.Count > 0 Then
                                     Select Case ds.Tables("ARTICO").Rows(0)("ar_umpdapra").ToString
                                         Case "C"
@@ -158,7 +158,7 @@ Partial Public Class CLDLBMENU
                 Case "BSVEBOLL"
                     Select Case strTipork
                         Case "J", "L", "M"
-                            ds = OpenRecordset(cmd, , "ARTICO")
+                            ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                             If ds.Tables("ARTICO").Rows.Count > 0 Then
                                 Select Case ds.Tables("ARTICO").Rows(0)("ar_umpdapra").ToString
                                     Case "C"
@@ -181,7 +181,7 @@ Partial Public Class CLDLBMENU
                         ' These document types use ar_umpdapr. "J", "L" and "M" above use
                         ' ar_umpdapra.
                         Case "A", "B", "C", "D", "E", "F", "I", "N", "S", "W", "Z"
-                            ds = OpenRecordset(cmd, , "ARTICO")
+                            ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                             If ds.Tables("ARTICO").Rows.Count > 0 Then
                                 Select Case ds.Tables("ARTICO").Rows(0)("ar_umpdapr").ToString
                                     Case "C"
@@ -203,7 +203,7 @@ Partial Public Class CLDLBMENU
 
                         ' Like "H", type "T" ignores the "Q" flag.
                         Case "T"
-                            ds = OpenRecordset(cmd, , "ARTICO")
+                            ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                             If ds.Tables("ARTICO").Rows.Count > 0 Then
                                 Select Case ds.Tables("ARTICO").Rows(0)("ar_umpdapra").ToString
                                     Case "C"
@@ -227,7 +227,7 @@ Partial Public Class CLDLBMENU
 
                 ' This program checks ar_umpdapr for every document type.
                 Case "BSCRGSOF"
-                    ds = OpenRecordset(cmd, , "ARTICO")
+                    ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                     If ds.Tables("ARTICO").Rows.Count > 0 Then
                         Select Case ds.Tables("ARTICO").Rows(0)("ar_umpdapr").ToString
                             Case "C"
@@ -269,7 +269,7 @@ Partial Public Class CLDLBMENU
         Try
             ' nMaga is an Integer, so it is appended without quoting.
             cmd = "SELECT tb_flclavo FROM tabmaga WHERE codditt = " & CLN__STD.CStrSQL(strDitta) & " AND tb_codmaga = " & nMaga.ToString
-            ds = OpenRecordset(cmd, , "TMP")
+            ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "TMP")
             If ds.Tables("TMP").Rows.Count > 0 Then
                 ' Only flag values "F" and "X" mark a subcontractor warehouse. Any other value,
                 ' including empty, does not.
@@ -335,7 +335,7 @@ Partial Public Class CLDLBMENU
             If strCodart <> "" Then
                 cmd = "SELECT ar_unmis, ar_confez2, ar_qtacon2, ar_unmis2, ar_conver, ar_formula, ar_um4 FROM artico " & _
                     "WHERE codditt = " & CLN__STD.CStrSQL(strDitta) & " AND ar_codart = " & CLN__STD.CStrSQL(strCodart)
-                ds = OpenRecordset(cmd, , "ARTICO")
+                ds = OpenRecordset(cmd, CLE__APP.DBTIPO.DBAZI, "ARTICO")
                 ' A missing article is reported through strError and the False result, not as an
                 ' exception.
                 If ds.Tables("ARTICO").Rows.Count = 0 Then

@@ -1,5 +1,5 @@
-' Stand-in for DevExpress WinForms 6.2 (XtraEditors.Repository): the settings and events of an editor, shared by a
-' standalone editor and by the in-place editors a grid column creates from it.
+' Stand-in for DevExpress WinForms 6.2 (XtraEditors.Repository): the settings and events of an editor, used by a
+' standalone editor and copied into the editors created from it (a grid column's in-place editors).
 Imports System.ComponentModel
 Imports DevExpress.Utils
 Imports DevExpress.XtraEditors.Controls
@@ -15,26 +15,18 @@ Namespace DevExpress.XtraEditors.Repository
         Implements ISupportInitialize
 
         Private _name As String = ""
-        Private ReadOnly _appearance As New AppearanceObject()
-        Private ReadOnly _appearanceDisabled As New AppearanceObject()
-        Private ReadOnly _appearanceFocused As New AppearanceObject()
         Private ReadOnly _displayFormat As New FormatInfo()
-        Private ReadOnly _editFormat As New FormatInfo()
         Private _initCount As Integer
 
         Public Event EditValueChanging As ChangingEventHandler
-        Public Event EditValueChanged As EventHandler
         Public Event Validating As CancelEventHandler
         Public Event MouseDown As MouseEventHandler
-        Public Event MouseUp As MouseEventHandler
         Public Event MouseMove As MouseEventHandler
         Public Event Click As EventHandler
         Public Event DoubleClick As EventHandler
         Public Event KeyDown As KeyEventHandler
-        Public Event KeyUp As KeyEventHandler
         Public Event KeyPress As KeyPressEventHandler
         Public Event Enter As EventHandler
-        Public Event Leave As EventHandler
 
         Public Property Name As String
             Get
@@ -53,23 +45,11 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property ContextMenuStrip As ContextMenuStrip
         Public Property BorderStyle As BorderStyles = BorderStyles.Default
 
-        Public ReadOnly Property Appearance As AppearanceObject
-            Get
-                Return _appearance
-            End Get
-        End Property
+        Public ReadOnly Property Appearance As New AppearanceObject()
 
-        Public ReadOnly Property AppearanceDisabled As AppearanceObject
-            Get
-                Return _appearanceDisabled
-            End Get
-        End Property
+        Public ReadOnly Property AppearanceDisabled As New AppearanceObject()
 
-        Public ReadOnly Property AppearanceFocused As AppearanceObject
-            Get
-                Return _appearanceFocused
-            End Get
-        End Property
+        Public ReadOnly Property AppearanceFocused As New AppearanceObject()
 
         Public ReadOnly Property DisplayFormat As FormatInfo
             Get
@@ -77,11 +57,7 @@ Namespace DevExpress.XtraEditors.Repository
             End Get
         End Property
 
-        Public ReadOnly Property EditFormat As FormatInfo
-            Get
-                Return _editFormat
-            End Get
-        End Property
+        Public ReadOnly Property EditFormat As New FormatInfo()
 
         Public ReadOnly Property IsLoading As Boolean
             Get
@@ -116,10 +92,14 @@ Namespace DevExpress.XtraEditors.Repository
             Return _displayFormat.GetDisplayText(editValue)
         End Function
 
-        ''' <summary>A new editor of this item's kind that uses this item as its Properties.</summary>
+        ''' <summary>
+        ''' A new editor of this item's kind whose Properties are a copy of this item: its own settings (so an
+        ''' in-place editor may change them for itself), sharing this item's collections, appearances and event
+        ''' handlers, which it raises with itself as sender.
+        ''' </summary>
         Public Function CreateEditor() As BaseEdit
             Dim ed As BaseEdit = CreateEditorCore()
-            ed.UseProperties(Me)
+            ed.UseProperties(CType(MemberwiseClone(), RepositoryItem))
             Return ed
         End Function
 
@@ -132,20 +112,12 @@ Namespace DevExpress.XtraEditors.Repository
             Return Not e.Cancel
         End Function
 
-        Friend Sub RaiseEditValueChanged(ByVal sender As Object, ByVal e As EventArgs)
-            RaiseEvent EditValueChanged(sender, e)
-        End Sub
-
         Friend Sub RaiseValidating(ByVal sender As Object, ByVal e As CancelEventArgs)
             RaiseEvent Validating(sender, e)
         End Sub
 
         Friend Sub RaiseMouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
             RaiseEvent MouseDown(sender, e)
-        End Sub
-
-        Friend Sub RaiseMouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
-            RaiseEvent MouseUp(sender, e)
         End Sub
 
         Friend Sub RaiseMouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
@@ -164,20 +136,12 @@ Namespace DevExpress.XtraEditors.Repository
             RaiseEvent KeyDown(sender, e)
         End Sub
 
-        Friend Sub RaiseKeyUp(ByVal sender As Object, ByVal e As KeyEventArgs)
-            RaiseEvent KeyUp(sender, e)
-        End Sub
-
         Friend Sub RaiseKeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
             RaiseEvent KeyPress(sender, e)
         End Sub
 
         Friend Sub RaiseEnter(ByVal sender As Object, ByVal e As EventArgs)
             RaiseEvent Enter(sender, e)
-        End Sub
-
-        Friend Sub RaiseLeave(ByVal sender As Object, ByVal e As EventArgs)
-            RaiseEvent Leave(sender, e)
         End Sub
     End Class
 
@@ -186,7 +150,6 @@ Namespace DevExpress.XtraEditors.Repository
 
         Public Property MaxLength As Integer
         Public Property PasswordChar As Char = ChrW(0)
-        Public Property CharacterCasing As CharacterCasing = CharacterCasing.Normal
 
         Protected Overrides Function CreateEditorCore() As BaseEdit
             Return New TextEdit()
@@ -237,21 +200,13 @@ Namespace DevExpress.XtraEditors.Repository
     Public Class RepositoryItemPopupBase
         Inherits RepositoryItemButtonEdit
 
-        Private ReadOnly _appearanceDropDown As New AppearanceObject()
-
         Public Event QueryPopUp As CancelEventHandler
-        Public Event Popup As EventHandler
-        Public Event Closed As ClosedEventHandler
 
         Public Sub New()
             Buttons(0).Kind = ButtonPredefines.Combo
         End Sub
 
-        Public ReadOnly Property AppearanceDropDown As AppearanceObject
-            Get
-                Return _appearanceDropDown
-            End Get
-        End Property
+        Public ReadOnly Property AppearanceDropDown As New AppearanceObject()
 
         Public Property ShowDropDown As ShowDropDown = ShowDropDown.SingleClick
         Public Property DropDownRows As Integer = 7
@@ -261,59 +216,23 @@ Namespace DevExpress.XtraEditors.Repository
             RaiseEvent QueryPopUp(sender, e)
             Return Not e.Cancel
         End Function
-
-        Friend Sub RaisePopup(ByVal sender As Object)
-            RaiseEvent Popup(sender, EventArgs.Empty)
-        End Sub
-
-        Friend Sub RaiseClosed(ByVal sender As Object, ByVal e As ClosedEventArgs)
-            RaiseEvent Closed(sender, e)
-        End Sub
     End Class
 
-    ''' <summary>The items of a combo box editor; the owner editor is told of each change.</summary>
+    ''' <summary>The items of a combo box editor.</summary>
     Public Class ComboBoxItemCollection
         Inherits System.Collections.ObjectModel.Collection(Of Object)
-
-        Friend Event CollectionChanged As EventHandler
 
         Public Sub AddRange(ByVal items As Object())
             For Each o As Object In items
                 Add(o)
             Next
         End Sub
-
-        Protected Overrides Sub InsertItem(ByVal index As Integer, ByVal item As Object)
-            MyBase.InsertItem(index, item)
-            RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
-
-        Protected Overrides Sub RemoveItem(ByVal index As Integer)
-            MyBase.RemoveItem(index)
-            RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
-
-        Protected Overrides Sub SetItem(ByVal index As Integer, ByVal item As Object)
-            MyBase.SetItem(index, item)
-            RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
-
-        Protected Overrides Sub ClearItems()
-            MyBase.ClearItems()
-            RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
     End Class
 
     Public Class RepositoryItemComboBox
         Inherits RepositoryItemPopupBase
 
-        Private ReadOnly _items As New ComboBoxItemCollection()
-
-        Public ReadOnly Property Items As ComboBoxItemCollection
-            Get
-                Return _items
-            End Get
-        End Property
+        Public ReadOnly Property Items As New ComboBoxItemCollection()
 
         Protected Overrides Function CreateEditorCore() As BaseEdit
             Return New ComboBoxEdit()
@@ -323,13 +242,7 @@ Namespace DevExpress.XtraEditors.Repository
     Public Class RepositoryItemDateEdit
         Inherits RepositoryItemPopupBase
 
-        Private ReadOnly _appearanceDropDownHeader As New AppearanceObject()
-
-        Public ReadOnly Property AppearanceDropDownHeader As AppearanceObject
-            Get
-                Return _appearanceDropDownHeader
-            End Get
-        End Property
+        Public ReadOnly Property AppearanceDropDownHeader As New AppearanceObject()
 
         Protected Overrides Function CreateEditorCore() As BaseEdit
             Return New DateEdit()
@@ -359,7 +272,7 @@ Namespace DevExpress.XtraEditors.Repository
         End Function
 
         ''' <summary>The index of the row whose ValueMember equals the value, or -1.</summary>
-        Public Function GetIndexByKeyValue(ByVal keyValue As Object) As Integer
+        Friend Function GetIndexByKeyValue(ByVal keyValue As Object) As Integer
             Dim lst As IList = GetList()
             If lst Is Nothing OrElse keyValue Is Nothing Then Return -1
             For i As Integer = 0 To lst.Count - 1
@@ -382,13 +295,7 @@ Namespace DevExpress.XtraEditors.Repository
     Public Class RepositoryItemLookUpEdit
         Inherits RepositoryItemLookUpEditBase
 
-        Private ReadOnly _columns As New LookUpColumnInfoCollection()
-
-        Public ReadOnly Property Columns As LookUpColumnInfoCollection
-            Get
-                Return _columns
-            End Get
-        End Property
+        Public ReadOnly Property Columns As New LookUpColumnInfoCollection()
 
         Public Property ShowHeader As Boolean = True
         Public Property ShowFooter As Boolean = True
@@ -407,12 +314,8 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property Caption As String = "Check"
         Public Property ValueChecked As Object = True
         Public Property ValueUnchecked As Object = False
-        Public Property ValueGrayed As Object
-        Public Property AllowGrayed As Boolean
         Public Property PictureChecked As Image
         Public Property PictureUnchecked As Image
-        Public Property PictureGrayed As Image
-        Public Property GlyphAlignment As HorzAlignment = HorzAlignment.Default
 
         Protected Overrides Function CreateEditorCore() As BaseEdit
             Return New CheckEdit()
@@ -427,18 +330,6 @@ Namespace DevExpress.XtraEditors.Repository
 
         Protected Overrides Function CreateEditorCore() As BaseEdit
             Return New PictureEdit()
-        End Function
-    End Class
-
-    Public Class RepositoryItemProgressBar
-        Inherits RepositoryItem
-
-        Public Property Minimum As Integer = 0
-        Public Property Maximum As Integer = 100
-        Public Property [Step] As Integer = 10
-
-        Protected Overrides Function CreateEditorCore() As BaseEdit
-            Return New ProgressBarControl()
         End Function
     End Class
 

@@ -61,7 +61,6 @@ Namespace DevExpress.Utils
         Public Property UseFont As Boolean
         Public Property UseTextOptions As Boolean
         Public Property UseImage As Boolean
-        Public Property UseBorderColor As Boolean
     End Class
 
     Public Class TextOptions
@@ -133,8 +132,6 @@ Namespace DevExpress.Utils
 
         Public Property GradientMode As LinearGradientMode = LinearGradientMode.Horizontal
 
-        Public Property Image As Image
-
         Public ReadOnly Property Options As AppearanceOptions
             Get
                 Return _options
@@ -146,35 +143,6 @@ Namespace DevExpress.Utils
                 Return _textOptions
             End Get
         End Property
-
-        Public Sub Assign(ByVal source As AppearanceObject)
-            If source Is Nothing Then Return
-            _backColor = source._backColor
-            _backColor2 = source._backColor2
-            _foreColor = source._foreColor
-            _font = source._font
-            GradientMode = source.GradientMode
-            _options.UseBackColor = source.Options.UseBackColor
-            _options.UseForeColor = source.Options.UseForeColor
-            _options.UseFont = source.Options.UseFont
-            _options.UseTextOptions = source.Options.UseTextOptions
-            _options.UseImage = source.Options.UseImage
-            _textOptions.HAlignment = source.TextOptions.HAlignment
-            _textOptions.VAlignment = source.TextOptions.VAlignment
-            _textOptions.WordWrap = source.TextOptions.WordWrap
-        End Sub
-
-        Public Sub Reset()
-            _backColor = Color.Empty
-            _backColor2 = Color.Empty
-            _foreColor = Color.Empty
-            _font = Nothing
-            _options.UseBackColor = False
-            _options.UseForeColor = False
-            _options.UseFont = False
-            _options.UseTextOptions = False
-            _options.UseImage = False
-        End Sub
 
         ''' <summary>Draws the text in the rectangle with this appearance's font, colour and alignment.</summary>
         Public Sub DrawString(ByVal cache As Drawing.GraphicsCache, ByVal s As String, ByVal bounds As Rectangle)

@@ -124,7 +124,7 @@ Namespace DevExpress.XtraBars
         End Property
 
         ''' <summary>The bar, sub-item or popup menu the link is on.</summary>
-        Public ReadOnly Property LinkedObject As Object
+        Friend ReadOnly Property LinkedObject As Object
             Get
                 Return _holder.Owner
             End Get
@@ -343,7 +343,6 @@ Namespace DevExpress.XtraBars
         Inherits Component
 
         Private ReadOnly _links As New List(Of BarItemLink)()
-        Private _enabled As Boolean = True
         Private _manager As BarManager
 
         Public Event ItemClick As ItemClickEventHandler
@@ -360,14 +359,7 @@ Namespace DevExpress.XtraBars
         Public Property UseOwnFont As Boolean
         Public Property ItemShortcut As New BarShortcut()
 
-        Public Overridable Property Enabled As Boolean
-            Get
-                Return _enabled
-            End Get
-            Set(ByVal value As Boolean)
-                _enabled = value
-            End Set
-        End Property
+        Public Overridable Property Enabled As Boolean = True
 
         Public Property Manager As BarManager
             Get
@@ -401,14 +393,6 @@ Namespace DevExpress.XtraBars
 
         Friend Sub RemoveLink(ByVal link As BarItemLink)
             _links.Remove(link)
-        End Sub
-
-        ''' <summary>Clicks the item: ItemPress, then ItemClick on the item and on its manager.</summary>
-        Public Sub PerformClick()
-            If Not _enabled Then Return
-            Dim l As BarItemLink = If(_links.Count > 0, _links(0), Nothing)
-            RaiseEvent ItemPress(Me, New ItemClickEventArgs(Me, l))
-            OnClick(l)
         End Sub
 
         ''' <summary>Raises ItemClick on the item and on its manager.</summary>
@@ -458,22 +442,8 @@ Namespace DevExpress.XtraBars
         End Property
     End Class
 
-    Public Enum BarButtonStyle
-        [Default] = 0
-        Check = 1
-        DropDown = 2
-    End Enum
-
     Public Class BarButtonItem
         Inherits BarBaseButtonItem
-
-        Public Property ButtonStyle As BarButtonStyle = BarButtonStyle.Default
-
-        ''' <summary>A check-style button toggles Down when clicked.</summary>
-        Protected Friend Overrides Sub OnClick(ByVal link As BarItemLink)
-            If ButtonStyle = BarButtonStyle.Check Then Down = Not Down
-            MyBase.OnClick(link)
-        End Sub
     End Class
 
     ''' <summary>A check item: Checked is its Down state and toggles when clicked.</summary>
@@ -573,7 +543,6 @@ Namespace DevExpress.XtraBars
 
         Private ReadOnly _itemLinks As BarItemLinkCollection
         Private ReadOnly _linksPersistInfo As New LinksInfo()
-        Private ReadOnly _optionsBar As New BarOptions()
         Private _manager As BarManager
         Private _visible As Boolean = True
         Private _dockStyle As BarDockStyle = BarDockStyle.Top
@@ -643,11 +612,7 @@ Namespace DevExpress.XtraBars
             _manager = value
         End Sub
 
-        Public ReadOnly Property OptionsBar As BarOptions
-            Get
-                Return _optionsBar
-            End Get
-        End Property
+        Public ReadOnly Property OptionsBar As New BarOptions()
 
         Public ReadOnly Property ItemLinks As BarItemLinkCollection
             Get
@@ -838,7 +803,6 @@ Namespace DevExpress.XtraBars
         End Property
 
         Public Property MainMenu As Bar
-        Public Property StatusBar As Bar
         Public Property ToolTipController As DevExpress.Utils.ToolTipController
         Public Property AllowCustomization As Boolean = True
         Public Property AllowQuickCustomization As Boolean = True
@@ -975,12 +939,6 @@ Namespace DevExpress.XtraBars
             End Get
         End Property
 
-        Public ReadOnly Property Opened As Boolean
-            Get
-                Return _opened
-            End Get
-        End Property
-
         Public Sub ShowPopup(ByVal p As Point)
             If _opened Then HidePopup()
             Dim e As New CancelEventArgs()
@@ -990,7 +948,7 @@ Namespace DevExpress.XtraBars
             RaiseEvent Popup(Me, EventArgs.Empty)
         End Sub
 
-        Public Sub HidePopup()
+        Private Sub HidePopup()
             If Not _opened Then Return
             _opened = False
             RaiseEvent CloseUp(Me, EventArgs.Empty)

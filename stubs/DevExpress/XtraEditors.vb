@@ -33,7 +33,7 @@ Namespace DevExpress.XtraEditors
 
     ''' <summary>
     ''' Base of the editors: holds EditValue and the Properties (a RepositoryItem), and raises the
-    ''' item's events with itself as sender.
+    ''' item's events with itself as sender (key events reach the item before the editor's own handlers).
     ''' </summary>
     Public Class BaseEdit
         Inherits Control
@@ -46,11 +46,10 @@ Namespace DevExpress.XtraEditors
         Private ReadOnly _lookAndFeel As New UserLookAndFeel()
 
         Public Event EditValueChanged As EventHandler
-        Public Event EditValueChanging As ChangingEventHandler
 
         Public Sub New()
             _properties = CreateRepositoryItem()
-            SetStyle(ControlStyles.Selectable, True)
+            SetStyle(ControlStyles.Selectable Or ControlStyles.SupportsTransparentBackColor, True)
         End Sub
 
         Protected Overridable Function CreateRepositoryItem() As RepositoryItem
@@ -63,7 +62,7 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
 
-        ''' <summary>Makes the editor use an item that belongs to someone else (RepositoryItem.CreateEditor).</summary>
+        ''' <summary>Makes the editor use a copy of a repository item (RepositoryItem.CreateEditor); the copy is never disposed.</summary>
         Friend Sub UseProperties(ByVal item As RepositoryItem)
             If Not _sharedProperties AndAlso _properties IsNot Nothing Then _properties.Dispose()
             _properties = item
@@ -92,8 +91,7 @@ Namespace DevExpress.XtraEditors
             Set(ByVal value As Object)
                 If Object.Equals(value, _editValue) Then Return
                 Dim e As New ChangingEventArgs(_editValue, value)
-                RaiseEvent EditValueChanging(Me, e)
-                If Not e.Cancel Then _properties.RaiseEditValueChanging(Me, e)
+                _properties.RaiseEditValueChanging(Me, e)
                 If e.Cancel Then
                     OnEditValueRejected()
                     Return
@@ -102,7 +100,6 @@ Namespace DevExpress.XtraEditors
                 _editValue = e.NewValue
                 OnEditValueChanged()
                 RaiseEvent EditValueChanged(Me, EventArgs.Empty)
-                _properties.RaiseEditValueChanged(Me, EventArgs.Empty)
             End Set
         End Property
 
@@ -116,6 +113,17 @@ Namespace DevExpress.XtraEditors
         ''' <summary>Sets the value without events (initial values).</summary>
         Protected Sub SetEditValueCore(ByVal value As Object)
             _editValue = value
+        End Sub
+
+        ''' <summary>Gives an in-place editor its starting value, without events.</summary>
+        Friend Sub InitEditValue(ByVal value As Object)
+            _editValue = value
+            _oldEditValue = value
+            UpdateDisplay()
+        End Sub
+
+        ''' <summary>Brings what the editor shows in line with its value.</summary>
+        Protected Overridable Sub UpdateDisplay()
         End Sub
 
         ''' <summary>Called after EditValue has changed, before EditValueChanged is raised.</summary>
@@ -160,28 +168,18 @@ Namespace DevExpress.XtraEditors
         End Sub
 
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
-            MyBase.OnKeyDown(e)
             If _properties IsNot Nothing Then _properties.RaiseKeyDown(Me, e)
-        End Sub
-
-        Protected Overrides Sub OnKeyUp(ByVal e As KeyEventArgs)
-            MyBase.OnKeyUp(e)
-            If _properties IsNot Nothing Then _properties.RaiseKeyUp(Me, e)
+            MyBase.OnKeyDown(e)
         End Sub
 
         Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
-            MyBase.OnKeyPress(e)
             If _properties IsNot Nothing Then _properties.RaiseKeyPress(Me, e)
+            MyBase.OnKeyPress(e)
         End Sub
 
         Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
             MyBase.OnMouseDown(e)
             If _properties IsNot Nothing Then _properties.RaiseMouseDown(Me, e)
-        End Sub
-
-        Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
-            MyBase.OnMouseUp(e)
-            If _properties IsNot Nothing Then _properties.RaiseMouseUp(Me, e)
         End Sub
 
         Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
@@ -204,11 +202,6 @@ Namespace DevExpress.XtraEditors
             If _properties IsNot Nothing Then _properties.RaiseEnter(Me, e)
         End Sub
 
-        Protected Overrides Sub OnLeave(ByVal e As EventArgs)
-            MyBase.OnLeave(e)
-            If _properties IsNot Nothing Then _properties.RaiseLeave(Me, e)
-        End Sub
-
         Protected Overrides Sub OnValidating(ByVal e As CancelEventArgs)
             MyBase.OnValidating(e)
             If _properties IsNot Nothing AndAlso Not e.Cancel Then _properties.RaiseValidating(Me, e)
@@ -223,18 +216,6 @@ Namespace DevExpress.XtraEditors
     ''' <summary>The text box inside a text editor.</summary>
     Public Class TextBoxMaskBox
         Inherits TextBox
-
-        Private ReadOnly _owner As TextEdit
-
-        Public Sub New(ByVal owner As TextEdit)
-            _owner = owner
-        End Sub
-
-        Public ReadOnly Property OwnerEdit As TextEdit
-            Get
-                Return _owner
-            End Get
-        End Property
 
         Public Function MaskBoxSelectionStart() As Integer
             Return SelectionStart
@@ -253,17 +234,15 @@ Namespace DevExpress.XtraEditors
         Private _settingText As Boolean
 
         Public Sub New()
-            _maskBox = New TextBoxMaskBox(Me)
+            _maskBox = New TextBoxMaskBox()
             _maskBox.BorderStyle = System.Windows.Forms.BorderStyle.None
             _maskBox.Dock = DockStyle.Fill
             _maskBox.TabStop = False
             Controls.Add(_maskBox)
             AddHandler _maskBox.TextChanged, AddressOf MaskBox_TextChanged
             AddHandler _maskBox.KeyDown, Sub(s, e) OnKeyDown(e)
-            AddHandler _maskBox.KeyUp, Sub(s, e) OnKeyUp(e)
             AddHandler _maskBox.KeyPress, Sub(s, e) OnKeyPress(e)
             AddHandler _maskBox.MouseDown, Sub(s, e) OnMouseDown(e)
-            AddHandler _maskBox.MouseUp, Sub(s, e) OnMouseUp(e)
             AddHandler _maskBox.MouseMove, Sub(s, e) OnMouseMove(e)
             AddHandler _maskBox.Click, Sub(s, e) OnClick(e)
             AddHandler _maskBox.DoubleClick, Sub(s, e) OnDoubleClick(e)
@@ -279,7 +258,7 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
 
-        Public ReadOnly Property MaskBox As TextBoxMaskBox
+        Friend ReadOnly Property MaskBox As TextBoxMaskBox
             Get
                 Return _maskBox
             End Get
@@ -311,12 +290,16 @@ Namespace DevExpress.XtraEditors
             OnTextChanged(EventArgs.Empty)
         End Sub
 
-        Protected Overrides Sub OnEditValueChanged()
+        Protected Overrides Sub UpdateDisplay()
             SetMaskText(DisplayText)
         End Sub
 
+        Protected Overrides Sub OnEditValueChanged()
+            UpdateDisplay()
+        End Sub
+
         Protected Overrides Sub OnEditValueRejected()
-            SetMaskText(DisplayText)
+            UpdateDisplay()
         End Sub
 
         Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
@@ -355,9 +338,6 @@ Namespace DevExpress.XtraEditors
             _maskBox.SelectAll()
         End Sub
 
-        Public Sub DeselectAll()
-            _maskBox.DeselectAll()
-        End Sub
     End Class
 
     ''' <summary>A text editor with buttons (Properties.Buttons); a button press raises Properties.ButtonClick.</summary>
@@ -373,10 +353,6 @@ Namespace DevExpress.XtraEditors
                 Return CType(MyBase.Properties, RepositoryItemButtonEdit)
             End Get
         End Property
-
-        Public Sub PerformClick(ByVal button As EditorButton)
-            Properties.RaiseButtonClick(Me, New ButtonPressedEventArgs(button))
-        End Sub
     End Class
 
     Public Class MemoEdit
@@ -398,11 +374,9 @@ Namespace DevExpress.XtraEditors
         End Property
     End Class
 
-    ''' <summary>A button editor with a drop-down: ShowPopup opens it (Popup), ClosePopup closes it (Closed).</summary>
+    ''' <summary>A button editor with a drop-down: ShowPopup opens it (QueryPopUp may refuse, then Popup).</summary>
     Public Class PopupBaseEdit
         Inherits ButtonEdit
-
-        Private _popupOpen As Boolean
 
         Public Event Popup As EventHandler
         Public Event Closed As ClosedEventHandler
@@ -417,26 +391,9 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
 
-        Public ReadOnly Property IsPopupOpen As Boolean
-            Get
-                Return _popupOpen
-            End Get
-        End Property
-
         Public Sub ShowPopup()
-            If _popupOpen Then Return
             If Not Properties.RaiseQueryPopUp(Me) Then Return
-            _popupOpen = True
             RaiseEvent Popup(Me, EventArgs.Empty)
-            Properties.RaisePopup(Me)
-        End Sub
-
-        Public Sub ClosePopup()
-            If Not _popupOpen Then Return
-            _popupOpen = False
-            Dim e As New ClosedEventArgs(PopupCloseMode.Normal)
-            RaiseEvent Closed(Me, e)
-            Properties.RaiseClosed(Me, e)
         End Sub
     End Class
 
@@ -449,16 +406,11 @@ Namespace DevExpress.XtraEditors
 
     ''' <summary>A combo box's drop-down window (its size and list).</summary>
     Public Class PopupListBoxForm
-        Private ReadOnly _listBox As New PopupListBox()
 
         Public Property Height As Integer
         Public Property Width As Integer
 
-        Public ReadOnly Property ListBox As PopupListBox
-            Get
-                Return _listBox
-            End Get
-        End Property
+        Public ReadOnly Property ListBox As New PopupListBox()
     End Class
 
     ''' <summary>A combo box: EditValue is one of Properties.Items (or any text).</summary>
@@ -470,10 +422,6 @@ Namespace DevExpress.XtraEditors
 
         Public Event SelectedIndexChanged As EventHandler
         Public Event SelectedValueChanged As EventHandler
-
-        Public Sub New()
-            AddHandler Properties.Items.CollectionChanged, Sub(s, e) CheckIndexChanged()
-        End Sub
 
         Protected Overrides Function CreateRepositoryItem() As RepositoryItem
             Return New RepositoryItemComboBox()
@@ -526,6 +474,11 @@ Namespace DevExpress.XtraEditors
         Protected Overrides Sub OnEditValueChanged()
             MyBase.OnEditValueChanged()
             CheckIndexChanged()
+        End Sub
+
+        Protected Overrides Sub UpdateDisplay()
+            MyBase.UpdateDisplay()
+            _lastIndex = SelectedIndex
         End Sub
 
         Private Sub CheckIndexChanged()
@@ -635,7 +588,6 @@ Namespace DevExpress.XtraEditors
         Private _lastChecked As Boolean
 
         Public Event CheckedChanged As EventHandler
-        Public Event CheckStateChanged As EventHandler
 
         Public Sub New()
             SetEditValueCore(Properties.ValueUnchecked)
@@ -666,21 +618,6 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
-        Public Property CheckState As CheckState
-            Get
-                If Checked Then Return CheckState.Checked
-                If Properties.AllowGrayed AndAlso SameValue(EditValue, Properties.ValueGrayed) Then Return CheckState.Indeterminate
-                Return CheckState.Unchecked
-            End Get
-            Set(ByVal value As CheckState)
-                Select Case value
-                    Case CheckState.Checked : EditValue = Properties.ValueChecked
-                    Case CheckState.Indeterminate : EditValue = Properties.ValueGrayed
-                    Case Else : EditValue = Properties.ValueUnchecked
-                End Select
-            End Set
-        End Property
-
         Public Overrides Property Text As String
             Get
                 If Properties Is Nothing Then Return ""
@@ -700,12 +637,10 @@ Namespace DevExpress.XtraEditors
                 _lastChecked = c
                 RaiseEvent CheckedChanged(Me, EventArgs.Empty)
             End If
-            RaiseEvent CheckStateChanged(Me, EventArgs.Empty)
         End Sub
 
-        Protected Overrides Sub OnClick(ByVal e As EventArgs)
-            If Not Properties.ReadOnly Then Checked = Not Checked
-            MyBase.OnClick(e)
+        Protected Overrides Sub UpdateDisplay()
+            _lastChecked = Checked
         End Sub
     End Class
 
@@ -738,32 +673,9 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    ''' <summary>A progress bar: Position between Properties.Minimum and Maximum.</summary>
+    ''' <summary>A progress bar (the code uses only its Control members).</summary>
     Public Class ProgressBarControl
         Inherits BaseEdit
-
-        Public Sub New()
-            SetEditValueCore(0)
-        End Sub
-
-        Protected Overrides Function CreateRepositoryItem() As RepositoryItem
-            Return New RepositoryItemProgressBar()
-        End Function
-
-        Public Shadows ReadOnly Property Properties As RepositoryItemProgressBar
-            Get
-                Return CType(MyBase.Properties, RepositoryItemProgressBar)
-            End Get
-        End Property
-
-        Public Property Position As Integer
-            Get
-                Return CInt(EditValue)
-            End Get
-            Set(ByVal value As Integer)
-                EditValue = Math.Max(Properties.Minimum, Math.Min(Properties.Maximum, value))
-            End Set
-        End Property
     End Class
 
     Public Class ListBoxDrawItemEventArgs
@@ -855,6 +767,15 @@ Namespace DevExpress.XtraEditors
     ''' <summary>A list box (items, data source, selection) on the WinForms ListBox.</summary>
     Public Class ListBoxControl
         Inherits ListBox
+        Implements ISupportInitialize
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            BeginUpdate()
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+            EndUpdate()
+        End Sub
 
         Protected Overrides Function CreateItemCollection() As ListBox.ObjectCollection
             Return New ListBoxItemCollection(Me)
@@ -973,13 +894,7 @@ Namespace DevExpress.XtraEditors
     Public Class GroupControl
         Inherits PanelControl
 
-        Private ReadOnly _appearanceCaption As New AppearanceObject()
-
-        Public ReadOnly Property AppearanceCaption As AppearanceObject
-            Get
-                Return _appearanceCaption
-            End Get
-        End Property
+        Public ReadOnly Property AppearanceCaption As New AppearanceObject()
 
         Public Property ShowCaption As Boolean = True
     End Class

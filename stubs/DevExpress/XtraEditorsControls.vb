@@ -52,12 +52,6 @@ Namespace DevExpress.XtraEditors.Controls
         DropDown = 3
     End Enum
 
-    Public Enum PopupCloseMode
-        Normal = 0
-        Cancel = 1
-        Immediate = 2
-    End Enum
-
     ''' <summary>A button of a button editor.</summary>
     Public Class EditorButton
         Public Sub New()
@@ -163,18 +157,6 @@ Namespace DevExpress.XtraEditors.Controls
 
     Public Class ClosedEventArgs
         Inherits EventArgs
-
-        Private ReadOnly _closeMode As PopupCloseMode
-
-        Public Sub New(ByVal closeMode As PopupCloseMode)
-            _closeMode = closeMode
-        End Sub
-
-        Public ReadOnly Property CloseMode As PopupCloseMode
-            Get
-                Return _closeMode
-            End Get
-        End Property
     End Class
 
     Public Delegate Sub ClosedEventHandler(ByVal sender As Object, ByVal e As ClosedEventArgs)
@@ -197,7 +179,6 @@ Namespace DevExpress.XtraEditors.Controls
 
         Public Property ErrorText As String
         Public Property ExceptionMode As ExceptionMode = ExceptionMode.DisplayError
-        Public Property WindowCaption As String = ""
 
         Public ReadOnly Property Value As Object
             Get

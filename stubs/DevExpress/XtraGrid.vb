@@ -37,35 +37,10 @@ Namespace DevExpress.XtraGrid
         DisplayText = 7
     End Enum
 
-    Public Enum FormatConditionEnum
-        None = 0
-        Equal = 1
-        NotEqual = 2
-        Between = 3
-        NotBetween = 4
-        Less = 5
-        Greater = 6
-        GreaterOrEqual = 7
-        LessOrEqual = 8
-        Expression = 9
-    End Enum
-
-    ''' <summary>A rule that gives cells (or whole rows) an appearance.</summary>
+    ''' <summary>A rule that gives the cells of a column (or whole rows) an appearance.</summary>
     Public Class StyleFormatCondition
-        Private ReadOnly _appearance As New AppearanceObject()
-
         Public Property ApplyToRow As Boolean
         Public Property Column As GridColumn
-        Public Property Condition As FormatConditionEnum = FormatConditionEnum.None
-        Public Property Value1 As Object
-        Public Property Value2 As Object
-        Public Property Expression As String = ""
-
-        Public ReadOnly Property Appearance As AppearanceObject
-            Get
-                Return _appearance
-            End Get
-        End Property
     End Class
 
     Public Class StyleFormatConditionCollection
@@ -143,12 +118,8 @@ Namespace DevExpress.XtraGrid
         Private _defaultCreated As Boolean
         Private ReadOnly _views As New ViewCollection()
         Private _availableViews As InfoCollection
-        Private ReadOnly _navigator As New ControlNavigator()
-        Private ReadOnly _lookAndFeel As New UserLookAndFeel()
         Private ReadOnly _hScroll As New Scrolling.HCrkScrollBar()
         Private ReadOnly _vScroll As New Scrolling.VCrkScrollBar()
-        Private _initCount As Integer
-
         Public Event DataSourceChanged As EventHandler
 
         Public Sub New()
@@ -180,8 +151,6 @@ Namespace DevExpress.XtraGrid
         Protected Overridable Sub OnDataSourceChanged(ByVal e As EventArgs)
             RaiseEvent DataSourceChanged(Me, e)
         End Sub
-
-        Public Property DataMember As String = ""
 
         ''' <summary>The view shown; setting it adds it to Views and drops the view the grid created by itself.</summary>
         Public Property MainView As BaseView
@@ -222,19 +191,11 @@ Namespace DevExpress.XtraGrid
             End Get
         End Property
 
-        Public ReadOnly Property EmbeddedNavigator As ControlNavigator
-            Get
-                Return _navigator
-            End Get
-        End Property
+        Public ReadOnly Property EmbeddedNavigator As New ControlNavigator()
 
         Public Property UseEmbeddedNavigator As Boolean
 
-        Public ReadOnly Property LookAndFeel As UserLookAndFeel
-            Get
-                Return _lookAndFeel
-            End Get
-        End Property
+        Public ReadOnly Property LookAndFeel As New UserLookAndFeel()
 
         ''' <summary>False: no print renderer comes with the stand-in.</summary>
         Public ReadOnly Property IsPrintingAvailable As Boolean
@@ -244,7 +205,7 @@ Namespace DevExpress.XtraGrid
         End Property
 
         ''' <summary>The registered kinds of view (filled by RegisterAvailableViewsCore on first use).</summary>
-        Public ReadOnly Property AvailableViews As InfoCollection
+        Private ReadOnly Property AvailableViews As InfoCollection
             Get
                 If _availableViews Is Nothing Then
                     _availableViews = New InfoCollection()
@@ -271,24 +232,15 @@ Namespace DevExpress.XtraGrid
             Return v
         End Function
 
-        Public ReadOnly Property IsLoading As Boolean
-            Get
-                Return _initCount > 0
-            End Get
-        End Property
-
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-            _initCount += 1
         End Sub
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
-            If _initCount > 0 Then _initCount -= 1
         End Sub
 
-        Public Sub RefreshDataSource()
-            For Each v As BaseView In _views
-                v.OnGridDataSourceChanged()
-            Next
+        Friend Sub OnViewDisposed(ByVal view As BaseView)
+            _views.Remove(view)
+            If _mainView Is view Then _mainView = Nothing
         End Sub
 
         ''' <summary>Keeps the scroll bars' ranges in step with the main view.</summary>
@@ -490,8 +442,6 @@ Namespace DevExpress.XtraGrid.Columns
         Private _filterInfo As New ColumnFilterInfo()
         Private ReadOnly _appearanceCell As New AppearanceObject()
         Private ReadOnly _appearanceHeader As New AppearanceObject()
-        Private ReadOnly _displayFormat As New FormatInfo()
-        Private ReadOnly _groupFormat As New FormatInfo()
         Private ReadOnly _summaryItem As New GridSummaryItem()
         Private ReadOnly _optionsColumn As New OptionsColumn()
         Private ReadOnly _optionsFilter As New OptionsColumnFilter()
@@ -554,17 +504,9 @@ Namespace DevExpress.XtraGrid.Columns
             End Get
         End Property
 
-        Public ReadOnly Property DisplayFormat As FormatInfo
-            Get
-                Return _displayFormat
-            End Get
-        End Property
+        Public ReadOnly Property DisplayFormat As New FormatInfo()
 
-        Public ReadOnly Property GroupFormat As FormatInfo
-            Get
-                Return _groupFormat
-            End Get
-        End Property
+        Public ReadOnly Property GroupFormat As New FormatInfo()
 
         Public ReadOnly Property SummaryItem As GridSummaryItem
             Get
@@ -711,10 +653,6 @@ Namespace DevExpress.XtraGrid.Columns
             GroupIndex = If(_view Is Nothing, 0, _view.GroupedColumns.Count)
         End Sub
 
-        Public Sub UnGroup()
-            GroupIndex = -1
-        End Sub
-
         ''' <summary>The width that fits the caption and the texts of the column's cells.</summary>
         Public Function GetBestWidth() As Integer
             Dim f As Font = _appearanceCell.Font
@@ -769,31 +707,16 @@ Namespace DevExpress.XtraGrid.Columns
 
         Default Public ReadOnly Property Item(ByVal fieldName As String) As GridColumn
             Get
-                Return ColumnByFieldName(fieldName)
+                For Each c As GridColumn In _list
+                    If c.FieldName = fieldName Then Return c
+                Next
+                Return Nothing
             End Get
         End Property
-
-        Public Function ColumnByFieldName(ByVal fieldName As String) As GridColumn
-            For Each c As GridColumn In _list
-                If c.FieldName = fieldName Then Return c
-            Next
-            Return Nothing
-        End Function
-
-        Public Function ColumnByName(ByVal name As String) As GridColumn
-            For Each c As GridColumn In _list
-                If c.Name = name Then Return c
-            Next
-            Return Nothing
-        End Function
 
         Public Function Add(ByVal column As GridColumn) As GridColumn
             Insert(_list.Count, column)
             Return column
-        End Function
-
-        Public Function AddField(ByVal fieldName As String) As GridColumn
-            Return Add(New GridColumn() With {.FieldName = fieldName, .Name = "col" & fieldName})
         End Function
 
         Public Sub AddRange(ByVal columns As GridColumn())
@@ -802,7 +725,7 @@ Namespace DevExpress.XtraGrid.Columns
             Next
         End Sub
 
-        Public Sub Insert(ByVal index As Integer, ByVal column As GridColumn)
+        Private Sub Insert(ByVal index As Integer, ByVal column As GridColumn)
             If column Is Nothing OrElse _list.Contains(column) Then Return
             If column.View IsNot Nothing AndAlso column.View IsNot _view Then column.View.Columns.Remove(column)
             _list.Insert(Math.Max(0, Math.Min(index, _list.Count)), column)
@@ -813,20 +736,6 @@ Namespace DevExpress.XtraGrid.Columns
             If Not _list.Remove(column) Then Return
             _view.OnColumnRemoved(column)
         End Sub
-
-        Public Sub RemoveAt(ByVal index As Integer)
-            Remove(_list(index))
-        End Sub
-
-        Public Sub Clear()
-            For Each c As GridColumn In New List(Of GridColumn)(_list)
-                Remove(c)
-            Next
-        End Sub
-
-        Public Function Contains(ByVal column As GridColumn) As Boolean
-            Return _list.Contains(column)
-        End Function
 
         Public Function IndexOf(ByVal column As GridColumn) As Integer
             Return _list.IndexOf(column)
@@ -1069,7 +978,6 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         Private _grid As GridControl
         Private _name As String = ""
-        Private _initCount As Integer
 
         Public Event KeyDown As KeyEventHandler
         Public Event KeyUp As KeyEventHandler
@@ -1104,29 +1012,15 @@ Namespace DevExpress.XtraGrid.Views.Base
             End Set
         End Property
 
-        Public ReadOnly Property IsLoading As Boolean
-            Get
-                Return _initCount > 0
-            End Get
-        End Property
-
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-            _initCount += 1
         End Sub
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
-            If _initCount > 0 Then _initCount -= 1
         End Sub
 
         Public Sub Focus()
             If _grid IsNot Nothing Then _grid.Focus()
         End Sub
-
-        Public ReadOnly Property IsFocusedView As Boolean
-            Get
-                Return _grid IsNot Nothing AndAlso _grid.ContainsFocus
-            End Get
-        End Property
 
         Public Overridable ReadOnly Property RowCount As Integer
             Get
@@ -1193,10 +1087,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Sub
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-            If disposing AndAlso _grid IsNot Nothing Then
-                If _grid.Views.Contains(Me) Then _grid.Views.Remove(Me)
-                If _grid.MainView Is Me Then _grid.MainView = Nothing
-            End If
+            If disposing AndAlso _grid IsNot Nothing Then _grid.OnViewDisposed(Me)
             MyBase.Dispose(disposing)
         End Sub
     End Class
@@ -1213,7 +1104,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private ReadOnly _visible As New List(Of GridColumn)()
         Private ReadOnly _sorted As New List(Of GridColumn)()
         Private ReadOnly _grouped As New List(Of GridColumn)()
-        Private ReadOnly _formatConditions As New StyleFormatConditionCollection()
         Private ReadOnly _optionsBehavior As New ColumnViewOptionsBehavior()
         Private ReadOnly _optionsFilter As New ColumnViewOptionsFilter()
         Private _list As IList
@@ -1235,12 +1125,10 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Event InvalidValueException As InvalidValueExceptionEventHandler
         Public Event ShowingEditor As CancelEventHandler
         Public Event ShownEditor As EventHandler
-        Public Event HiddenEditor As EventHandler
         Public Event ValidatingEditor As BaseContainerValidateEditorEventHandler
         Public Event ColumnFilterChanged As EventHandler
         Public Event ColumnWidthChanged As ColumnEventHandler
         Public Event TopRowChanged As EventHandler
-        Public Event EndSorting As EventHandler
 
         Public Sub New()
             _columns = New GridColumnCollection(Me)
@@ -1276,11 +1164,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             End Get
         End Property
 
-        Public ReadOnly Property FormatConditions As StyleFormatConditionCollection
-            Get
-                Return _formatConditions
-            End Get
-        End Property
+        Public ReadOnly Property FormatConditions As New StyleFormatConditionCollection()
 
         Public ReadOnly Property OptionsBehavior As ColumnViewOptionsBehavior
             Get
@@ -1335,13 +1219,11 @@ Namespace DevExpress.XtraGrid.Views.Base
             ElseIf Not _sorted.Contains(column) Then
                 _sorted.Add(column)
             End If
-            RaiseEvent EndSorting(Me, EventArgs.Empty)
         End Sub
 
         Friend Sub SetSortIndex(ByVal column As GridColumn, ByVal index As Integer)
             _sorted.Remove(column)
             _sorted.Insert(Math.Min(index, _sorted.Count), column)
-            RaiseEvent EndSorting(Me, EventArgs.Empty)
         End Sub
 
         Friend Sub SetGroupIndex(ByVal column As GridColumn, ByVal index As Integer)
@@ -1354,12 +1236,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             If _grouped.Count = 0 Then Return
             For Each c As GridColumn In New List(Of GridColumn)(_grouped)
                 c.GroupIndex = -1
-            Next
-        End Sub
-
-        Public Sub ClearSorting()
-            For Each c As GridColumn In New List(Of GridColumn)(_sorted)
-                c.SortOrder = DevExpress.Data.ColumnSortOrder.None
             Next
         End Sub
 
@@ -1408,17 +1284,15 @@ Namespace DevExpress.XtraGrid.Views.Base
             Dim target As Integer = GridControl.InvalidRowHandle
             If RowCount > 0 Then target = If(bs IsNot Nothing AndAlso bs.Position >= 0, bs.Position, 0)
             SetFocusedRowCore(target)
-            If _focusedColumn Is Nothing AndAlso _visible.Count > 0 Then FocusedColumn = _visible(0)
             If GridControl IsNot Nothing Then GridControl.UpdateScrollBars()
         End Sub
 
         Private Sub List_ListChanged(ByVal sender As Object, ByVal e As ListChangedEventArgs)
             If GridControl IsNot Nothing Then GridControl.UpdateScrollBars()
-            If TypeOf _list Is BindingSource Then Return
             Dim n As Integer = RowCount
             If n = 0 Then
                 SetFocusedRowCore(GridControl.InvalidRowHandle)
-            ElseIf _focusedRow < 0 Then
+            ElseIf _focusedRow = GridControl.InvalidRowHandle Then
                 SetFocusedRowCore(0)
             ElseIf _focusedRow >= n Then
                 SetFocusedRowCore(n - 1)
@@ -1444,7 +1318,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             End Get
         End Property
 
-        Public Function IsValidRowHandle(ByVal rowHandle As Integer) As Boolean
+        Friend Function IsValidRowHandle(ByVal rowHandle As Integer) As Boolean
             Return rowHandle >= 0 AndAlso rowHandle < RowCount
         End Function
 
@@ -1457,14 +1331,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             Dim r As DataRowView = TryCast(GetRow(rowHandle), DataRowView)
             If r Is Nothing Then Return Nothing
             Return r.Row
-        End Function
-
-        Public Function GetFocusedRow() As Object
-            Return GetRow(_focusedRow)
-        End Function
-
-        Public Function GetFocusedDataRow() As DataRow
-            Return GetDataRow(_focusedRow)
         End Function
 
         Private Function GetProperty(ByVal row As Object, ByVal fieldName As String) As PropertyDescriptor
@@ -1493,23 +1359,15 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Function
 
         ''' <summary>The text a cell shows: its column editor's text, else the column's DisplayFormat.</summary>
-        Public Function GetRowCellDisplayText(ByVal rowHandle As Integer, ByVal column As GridColumn) As String
+        Friend Function GetRowCellDisplayText(ByVal rowHandle As Integer, ByVal column As GridColumn) As String
             If column Is Nothing Then Return ""
             Dim v As Object = GetRowCellValue(rowHandle, column)
             If column.ColumnEdit IsNot Nothing Then Return column.ColumnEdit.GetDisplayText(v)
             Return column.DisplayFormat.GetDisplayText(v)
         End Function
 
-        Public Function GetRowCellDisplayText(ByVal rowHandle As Integer, ByVal fieldName As String) As String
-            Return GetRowCellDisplayText(rowHandle, _columns(fieldName))
-        End Function
-
         Public Function GetFocusedRowCellDisplayText(ByVal column As GridColumn) As String
             Return GetRowCellDisplayText(_focusedRow, column)
-        End Function
-
-        Public Function GetFocusedRowCellDisplayText(ByVal fieldName As String) As String
-            Return GetRowCellDisplayText(_focusedRow, fieldName)
         End Function
 
         Public Function GetFocusedDisplayText() As String
@@ -1557,14 +1415,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             SetRowCellValue(_focusedRow, _focusedColumn, value)
         End Sub
 
-        Public Sub SetFocusedRowCellValue(ByVal column As GridColumn, ByVal value As Object)
-            SetRowCellValue(_focusedRow, column, value)
-        End Sub
-
-        Public Sub SetFocusedRowCellValue(ByVal fieldName As String, ByVal value As Object)
-            SetRowCellValue(_focusedRow, fieldName, value)
-        End Sub
-
         ''' <summary>Removes the row from the data source (a DataRowView row is deleted).</summary>
         Public Sub DeleteRow(ByVal rowHandle As Integer)
             If Not IsValidRowHandle(rowHandle) Then Return
@@ -1575,10 +1425,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             _list.RemoveAt(rowHandle)
         End Sub
 
-        Public Sub DeleteSelectedRows()
-            DeleteRow(_focusedRow)
-        End Sub
-
         ''' <summary>Adds a row to the data source and focuses it.</summary>
         Public Sub AddNewRow()
             Dim ibl As IBindingList = TryCast(_list, IBindingList)
@@ -1586,13 +1432,10 @@ Namespace DevExpress.XtraGrid.Views.Base
             CloseEditor()
             Dim o As Object = ibl.AddNew()
             FocusedRowHandle = _list.IndexOf(o)
+            If _list.IndexOf(o) = _focusedRow Then _rowModified = True
         End Sub
 
         Public Sub RefreshRow(ByVal rowHandle As Integer)
-            If GridControl IsNot Nothing Then GridControl.Invalidate()
-        End Sub
-
-        Public Sub RefreshData()
             If GridControl IsNot Nothing Then GridControl.Invalidate()
         End Sub
 
@@ -1605,10 +1448,10 @@ Namespace DevExpress.XtraGrid.Views.Base
         ''' <summary>Posts the editor and ends the editing of the focused row (RowUpdated when it was modified).</summary>
         Public Function UpdateCurrentRow() As Boolean
             CloseEditor()
+            Dim row As Object = GetRow(_focusedRow)
+            If TypeOf row Is IEditableObject Then CType(row, IEditableObject).EndEdit()
             If _rowModified Then
                 _rowModified = False
-                Dim row As Object = GetRow(_focusedRow)
-                If TypeOf row Is IEditableObject Then CType(row, IEditableObject).EndEdit()
                 RaiseEvent RowUpdated(Me, New RowObjectEventArgs(_focusedRow, row))
             End If
             Return True
@@ -1619,15 +1462,16 @@ Namespace DevExpress.XtraGrid.Views.Base
 #Region "Focus"
 
         ''' <summary>
-        ''' The focused row. Moving to another valid row raises BeforeLeaveRow (which may refuse it), ends the row's
-        ''' editing, moves a BindingSource's Position and raises FocusedRowChanged. An invalid handle is ignored.
+        ''' The focused row. Moving to another row raises BeforeLeaveRow (which may refuse it), ends the row's
+        ''' editing, moves a BindingSource's Position and raises FocusedRowChanged. A handle past the last row is
+        ''' ignored; a negative handle focuses no data row.
         ''' </summary>
         Public Property FocusedRowHandle As Integer
             Get
                 Return _focusedRow
             End Get
             Set(ByVal value As Integer)
-                If value = _focusedRow OrElse Not IsValidRowHandle(value) Then Return
+                If value = _focusedRow OrElse value >= RowCount Then Return
                 If IsValidRowHandle(_focusedRow) Then
                     Dim e As New RowAllowEventArgs(_focusedRow, True)
                     RaiseEvent BeforeLeaveRow(Me, e)
@@ -1656,6 +1500,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                 End Try
             End If
             If value >= 0 AndAlso value < _topRowIndex Then TopRowIndex = value
+            If _focusedColumn Is Nothing AndAlso _visible.Count > 0 Then _focusedColumn = _visible(0)
             RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs(prev, value))
         End Sub
 
@@ -1680,14 +1525,6 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         Public Sub MoveLast()
             FocusedRowHandle = RowCount - 1
-        End Sub
-
-        Public Sub MoveNext()
-            FocusedRowHandle = _focusedRow + 1
-        End Sub
-
-        Public Sub MovePrev()
-            FocusedRowHandle = _focusedRow - 1
         End Sub
 
         Public Property TopRowIndex As Integer
@@ -1749,12 +1586,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             End Get
         End Property
 
-        Public ReadOnly Property IsEditing As Boolean
-            Get
-                Return _activeEditor IsNot Nothing
-            End Get
-        End Property
-
         Public Property EditingValue As Object
             Get
                 If _activeEditor Is Nothing Then Return Nothing
@@ -1796,8 +1627,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                 item = _defaultEditItem
             End If
             Dim ed As BaseEdit = item.CreateEditor()
-            ed.EditValue = GetRowCellValue(_focusedRow, _focusedColumn)
-            ed.Visible = False
+            ed.InitEditValue(GetRowCellValue(_focusedRow, _focusedColumn))
             _editingValueModified = False
             _activeEditor = ed
             AddHandler ed.EditValueChanged, AddressOf ActiveEditor_EditValueChanged
@@ -1835,10 +1665,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             Return True
         End Function
 
-        Public Function PostEditor() As Boolean
-            Return ValidateEditor()
-        End Function
-
         ''' <summary>Posts the editor's value and closes it.</summary>
         Public Sub CloseEditor()
             If _activeEditor Is Nothing Then Return
@@ -1846,7 +1672,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Sub
 
         ''' <summary>Closes the editor without posting its value.</summary>
-        Public Sub HideEditor()
+        Private Sub HideEditor()
             Dim ed As BaseEdit = _activeEditor
             If ed Is Nothing Then Return
             _activeEditor = Nothing
@@ -1855,7 +1681,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             RemoveHandler ed.KeyDown, AddressOf ActiveEditor_KeyDown
             If ed.Parent IsNot Nothing Then ed.Parent.Controls.Remove(ed)
             ed.Dispose()
-            RaiseEvent HiddenEditor(Me, EventArgs.Empty)
         End Sub
 
 #End Region
@@ -1897,40 +1722,32 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public Property ShowFilterPanelMode As ShowFilterPanelMode = ShowFilterPanelMode.Default
         Public Property ShowFooter As Boolean
         Public Property EnableAppearanceEvenRow As Boolean
-        Public Property EnableAppearanceOddRow As Boolean
         Public Property ShowIndicator As Boolean = True
         Public Property ShowColumnHeaders As Boolean = True
         Public Property ShowHorzLines As Boolean = True
-        Public Property ShowVertLines As Boolean = True
-        Public Property RowAutoHeight As Boolean
     End Class
 
     Public Class GridOptionsCustomization
         Public Property AllowRowSizing As Boolean
         Public Property AllowColumnMoving As Boolean = True
-        Public Property AllowColumnResizing As Boolean = True
         Public Property AllowFilter As Boolean = True
         Public Property AllowGroup As Boolean = True
-        Public Property AllowSort As Boolean = True
     End Class
 
     Public Class GridOptionsSelection
         Public Property EnableAppearanceFocusedRow As Boolean = True
         Public Property EnableAppearanceFocusedCell As Boolean = True
-        Public Property MultiSelect As Boolean
     End Class
 
     Public Class GridOptionsNavigation
         Public Property EnterMoveNextColumn As Boolean
         Public Property UseTabKey As Boolean = True
-        Public Property AutoMoveRowFocus As Boolean = True
     End Class
 
     Public Class GridOptionsPrint
         Public Property AutoWidth As Boolean = True
         Public Property UsePrintStyles As Boolean
         Public Property EnableAppearanceEvenRow As Boolean
-        Public Property EnableAppearanceOddRow As Boolean
     End Class
 
     Public Class GridOptionsDetail
@@ -1945,12 +1762,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public ReadOnly Property FocusedCell As New AppearanceObject()
         Public ReadOnly Property Row As New AppearanceObject()
         Public ReadOnly Property EvenRow As New AppearanceObject()
-        Public ReadOnly Property OddRow As New AppearanceObject()
-        Public ReadOnly Property HeaderPanel As New AppearanceObject()
-        Public ReadOnly Property FooterPanel As New AppearanceObject()
-        Public ReadOnly Property GroupRow As New AppearanceObject()
-        Public ReadOnly Property SelectedRow As New AppearanceObject()
-        Public ReadOnly Property Empty As New AppearanceObject()
     End Class
 
     Public Class RowCellStyleEventArgs
@@ -2058,14 +1869,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Inherits ColumnView
 
         Private ReadOnly _optionsView As New GridOptionsView()
-        Private ReadOnly _optionsCustomization As New GridOptionsCustomization()
-        Private ReadOnly _optionsSelection As New GridOptionsSelection()
-        Private ReadOnly _optionsNavigation As New GridOptionsNavigation()
-        Private ReadOnly _optionsPrint As New GridOptionsPrint()
-        Private ReadOnly _optionsDetail As New GridOptionsDetail()
         Private ReadOnly _appearance As New GridViewAppearances()
-        Private ReadOnly _appearancePrint As New GridViewAppearances()
-        Private ReadOnly _groupSummary As New GridGroupSummaryItemCollection()
         Private _leftCoord As Integer
         Private _rowHeight As Integer = -1
 
@@ -2082,35 +1886,15 @@ Namespace DevExpress.XtraGrid.Views.Grid
             End Get
         End Property
 
-        Public ReadOnly Property OptionsCustomization As GridOptionsCustomization
-            Get
-                Return _optionsCustomization
-            End Get
-        End Property
+        Public ReadOnly Property OptionsCustomization As New GridOptionsCustomization()
 
-        Public ReadOnly Property OptionsSelection As GridOptionsSelection
-            Get
-                Return _optionsSelection
-            End Get
-        End Property
+        Public ReadOnly Property OptionsSelection As New GridOptionsSelection()
 
-        Public ReadOnly Property OptionsNavigation As GridOptionsNavigation
-            Get
-                Return _optionsNavigation
-            End Get
-        End Property
+        Public ReadOnly Property OptionsNavigation As New GridOptionsNavigation()
 
-        Public ReadOnly Property OptionsPrint As GridOptionsPrint
-            Get
-                Return _optionsPrint
-            End Get
-        End Property
+        Public ReadOnly Property OptionsPrint As New GridOptionsPrint()
 
-        Public ReadOnly Property OptionsDetail As GridOptionsDetail
-            Get
-                Return _optionsDetail
-            End Get
-        End Property
+        Public ReadOnly Property OptionsDetail As New GridOptionsDetail()
 
         Public ReadOnly Property Appearance As GridViewAppearances
             Get
@@ -2118,11 +1902,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             End Get
         End Property
 
-        Public ReadOnly Property AppearancePrint As GridViewAppearances
-            Get
-                Return _appearancePrint
-            End Get
-        End Property
+        Public ReadOnly Property AppearancePrint As New GridViewAppearances()
 
         ''' <summary>The height of a data row (-1: the height of the font plus padding).</summary>
         Public Property RowHeight As Integer
@@ -2138,16 +1918,11 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public Property IndicatorWidth As Integer = -1
         Public Property HorzScrollStep As Integer = 3
         Public Property HorzScrollVisibility As ScrollVisibility = ScrollVisibility.Auto
-        Public Property VertScrollVisibility As ScrollVisibility = ScrollVisibility.Auto
         Public Property GroupPanelText As String = ""
         Public Property GroupFooterShowMode As GroupFooterShowMode = GroupFooterShowMode.VisibleIfExpanded
         Public Property CustomizationFormBounds As Rectangle
 
-        Public ReadOnly Property GroupSummary As GridGroupSummaryItemCollection
-            Get
-                Return _groupSummary
-            End Get
-        End Property
+        Public ReadOnly Property GroupSummary As New GridGroupSummaryItemCollection()
 
         ''' <summary>The footer summaries: the SummaryItem of every column.</summary>
         Public ReadOnly Property TotalSummary As IList(Of GridSummaryItem)
@@ -2176,10 +1951,8 @@ Namespace DevExpress.XtraGrid.Views.Grid
             RaiseEvent EndGrouping(Me, EventArgs.Empty)
         End Sub
 
+        ''' <summary>Groups are not laid out as rows here, so there is nothing to expand.</summary>
         Public Sub ExpandAllGroups()
-        End Sub
-
-        Public Sub CollapseAllGroups()
         End Sub
 
         Public Sub BestFitColumns()
@@ -2234,14 +2007,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public Function CreateExportLink(ByVal provider As DevExpress.XtraExport.IExportProvider) As DevExpress.XtraGrid.Export.GridViewExportLink
             Return New DevExpress.XtraGrid.Export.GridViewExportLink(Me, provider)
         End Function
-
-        Public Sub ExportToHtml(ByVal fileName As String)
-            CreateExportLink(New DevExpress.XtraExport.ExportHtmlProvider(fileName)).ExportTo(True)
-        End Sub
-
-        Public Sub ExportToXls(ByVal fileName As String)
-            CreateExportLink(New DevExpress.XtraExport.ExportXlsProvider(fileName)).ExportTo(True)
-        End Sub
 
         Public Sub ExportToRtf(ByVal fileName As String)
             CreateExportLink(New DevExpress.XtraExport.ExportRtfProvider(fileName)).ExportTo(True)

@@ -175,13 +175,7 @@ Namespace DevExpress.XtraPrinting
     Public Class PrintingSystem
         Inherits System.ComponentModel.Component
 
-        Private ReadOnly _links As New LinkCollection()
-
-        Public ReadOnly Property Links As LinkCollection
-            Get
-                Return _links
-            End Get
-        End Property
+        Public ReadOnly Property Links As New LinkCollection()
     End Class
 
     ''' <summary>The page settings of a printed component. Creating, previewing or printing the document is not available.</summary>

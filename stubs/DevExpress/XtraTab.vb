@@ -41,15 +41,10 @@ Namespace DevExpress.XtraTab
     Public Class XtraTabPage
         Inherits Panel
 
-        Private ReadOnly _appearance As New PageAppearance()
         Private _pageEnabled As Boolean = True
         Private _pageVisible As Boolean = True
 
-        Public ReadOnly Property Appearance As PageAppearance
-            Get
-                Return _appearance
-            End Get
-        End Property
+        Public ReadOnly Property Appearance As New PageAppearance()
 
         Public ReadOnly Property TabControl As XtraTabControl
             Get

@@ -1,0 +1,319 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Data.Common
+Imports SytaVan.CLE__APP
+
+Partial Public Class CLDLBBASE
+    Inherits MarshalByRefObject
+
+#Region " Activity log (actlog, archivio procedura) "
+    Public Overridable Function ScriviActLog(ByVal strDitta As String, ByVal strNomprog As String, ByVal strNomogglog As String, ByVal strNomtab As String,
+                                             ByVal strSqlwhere As String, ByVal strTipoop As String, ByVal strTipoogg As String, ByVal strDesogglog As String,
+                                             ByVal fLocale As Boolean) As Boolean
+        Try
+            If oCld.IsInTrans Then lProgrTransActLog += 1
+            Return ScriviRigaActLog(oApp.Db.Nome, strDitta, strNomprog, strNomogglog, strNomtab, strSqlwhere, strTipoop, strTipoogg, strDesogglog, Environment.MachineName)
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>Accessi e uscite (strTipo: LIN, LOU, LFU, LCA, LCD, EXE ...).</summary>
+    Public Overridable Function ScriviActLogAccesso(ByVal strDatabase As String, ByVal strDitta As String, ByVal strDescrizione As String, ByVal strTipo As String, ByVal strNomePC As String) As Boolean
+        Try
+            Return ScriviRigaActLog(strDatabase, strDitta, "", "", "", "", strTipo, "", strDescrizione, strNomePC)
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    Private Function ScriviRigaActLog(ByVal strDatabase As String, ByVal strDitta As String, ByVal strNomprog As String, ByVal strNomogglog As String, ByVal strNomtab As String,
+                                      ByVal strSqlwhere As String, ByVal strTipoop As String, ByVal strTipoogg As String, ByVal strDesogglog As String, ByVal strNomePC As String) As Boolean
+        oCld.ExecutePar("INSERT INTO actlog (al_data, al_opnome, al_database, al_codditt, al_nomprog, al_nomogglog, al_nomtab, al_sqlwhere, " &
+                        "al_tipoop, al_tipoogg, al_desogglog, al_nomepc, al_progtrans) VALUES (" & SegnaPar(13) & ")", DBTIPO.DBPRC,
+                        ParData(Now, DBTIPO.DBPRC, True), Blank(oApp.User.Nome), Blank(strDatabase), Blank(strDitta), Blank(strNomprog), Blank(strNomogglog),
+                        Blank(strNomtab), Blank(strSqlwhere), Blank(strTipoop), Blank(strTipoogg), Blank(strDesogglog), Blank(strNomePC), lProgrTransActLog)
+        Return True
+    End Function
+
+    ''' <summary>Data di ultimo aggiornamento della tabella per la ditta, tra le opzioni di registro.</summary>
+    Public Overridable Function ScriviDataUltAgg(ByVal strDitta As String, ByVal strTabella As String, ByVal strDataUltAgg As String, ByRef dbConn As DbConnection) As Boolean
+        Return SaveSettingBusDitt(strDitta, "DATAULTAGG", strTabella.ToUpper, ".", "DataUltAgg", strDataUltAgg, " ", "NN.", "NS.", "NN.")
+    End Function
+
+    ''' <summary>
+    ''' Segnala alle sessioni con la cache (oApp.DSShared) che strTabella e' cambiata: aggiorna
+    ''' l'opzione Recent/DBCacheDateUpd che il loro timer confronta (CLE__MENU.timerDSCache_Elapsed).
+    ''' </summary>
+    Public Overridable Function DBCacheAggDBCacheDate(ByVal strTabella As String) As Boolean
+        If oApp.bDSShared AndAlso ("," & oApp.strDSShared.Replace(" ", "").ToUpper & ",").IndexOf("," & strTabella.Trim.ToUpper & ",") = -1 Then Return True
+        Return SaveSettingBusDitt(oApp.Ditta, "RECENT", ".", ".", "DBCacheDateUpd", Now.ToString, " ", "NNN", "NNN", "NNN")
+    End Function
+#End Region
+
+#Region " Valute e IVA (cambi, tabvalu, tabciva: database azienda) "
+    ''' <summary>Cambio della valuta valido alla data (l'ultimo registrato fino a quella data); 0 se manca.</summary>
+    Public Overridable Function CercaCambioDiOggi(ByVal nCodVal As Integer, ByVal dtDataValidita As String) As Decimal
+        Dim dttCambi As DataTable = Nothing
+        Try
+            dttCambi = oCld.OpenRecordsetPar("SELECT cb_cambio FROM cambi WHERE cb_codvalu = @p0 AND cb_data <= @p1 ORDER BY cb_data DESC", DBTIPO.DBAZI,
+                                             nCodVal, ParData(NTSCDate(dtDataValidita), DBTIPO.DBAZI, False))
+            If dttCambi.Rows.Count = 0 Then Return 0
+            Return NTSCDec(dttCambi.Rows(0)("cb_cambio"))
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    Public Overridable Sub AggiornaCambio(ByVal nCodVal As Integer, ByVal dtDataValidita As String, ByVal dCambio As Decimal, ByVal bSovrascrivi As Boolean)
+        Dim oData As Object = Nothing
+        Try
+            oData = ParData(NTSCDate(dtDataValidita), DBTIPO.DBAZI, False)
+            If oCld.OpenRecordsetPar("SELECT cb_cambio FROM cambi WHERE cb_codvalu = @p0 AND cb_data = @p1", DBTIPO.DBAZI, nCodVal, oData).Rows.Count = 0 Then
+                oCld.ExecutePar("INSERT INTO cambi (cb_codvalu, cb_data, cb_cambio) VALUES (@p0, @p1, @p2)", DBTIPO.DBAZI, nCodVal, oData, dCambio)
+            ElseIf bSovrascrivi Then
+                oCld.ExecutePar("UPDATE cambi SET cb_cambio = @p2 WHERE cb_codvalu = @p0 AND cb_data = @p1", DBTIPO.DBAZI, nCodVal, oData, dCambio)
+            End If
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Sub
+
+    ''' <summary>Aliquota in percentuale (22 per il 22%) del codice IVA; 0 per il codice 0 o inesistente.</summary>
+    Public Overridable Function AliquotaIva(ByVal nCodiceIva As Integer) As Decimal
+        Dim dttCiva As DataTable = Nothing
+        Try
+            If nCodiceIva = 0 Then Return 0
+            dttCiva = oCld.OpenRecordsetPar("SELECT tb_aliq FROM tabciva WHERE tb_codciva = @p0", DBTIPO.DBAZI, nCodiceIva)
+            If dttCiva.Rows.Count = 0 Then Return 0
+            Return NTSCDec(dttCiva.Rows(0)("tb_aliq"))
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    Public Overridable Function CalcolaIva(ByVal dImponibile As Decimal, ByVal CodiceIva As Integer, ByVal nDec As Integer) As Decimal
+        Return ArrDbl(dImponibile * AliquotaIva(CodiceIva) / 100, nDec)
+    End Function
+
+    ''' <summary>Separa un importo IVA compresa in imponibile e imposta (nDec -1: decimali della valuta di conto).</summary>
+    Public Overridable Sub Scorporo(ByVal dIvaInclusa As Decimal, ByVal nCodiceIva As Integer, ByRef dImponibile As Decimal, ByRef dImposta As Decimal, ByVal nDec As Integer)
+        If nDec = -1 Then nDec = TrovaNdec(0)
+        dImponibile = ArrDbl(dIvaInclusa * 100 / (100 + AliquotaIva(nCodiceIva)), nDec)
+        dImposta = dIvaInclusa - dImponibile
+    End Sub
+
+    ''' <summary>Importo in valuta di conto convertito nella valuta nCodVal (cambio = unita' di valuta per unita' di conto).</summary>
+    Public Overridable Function ConvImpValuta(ByVal strDitta As String, ByVal bPrzun As Boolean, ByVal dImpval As Decimal, ByVal nCodVal As Integer,
+                                              ByVal dtDataValidita As Date, ByVal dCambiout As Decimal, ByRef bCancel As Boolean) As Decimal
+        bCancel = False
+        If nCodVal = 0 Then Return dImpval
+        If dCambiout = 0 Then dCambiout = CercaCambioDiOggi(nCodVal, dtDataValidita.ToShortDateString)
+        If dCambiout = 0 Then
+            bCancel = True
+            Return 0
+        End If
+        Return ArrDbl(dImpval * dCambiout, CInt(IIf(bPrzun, TrovaNdecSuPrzUn(nCodVal), TrovaNdec(nCodVal))))
+    End Function
+
+    ''' <summary>Importo nella valuta nCodVal convertito nella valuta di conto; dCambiout 0 = cambio della data, restituito.</summary>
+    Public Overridable Function ConvImpEur(ByVal bPrzun As Boolean, ByVal dImportoin As Decimal, ByVal nCodVal As Integer, ByVal dtDataValidita As Date,
+                                           ByRef dCambiout As Decimal, ByRef bCancel As Boolean) As Decimal
+        bCancel = False
+        If nCodVal = 0 Then Return dImportoin
+        If dCambiout = 0 Then dCambiout = CercaCambioDiOggi(nCodVal, dtDataValidita.ToShortDateString)
+        If dCambiout = 0 Then
+            bCancel = True
+            Return 0
+        End If
+        Return ArrDbl(dImportoin / dCambiout, CInt(IIf(bPrzun, TrovaNdecSuPrzUn(0), TrovaNdec(0))))
+    End Function
+
+    ''' <summary>Decimali degli importi della valuta (0 = valuta di conto).</summary>
+    Public Overridable Function TrovaNdec(ByVal nCodvaluta As Integer) As Integer
+        If nCodvaluta = 0 Then Return oApp.NDecImporti
+        Return NdecValuta(nCodvaluta, "tb_ndecimp", oApp.NDecImpVal)
+    End Function
+
+    ''' <summary>Decimali dei prezzi unitari della valuta (0 = valuta di conto).</summary>
+    Public Overridable Function TrovaNdecSuPrzUn(ByVal nCodvalu As Integer) As Integer
+        If nCodvalu = 0 Then Return oApp.NDecPrzUn
+        Return NdecValuta(nCodvalu, "tb_ndecprz", oApp.NDecPrzUnVal)
+    End Function
+
+    'Con l'opzione NdecDaTabvalu i decimali vengono dalla tabella valute, altrimenti (o se la valuta manca) da nDefault
+    Private Function NdecValuta(ByVal nCodvalu As Integer, ByVal strCampo As String, ByVal nDefault As Integer) As Integer
+        Dim dttValu As DataTable = Nothing
+        Try
+            If Not oApp.NdecDaTabvalu Then Return nDefault
+            dttValu = oCld.OpenRecordsetPar("SELECT " & strCampo & " FROM tabvalu WHERE tb_codvalu = @p0", DBTIPO.DBAZI, nCodvalu)
+            If dttValu.Rows.Count = 0 Then Return nDefault
+            Return NTSCInt(dttValu.Rows(0)(strCampo))
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+#End Region
+
+#Region " Ricerche "
+    Public Overridable Function GetEmailBusUser(ByVal strDitta As String, ByVal strUser As String) As String
+        Dim dttOp As DataTable = Nothing
+        Try
+            dttOp = oCld.OpenRecordsetPar("SELECT OpSumail FROM operat WHERE OpNome = @p0", DBTIPO.DBPRC, strUser)
+            If dttOp.Rows.Count = 0 Then Return ""
+            Return NTSCStr(dttOp.Rows(0)("opsumail"))
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>Conto cliente/fornitore (an_tipo strTipoconto) per anagrafica generale, partita IVA o codice fiscale, in quest'ordine; 0 se non trovato.</summary>
+    Public Overridable Function TrovaContoCFDaPivaCodfisAnagen(ByVal strDitta As String, ByVal strTipoconto As String, ByVal strPiva As String, ByVal strCodfisc As String, ByVal lCodAnagen As Integer) As Integer
+        Dim lConto As Integer = 0
+        Try
+            If lCodAnagen <> 0 Then lConto = ContoAnagra(strDitta, strTipoconto, "an_codanag", lCodAnagen)
+            If lConto = 0 And NTSCStr(strPiva).Trim <> "" Then lConto = ContoAnagra(strDitta, strTipoconto, "an_pariva", strPiva)
+            If lConto = 0 And NTSCStr(strCodfisc).Trim <> "" Then lConto = ContoAnagra(strDitta, strTipoconto, "an_codfis", strCodfisc)
+            Return lConto
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    Private Function ContoAnagra(ByVal strDitta As String, ByVal strTipoconto As String, ByVal strCampo As String, ByVal oValore As Object) As Integer
+        Dim dttAnagra As DataTable = oCld.OpenRecordsetPar("SELECT an_conto FROM anagra WHERE codditt = @p0 AND an_tipo = @p1 AND " & strCampo & " = @p2 ORDER BY an_conto",
+                                                           DBTIPO.DBAZI, strDitta, strTipoconto, oValore)
+        If dttAnagra.Rows.Count = 0 Then Return 0
+        Return NTSCInt(dttAnagra.Rows(0)("an_conto"))
+    End Function
+
+    ''' <summary>Conto con il codice di controllo nCodcovg (an_codcontr); 0 se non trovato.</summary>
+    Public Overridable Function TrovaContoDaCodcontr(ByVal strCodditt As String, ByVal nCodcovg As Integer) As Integer
+        Dim dttAnagra As DataTable = Nothing
+        Try
+            dttAnagra = oCld.OpenRecordsetPar("SELECT an_conto FROM anagra WHERE codditt = @p0 AND an_codcontr = @p1 ORDER BY an_conto", DBTIPO.DBAZI, strCodditt, nCodcovg)
+            If dttAnagra.Rows.Count = 0 Then Return 0
+            Return NTSCInt(dttAnagra.Rows(0)("an_conto"))
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>Il conto se indicato, altrimenti quello del codice di controllo.</summary>
+    Public Overridable Function TrovaContoDaContrEConto(ByVal strCodditt As String, ByVal nCodcovg As Integer, ByVal lConto As Integer) As Integer
+        If lConto <> 0 Then Return lConto
+        If nCodcovg = 0 Then Return 0
+        Return TrovaContoDaCodcontr(strCodditt, nCodcovg)
+    End Function
+
+    Public Overridable Function RitornaTipoConto(ByVal lConto As Integer, ByVal strDitta As String) As String
+        Dim dttAnagra As DataTable = Nothing
+        Try
+            dttAnagra = oCld.OpenRecordsetPar("SELECT an_tipo FROM anagra WHERE codditt = @p0 AND an_conto = @p1", DBTIPO.DBAZI, strDitta, lConto)
+            If dttAnagra.Rows.Count = 0 Then Return ""
+            Return NTSCStr(dttAnagra.Rows(0)("an_tipo"))
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>Esercizio contabile (tabella esercizi) che contiene dtDate.</summary>
+    Public Overridable Function EscompFromDate(ByVal strDitta As String, ByVal dtDate As Date, ByRef nEscomp As Integer, ByRef dttEscomp As DataTable) As Boolean
+        Try
+            dttEscomp = oCld.OpenRecordsetPar("SELECT * FROM esercizi WHERE codditt = @p0 AND es_dtinizio <= @p1 AND es_dtfine >= @p1 ORDER BY es_escomp", DBTIPO.DBAZI,
+                                              strDitta, ParData(dtDate, DBTIPO.DBAZI, False))
+            nEscomp = 0
+            If dttEscomp.Rows.Count = 0 Then Return False
+            nEscomp = NTSCInt(dttEscomp.Rows(0)("es_escomp"))
+            Return True
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>Vero se dtData cade in un esercizio della ditta (nell'esercizio nAnno, se diverso da -1).</summary>
+    Public Overridable Function DataInEsercizio(ByVal strDitta As String, ByVal dtData As DateTime, ByVal nAnno As Integer) As Boolean
+        Dim dttEsco As DataTable = Nothing
+        Dim nEscomp As Integer = 0
+        Try
+            If Not EscompFromDate(strDitta, dtData, nEscomp, dttEsco) Then Return False
+            Return nAnno = -1 OrElse dttEsco.Select("es_escomp = " & nAnno.ToString).Length > 0
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    Public Overridable Function CaricaUmMis(ByVal strDitta As String, ByRef dttOut As DataTable) As Boolean
+        Try
+            dttOut = oCld.OpenRecordsetPar("SELECT * FROM tabumis WHERE codditt = @p0 ORDER BY tb_codumis", DBTIPO.DBAZI, strDitta)
+            Return True
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>Riga di release del database azienda.</summary>
+    Public Overridable Function GetBusRelease(ByRef dttOut As DataTable) As Boolean
+        Try
+            dttOut = oCld.OpenRecordsetPar("SELECT * FROM release WHERE rel_sw = @p0", DBTIPO.DBAZI, "Business")
+            Return True
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>Prossimo numero del registro cronologico della ditta per l'anno di strData (numeratore 'RC').</summary>
+    Public Overridable Function LegAggRegcDitt(ByVal strCodditt As String, ByVal strData As String, ByRef dbConn As DbConnection) As Integer
+        Dim nAnno As Integer = NTSCDate(strData).Year
+        Dim strMsg As String = ""
+        Dim lNum As Integer = LegNuma(strCodditt, "RC", " ", nAnno, True, dbConn)
+        Return AggNuma(strCodditt, "RC", " ", nAnno, lNum, True, False, strMsg, dbConn)
+    End Function
+#End Region
+
+#Region " Blocchi dei documenti in modifica (doclock, database azienda) "
+    'Un blocco e' della sessione che lo ha preso, riconosciuta dalla data/ora dtControllaConcorrenzaOggettiDataLock
+    Private Const SQLLOCKDOC As String = "codditt = @p0 AND dk_tipork = @p2 AND dk_anno = @p3 AND dk_serie = @p4 AND dk_numdoc = @p5 AND dk_vers = @p6"
+
+    Public Overridable Function DocumentLockAdd(ByVal strDitta As String, ByVal dtControllaConcorrenzaOggettiDataLock As Date, ByVal strTipork As String, ByVal nAnno As Integer,
+                                                ByVal strSerie As String, ByVal lNumdoc As Integer, ByVal lVers As Integer) As Boolean
+        Dim oData As Object = ParData(dtControllaConcorrenzaOggettiDataLock, DBTIPO.DBAZI, True)
+        Try
+            oCld.ExecutePar("DELETE FROM doclock WHERE " & SQLLOCKDOC & " AND dk_datalock = @p1", DBTIPO.DBAZI, strDitta, oData, strTipork, nAnno, Blank(strSerie), lNumdoc, lVers)
+            oCld.ExecutePar("INSERT INTO doclock (codditt, dk_datalock, dk_tipork, dk_anno, dk_serie, dk_numdoc, dk_vers, dk_opnome) VALUES (" & SegnaPar(8) & ")",
+                            DBTIPO.DBAZI, strDitta, oData, strTipork, nAnno, Blank(strSerie), lNumdoc, lVers, Blank(oApp.User.Nome))
+            Return True
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>Falso (con il messaggio) se il documento e' bloccato da un'altra sessione.</summary>
+    Public Overridable Function DocumentLockCheck(ByVal strDitta As String, ByVal dtControllaConcorrenzaOggettiDataLock As Date, ByVal strTipork As String, ByVal nAnno As Integer,
+                                                  ByVal strSerie As String, ByVal lNumdoc As Integer, ByVal lVers As Integer, ByRef strMsgOut As String) As Boolean
+        Dim dttLock As DataTable = Nothing
+        Try
+            strMsgOut = ""
+            dttLock = oCld.OpenRecordsetPar("SELECT dk_opnome FROM doclock WHERE " & SQLLOCKDOC & " AND dk_datalock <> @p1", DBTIPO.DBAZI,
+                                            strDitta, ParData(dtControllaConcorrenzaOggettiDataLock, DBTIPO.DBAZI, True), strTipork, nAnno, Blank(strSerie), lNumdoc, lVers)
+            If dttLock.Rows.Count = 0 Then Return True
+            strMsgOut = "Il documento |" & strTipork & " " & nAnno.ToString & "/" & strSerie & "/" & lNumdoc.ToString & "| e' in modifica da parte dell'operatore |" &
+                        NTSCStr(dttLock.Rows(0)("dk_opnome")).Trim & "|"
+            Return False
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    Public Overridable Function DocumentLockRemove(ByVal strDitta As String, ByVal dtControllaConcorrenzaOggettiDataLock As Date) As Boolean
+        Try
+            oCld.ExecutePar("DELETE FROM doclock WHERE codditt = @p0 AND dk_datalock = @p1", DBTIPO.DBAZI, strDitta, ParData(dtControllaConcorrenzaOggettiDataLock, DBTIPO.DBAZI, True))
+            Return True
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+#End Region
+
+End Class
