@@ -14,7 +14,7 @@ Public Class SbsProcess
 
     Shared Sub New()
         ' The DEMO profile and its two databases, made by the shipped script.
-        Esegui("bash", """" & Path.GetFullPath(Path.Combine(Dir, "../../../../001_SytaVan/db/create.sh")) & """ """ & Dir & """")
+        Esegui("bash", """" & DbFixture.CreateSh() & """ """ & Dir & """")
     End Sub
 
     Public Shared Sub Esegui(ByVal strComando As String, ByVal strArgomenti As String)

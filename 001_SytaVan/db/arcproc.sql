@@ -79,6 +79,18 @@ CREATE TABLE sbslog (
 CREATE TABLE tabling (
   tb_codling INTEGER NOT NULL PRIMARY KEY, tb_desling TEXT, tb_vbname TEXT);
 
+-- Activity log (CLDLBBASE.ScriviActLog, ScriviActLogAccesso): al_progtrans numbers the rows
+-- written inside one transaction.
+CREATE TABLE actlog (
+  al_data DATETIME, al_opnome TEXT COLLATE NOCASE, al_database TEXT COLLATE NOCASE,
+  al_codditt TEXT COLLATE NOCASE, al_nomprog TEXT COLLATE NOCASE, al_nomogglog TEXT COLLATE NOCASE,
+  al_nomtab TEXT COLLATE NOCASE, al_sqlwhere TEXT, al_tipoop TEXT, al_tipoogg TEXT,
+  al_desogglog TEXT, al_nomepc TEXT, al_progtrans INTEGER);
+
+-- Instance ids of the work tables of this database (CLDLBBASE.GetTblInstId, ResetTblInstId).
+CREATE TABLE tblinstid (
+  ti_nomtab TEXT COLLATE NOCASE NOT NULL, ti_instid INTEGER NOT NULL, PRIMARY KEY (ti_nomtab, ti_instid));
+
 -- This machine: SystemInst 1 (settings per machine, not per Windows user), the folders of the
 -- profile, no Windows locale check (kernel32 is absent under Mono), the client update folder.
 INSERT INTO regedit VALUES (@pc, '*', 'Business', '*', '*', 'SystemInst', '1');

@@ -81,6 +81,54 @@ CREATE TABLE artico (
 CREATE TABLE release (
   rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER);
 
+-- Numbering per company (tabnuma) and general (tabnumg): tb_numprog is the last number used
+-- (CLDLBBASE.LegNuma, AggNuma, DelNuma, LegNumg, AggNumg, LegAggRegcDitt).
+CREATE TABLE tabnuma (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_numtipo TEXT COLLATE NOCASE NOT NULL,
+  tb_numserie TEXT COLLATE NOCASE NOT NULL, tb_numcodl INTEGER NOT NULL, tb_numprog INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, tb_numtipo, tb_numserie, tb_numcodl));
+CREATE TABLE tabnumg (
+  tb_numtipo TEXT COLLATE NOCASE NOT NULL, tb_numserie TEXT COLLATE NOCASE NOT NULL,
+  tb_numcodl INTEGER NOT NULL, tb_numprog INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (tb_numtipo, tb_numserie, tb_numcodl));
+
+-- Currencies (decimals of amounts and prices) and exchange rates by date, stored 'yyyy-MM-dd'.
+CREATE TABLE tabvalu (
+  tb_codvalu INTEGER NOT NULL PRIMARY KEY, tb_desvalu TEXT, tb_ndecimp INTEGER NOT NULL DEFAULT 2,
+  tb_ndecprz INTEGER NOT NULL DEFAULT 2);
+CREATE TABLE cambi (
+  cb_codvalu INTEGER NOT NULL, cb_data DATETIME NOT NULL, cb_cambio REAL NOT NULL DEFAULT 0,
+  PRIMARY KEY (cb_codvalu, cb_data));
+
+-- Accounts, customers and suppliers (an_tipo).
+CREATE TABLE anagra (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', an_conto INTEGER NOT NULL,
+  an_tipo TEXT COLLATE NOCASE NOT NULL DEFAULT 'C', an_descr1 TEXT, an_descr2 TEXT,
+  an_codmast INTEGER NOT NULL DEFAULT 0, an_citta TEXT, an_email TEXT,
+  an_pariva TEXT COLLATE NOCASE, an_codfis TEXT COLLATE NOCASE, an_codanag INTEGER NOT NULL DEFAULT 0,
+  an_codcontr INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, an_conto));
+
+-- Accounting years of the company.
+CREATE TABLE esercizi (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', es_escomp INTEGER NOT NULL,
+  es_dtinizio DATETIME NOT NULL, es_dtfine DATETIME NOT NULL, PRIMARY KEY (codditt, es_escomp));
+
+-- Units of measure.
+CREATE TABLE tabumis (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codumis TEXT COLLATE NOCASE NOT NULL,
+  tb_desumis TEXT, PRIMARY KEY (codditt, tb_codumis));
+
+-- Documents being edited: one row per session (dk_datalock) and document.
+CREATE TABLE doclock (
+  codditt TEXT COLLATE NOCASE NOT NULL, dk_datalock DATETIME NOT NULL, dk_tipork TEXT COLLATE NOCASE NOT NULL,
+  dk_anno INTEGER NOT NULL, dk_serie TEXT COLLATE NOCASE NOT NULL, dk_numdoc INTEGER NOT NULL,
+  dk_vers INTEGER NOT NULL, dk_opnome TEXT COLLATE NOCASE,
+  PRIMARY KEY (codditt, dk_tipork, dk_anno, dk_serie, dk_numdoc, dk_vers, dk_datalock));
+
+-- Instance ids of the work tables of this database (CLDLBBASE.GetTblInstId, ResetTblInstId).
+CREATE TABLE tblinstid (
+  ti_nomtab TEXT COLLATE NOCASE NOT NULL, ti_instid INTEGER NOT NULL, PRIMARY KEY (ti_nomtab, ti_instid));
+
 INSERT INTO release VALUES ('Business', 21, 26);
 INSERT INTO tabanaz VALUES ('DITTA1', 'Ditta di prova');
 INSERT INTO tabinst (codditt, tb_codinst, tb_denom) VALUES ('DITTA1', 1, 'Ditta di prova');
@@ -88,3 +136,72 @@ INSERT INTO tabinsg (tb_codinsg, tb_opz_1, tb_maxlencodart, tb_seriemaxlen) VALU
 INSERT INTO anazmod (codditt, am_modulo)
   WITH RECURSIVE n(m) AS (SELECT 1 UNION ALL SELECT m + 1 FROM n WHERE m < 260)
   SELECT 'DITTA1', m FROM n WHERE m % 100 BETWEEN 1 AND 60;
+
+-- Mail (CLEXXWMAI over CLDXXWMAI): messages (em_id; em_tipo 'B' outbox, 'S' sent), their
+-- recipients (emd_tipodes T to, C cc, D bcc, B reference) and attachments, the operators'
+-- accounts (emailconf, one per operator and address) and the addresses they send on behalf of.
+CREATE TABLE emails (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', em_id INTEGER NOT NULL PRIMARY KEY,
+  em_tipo TEXT COLLATE NOCASE, em_cartella TEXT COLLATE NOCASE, em_mitt TEXT COLLATE NOCASE,
+  em_nomemitt TEXT, em_tipomitt TEXT, em_opmitt TEXT COLLATE NOCASE, em_leadmitt INTEGER,
+  em_contomitt INTEGER, em_ogprogr INTEGER, em_indrisp TEXT COLLATE NOCASE, em_mailserver TEXT COLLATE NOCASE,
+  em_oggetto TEXT, em_testomsg TEXT, em_tptesto TEXT, em_charset TEXT, em_letta TEXT,
+  em_idmsgest TEXT, em_idmsgserver TEXT COLLATE NOCASE, em_dtorsent DATETIME, em_dtorrec DATETIME,
+  em_dtorscad DATETIME, em_inoltrrepl TEXT, em_meeting TEXT, em_richric TEXT, em_prior INTEGER,
+  em_tipork TEXT, em_anno INTEGER, em_serie TEXT, em_numord INTEGER, em_vers INTEGER,
+  em_numrata INTEGER, em_numcontr INTEGER, em_codoppo INTEGER, em_codcrac INTEGER,
+  em_codcamp INTEGER, em_qsprogr INTEGER, em_socodsolu INTEGER, em_codchia INTEGER);
+CREATE TABLE emaildes (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', emd_id INTEGER NOT NULL, emd_riga INTEGER NOT NULL,
+  emd_tipodes TEXT, emd_dest TEXT COLLATE NOCASE, emd_nomedest TEXT, emd_tipodest TEXT,
+  emd_opdest TEXT COLLATE NOCASE, emd_leaddest INTEGER, emd_contodest INTEGER, emd_ogprogr INTEGER,
+  PRIMARY KEY (emd_id, emd_riga));
+CREATE TABLE emailall (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ema_id INTEGER NOT NULL, ema_riga INTEGER NOT NULL,
+  ema_nomf TEXT, ema_cid TEXT, ema_folder TEXT, ema_tipoall TEXT, PRIMARY KEY (ema_id, ema_riga));
+CREATE TABLE emailconf (
+  em_user TEXT COLLATE NOCASE NOT NULL, em_email TEXT COLLATE NOCASE NOT NULL, em_firmamail TEXT,
+  em_configu TEXT, em_nomeservu TEXT, em_portaservu INTEGER, em_securecu TEXT, em_exchuser TEXT,
+  em_pwdmail TEXT, em_exchuseru TEXT, em_pwdmailu TEXT, em_useimap TEXT NOT NULL DEFAULT 'N',
+  em_nomeserv TEXT, em_portaserv INTEGER, em_securec TEXT, PRIMARY KEY (em_user, em_email));
+CREATE TABLE emaildel (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', eda_opnome TEXT COLLATE NOCASE NOT NULL,
+  eda_mailserver TEXT COLLATE NOCASE NOT NULL, PRIMARY KEY (codditt, eda_opnome, eda_mailserver));
+
+-- People of the organization (og_coperat an operator, og_conto an account, og_codlead a lead),
+-- leads and the alternative destinations of the accounts.
+CREATE TABLE organig (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', og_progr INTEGER NOT NULL,
+  og_descont TEXT, og_descont2 TEXT, og_email TEXT COLLATE NOCASE, og_coperat TEXT COLLATE NOCASE,
+  og_conto INTEGER NOT NULL DEFAULT 0, og_codlead INTEGER NOT NULL DEFAULT 0, og_coddest INTEGER NOT NULL DEFAULT 0,
+  og_codruaz TEXT COLLATE NOCASE, og_old TEXT NOT NULL DEFAULT 'N', og_tipork TEXT COLLATE NOCASE,
+  PRIMARY KEY (codditt, og_progr));
+CREATE TABLE leads (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', le_codlead INTEGER NOT NULL, le_descr1 TEXT,
+  le_descr2 TEXT, le_email TEXT COLLATE NOCASE, le_conto INTEGER NOT NULL DEFAULT 0,
+  le_coddest INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, le_codlead));
+CREATE TABLE destdiv (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', dd_conto INTEGER NOT NULL,
+  dd_coddest INTEGER NOT NULL, PRIMARY KEY (codditt, dd_conto, dd_coddest));
+
+-- Prices (CLDLBMENU.CercaPrezzo, CercaCondCommerciali_*): list lc_listino, or the special price
+-- of account lc_conto (and destination lc_coddest) with lc_listino 0, valid from lc_datagg to
+-- lc_datscad ('yyyy-MM-dd') and for quantities lc_daquant to lc_aquant.
+CREATE TABLE listini (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', lc_progr INTEGER NOT NULL PRIMARY KEY,
+  lc_codart TEXT COLLATE NOCASE NOT NULL, lc_listino INTEGER NOT NULL DEFAULT 0,
+  lc_conto INTEGER NOT NULL DEFAULT 0, lc_coddest INTEGER NOT NULL DEFAULT 0,
+  lc_codvalu INTEGER NOT NULL DEFAULT 0, lc_codtpro INTEGER NOT NULL DEFAULT 0,
+  lc_fase INTEGER NOT NULL DEFAULT 0, lc_codlavo INTEGER NOT NULL DEFAULT 0,
+  lc_codcas TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', lc_datagg DATETIME NOT NULL,
+  lc_datscad DATETIME NOT NULL DEFAULT '2099-12-31', lc_daquant REAL NOT NULL DEFAULT 0,
+  lc_aquant REAL NOT NULL DEFAULT 9999999999, lc_prezzo REAL NOT NULL DEFAULT 0,
+  lc_perqta REAL NOT NULL DEFAULT 1, lc_unmis TEXT, lc_netto TEXT NOT NULL DEFAULT 'N', lc_tipo TEXT);
+
+-- Selection lists of accounts (CLD__MENU.GeneraListaSel 'C').
+CREATE TABLE tablsel (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codlsel INTEGER NOT NULL, tb_deslsel TEXT,
+  tb_dtcomp DATETIME, tb_opnomeinc TEXT COLLATE NOCASE, PRIMARY KEY (codditt, tb_codlsel));
+CREATE TABLE listsel (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', lse_codlsel INTEGER NOT NULL,
+  lse_conto INTEGER NOT NULL, PRIMARY KEY (codditt, lse_codlsel, lse_conto));

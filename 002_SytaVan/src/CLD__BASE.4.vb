@@ -276,8 +276,8 @@ Partial Public Class CLD__BASE
 
             sqlComando.Connection = dbConn
 
-            'Imposto Transazione
-            If IsInTrans And bChiudiConnesione Then sqlComando.Transaction = traDb
+            'Imposto Transazione (solo sulla connessione che la tiene)
+            If IsInTrans AndAlso traDb.Connection Is dbConn Then sqlComando.Transaction = traDb
 
             If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
                 sqlComando.CommandTimeout = DirectCast(oApp.Db, CLA__DBAS).QueryTimeOut
@@ -452,8 +452,8 @@ Partial Public Class CLD__BASE
 
             sqlComando.Connection = dbConn
 
-            'Imposto Transazione
-            If IsInTrans Then
+            'Imposto Transazione (solo sulla connessione che la tiene)
+            If IsInTrans AndAlso traDb.Connection Is dbConn Then
                 sqlComando.Transaction = traDb
             End If
 

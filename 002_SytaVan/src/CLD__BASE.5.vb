@@ -92,8 +92,8 @@ Partial Public Class CLD__BASE
             ' whose transaction belongs to a different connection.
             sqlCmd.Connection = dbConn
 
-            'nel caso sia aperta una transazione la setto come transazione della query
-            If IsInTrans Then sqlCmd.Transaction = traDb
+            'nel caso sia aperta una transazione su questa connessione la setto come transazione della query
+            If IsInTrans AndAlso traDb.Connection Is dbConn Then sqlCmd.Transaction = traDb
 
             ' Only the company and own-archive databases get their configured timeout. Any other
             ' DBTIPO keeps the timeout the command already has.

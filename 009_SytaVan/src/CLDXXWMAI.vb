@@ -25,9 +25,9 @@ Public Class CLDXXWMAI
             strSQL = "SELECT organig.codditt, emailconf.em_email " & _
                      " FROM emailconf LEFT JOIN organig ON organig.og_coperat = emailconf.em_user " & _
                      "  AND organig.og_email = emailconf.em_email " & _
-                     " WHERE emailconf.em_user = " & CStrSQL(strUser) & _
+                     " WHERE emailconf.em_user = @p0" & _
                      " ORDER BY emailconf.em_email, organig.codditt"
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strUser)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -41,9 +41,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT DISTINCT eda_mailserver, eda_mailserver AS xx_cod FROM emaildel " & _
-                     " WHERE eda_opnome = " & CStrSQL(strUser) & _
+                     " WHERE eda_opnome = @p0" & _
                      " ORDER BY eda_mailserver"
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strUser)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -54,9 +54,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT codditt FROM emaildel " & _
-                     " WHERE eda_mailserver = " & CStrSQL(strIndirizzo) & _
-                     "   AND eda_opnome = " & CStrSQL(strUser)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE eda_mailserver = @p0" & _
+                     "   AND eda_opnome = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strIndirizzo, strUser)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -70,9 +70,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT em_firmamail FROM emailconf " & _
-                     " WHERE em_user = " & CStrSQL(oApp.User.Nome) & _
-                     "   AND em_email = " & CStrSQL(strEmail)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE em_user = @p0" & _
+                     "   AND em_email = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, oApp.User.Nome, strEmail)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -83,9 +83,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT * FROM emailconf " & _
-                     " WHERE em_email = " & CStrSQL(strMitt) & _
-                     "   AND em_user = " & CStrSQL(strUser)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE em_email = @p0" & _
+                     "   AND em_user = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strMitt, strUser)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -112,10 +112,10 @@ Public Class CLDXXWMAI
             ' The companies the operator is not barred from (accdito opdi_abilit 'N').
             strSQL = "SELECT codditt, tb_azrags1 FROM tabanaz " & _
                      " WHERE codditt NOT IN (SELECT codditt FROM accdito " & _
-                     "                        WHERE opdi_opnome = " & CStrSQL(oApp.User.Nome) & _
+                     "                        WHERE opdi_opnome = @p0" & _
                      "                          AND opdi_abilit = 'N') " & _
                      " ORDER BY codditt"
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, oApp.User.Nome)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -129,12 +129,13 @@ Public Class CLDXXWMAI
     Public Overridable Function LeggiDatiEmail(ByVal lId As Integer, ByRef dsOut As DataSet) As Boolean
         Dim strSQL As String = ""
         Try
-            strSQL = "SELECT * FROM emails WHERE em_id = " & lId
-            OpenRecordset(strSQL, DBTIPO.DBAZI, "EMAILS", dsOut)
-            strSQL = "SELECT * FROM emaildes WHERE emd_id = " & lId & " ORDER BY emd_riga"
-            OpenRecordset(strSQL, DBTIPO.DBAZI, "EMAILDES", dsOut)
-            strSQL = "SELECT * FROM emailall WHERE ema_id = " & lId & " ORDER BY ema_riga"
-            OpenRecordset(strSQL, DBTIPO.DBAZI, "EMAILALL", dsOut)
+            If dsOut Is Nothing Then dsOut = New DataSet
+            strSQL = "SELECT * FROM emails WHERE em_id = @p0"
+            AggiungiTabella(dsOut, "EMAILS", OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lId))
+            strSQL = "SELECT * FROM emaildes WHERE emd_id = @p0 ORDER BY emd_riga"
+            AggiungiTabella(dsOut, "EMAILDES", OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lId))
+            strSQL = "SELECT * FROM emailall WHERE ema_id = @p0 ORDER BY ema_riga"
+            AggiungiTabella(dsOut, "EMAILALL", OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lId))
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -155,35 +156,29 @@ Public Class CLDXXWMAI
             ApriTrans(dbc)
 
             If lNewId <> 0 Then
-                Execute("DELETE FROM emailall WHERE ema_id = " & lNewId, DBTIPO.DBAZI, dbc)
-                Execute("DELETE FROM emaildes WHERE emd_id = " & lNewId, DBTIPO.DBAZI, dbc)
-                Execute("DELETE FROM emails WHERE em_id = " & lNewId, DBTIPO.DBAZI, dbc)
+                ExecuteParConn("DELETE FROM emailall WHERE ema_id = @p0", DBTIPO.DBAZI, dbc, lNewId)
+                ExecuteParConn("DELETE FROM emaildes WHERE emd_id = @p0", DBTIPO.DBAZI, dbc, lNewId)
+                ExecuteParConn("DELETE FROM emails WHERE em_id = @p0", DBTIPO.DBAZI, dbc, lNewId)
             Else
-                lNewId = NTSCInt(OpenRecordset("SELECT MAX(em_id) AS em_id FROM emails", DBTIPO.DBAZI, dbc).Rows(0)("em_id")) + 1
+                lNewId = NTSCInt(OpenRecordsetParConn("SELECT MAX(em_id) AS em_id FROM emails", DBTIPO.DBAZI, dbc).Rows(0)("em_id")) + 1
             End If
 
             With dsEmail.Tables("EMAILS")
                 .Rows(0)("em_id") = lNewId
-                strSQL = "INSERT INTO emails " & GetQueryInsertField(dsEmail.Tables("EMAILS"), "em_", "") & _
-                         " VALUES " & GetQueryInsertValue(dsEmail.Tables("EMAILS"), .Rows(0), "em_", "")
-                Execute(strSQL, DBTIPO.DBAZI, dbc)
+                strSQL = InserisciRiga("emails", dsEmail.Tables("EMAILS"), .Rows(0), "em_", dbc)
             End With
             For Each dtr As DataRow In dsEmail.Tables("EMAILDES").Rows
                 dtr("emd_id") = lNewId
-                strSQL = "INSERT INTO emaildes " & GetQueryInsertField(dsEmail.Tables("EMAILDES"), "emd_", "") & _
-                         " VALUES " & GetQueryInsertValue(dsEmail.Tables("EMAILDES"), dtr, "emd_", "")
-                Execute(strSQL, DBTIPO.DBAZI, dbc)
+                strSQL = InserisciRiga("emaildes", dsEmail.Tables("EMAILDES"), dtr, "emd_", dbc)
             Next
             For Each dtr As DataRow In dsEmail.Tables("EMAILALL").Rows
                 dtr("ema_id") = lNewId
-                strSQL = "INSERT INTO emailall " & GetQueryInsertField(dsEmail.Tables("EMAILALL"), "ema_", "") & _
-                         " VALUES " & GetQueryInsertValue(dsEmail.Tables("EMAILALL"), dtr, "ema_", "")
-                Execute(strSQL, DBTIPO.DBAZI, dbc)
+                strSQL = InserisciRiga("emailall", dsEmail.Tables("EMAILALL"), dtr, "ema_", dbc)
             Next
 
             If lIdMailOrigine <> 0 Then
-                strSQL = "UPDATE emails SET em_inoltrrepl = 'S' WHERE em_id = " & lIdMailOrigine
-                Execute(strSQL, DBTIPO.DBAZI, dbc)
+                strSQL = "UPDATE emails SET em_inoltrrepl = 'S' WHERE em_id = @p0"
+                ExecuteParConn(strSQL, DBTIPO.DBAZI, dbc, lIdMailOrigine)
             End If
 
             ChiudiTrans()
@@ -203,12 +198,12 @@ Public Class CLDXXWMAI
     Public Overridable Function DeleteMail(ByVal strDitta As String, ByVal strMitt As String, ByVal lId As Integer, ByVal strCartellaAllegati As String) As Boolean
         Dim strSQL As String = ""
         Try
-            strSQL = "DELETE FROM emailall WHERE ema_id = " & lId
-            Execute(strSQL, DBTIPO.DBAZI)
-            strSQL = "DELETE FROM emaildes WHERE emd_id = " & lId
-            Execute(strSQL, DBTIPO.DBAZI)
-            strSQL = "DELETE FROM emails WHERE em_id = " & lId
-            Execute(strSQL, DBTIPO.DBAZI)
+            strSQL = "DELETE FROM emailall WHERE ema_id = @p0"
+            ExecutePar(strSQL, DBTIPO.DBAZI, lId)
+            strSQL = "DELETE FROM emaildes WHERE emd_id = @p0"
+            ExecutePar(strSQL, DBTIPO.DBAZI, lId)
+            strSQL = "DELETE FROM emails WHERE em_id = @p0"
+            ExecutePar(strSQL, DBTIPO.DBAZI, lId)
             If Directory.Exists(strCartellaAllegati) Then Directory.Delete(strCartellaAllegati, True)
             Return True
         Catch ex As Exception
@@ -223,9 +218,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "UPDATE emails SET em_tipo = 'S', " & _
-                     "       em_cartella = " & CStrSQL(oApp.Tr(Me, 134417710072301616, "Posta inviata")) & _
-                     " WHERE em_id = " & lId
-            Execute(strSQL, DBTIPO.DBAZI)
+                     "       em_cartella = @p0" & _
+                     " WHERE em_id = @p1"
+            ExecutePar(strSQL, DBTIPO.DBAZI, oApp.Tr(Me, 134417710072301616, "Posta inviata"), lId)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -239,9 +234,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT em_id FROM emails " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND em_idmsgserver = " & CStrSQL(strIdMsgServer)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND em_idmsgserver = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strIdMsgServer)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -256,9 +251,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT * FROM organig " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND og_coperat = " & CStrSQL(strUser)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND og_coperat = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strUser)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -269,9 +264,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT * FROM organig " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND og_email = " & CStrSQL(strEmail)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND og_email = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strEmail)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -282,9 +277,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT og_progr, og_descont, og_descont2 FROM organig " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND og_email = " & CStrSQL(strEmail)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND og_email = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strEmail)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -295,9 +290,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT og_descont, og_descont2 FROM organig " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND og_progr = " & lProgr
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND og_progr = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, lProgr)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -308,9 +303,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT le_codlead, le_descr1, le_descr2 FROM leads " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND le_email = " & CStrSQL(strEmail)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND le_email = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strEmail)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -321,9 +316,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT an_conto, an_descr1, an_descr2 FROM anagra " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND an_email = " & CStrSQL(strEmail)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND an_email = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strEmail)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -341,9 +336,9 @@ Public Class CLDXXWMAI
                      " FROM (leads LEFT JOIN anagra ON leads.codditt = anagra.codditt AND leads.le_conto = anagra.an_conto) " & _
                      " LEFT JOIN destdiv ON leads.codditt = destdiv.codditt AND leads.le_conto = destdiv.dd_conto " & _
                      "  AND leads.le_coddest = destdiv.dd_coddest " & _
-                     " WHERE leads.codditt = " & CStrSQL(strDitta) & _
-                     "   AND leads.le_email = " & CStrSQL(strEmail)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE leads.codditt = @p0" & _
+                     "   AND leads.le_email = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strEmail)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -355,9 +350,9 @@ Public Class CLDXXWMAI
         Try
             strSQL = "SELECT anagra.an_conto, anagra.an_descr1, leads.le_codlead " & _
                      " FROM anagra LEFT JOIN leads ON anagra.codditt = leads.codditt AND anagra.an_conto = leads.le_conto " & _
-                     " WHERE anagra.codditt = " & CStrSQL(strDitta) & _
-                     "   AND anagra.an_email = " & CStrSQL(strEmail)
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE anagra.codditt = @p0" & _
+                     "   AND anagra.an_email = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strEmail)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -368,9 +363,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT le_conto FROM leads " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND le_codlead = " & lLead
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND le_codlead = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, lLead)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -382,10 +377,10 @@ Public Class CLDXXWMAI
         Try
             strSQL = "SELECT destdiv.dd_conto " & _
                      " FROM leads INNER JOIN destdiv ON leads.codditt = destdiv.codditt AND leads.le_conto = destdiv.dd_conto " & _
-                     " WHERE leads.codditt = " & CStrSQL(strDitta) & _
-                     "   AND leads.le_codlead = " & lLead & _
-                     "   AND destdiv.dd_coddest = " & lCoddest
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE leads.codditt = @p0" & _
+                     "   AND leads.le_codlead = @p1" & _
+                     "   AND destdiv.dd_coddest = @p2"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, lLead, lCoddest)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -396,9 +391,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT le_codlead FROM leads " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND le_conto = " & lConto
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND le_conto = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, lConto)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -408,28 +403,29 @@ Public Class CLDXXWMAI
     ''' <summary>
     ''' Filters of CercaDestLead/Conto/Operat, which list the people of the organization linked to a
     ''' lead, an account or an operator: bOttimistico matches name and surname anywhere instead of
-    ''' at the start. backcolor_row is left for the caller's colouring.
+    ''' at the start. backcolor_row is left for the caller's colouring. The values go to lstPar.
     ''' </summary>
-    Private Function CercaDestWhere(ByVal strNome As String, ByVal strCognome As String, ByVal strRuolo As String, ByVal bOttimistico As Boolean, ByVal bVisObsoleti As Boolean) As String
+    Private Function CercaDestWhere(ByVal strNome As String, ByVal strCognome As String, ByVal strRuolo As String, ByVal bOttimistico As Boolean, ByVal bVisObsoleti As Boolean, ByVal lstPar As List(Of Object)) As String
         Dim strWhere As String = ""
         Dim strInizio As String = IIf(bOttimistico, "%", "").ToString
-        If strNome.Trim <> "" Then strWhere &= " AND organig.og_descont LIKE " & CStrSQL(strInizio & strNome.Trim & "%")
-        If strCognome.Trim <> "" Then strWhere &= " AND organig.og_descont2 LIKE " & CStrSQL(strInizio & strCognome.Trim & "%")
-        If strRuolo.Trim <> "" Then strWhere &= " AND organig.og_codruaz = " & CStrSQL(strRuolo.Trim)
+        If strNome.Trim <> "" Then strWhere &= " AND organig.og_descont LIKE " & Par(lstPar, strInizio & strNome.Trim & "%")
+        If strCognome.Trim <> "" Then strWhere &= " AND organig.og_descont2 LIKE " & Par(lstPar, strInizio & strCognome.Trim & "%")
+        If strRuolo.Trim <> "" Then strWhere &= " AND organig.og_codruaz = " & Par(lstPar, strRuolo.Trim)
         If Not bVisObsoleti Then strWhere &= " AND organig.og_old <> 'S'"
         Return strWhere
     End Function
 
     Public Overridable Function CercaDestLead(ByVal strDitta As String, ByVal strNome As String, ByVal strCognome As String, ByVal lCod As Integer, ByVal strRuolo As String, ByVal bOttimistico As Boolean, ByRef dttOut As DataTable, ByVal bVisObsoleti As Boolean) As Boolean
         Dim strSQL As String = ""
+        Dim lstPar As New List(Of Object)(New Object() {strDitta})
         Try
             strSQL = "SELECT organig.*, leads.le_descr1, organig.og_old AS xx_old1, 0 AS backcolor_row " & _
                      " FROM organig INNER JOIN leads ON organig.codditt = leads.codditt AND organig.og_codlead = leads.le_codlead " & _
-                     " WHERE organig.codditt = " & CStrSQL(strDitta) & _
-                     IIf(lCod <> 0, " AND organig.og_codlead = " & lCod, "").ToString & _
-                     CercaDestWhere(strNome, strCognome, strRuolo, bOttimistico, bVisObsoleti) & _
+                     " WHERE organig.codditt = @p0" & _
+                     IIf(lCod <> 0, " AND organig.og_codlead = " & Par(lstPar, lCod), "").ToString & _
+                     CercaDestWhere(strNome, strCognome, strRuolo, bOttimistico, bVisObsoleti, lstPar) & _
                      " ORDER BY organig.og_descont, organig.og_descont2"
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lstPar.ToArray)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -438,14 +434,15 @@ Public Class CLDXXWMAI
 
     Public Overridable Function CercaDestConto(ByVal strDitta As String, ByVal strNome As String, ByVal strCognome As String, ByVal lCod As Integer, ByVal strRuolo As String, ByVal bOttimistico As Boolean, ByRef dttOut As DataTable, ByVal bVisObsoleti As Boolean) As Boolean
         Dim strSQL As String = ""
+        Dim lstPar As New List(Of Object)(New Object() {strDitta})
         Try
             strSQL = "SELECT organig.*, anagra.an_descr1, organig.og_old AS xx_old, 0 AS backcolor_row " & _
                      " FROM organig INNER JOIN anagra ON organig.codditt = anagra.codditt AND organig.og_conto = anagra.an_conto " & _
-                     " WHERE organig.codditt = " & CStrSQL(strDitta) & _
-                     IIf(lCod <> 0, " AND organig.og_conto = " & lCod, "").ToString & _
-                     CercaDestWhere(strNome, strCognome, strRuolo, bOttimistico, bVisObsoleti) & _
+                     " WHERE organig.codditt = @p0" & _
+                     IIf(lCod <> 0, " AND organig.og_conto = " & Par(lstPar, lCod), "").ToString & _
+                     CercaDestWhere(strNome, strCognome, strRuolo, bOttimistico, bVisObsoleti, lstPar) & _
                      " ORDER BY organig.og_descont, organig.og_descont2"
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lstPar.ToArray)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -454,15 +451,16 @@ Public Class CLDXXWMAI
 
     Public Overridable Function CercaDestOperat(ByVal strDitta As String, ByVal strNome As String, ByVal strCognome As String, ByVal strCod As String, ByVal strRuolo As String, ByVal bOttimistico As Boolean, ByRef dttOut As DataTable, ByVal bVisObsoleti As Boolean) As Boolean
         Dim strSQL As String = ""
+        Dim lstPar As New List(Of Object)(New Object() {strDitta})
         Try
             ' Internal people (og_tipork 'I') are the operators.
             strSQL = "SELECT organig.*, 0 AS backcolor_row FROM organig " & _
-                     " WHERE organig.codditt = " & CStrSQL(strDitta) & _
+                     " WHERE organig.codditt = @p0" & _
                      "   AND organig.og_tipork = 'I'" & _
-                     IIf(strCod.Trim <> "", " AND organig.og_coperat = " & CStrSQL(strCod.Trim), "").ToString & _
-                     CercaDestWhere(strNome, strCognome, strRuolo, bOttimistico, bVisObsoleti) & _
+                     IIf(strCod.Trim <> "", " AND organig.og_coperat = " & Par(lstPar, strCod.Trim), "").ToString & _
+                     CercaDestWhere(strNome, strCognome, strRuolo, bOttimistico, bVisObsoleti, lstPar) & _
                      " ORDER BY organig.og_descont, organig.og_descont2"
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lstPar.ToArray)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -475,18 +473,18 @@ Public Class CLDXXWMAI
     ''' </summary>
     Public Overridable Function RicercaAutoComposizione(ByVal strDitta As String, ByVal strEmail As String, ByVal strTesto As String, ByRef dttOut As DataTable) As Boolean
         Dim strSQL As String = ""
-        Dim strLike As String = CStrSQL(strTesto.Trim & "%")
         Try
+            ' @p0 the company, @p1 the typed text followed by %, in each of the three parts.
             strSQL = "SELECT og_email AS xx_proposto, og_descont AS xx_descr, " & Color.Blue.ToArgb & " AS xx_colore FROM organig " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & " AND og_email LIKE " & strLike & _
+                     " WHERE codditt = @p0 AND og_email LIKE @p1" & _
                      " UNION ALL " & _
                      "SELECT le_email AS xx_proposto, le_descr1 AS xx_descr, " & Color.Green.ToArgb & " AS xx_colore FROM leads " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & " AND le_email LIKE " & strLike & _
+                     " WHERE codditt = @p0 AND le_email LIKE @p1" & _
                      " UNION ALL " & _
                      "SELECT an_email AS xx_proposto, an_descr1 AS xx_descr, " & Color.Black.ToArgb & " AS xx_colore FROM anagra " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & " AND an_email LIKE " & strLike & _
+                     " WHERE codditt = @p0 AND an_email LIKE @p1" & _
                      " ORDER BY xx_proposto"
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strTesto.Trim & "%")
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -520,12 +518,12 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT td_oggetto, td_codoppo FROM testoff " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND td_anno = " & lAnno & _
-                     "   AND td_serie = " & CStrSQL(strSerie) & _
-                     "   AND td_numord = " & lNum & _
-                     "   AND td_vers = " & lVers
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND td_anno = @p1" & _
+                     "   AND td_serie = @p2" & _
+                     "   AND td_numord = @p3" & _
+                     "   AND td_vers = @p4"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, lAnno, strSerie, lNum, lVers)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -536,12 +534,12 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT tm_tipork FROM testmag " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND tm_tipork = " & CStrSQL(strTipork) & _
-                     "   AND tm_anno = " & lAnno & _
-                     "   AND tm_serie = " & CStrSQL(strSerie) & _
-                     "   AND tm_numdoc = " & lNum
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND tm_tipork = @p1" & _
+                     "   AND tm_anno = @p2" & _
+                     "   AND tm_serie = @p3" & _
+                     "   AND tm_numdoc = @p4"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strTipork, lAnno, strSerie, lNum)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -552,12 +550,12 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT td_tipork FROM testord " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND td_tipork = " & CStrSQL(strTipork) & _
-                     "   AND td_anno = " & lAnno & _
-                     "   AND td_serie = " & CStrSQL(strSerie) & _
-                     "   AND td_numord = " & lNum
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND td_tipork = @p1" & _
+                     "   AND td_anno = @p2" & _
+                     "   AND td_serie = @p3" & _
+                     "   AND td_numord = @p4"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, strTipork, lAnno, strSerie, lNum)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -568,13 +566,13 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT sc_numrata FROM scaden " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND sc_annpar = " & lAnno & _
-                     "   AND sc_alfpar = " & CStrSQL(strSerie) & _
-                     "   AND sc_numpar = " & lNum & _
-                     "   AND sc_numrata = " & lRata & _
-                     "   AND sc_conto = " & lConto
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND sc_annpar = @p1" & _
+                     "   AND sc_alfpar = @p2" & _
+                     "   AND sc_numpar = @p3" & _
+                     "   AND sc_numrata = @p4" & _
+                     "   AND sc_conto = @p5"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, lAnno, strSerie, lNum, lRata, lConto)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -589,14 +587,14 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Dim strSelect As String = "SELECT cract.codditt, cract.ca_codcrac, cract.ca_oggetto, cract.ca_codoppo, acccrm.opcr_crmmod " & _
                                   " FROM cract INNER JOIN acccrm ON cract.codditt = acccrm.codditt AND cract.ca_opnomeinc = acccrm.opcr_alopnome " & _
-                                  " WHERE cract.ca_codcrac = " & lCod & _
-                                  "   AND acccrm.opcr_opnome = " & CStrSQL(oApp.User.Nome) & _
+                                  " WHERE cract.ca_codcrac = @p0" & _
+                                  "   AND acccrm.opcr_opnome = @p1" & _
                                   "   AND acccrm.opcr_crmvis = 'S' "
         Try
-            strSQL = strSelect & " AND cract.codditt = " & CStrSQL(strDitta) & " ORDER BY acccrm.opcr_crmmod DESC"
-            dttAtt = OpenRecordset(strSQL, DBTIPO.DBAZI)
-            strSQL = strSelect & " AND cract.codditt <> " & CStrSQL(strDitta) & " ORDER BY cract.codditt, acccrm.opcr_crmmod DESC"
-            dttAttCrm = OpenRecordset(strSQL, DBTIPO.DBAZI)
+            strSQL = strSelect & " AND cract.codditt = @p2 ORDER BY acccrm.opcr_crmmod DESC"
+            dttAtt = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lCod, oApp.User.Nome, strDitta)
+            strSQL = strSelect & " AND cract.codditt <> @p2 ORDER BY cract.codditt, acccrm.opcr_crmmod DESC"
+            dttAttCrm = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lCod, oApp.User.Nome, strDitta)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -607,9 +605,9 @@ Public Class CLDXXWMAI
         Dim strSQL As String = ""
         Try
             strSQL = "SELECT * FROM cract " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND ca_codcrac = " & lCod
-            dttOut = OpenRecordset(strSQL, DBTIPO.DBAZI)
+                     " WHERE codditt = @p0" & _
+                     "   AND ca_codcrac = @p1"
+            dttOut = OpenRecordsetPar(strSQL, DBTIPO.DBAZI, strDitta, lCod)
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -622,9 +620,9 @@ Public Class CLDXXWMAI
     Public Overridable Function AggiornaAttivit(ByVal dtrEmail As DataRow, ByVal lCod As Integer) As Boolean
         Dim strSQL As String = ""
         Try
-            strSQL = "UPDATE emails SET em_codcrac = " & lCod & _
-                     " WHERE em_id = " & NTSCInt(dtrEmail("em_id"))
-            Execute(strSQL, DBTIPO.DBAZI)
+            strSQL = "UPDATE emails SET em_codcrac = @p0" & _
+                     " WHERE em_id = @p1"
+            ExecutePar(strSQL, DBTIPO.DBAZI, lCod, NTSCInt(dtrEmail("em_id")))
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -632,17 +630,17 @@ Public Class CLDXXWMAI
     End Function
 
     ''' <summary>
-    ''' Filters shared by the zooms: a bound left empty (0 or "") is not applied.
+    ''' Filters shared by the zooms: a bound left empty (0 or "") is not applied. The values go to lstPar.
     ''' </summary>
-    Private Function ZoomWhere(ByVal strCampo As String, ByVal lDa As Integer, ByVal lA As Integer) As String
+    Private Function ZoomWhere(ByVal strCampo As String, ByVal lDa As Integer, ByVal lA As Integer, ByVal lstPar As List(Of Object)) As String
         ZoomWhere = ""
-        If lDa <> 0 Then ZoomWhere &= " AND " & strCampo & " >= " & lDa
-        If lA <> 0 Then ZoomWhere &= " AND " & strCampo & " <= " & lA
+        If lDa <> 0 Then ZoomWhere &= " AND " & strCampo & " >= " & Par(lstPar, lDa)
+        If lA <> 0 Then ZoomWhere &= " AND " & strCampo & " <= " & Par(lstPar, lA)
     End Function
-    Private Function ZoomWhereData(ByVal strCampo As String, ByVal strDa As String, ByVal strA As String) As String
+    Private Function ZoomWhereData(ByVal strCampo As String, ByVal strDa As String, ByVal strA As String, ByVal lstPar As List(Of Object)) As String
         ZoomWhereData = ""
-        If strDa.Trim <> "" Then ZoomWhereData &= " AND " & strCampo & " >= " & CDataSQL(strDa)
-        If strA.Trim <> "" Then ZoomWhereData &= " AND " & strCampo & " <= " & CDataSQL(strA)
+        If strDa.Trim <> "" Then ZoomWhereData &= " AND " & strCampo & " >= " & Par(lstPar, NTSCDate(strDa))
+        If strA.Trim <> "" Then ZoomWhereData &= " AND " & strCampo & " <= " & Par(lstPar, NTSCDate(strA))
     End Function
 
     ''' <summary>
@@ -653,17 +651,18 @@ Public Class CLDXXWMAI
                              ByVal strDatConsDa As String, ByVal strDatConsA As String, ByVal strOggetto As String,
                              ByVal strDitta As String) As DataSet
         Dim strSQL As String = ""
+        Dim lstPar As New List(Of Object)(New Object() {strDitta})
         Try
             strSQL = "SELECT td_anno, td_serie, td_numord, td_vers, td_conto, td_codlead, td_datord, td_datcons, td_oggetto FROM testoff " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     IIf(nAnno <> 0, " AND td_anno = " & nAnno, "").ToString & _
-                     IIf(strSerie.Trim <> "", " AND td_serie = " & CStrSQL(strSerie), "").ToString & _
-                     ZoomWhere("td_conto", lContoDa, lContoA) & _
-                     ZoomWhereData("td_datord", strDataDa, strDataA) & _
-                     ZoomWhereData("td_datcons", strDatConsDa, strDatConsA) & _
-                     IIf(strOggetto.Trim <> "", " AND td_oggetto LIKE " & CStrSQL("%" & strOggetto.Trim & "%"), "").ToString & _
+                     " WHERE codditt = @p0" & _
+                     IIf(nAnno <> 0, " AND td_anno = " & Par(lstPar, nAnno), "").ToString & _
+                     IIf(strSerie.Trim <> "", " AND td_serie = " & Par(lstPar, strSerie), "").ToString & _
+                     ZoomWhere("td_conto", lContoDa, lContoA, lstPar) & _
+                     ZoomWhereData("td_datord", strDataDa, strDataA, lstPar) & _
+                     ZoomWhereData("td_datcons", strDatConsDa, strDatConsA, lstPar) & _
+                     IIf(strOggetto.Trim <> "", " AND td_oggetto LIKE " & Par(lstPar, "%" & strOggetto.Trim & "%"), "").ToString & _
                      " ORDER BY td_anno, td_serie, td_numord, td_vers"
-            Return OpenRecordset(strSQL, DBTIPO.DBAZI, "TESTOFF")
+            Return AggiungiTabella(New DataSet, "TESTOFF", OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lstPar.ToArray))
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
         End Try
@@ -677,23 +676,24 @@ Public Class CLDXXWMAI
                              ByVal strDatConsDa As String, ByVal strDatConsA As String, ByVal strEvaso As String, ByVal strRiferim As String, ByVal strDitta As String) As DataSet
         Dim strSQL As String = ""
         Dim strTab As String = "testmag", strPre As String = "tm_", strNum As String = "tm_numdoc", strData As String = "tm_datdoc"
+        Dim lstPar As New List(Of Object)(New Object() {strDitta, strTipork})
         Try
             If "#$HOQRVXY".IndexOf(strTipork) <> -1 Then
                 strTab = "testord" : strPre = "td_" : strNum = "td_numord" : strData = "td_datord"
             End If
             strSQL = "SELECT " & strPre & "tipork, " & strPre & "anno, " & strPre & "serie, " & strNum & ", " & strPre & "conto, " & _
                      strData & ", " & strPre & "datcons, " & strPre & "flevas, " & strPre & "riferim FROM " & strTab & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     "   AND " & strPre & "tipork = " & CStrSQL(strTipork) & _
-                     IIf(nAnno <> 0, " AND " & strPre & "anno = " & nAnno, "").ToString & _
-                     IIf(strSerie.Trim <> "", " AND " & strPre & "serie = " & CStrSQL(strSerie), "").ToString & _
-                     ZoomWhere(strPre & "conto", lContoDa, lContoA) & _
-                     ZoomWhereData(strData, strDataDa, strDataA) & _
-                     ZoomWhereData(strPre & "datcons", strDatConsDa, strDatConsA) & _
-                     IIf(strEvaso.Trim <> "", " AND " & strPre & "flevas = " & CStrSQL(strEvaso.Trim), "").ToString & _
-                     IIf(strRiferim.Trim <> "", " AND " & strPre & "riferim LIKE " & CStrSQL("%" & strRiferim.Trim & "%"), "").ToString & _
+                     " WHERE codditt = @p0" & _
+                     "   AND " & strPre & "tipork = @p1" & _
+                     IIf(nAnno <> 0, " AND " & strPre & "anno = " & Par(lstPar, nAnno), "").ToString & _
+                     IIf(strSerie.Trim <> "", " AND " & strPre & "serie = " & Par(lstPar, strSerie), "").ToString & _
+                     ZoomWhere(strPre & "conto", lContoDa, lContoA, lstPar) & _
+                     ZoomWhereData(strData, strDataDa, strDataA, lstPar) & _
+                     ZoomWhereData(strPre & "datcons", strDatConsDa, strDatConsA, lstPar) & _
+                     IIf(strEvaso.Trim <> "", " AND " & strPre & "flevas = " & Par(lstPar, strEvaso.Trim), "").ToString & _
+                     IIf(strRiferim.Trim <> "", " AND " & strPre & "riferim LIKE " & Par(lstPar, "%" & strRiferim.Trim & "%"), "").ToString & _
                      " ORDER BY " & strPre & "anno, " & strPre & "serie, " & strNum
-            Return OpenRecordset(strSQL, DBTIPO.DBAZI, strTab.ToUpper)
+            Return AggiungiTabella(New DataSet, strTab.ToUpper, OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lstPar.ToArray))
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
         End Try
@@ -706,18 +706,60 @@ Public Class CLDXXWMAI
                              ByVal lContoA As Integer, ByVal strDataDa As String, ByVal strDataA As String,
                              ByVal lPagDa As Integer, ByVal lPagA As Integer, ByVal lCodbanca As Integer, ByVal strDitta As String) As DataSet
         Dim strSQL As String = ""
+        Dim lstPar As New List(Of Object)(New Object() {strDitta})
         Try
             strSQL = "SELECT sc_annpar, sc_alfpar, sc_numpar, sc_numrata, sc_conto, sc_datsca, sc_importo, sc_codpaga, sc_codbanc FROM scaden " & _
-                     " WHERE codditt = " & CStrSQL(strDitta) & _
-                     ZoomWhere("sc_conto", lContoDa, lContoA) & _
-                     ZoomWhereData("sc_datsca", strDataDa, strDataA) & _
-                     ZoomWhere("sc_codpaga", lPagDa, lPagA) & _
-                     IIf(lCodbanca <> 0, " AND sc_codbanc = " & lCodbanca, "").ToString & _
+                     " WHERE codditt = @p0" & _
+                     ZoomWhere("sc_conto", lContoDa, lContoA, lstPar) & _
+                     ZoomWhereData("sc_datsca", strDataDa, strDataA, lstPar) & _
+                     ZoomWhere("sc_codpaga", lPagDa, lPagA, lstPar) & _
+                     IIf(lCodbanca <> 0, " AND sc_codbanc = " & Par(lstPar, lCodbanca), "").ToString & _
                      " ORDER BY sc_conto, sc_datsca, sc_annpar, sc_alfpar, sc_numpar, sc_numrata"
-            Return OpenRecordset(strSQL, DBTIPO.DBAZI, "SCADEN")
+            Return AggiungiTabella(New DataSet, "SCADEN", OpenRecordsetPar(strSQL, DBTIPO.DBAZI, lstPar.ToArray))
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
         End Try
+    End Function
+
+#End Region
+
+#Region " Parametri "
+
+    ''' <summary>
+    ''' Adds oValore to the values of the query and returns its name (@p0, @p1, ... in order).
+    ''' </summary>
+    Private Function Par(ByVal lstPar As List(Of Object), ByVal oValore As Object) As String
+        lstPar.Add(oValore)
+        Return "@p" & (lstPar.Count - 1).ToString
+    End Function
+
+    ''' <summary>
+    ''' Puts dttTab into dsOut under strNome, as OpenRecordset does with a table name.
+    ''' </summary>
+    Private Function AggiungiTabella(ByVal dsOut As DataSet, ByVal strNome As String, ByVal dttTab As DataTable) As DataSet
+        dttTab.TableName = strNome
+        dsOut.Tables.Add(dttTab)
+        Return dsOut
+    End Function
+
+    ''' <summary>
+    ''' INSERT of dtr into strTabella on dbc, with the columns GetQueryInsertField takes (codditt and
+    ''' those with strPrefisso) and their values as parameters. Returns the query.
+    ''' </summary>
+    Private Function InserisciRiga(ByVal strTabella As String, ByVal dtt As DataTable, ByVal dtr As DataRow, ByVal strPrefisso As String, ByVal dbc As DbConnection) As String
+        Dim lstCampi As New List(Of String)
+        Dim lstNomi As New List(Of String)
+        Dim lstPar As New List(Of Object)
+        Dim strSQL As String
+        For Each dtc As DataColumn In dtt.Columns
+            If dtc.ColumnName.ToLower = "codditt" OrElse dtc.ColumnName.StartsWith(strPrefisso, StringComparison.OrdinalIgnoreCase) Then
+                lstCampi.Add(dtc.ColumnName)
+                lstNomi.Add(Par(lstPar, dtr(dtc)))
+            End If
+        Next
+        strSQL = "INSERT INTO " & strTabella & " (" & String.Join(", ", lstCampi.ToArray) & ") VALUES (" & String.Join(", ", lstNomi.ToArray) & ")"
+        ExecuteParConn(strSQL, DBTIPO.DBAZI, dbc, lstPar.ToArray)
+        Return strSQL
     End Function
 
 #End Region

@@ -344,7 +344,7 @@ Partial Public Class CLEXXWMAI
         Try
 
             ' Ricostruzione percorso '
-            If strPercorso.Substring(1, 1) <> ":" Then
+            If strPercorso.Substring(1, 1) <> ":" And Not strPercorso.StartsWith("/") Then
                 strPercorso = "\\" + strPercorso
             End If
 

@@ -128,7 +128,7 @@ Partial Public Class CLEXXWMAI
             If swOut Is Nothing Then
                 Return False
             End If
-            swOut.WriteLine(strMsg)
+            swOut.Write(strMsg & vbCrLf)   'SMTP vuole CRLF, qualunque sia il fine riga del sistema
             If bLog = True Then
                 LogWrite(strMsg, False) 'TS20110302
             End If
