@@ -217,6 +217,14 @@ Partial Public Class FRM__CHIL
 
     End Function
 
+    ' Mono raises Shown inside Visible = True, before the Load handlers below; IS_FORM_Shown raises
+    ' it after them, as under .NET. True only while IS_FORM_Load makes the form visible.
+    Private bInFormLoadVisible As Boolean = False
+
+    Protected Overrides Sub OnShown(ByVal e As System.EventArgs)
+        If Not bInFormLoadVisible Then MyBase.OnShown(e)
+    End Sub
+
     Public Sub IS_FORM_Load(ByVal sender As Object)
 
         Try
@@ -239,7 +247,9 @@ Partial Public Class FRM__CHIL
                     End If
                 End If
             Next
+            bInFormLoadVisible = True
             Me.Visible = True
+            bInFormLoadVisible = False
             ' Handlers run in the reverse of the order reflection listed them, and only after the
             ' form is made visible.
             For i As Integer = arr_Metodes.Count - 1 To 0 Step -1

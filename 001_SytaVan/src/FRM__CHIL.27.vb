@@ -118,8 +118,11 @@ Partial Public Class FRM__CHIL
             'restituiscono sempre false. Quindi, al fine di ottenere il valore esatto, sfrutto questa 
             'funzione per evitarci sorprese. Arriviamo alla funzione reale.
             oMethodGetState = oCtrl.GetType.GetMethod("GetState", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            ' Types without a non-public instance GetState fall back to Visible.
-            If oMethodGetState Is Nothing Then Return oCtrl.Visible
+            ' Mono has no GetState: its VisibleInternal holds the same own flag. Without either, Visible.
+            If oMethodGetState Is Nothing Then
+                Dim oVisibleInternal As Reflection.PropertyInfo = GetType(Control).GetProperty("VisibleInternal", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Return If(oVisibleInternal Is Nothing, oCtrl.Visible, CBool(oVisibleInternal.GetValue(oCtrl, Nothing)))
+            End If
             Return CBool(oMethodGetState.Invoke(oCtrl, New Object() {2}))
 
         End If

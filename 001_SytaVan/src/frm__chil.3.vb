@@ -235,7 +235,6 @@ Partial Public Class FRM__CHIL
                 End If
             End If
         Catch ex As System.Exception
-            Console.WriteLine("DBGSHOWN " & ex.ToString)
         Finally
             ' Finally runs on every exit, including the Exit Sub after CanExecuteChild and any
             ' exception swallowed by the empty Catch, so the cursor and multiplier are always
@@ -367,7 +366,6 @@ Partial Public Class FRM__CHIL
         Try
             Return CanExecuteDitt_P(Nothing, True)
         Catch ex As Exception
-            Console.WriteLine("DBGCANEX " & ex.ToString)
             GestError(ex, Me, String.Empty, oApp.InfoError, oApp.ErrorLogFile, True)
         End Try
     End Function
