@@ -28,7 +28,7 @@ CREATE TABLE valprop (vp_nomprop TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, vp_va
 
 -- Version of the archives (CLD__MENU.GetVerDB): rel_sw 'Business', CLE__APP.BUSNET_VERSIONDB.
 CREATE TABLE release (
-  rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER);
+  rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER, rel_pers TEXT);
 
 -- Table definitions read by CLE__MENU.RiempiDalConf; the code adds its own built-in rows.
 CREATE TABLE dalconf (
@@ -100,7 +100,7 @@ INSERT INTO regedit VALUES (@pc, '*', 'Business', @profile, '*', 'OfficeDir', @d
 INSERT INTO regedit VALUES (@pc, '*', 'Business', @profile, 'ActKey', 'DisableCheckRegionalSettings', '1');
 INSERT INTO regedit VALUES (@pc, '*', 'Business', @profile, 'BUSAGG', 'BusAggDir', @dir || '/busagg');
 
-INSERT INTO release VALUES ('Business', 21, 26);
+INSERT INTO release (rel_sw, rel_maior, rel_minor) VALUES ('Business', 21, 26);
 
 -- One operator (password compared as plain text, without case), one company database.
 INSERT INTO operat (OpNome, OpPasswd, OpAbil, OpDatscad, OpAzienda, OpCodling, OpGruppo,
@@ -108,3 +108,29 @@ INSERT INTO operat (OpNome, OpPasswd, OpAbil, OpDatscad, OpAzienda, OpCodling, O
   VALUES ('admin', 'admin', 'S', '1900-01-01 00:00:00', 'AZIENDA', 0, 0, 'N', '1900-01-01 00:00:00', 0, 'P');
 INSERT INTO aziende (AzCodaz, AzDescr, az_adoconnect, AzSubdatatype)
   VALUES ('AZIENDA', 'Azienda di prova', 'Data Source=' || @dir || '/azienda.db;', 'SQLite');
+
+-- The menu (CLD__MENU.LegMenu): entries (mnprogr '.' a folder; mnlungdescr 0/2 desktop, 3 web, 4/5
+-- both), their translations, and the programs bound to a module of TABINSG (accmoduli), or
+-- enabled per operator group (accoper) and per operator (accopeu); recents, visits of the guide.
+CREATE TABLE menupop (
+  mnlivello INTEGER NOT NULL, mnliv1 INTEGER NOT NULL, mnliv2 INTEGER NOT NULL, mnliv3 INTEGER NOT NULL,
+  mndescr TEXT, mnprogr TEXT COLLATE NOCASE, mnparam TEXT COLLATE NOCASE, mncodstringa INTEGER,
+  mncaption TEXT, mnnomtabella TEXT, mnlungdescr INTEGER NOT NULL DEFAULT 0, mnmantieni TEXT,
+  PRIMARY KEY (mnlivello, mnliv1, mnliv2, mnliv3));
+CREATE TABLE menulin (
+  mnllivello INTEGER NOT NULL, mnlliv1 INTEGER NOT NULL, mnlliv2 INTEGER NOT NULL, mnlliv3 INTEGER NOT NULL,
+  mnlcodling INTEGER NOT NULL, mnldescr TEXT, PRIMARY KEY (mnllivello, mnlliv1, mnlliv2, mnlliv3, mnlcodling));
+CREATE TABLE accmoduli (mnmd_nomprog TEXT COLLATE NOCASE NOT NULL, mnmd_modulo INTEGER NOT NULL, PRIMARY KEY (mnmd_nomprog, mnmd_modulo));
+CREATE TABLE accoper (
+  mnop_gruppo INTEGER NOT NULL, mnop_nomprog TEXT COLLATE NOCASE NOT NULL, mnop_abilit TEXT, PRIMARY KEY (mnop_gruppo, mnop_nomprog));
+CREATE TABLE accopeu (
+  mnou_opnome TEXT COLLATE NOCASE NOT NULL, mnou_nomprog TEXT COLLATE NOCASE NOT NULL, mnou_abilit TEXT, PRIMARY KEY (mnou_opnome, mnou_nomprog));
+CREATE TABLE recents (rt_ultagg DATETIME);
+
+-- The operator's own menu (CLD__MENU.GetMnuOperatCustom, SetMnuOperatCustom), in order of MncRiga.
+CREATE TABLE menuopc (
+  MncOperat TEXT COLLATE NOCASE NOT NULL, MncRiga INTEGER NOT NULL, MncProgr TEXT, MncLivello INTEGER,
+  MncLiv1 INTEGER, MncLiv2 INTEGER, MncLiv3 INTEGER, PRIMARY KEY (MncOperat, MncRiga));
+
+-- Passwords an operator had (CLD__MENU.SaveOperatorePwd, CheckOldPassword, with GDPR active).
+CREATE TABLE pwdsto (ps_user TEXT COLLATE NOCASE NOT NULL, ps_password TEXT, ps_dtorcambio DATETIME);

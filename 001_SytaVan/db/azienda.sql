@@ -79,7 +79,7 @@ CREATE TABLE artico (
 
 -- Version of the archives (CLD__MENU.GetVerDB).
 CREATE TABLE release (
-  rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER);
+  rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER, rel_pers TEXT);
 
 -- Numbering per company (tabnuma) and general (tabnumg): tb_numprog is the last number used
 -- (CLDLBBASE.LegNuma, AggNuma, DelNuma, LegNumg, AggNumg, LegAggRegcDitt).
@@ -129,7 +129,7 @@ CREATE TABLE doclock (
 CREATE TABLE tblinstid (
   ti_nomtab TEXT COLLATE NOCASE NOT NULL, ti_instid INTEGER NOT NULL, PRIMARY KEY (ti_nomtab, ti_instid));
 
-INSERT INTO release VALUES ('Business', 21, 26);
+INSERT INTO release (rel_sw, rel_maior, rel_minor) VALUES ('Business', 21, 26);
 INSERT INTO tabanaz VALUES ('DITTA1', 'Ditta di prova');
 INSERT INTO tabinst (codditt, tb_codinst, tb_denom) VALUES ('DITTA1', 1, 'Ditta di prova');
 INSERT INTO tabinsg (tb_codinsg, tb_opz_1, tb_maxlencodart, tb_seriemaxlen) VALUES (1, 'E', 18, 1);
@@ -205,3 +205,26 @@ CREATE TABLE tablsel (
 CREATE TABLE listsel (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', lse_codlsel INTEGER NOT NULL,
   lse_conto INTEGER NOT NULL, PRIMARY KEY (codditt, lse_codlsel, lse_conto));
+
+-- Municipalities by cadastral code and foreign states (CLD__MENU.GetComuneFromCo_codcom4).
+CREATE TABLE comuni (
+  co_codcomu INTEGER NOT NULL PRIMARY KEY, co_denom TEXT, co_prov TEXT, co_codcom4 TEXT COLLATE NOCASE);
+CREATE TABLE tabstat (tb_codstat INTEGER NOT NULL PRIMARY KEY, tb_desstat TEXT, tb_codpercf TEXT COLLATE NOCASE);
+
+-- Document headers (CLD__MENU.SocialRicercaDocumenti), dates stored 'yyyy-MM-dd'.
+CREATE TABLE testmag (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tm_tipork TEXT NOT NULL, tm_anno INTEGER NOT NULL,
+  tm_serie TEXT NOT NULL, tm_numdoc INTEGER NOT NULL, tm_datdoc DATETIME, tm_conto INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
+
+-- CRM rights of the operators (CLD__MENU.CercaAccessiCrmDaLead): on a lead (acclead), on the
+-- leads of another operator (acccrm, opcr_alopnome), on the company (accdito).
+CREATE TABLE acclead (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', opcr_opnome TEXT COLLATE NOCASE NOT NULL,
+  opcr_codlead INTEGER NOT NULL, opcr_crmvis TEXT, opcr_crmmod TEXT, PRIMARY KEY (codditt, opcr_opnome, opcr_codlead));
+CREATE TABLE acccrm (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', opcr_opnome TEXT COLLATE NOCASE NOT NULL,
+  opcr_alopnome TEXT COLLATE NOCASE NOT NULL, opcr_crmvis TEXT, opcr_crmmod TEXT, PRIMARY KEY (codditt, opcr_opnome, opcr_alopnome));
+CREATE TABLE accdito (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', opdi_opnome TEXT COLLATE NOCASE NOT NULL,
+  opdi_abilit TEXT, opdi_crmvis TEXT, opdi_crmmod TEXT, opdi_amm TEXT, PRIMARY KEY (codditt, opdi_opnome));

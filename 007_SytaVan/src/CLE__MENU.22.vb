@@ -98,7 +98,7 @@ Partial Public Class CLE__MENU
 			' Continues from the first word that did not narrow the types. If every word matched,
 			' x is already past the end and nothing is added.
 			For x = x To strValue.Length - 1
-				If strValue(x).Split("\/-").Length = 3 Then
+				If strValue(x).Split("\/-".ToCharArray).Length = 3 Then
 					' data
 					dttQuery.Rows(0)("datadoc") = NTSCDate(strValue(x))
 

@@ -214,7 +214,7 @@ Partial Public Class CLN__STD
                     If Not bQuotation Then
                         stCurrWord = stCurrWord & strIn.Substring(nApice, nScan - nApice).ToLower
                     Else
-                        stCurrWord = stCurrWord & strIn.Substring(nApice, nScan - nApice).Replace("(", "╠").Replace(")", "╦").Replace(",", "╬")
+                        stCurrWord = stCurrWord & strIn.Substring(nApice, nScan - nApice).Replace("(", "╠").Replace(")", "╦").Replace(",", "╬").Replace("+", "╪")
                     End If
                     bQuotation = Not bQuotation
                     nApice = nScan
@@ -492,7 +492,7 @@ Partial Public Class CLN__STD
                 strParsed = strParsed & ";"
 
                 strParsed = strParsed.Replace(" ( ", "(").Replace(" ) ", ")").Replace(" ,", ",")
-                strParsed = strParsed.Replace("╦", ")").Replace("╠", "(").Replace("╬", ",")
+                strParsed = strParsed.Replace("╦", ")").Replace("╠", "(").Replace("╬", ",").Replace("╪", "+")
 
                 'Faccio il replace di tip da mssql a sqlite
                 '---------------------------------------------------------------------------------------------

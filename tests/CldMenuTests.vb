@@ -1,0 +1,95 @@
+' CLD__MENU behind the licence check: the password rules of CheckOperatore and SaveOperatorePwd, and the menu an operator sees (LegMenu through CLE__MENU.InitVociMenu).
+Imports SytaVan.CLE__APP
+
+<Collection("Db")>
+Public Class CldMenuTests
+    Private ReadOnly f As DbFixture
+    Private ReadOnly c As CLD__MENU
+
+    Public Sub New(ByVal fix As DbFixture)
+        f = fix
+        c = fix.Cld
+    End Sub
+
+    Private Sub Sql(ByVal strSQL As String, Optional ByVal tipoDb As DBTIPO = DBTIPO.DBPRC)
+        c.Execute(strSQL, tipoDb)
+    End Sub
+
+    Private Function Controlla(ByVal strOp As String, ByVal strPwd As String) As Integer
+        Dim strDb As String = "", strGruppo As String = "", nLingua As Integer, nGruppo As Integer
+        Return c.CheckOperatore(strOp, strPwd, strDb, strGruppo, nLingua, "", "", nGruppo)
+    End Function
+
+    <Fact>
+    Public Sub PasswordCodificateEMaiuscole()
+        ' without the complex-password option the case does not count
+        CleMenuSessioneTests.Operatore(c, "tscase", "Pippo")
+        Assert.Equal(0, Controlla("tscase", "PIPPO"))
+        c.SaveSettingBus("OPZIONI", ".", ".", "PwdComplessa", "-1", " ", "NNN", "NNN", "NNN")
+        Try
+            Assert.Equal(-1, Controlla("tscase", "PIPPO"))
+            Assert.Equal(0, Controlla("tscase", "Pippo"))
+        Finally
+            c.SaveSettingBus("OPZIONI", ".", ".", "PwdComplessa", "0", " ", "NNN", "NNN", "NNN")
+        End Try
+        ' a stored password longer than 80 characters is the one-way code of operator and password
+        Dim strHash As String = CLN__STD.CodificaPasswordOneWay("tshash", "segreta")
+        CleMenuSessioneTests.Operatore(c, "tshash", strHash)
+        Assert.Equal(0, Controlla("tshash", "segreta"))
+        Assert.Equal(-1, Controlla("tshash", strHash))
+        ' with the encoding option (BN__GESP/FRM__GESP "cri") both the check and the saving encode
+        Sql("INSERT INTO regprop VALUES ('BN__GESP', 'FRM__GESP', '.', 'N', 'N', 'N', 'cri', '-1')")
+        Try
+            CleMenuSessioneTests.Operatore(c, "tscri", "x")
+            Assert.True(c.SaveOperatorePwd("tscri", "abc", 0))
+            Dim r As DataRow = c.OpenRecordset("SELECT OpPasswd, OpDatscad FROM operat WHERE OpNome = 'tscri'", DBTIPO.DBPRC).Rows(0)
+            Assert.Equal("bbb", r("OpPasswd"))
+            Assert.Equal(New Date(2099, 12, 31), CLN__STD.NTSCDate(r("OpDatscad")).Date)
+            Assert.Equal(0, Controlla("tscri", "abc"))
+            Assert.Equal(-1, Controlla("tscri", "bbb"))
+        Finally
+            Sql("DELETE FROM regprop WHERE rp_liv1 = 'BN__GESP'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MenuVisibileAllOperatore()
+        CleMenuSessioneTests.Operatore(c, "tsmenu", "x")
+        CleMenuSessioneTests.Operatore(c, "tsingl", "x", "OpCodling = 2")
+        For Each strSQL As String In {"INSERT INTO menupop (mnlivello, mnliv1, mnliv2, mnliv3, mndescr, mnprogr, mnlungdescr) VALUES (1, 1, 0, 0, 'Cartella', '.', 0)",
+                                      "INSERT INTO menupop (mnlivello, mnliv1, mnliv2, mnliv3, mndescr, mnprogr, mnlungdescr) VALUES (2, 1, 1, 0, 'Libero', 'BSMELIB', 0)",
+                                      "INSERT INTO menupop (mnlivello, mnliv1, mnliv2, mnliv3, mndescr, mnprogr, mnlungdescr) VALUES (2, 1, 2, 0, 'Web', 'BSMEWEB', 3)",
+                                      "INSERT INTO menupop (mnlivello, mnliv1, mnliv2, mnliv3, mndescr, mnprogr, mnlungdescr) VALUES (2, 1, 3, 0, 'Modulo 2', 'BSMEMO2', 4)",
+                                      "INSERT INTO menupop (mnlivello, mnliv1, mnliv2, mnliv3, mndescr, mnprogr, mnlungdescr) VALUES (2, 1, 4, 0, 'Modulo 101', 'BSMEM101', 5)",
+                                      "INSERT INTO menupop (mnlivello, mnliv1, mnliv2, mnliv3, mndescr, mnprogr, mnlungdescr) VALUES (2, 1, 5, 0, 'Gruppo', 'BSMEGRU', 2)",
+                                      "INSERT INTO menupop (mnlivello, mnliv1, mnliv2, mnliv3, mndescr, mnprogr, mnlungdescr) VALUES (2, 1, 6, 0, 'Operatore', 'BSMEOPE', 0)",
+                                      "INSERT INTO menulin VALUES (2, 1, 1, 0, 2, 'Free')",
+                                      "INSERT INTO accmoduli VALUES ('BSMEMO2', 2)",
+                                      "INSERT INTO accmoduli VALUES ('BSMEM101', 101)",
+                                      "INSERT INTO accoper VALUES (1, 'BSMEGRU', 'N')",
+                                      "INSERT INTO accopeu VALUES ('tsmenu', 'BSMEOPE', 'N')",
+                                      "INSERT INTO accopeu VALUES ('tsingl', 'BSMEOPE', 'S')"}
+            Sql(strSQL)
+        Next
+        ' module 101 is the first flag of tb_modsup
+        Sql("UPDATE tabinsg SET tb_modsup_1 = 'S'", DBTIPO.DBAZI)
+        Dim Menu = Function(strOp As String) As String
+                       Dim dtt As DataTable = Nothing
+                       f.App.User.Nome = strOp
+                       Try
+                           Assert.True(f.Menu.InitVociMenu(dtt))
+                       Finally
+                           f.App.User.Nome = "admin"
+                       End Try
+                       Return String.Join(" ", dtt.Rows.Cast(Of DataRow).Select(Function(r) r("mnprogr").ToString & "=" & r("mndescr").ToString))
+                   End Function
+        Try
+            Assert.Equal("BSMELIB=Libero BSMEM101=Modulo 101", Menu("tsmenu"))
+            ' another group and language
+            Sql("UPDATE operat SET OpGruppo = 2 WHERE OpNome = 'tsingl'")
+            Assert.Equal("BSMELIB=Free BSMEM101=Modulo 101 BSMEGRU=Gruppo BSMEOPE=Operatore", Menu("tsingl"))
+        Finally
+            Sql("UPDATE tabinsg SET tb_modsup_1 = 'N'", DBTIPO.DBAZI)
+        End Try
+    End Sub
+End Class
