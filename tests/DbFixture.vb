@@ -18,11 +18,7 @@ Public Class DbFixture
 
     Public Sub New()
         Directory.CreateDirectory(Dir)
-        Using p As Process = Process.Start(New ProcessStartInfo("bash", """" & CreateSh() & """ """ & Dir & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            If p.ExitCode <> 0 Then Throw New Exception("create.sh failed")
-        End Using
+        CreaDb(Dir)
         ' The code loads System.Data.SQLite.dll by name from the current folder and looks for
         ' <profile>.cfg in its start folder.
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
@@ -41,8 +37,21 @@ Public Class DbFixture
         If Not Menu.SetAziendaDitta("AZIENDA", "DITTA1", strErr) Then Throw New Exception(strErr)
     End Sub
 
+    ''' <summary>The DEMO profile and its two databases, made in strDir by the shipped create.sh.</summary>
+    Friend Shared Sub CreaDb(ByVal strDir As String)
+        Esegui("bash", """" & CreateSh() & """ """ & strDir & """")
+    End Sub
+
+    Public Shared Sub Esegui(ByVal strComando As String, ByVal strArgomenti As String)
+        Using pr As Process = Process.Start(New ProcessStartInfo(strComando, strArgomenti) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            pr.StandardOutput.ReadToEnd()
+            pr.WaitForExit()
+            If pr.ExitCode <> 0 Then Throw New Exception(strComando & " " & strArgomenti & " failed")
+        End Using
+    End Sub
+
     'create.sh beside this source file's folder (found the same wherever the tests are built)
-    Friend Shared Function CreateSh(<Runtime.CompilerServices.CallerFilePath> Optional ByVal strQui As String = "") As String
+    Private Shared Function CreateSh(<Runtime.CompilerServices.CallerFilePath> Optional ByVal strQui As String = "") As String
         Return Path.GetFullPath(Path.Combine(Path.GetDirectoryName(strQui), "../001_SytaVan/db/create.sh"))
     End Function
 

@@ -13,16 +13,7 @@ Public Class SbsProcess
     Public ReadOnly P As Process
 
     Shared Sub New()
-        ' The DEMO profile and its two databases, made by the shipped script.
-        Esegui("bash", """" & DbFixture.CreateSh() & """ """ & Dir & """")
-    End Sub
-
-    Public Shared Sub Esegui(ByVal strComando As String, ByVal strArgomenti As String)
-        Using pr As Process = Process.Start(New ProcessStartInfo(strComando, strArgomenti) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            pr.StandardOutput.ReadToEnd()
-            pr.WaitForExit()
-            If pr.ExitCode <> 0 Then Throw New Exception(strComando & " " & strArgomenti & " failed")
-        End Using
+        DbFixture.CreaDb(Dir)
     End Sub
 
     Public Sub New(Optional ByVal bConArgomenti As Boolean = True)

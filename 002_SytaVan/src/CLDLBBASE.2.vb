@@ -100,22 +100,16 @@ Partial Public Class CLDLBBASE
                         Continue For
                 End Select
 
-                If dtr.RowState <> DataRowState.Added Then
-                    For Each strChiave As String In lChiavi
-                        Dim oVal As Object = strDitta
-                        If dttTable.Columns.Contains(strChiave) Then oVal = dtr(strChiave, DataRowVersion.Original)
-                        strWhere &= CStr(IIf(strWhere = "", " WHERE ", " AND ")) & strChiave & " = @p" & aPar.Count.ToString
-                        strLog &= CStr(IIf(strLog = "", " WHERE ", " AND ")) & strChiave & " = " & ValSQL(oVal, oVal.GetType)
-                        aPar.Add(ParValore(oVal, tipoDb))
-                    Next
-                    strSQL &= strWhere
-                Else
-                    For Each strChiave As String In lChiavi
-                        Dim oVal As Object = strDitta
-                        If dttTable.Columns.Contains(strChiave) Then oVal = dtr(strChiave)
-                        strLog &= CStr(IIf(strLog = "", " WHERE ", " AND ")) & strChiave & " = " & ValSQL(oVal, oVal.GetType)
-                    Next
-                End If
+                'Chiave (valori originali se la riga e' modificata o cancellata): nel log e, tranne che per l'inserimento, nella WHERE
+                For Each strChiave As String In lChiavi
+                    Dim oVal As Object = strDitta
+                    If dttTable.Columns.Contains(strChiave) Then oVal = dtr(strChiave, If(strTipoOp = "I", DataRowVersion.Default, DataRowVersion.Original))
+                    strLog &= CStr(IIf(strLog = "", " WHERE ", " AND ")) & strChiave & " = " & ValSQL(oVal, oVal.GetType)
+                    If strTipoOp = "I" Then Continue For
+                    strWhere &= CStr(IIf(strWhere = "", " WHERE ", " AND ")) & strChiave & " = @p" & aPar.Count.ToString
+                    aPar.Add(ParValore(oVal, tipoDb))
+                Next
+                strSQL &= strWhere
 
                 oCld.ExecuteParConn(strSQL, tipoDb, dbConn, aPar.ToArray)
                 If NTSCStr(strActLogProg) <> "" Then ScriviActLog(strDitta, strActLogProg, strActLogNomOggLog, strNomeTab, strLog, strTipoOp, "D", strActLogDesLog, False)

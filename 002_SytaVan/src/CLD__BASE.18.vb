@@ -81,6 +81,14 @@ Partial Public Class CLD__BASE
     End Function
 
     ''' <summary>
+    ''' Aggiunge oValore ai valori della query e ne restituisce il nome (@p0, @p1, ... in ordine).
+    ''' </summary>
+    Protected Function Par(ByVal lstPar As List(Of Object), ByVal oValore As Object) As String
+        lstPar.Add(oValore)
+        Return "@p" & (lstPar.Count - 1).ToString
+    End Function
+
+    ''' <summary>
     ''' Comando (non ancora connesso) della classe del provider di tipoDb, con il testo tradotto
     ''' come in OpenRecordset_P/Execute_P e i parametri @p0, @p1, ... (Nothing -> DBNull).
     ''' </summary>

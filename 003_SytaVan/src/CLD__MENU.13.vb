@@ -377,7 +377,7 @@ Partial Public Class CLD__MENU
     Public Overridable Function SocialGetNotizie(ByVal lTopNews As Integer, ByVal dttFiltri As DataTable, ByRef dttIdNews As DataTable) As Boolean
         Dim strQuery As String = ""
         Dim strTipi As String = ""
-        Dim alParametri As New ArrayList
+        Dim alParametri As New List(Of Object)
 
         Try
             alParametri.Add(oApp.User.Nome)
@@ -387,8 +387,7 @@ Partial Public Class CLD__MENU
 
             If Not dttFiltri Is Nothing Then
                 For Each dtrFiltro As DataRow In dttFiltri.Rows
-                    strTipi &= "@p" & alParametri.Count.ToString & ", "
-                    alParametri.Add(NTSCStr(dtrFiltro("tipo")))
+                    strTipi &= Par(alParametri, NTSCStr(dtrFiltro("tipo"))) & ", "
                 Next
                 If strTipi.Length > 0 Then
                     strQuery &= " AND sun_tipo IN (" & strTipi.Remove(strTipi.Length - 2) & ")"

@@ -21,18 +21,7 @@ Partial Public Class CLDLBMENU
     End Function
 
     Public Overridable Sub ScrividttPar(ByRef dttPar As DataTable, ByVal strNome As String, ByVal strValore As String)
-        Dim dtrPar As DataRow
-        Try
-            For Each dtrPar In dttPar.Rows
-                If NTSCStr(dtrPar.Item(0)) = strNome Then
-                    dtrPar.Item(1) = strValore
-                    Exit Sub
-                End If
-            Next
-            SvuotaCreaRigadttPar(dttPar, strNome, strValore, "R")
-        Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, strNome, oApp.InfoError, "", False))
-        End Try
+        SvuotaCreaRigadttPar(dttPar, strNome, strValore, "R")
     End Sub
 
     Public Overridable Sub AccodadttPar(ByRef dttPar As DataTable, ByVal strNome As String, ByVal strValore As String)

@@ -82,7 +82,7 @@ Partial Public Class CLDLBMENU
         Dim strMsg As String
         Dim lstPar As New List(Of Object)(New Object() {strDitta, strCodart, nFase})
         Dim lstParData As New List(Of Object)
-        Dim strParData As String
+        Dim strParData As String = ""
         Dim dttTmp As DataTable
         Dim rsTemp() As DataRow
         Dim lstQta As New List(Of Decimal)
@@ -108,12 +108,10 @@ Partial Public Class CLDLBMENU
             ElseIf nCodmaga = -2 Then
                 strFiltroMaga = " AND (tabmaga.tb_flclavo = 'C' OR tabmaga.tb_flclavo = 'X')"
             ElseIf nCodmaga > 0 Then
-                strFiltroMaga = " AND tabmaga.tb_codmaga = @p3"
-                lstPar.Add(nCodmaga)
+                strFiltroMaga = " AND tabmaga.tb_codmaga = " & Par(lstPar, nCodmaga)
             End If
-            strParData = "@p" & lstPar.Count
             lstParData.AddRange(lstPar)
-            If dtData <> "" Then lstParData.Add(NTSCDate(dtData))
+            If dtData <> "" Then strParData = Par(lstParData, NTSCDate(dtData))
 
             ' Esistenza attuale, poi riportata alla data togliendo i movimenti successivi
             If Not dsTableInMem Is Nothing AndAlso dsTableInMem.Tables.Contains("ARTPRO") Then
@@ -248,8 +246,7 @@ Partial Public Class CLDLBMENU
                 If Not bUpdateexistingrk Then Return True
                 strQuery = "UPDATE sconti SET so_scont1 = @p9, so_scont2 = @p10, so_scont3 = @p11, so_scont4 = @p12, so_scont5 = @p13, so_scont6 = @p14" _
                          & strChiave & " AND so_datagg = @p8"
-                ExecuteParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, strDitta, strCodart, lConto, lCoddest, nClscan, nClscar, nCodtpro, dDaQuant, dtDatAgg, _
-                               dScont1, dScont2, dScont3, dScont4, dScont5, dScont6)
+                ExecuteParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, aChiave.Concat(New Object() {dScont1, dScont2, dScont3, dScont4, dScont5, dScont6}).ToArray)
                 If lConto > 0 Then UpdateTimeStampConto(strDitta, lConto, dbConn)
                 Return True
             End If
@@ -270,13 +267,11 @@ Partial Public Class CLDLBMENU
             strQuery = "INSERT INTO sconti (codditt, so_codart, so_conto, so_coddest, so_clscan, so_clscar, so_codtpro, so_daquant, so_datagg, so_datscad, " _
                      & "so_aquant, so_unmis, so_scont1, so_scont2, so_scont3, so_scont4, so_scont5, so_scont6) VALUES " _
                      & "(@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13, @p14, @p15, @p16, @p17)"
-            ExecuteParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, strDitta, strCodart, lConto, lCoddest, nClscan, nClscar, nCodtpro, dDaQuant, dtDatAgg, _
-                           dtDatscad, dAquant, strUnmis, dScont1, dScont2, dScont3, dScont4, dScont5, dScont6)
+            ExecuteParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, aChiave.Concat(New Object() {dtDatscad, dAquant, strUnmis, dScont1, dScont2, dScont3, dScont4, dScont5, dScont6}).ToArray)
 
             ' Gli sconti precedenti ancora validi alla data scadono il giorno prima
             strQuery = "UPDATE sconti SET so_datscad = @p9" & strChiave & " AND so_datagg < @p8 AND so_datscad >= @p8"
-            ExecuteParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, strDitta, strCodart, lConto, lCoddest, nClscan, nClscar, nCodtpro, dDaQuant, dtDatAgg, _
-                           DateAdd("d", -1, dtDatAgg))
+            ExecuteParConn(strQuery, CLE__APP.DBTIPO.DBAZI, dbConn, aChiave.Concat(New Object() {DateAdd("d", -1, dtDatAgg)}).ToArray)
 
             Return True
         Catch ex As Exception

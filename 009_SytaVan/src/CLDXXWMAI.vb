@@ -156,9 +156,7 @@ Public Class CLDXXWMAI
             ApriTrans(dbc)
 
             If lNewId <> 0 Then
-                ExecuteParConn("DELETE FROM emailall WHERE ema_id = @p0", DBTIPO.DBAZI, dbc, lNewId)
-                ExecuteParConn("DELETE FROM emaildes WHERE emd_id = @p0", DBTIPO.DBAZI, dbc, lNewId)
-                ExecuteParConn("DELETE FROM emails WHERE em_id = @p0", DBTIPO.DBAZI, dbc, lNewId)
+                CancellaRighe(lNewId, dbc)
             Else
                 lNewId = NTSCInt(OpenRecordsetParConn("SELECT MAX(em_id) AS em_id FROM emails", DBTIPO.DBAZI, dbc).Rows(0)("em_id")) + 1
             End If
@@ -196,20 +194,24 @@ Public Class CLDXXWMAI
     ''' attachment files.
     ''' </summary>
     Public Overridable Function DeleteMail(ByVal strDitta As String, ByVal strMitt As String, ByVal lId As Integer, ByVal strCartellaAllegati As String) As Boolean
-        Dim strSQL As String = ""
         Try
-            strSQL = "DELETE FROM emailall WHERE ema_id = @p0"
-            ExecutePar(strSQL, DBTIPO.DBAZI, lId)
-            strSQL = "DELETE FROM emaildes WHERE emd_id = @p0"
-            ExecutePar(strSQL, DBTIPO.DBAZI, lId)
-            strSQL = "DELETE FROM emails WHERE em_id = @p0"
-            ExecutePar(strSQL, DBTIPO.DBAZI, lId)
+            CancellaRighe(lId, Nothing)
             If Directory.Exists(strCartellaAllegati) Then Directory.Delete(strCartellaAllegati, True)
             Return True
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
+
+    ''' <summary>
+    ''' The rows of message lId (attachments, recipients, the message) on dbc, or on a connection of
+    ''' their own when dbc is Nothing.
+    ''' </summary>
+    Private Sub CancellaRighe(ByVal lId As Integer, ByVal dbc As DbConnection)
+        ExecuteParConn("DELETE FROM emailall WHERE ema_id = @p0", DBTIPO.DBAZI, dbc, lId)
+        ExecuteParConn("DELETE FROM emaildes WHERE emd_id = @p0", DBTIPO.DBAZI, dbc, lId)
+        ExecuteParConn("DELETE FROM emails WHERE em_id = @p0", DBTIPO.DBAZI, dbc, lId)
+    End Sub
 
     ''' <summary>
     ''' A sent message has em_tipo 'S' and sits in the sent folder.
@@ -724,14 +726,6 @@ Public Class CLDXXWMAI
 #End Region
 
 #Region " Parametri "
-
-    ''' <summary>
-    ''' Adds oValore to the values of the query and returns its name (@p0, @p1, ... in order).
-    ''' </summary>
-    Private Function Par(ByVal lstPar As List(Of Object), ByVal oValore As Object) As String
-        lstPar.Add(oValore)
-        Return "@p" & (lstPar.Count - 1).ToString
-    End Function
 
     ''' <summary>
     ''' Puts dttTab into dsOut under strNome, as OpenRecordset does with a table name.
