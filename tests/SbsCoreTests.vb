@@ -11,6 +11,18 @@ Public Class SbsCoreTests
     End Sub
 
     <Fact>
+    Public Sub EsceQuandoIlPadreFinisce()
+        Using padre As Process = Process.Start("sleep", "4"), s As New SbsProcess(True, padre.Id)
+            ' the parent is seen alive at the first checks, then gone
+            Assert.Equal("", s.Richiesta("KILL"))
+            padre.WaitForExit()
+            Dim t As Date = Now
+            Assert.Equal(1, s.Termina(20))
+            Assert.True((Now - t).TotalSeconds < 5)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub KillERichiesteSenzaLoginRispondonoVuoto()
         Using s As New SbsProcess
             ' a request split over two reads is put together by its length
@@ -75,6 +87,8 @@ Public Class SbsCoreTests
             Assert.Equal("A*NTS0**NTS1**NTS2*B", s.Richiesta("GET_SBC_AGG:DEMO:DATI.EXE"))
             ' no file outside the package folder
             Assert.Equal("", s.Richiesta("GET_SBC_AGG:DEMO:../../../DEMO.cfg"))
+            ' a second LOGIN in the same SBS passes the version check and reaches the profile
+            Assert.Equal("9|Profilo 'NESSUNO.cfg' di accesso INESISTENTE", s.Richiesta(SbsProcess.Login("WIN-TEST", "NESSUNO|AZIENDA|DITTA1")))
         End Using
         Using s As New SbsProcess
             ' the same version gets no update: the LOGIN goes on to the licence check

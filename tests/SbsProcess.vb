@@ -3,7 +3,7 @@ Imports System.Text
 
 ''' <summary>
 ''' Starts SBS.exe from the tests' output folder as the gateway does (five arguments, this process
-''' as its parent) and speaks its framing: "&lt;length&gt;.&lt;payload&gt;" both ways.
+''' or the given one as its parent) and speaks its framing: "&lt;length&gt;.&lt;payload&gt;" both ways.
 ''' </summary>
 Public Class SbsProcess
     Implements IDisposable
@@ -16,8 +16,8 @@ Public Class SbsProcess
         DbFixture.CreaDb(Dir)
     End Sub
 
-    Public Sub New(Optional ByVal bConArgomenti As Boolean = True)
-        Dim psi As New ProcessStartInfo("mono", "SBS.exe" & If(bConArgomenti, " SBS_PID:" & Process.GetCurrentProcess.Id &
+    Public Sub New(Optional ByVal bConArgomenti As Boolean = True, Optional ByVal nPadre As Integer = 0)
+        Dim psi As New ProcessStartInfo("mono", "SBS.exe" & If(bConArgomenti, " SBS_PID:" & If(nPadre = 0, Process.GetCurrentProcess.Id, nPadre) &
             " SOCK_IP:127.0.0.1 SOCK_PORT:8085 VISSTUDIO:0 WEBDIR:" & Dir, ""))
         psi.WorkingDirectory = Dir
         psi.UseShellExecute = False

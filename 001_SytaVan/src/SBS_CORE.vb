@@ -204,7 +204,7 @@ Public Module SBS_CORE
     Sub ThreadCheckSbs(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
         ' *** ogni 2 secondi controllo che sia ancora attivo il processo padre
         Try
-            System.Diagnostics.Process.GetProcessById(SBS_PID)
+            System.Diagnostics.Process.GetProcessById(SBS_PID).Dispose()
         Catch ex As Exception
             ' ** Log per sessione terminata
             If Not oBusnet Is Nothing Then
@@ -266,7 +266,7 @@ Public Module SBS_CORE
                 strRequest = strRequest & "|" & arrLogin(i)
             Next
             ' *** 11/06/2013 - Controllo Versioni
-            strServerVersion = (My.Application.Info.Version.Major + 1994) & "." & strServerVersion
+            strServerVersion = (My.Application.Info.Version.Major + 1994) & "." & strServerVersion.Substring(strServerVersion.LastIndexOf(".") + 1)
             strVersion = arrLogin(2).Substring(0, 6)
             ' Only the first five characters are compared. For example, client "2017.3" against
             ' server "2017.1" passes here, and then 3 is compared with 1 below.
