@@ -432,6 +432,98 @@ Partial Public Class FRM__CHIL
 
     End Sub
 
+    ''' <summary>
+    ''' True when the change of a control goes to the client: the layout has been sent and the form
+    ''' is neither loading nor closing.
+    ''' </summary>
+    Private Function IS_NTSUIcontrol_DaInviare() As Boolean
+        If oMenu Is Nothing OrElse oMenu.oBusnet_IS Is Nothing Then Return False
+        Return Not bInFormLoad AndAlso Not bInFormClosing AndAlso bLayoutSendToClient
+    End Function
+
+    ''' <summary>
+    ''' Sends strInvio when strValore differs from the value that dtt (filled by the layout) keeps
+    ''' for strChiave, and keeps strValore there. A control with no row is always sent.
+    ''' </summary>
+    Private Sub IS_NTSUIcontrol_InviaSeDiverso(ByVal dtt As DataTable, ByVal strChiave As String, ByVal strValore As String, ByVal strInvio As String)
+        If dtt Is Nothing Then Exit Sub
+        Dim aRows() As DataRow = dtt.Select("name = " & CLN__STD.CStrSQL(strChiave))
+        If aRows.Length > 0 AndAlso aRows(0).Item(1).ToString = strValore Then Exit Sub
+        If aRows.Length > 0 Then aRows(0).Delete()
+        dtt.Rows.Add(New Object() {strChiave, strValore})
+        dtt.AcceptChanges()
+
+        'Invio l'info al client
+        IS_ChildRespondSBAppend(Me, strInvio)
+    End Sub
+
+    Private Sub IS_NTSUIcontrol_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If Not IS_NTSUIcontrol_DaInviare() Then Exit Sub
+        ' The text typed on the client is kept in the table by SBS_MENU and not sent back.
+        If oMenu.oBusnet_IS.bInAggServerFromClient Then Exit Sub
+
+        ' As in the layout: a combo gives its selected item, the table is keyed by the bare name
+        ' and keeps the raw text, and the "@&§°" marker is not sent.
+        Dim strTesto As String = CType(sender, Control).Text
+        If TypeOf sender Is NTSComboBox Then strTesto = CLN__STD.NTSCStr(CType(sender, NTSComboBox).SelectedItem)
+        IS_NTSUIcontrol_InviaSeDiverso(IS_dttTextSend, CType(sender, Control).Name, strTesto, IS_GetCtrlNamePrefix(sender) & CType(sender, Control).Name & "|TEXT|" & strTesto.Replace("@&§°", ""))
+
+    End Sub
+
+    Private Sub IS_NTSUIcontrol_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If Not IS_NTSUIcontrol_DaInviare() Then Exit Sub
+
+        ' The control's own flag, as in the layout: a parent hidden or shown sends nothing.
+        Dim strNome As String = IS_GetCtrlNamePrefix(sender) & CType(sender, Control).Name
+        Dim strVisible As String = IIf(IS_IsControlVisible(CType(sender, Control)), "-1", "0").ToString
+        IS_NTSUIcontrol_InviaSeDiverso(IS_dttVisibleSend, strNome, strVisible, strNome & "|VISIBLE|" & strVisible)
+
+    End Sub
+
+    Private Sub IS_NTSUIcontrol_ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If Not IS_NTSUIcontrol_DaInviare() Then Exit Sub
+        If IS_dttBackColorSend Is Nothing Then Exit Sub
+
+        ' The table keeps both colours as Color.ToString; each one that changed is sent as R:G:B:A.
+        Dim oCtrl As Control = CType(sender, Control)
+        Dim strNome As String = IS_GetCtrlNamePrefix(sender) & oCtrl.Name
+        Dim aRows() As DataRow = IS_dttBackColorSend.Select("name = " & CLN__STD.CStrSQL(strNome))
+        For Each strColore As String In New String() {"BACK", "FORE"}
+            Dim oColore As Color = IIf(strColore = "BACK", oCtrl.BackColor, oCtrl.ForeColor)
+            If aRows.Length = 0 OrElse aRows(0).Item(strColore.ToLower & "color").ToString <> oColore.ToString Then
+                IS_ChildRespondSBAppend(Me, strNome & "|COLOR" & strColore & "|" & oColore.R.ToString & ":" & oColore.G.ToString & ":" & oColore.B.ToString & ":" & oColore.A.ToString)
+            End If
+        Next
+        If aRows.Length > 0 Then aRows(0).Delete()
+        IS_dttBackColorSend.Rows.Add(New Object() {strNome, oCtrl.BackColor.ToString(), oCtrl.ForeColor.ToString()})
+        IS_dttBackColorSend.AcceptChanges()
+
+    End Sub
+
+    Private Sub IS_NTSUIcontrol_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If Not IS_NTSUIcontrol_DaInviare() Then Exit Sub
+
+        'Invio l'info al client
+        IS_ChildRespondSBAppend(Me, IS_GetCtrlNamePrefix(sender) & CType(sender, Control).Name & "|CHECKED|" & CType(sender, DevExpress.XtraEditors.CheckEdit).Checked.ToString)
+
+    End Sub
+
+    Private Sub IS_NTSUIcontrol_SelectedPageChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If Not IS_NTSUIcontrol_DaInviare() Then Exit Sub
+        ' The page the client itself selected is not sent back.
+        If oMenu.oBusnet_IS.bInCambioTabpage Then Exit Sub
+        If CType(sender, NTSTabControl).SelectedTabPage Is Nothing Then Exit Sub
+
+        ' The page goes by its name, as in the layout.
+        IS_ChildRespondSBAppend(Me, IS_GetCtrlNamePrefix(sender) & CType(sender, Control).Name & "|SELECTEDINDEX|" & CType(sender, NTSTabControl).SelectedTabPage.Name)
+
+    End Sub
+
     '########################### FUNZIONI PER LA SINCR LAYOUT CON IL CLIENT W5 (fine) ############################
 
 

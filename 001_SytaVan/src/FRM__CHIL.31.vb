@@ -369,6 +369,8 @@ Partial Public Class FRM__CHIL
             IS_ChildRespondSBReset()
             If Not oApp.oMenu.oBusnet_IS.SendMsgBoxOrModalFormClient(str0, strAck) Then
                 'SERVER QUI PER UN RAIN-BLUES (è saltato il collegamneto tra i PC)
+                ' The box leaves the table of forms, so that a resume finds the form under it.
+                oApp.oMenu.oBusnet_IS.RemoveFormFromDatatable(oForm.Name, oForm.nIstance)
                 If Not oForm Is Nothing Then oForm.Dispose()
                 oForm = Nothing
                 Exit While

@@ -308,7 +308,18 @@ Partial Public Class FRM__CHIL
         frm.IS_AttachHandler(oCtrl, "SizeChanged", "IS_NTSUIcontrol_SizeChanged")
         frm.IS_AttachHandler(oCtrl, "ParentChanged", "IS_NTSUIcontrol_ParentChanged")
         frm.IS_AttachHandler(oCtrl, "EnabledChanged", "IS_NTSUIcontrol_EnabledChanged")
-        If TypeOf oCtrl Is NTSTextBox Then
+        frm.IS_AttachHandler(oCtrl, "TextChanged", "IS_NTSUIcontrol_TextChanged")
+        If Not oCtrl Is frm Then frm.IS_AttachHandler(oCtrl, "VisibleChanged", "IS_NTSUIcontrol_VisibleChanged")
+        ' The controls whose colours the layout sends
+        If strTipo = "SytaVan.NTSLabel" OrElse strTipo = "SytaVan.NTSPanel" OrElse TypeOf oCtrl Is NTSTextBox Then
+            frm.IS_AttachHandler(oCtrl, "BackColorChanged", "IS_NTSUIcontrol_ColorChanged")
+            frm.IS_AttachHandler(oCtrl, "ForeColorChanged", "IS_NTSUIcontrol_ColorChanged")
+        End If
+        If TypeOf oCtrl Is DevExpress.XtraEditors.CheckEdit Then
+            frm.IS_AttachHandler(oCtrl, "CheckedChanged", "IS_NTSUIcontrol_CheckedChanged")
+        ElseIf strTipo = "SytaVan.NTSTabControl" Then
+            frm.IS_AttachHandler(oCtrl, "SelectedPageChanged", "IS_NTSUIcontrol_SelectedPageChanged")
+        ElseIf TypeOf oCtrl Is NTSTextBox Then
             frm.IS_AttachHandler(oCtrl, "NTSVisZoomChanged", "IS_NTSUIcontrol_NTSVisZoomChanged")
             frm.IS_AttachHandler(oCtrl, "NTSMaxLenChanged", "IS_NTSUIcontrol_NTSMaxLenChanged")
         ElseIf strTipo = "SytaVan.NTSButton" Then

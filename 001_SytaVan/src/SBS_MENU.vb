@@ -1503,13 +1503,15 @@ Public Class SBS_MENU
 
     ''' <summary>
     ''' The control is recorded as focused even if SetFocus has no effect. Reading Handle
-    ''' creates the window handle if it does not exist yet. A grid also gets focus on its
-    ''' default view.
+    ''' creates the window handle if it does not exist yet. Select makes the control the active
+    ''' one of its form, which raises Enter, Leave and the validation where the host's SetFocus
+    ''' does not (Mono). A grid also gets focus on its default view.
     ''' </summary>
     Public Sub SetCtrlFocus(ByRef oCtrl As Control)
         oCtrlFocused = oCtrl
         SetFocus(oCtrl.Handle)
         SetFocus(oCtrl.Handle)
+        oCtrl.Select()
         If oCtrl.GetType.ToString = "SytaVan.NTSGrid" Then
             CType(CType(oCtrl, NTSGrid).DefaultView, NTSGridView).Focus()
             CType(CType(oCtrl, NTSGrid).DefaultView, NTSGridView).Focus()

@@ -472,7 +472,10 @@ Namespace DevExpress.XtraEditors
         End Property
 
         Protected Overrides Sub OnEditValueChanged()
+            ' The base updates the display, which remembers the new index: the old one is compared.
+            Dim nLastIndex As Integer = _lastIndex
             MyBase.OnEditValueChanged()
+            _lastIndex = nLastIndex
             CheckIndexChanged()
         End Sub
 

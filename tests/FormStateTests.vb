@@ -1,0 +1,162 @@
+' The form's state on the client, through SBS_MENU.ProcessMessage after LOGIN (behind the licence
+' check): what the form's code changes reaches the reply, combo and focus events from the client,
+' the resume after a connection lost during a message box.
+Imports System.IO
+Imports System.Reflection
+
+<Collection("Db")>
+Public Class FormStateTests
+    Implements IDisposable
+
+    Private ReadOnly f As DbFixture
+    Private ReadOnly oBus As New SBS_MENU
+    Private ReadOnly strSoType As String, bNetOnly As Boolean
+    ' What the client answers to what the server pushes during a message box
+    Private strRispostaClient As String = ""
+
+    ''' <summary>The session as SbsMenuTests builds it, with the test child program in NetDir.</summary>
+    Public Sub New(ByVal fix As DbFixture)
+        f = fix
+        ImpostaBis(True)
+        File.Copy(GetType(FRMSBSSTA).Assembly.Location, Path.Combine(f.App.NetDir, "BNSBSTST.DLL"), True)
+        oBus.Start("", "127.0.0.1", 8085, 7, "2017.1", "2017.1", "", "127.0.0.1", "")
+        Campo("oMenu").SetValue(oBus, f.Menu)
+        Campo("oApp").SetValue(oBus, f.App)
+        strSoType = f.App.SO_TYPE : bNetOnly = f.App.User.NetOnly
+        f.Menu.oBusnet_IS = oBus : f.App.oBusIS = oBus
+        f.App.SO_TYPE = "WIN" : f.App.User.NetOnly = True
+        f.Menu.oCld = New CLE__GESC
+        f.Menu.oChildModal.Clear()
+        AddHandler oBus.SentToSockClient, Sub(ByRef strReq As String, ByRef strResp As String) strResp = strRispostaClient
+    End Sub
+
+    Private Shared Function Campo(ByVal strNome As String) As FieldInfo
+        Return GetType(SBS_MENU).GetField(strNome, BindingFlags.Instance Or BindingFlags.NonPublic)
+    End Function
+
+    Private Shared Sub ImpostaBis(ByVal bVal As Boolean)
+        GetType(CLN__STD).GetField("BUSIS", BindingFlags.Static Or BindingFlags.NonPublic).SetValue(Nothing, bVal)
+    End Sub
+
+    Private Function Richiesta(ByVal strReq As String) As String
+        Dim strRisp As String = ""
+        oBus.ProcessMessage(strReq, strRisp)
+        Return strRisp
+    End Function
+
+    Private Function ApriForm() As FRMSBSSTA
+        Richiesta("UI:BNSBSTST.FRMSBSSTA")
+        Dim frm As FRMSBSSTA = CType(oBus.GetCurrentForm, FRMSBSSTA)
+        frm.lstEventi.Clear()
+        Return frm
+    End Function
+
+    <Fact>
+    Public Sub LeModificheDelFormArrivanoNellaRisposta()
+        ApriForm()
+        Dim strRisp As String = Richiesta("FRMSBSSTA.1.cmdCambia.Click.")
+        For Each strVoce As String In {"edDescr|TEXT|Nuova", "lbStato|TEXT|Fatto", "ckAttivo|CHECKED|True", "cbTipo|TEXT|Beta",
+                                       "pnDati|VISIBLE|0", "lbStato|COLORBACK|255:0:0:255", "tbDati|SELECTEDINDEX|tpDue"}
+            Assert.Contains("§FRMSBSSTA.1|" & strVoce, strRisp)
+        Next
+        ' what the client already has is not sent again
+        Assert.Equal("", Richiesta("FRMSBSSTA.1.cmdCambia.Click."))
+        ' the text typed on the client is not sent back
+        Richiesta("FRMSBSSTA.1.edCodice.Enter.")
+        Assert.Equal("", Richiesta("FRMSBSSTA.1.edCodice.Leave.A1"))
+    End Sub
+
+    <Fact>
+    Public Sub SelezioneDelComboDalClient()
+        Dim frm As FRMSBSSTA = ApriForm()
+        Richiesta("FRMSBSSTA.1.cbTipo.SelectedIndexChanged.Beta")
+        Assert.Equal("B", frm.cbTipo.SelectedValue)
+        Assert.Equal({"cbTipo.SelectedIndexChanged"}, frm.lstEventi)
+    End Sub
+
+    <Fact>
+    Public Sub FocusDalClient()
+        Dim frm As FRMSBSSTA = ApriForm()
+        Richiesta("FRMSBSSTA.1.edCodice.Enter.")
+        frm.lstEventi.Clear()
+        ' from a text box to a check box, then to another text box
+        Richiesta("FRMSBSSTA.1.ckAttivo.Enter.")
+        Assert.Equal({"edCodice.Leave", "edCodice.Validating", "edCodice.Validated", "ckAttivo.Enter"}, frm.lstEventi)
+        frm.lstEventi.Clear()
+        Richiesta("FRMSBSSTA.1.edDescr.Enter.")
+        Assert.Equal({"ckAttivo.Leave", "ckAttivo.Validating", "ckAttivo.Validated", "edDescr.Enter"}, frm.lstEventi)
+    End Sub
+
+    <Fact>
+    Public Sub RipresaDopoConnessionePersaInUnMessaggio()
+        ApriForm()
+        strRispostaClient = "***CHIUDI***"
+        Richiesta("FRMSBSSTA.1.cmdAvvisa.Click.")
+        Assert.StartsWith("0|CTRL:FORM;PARENT:;NAME:FRMSBSSTA|", Richiesta("CAMBIA_SESSIONE_GETLAYOUT|"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each oRow As DataRow In CType(Campo("dttForm").GetValue(oBus), DataTable).Rows
+            CType(oRow("frm"), FRM__CHIL).Dispose()
+        Next
+        ImpostaBis(False)
+        f.App.SO_TYPE = strSoType : f.App.User.NetOnly = bNetOnly : f.App.oBusIS = Nothing : f.Menu.oBusnet_IS = Nothing
+    End Sub
+End Class
+
+''' <summary>
+''' A child program whose code changes its controls (cmdCambia), shows a message (cmdAvvisa) and
+''' records its focus and combo events in lstEventi.
+''' </summary>
+Public Class FRMSBSSTA
+    Inherits FRM__CHIL
+
+    Public edCodice As New NTSTextBoxStr With {.Name = "edCodice", .Location = New Point(80, 10)}
+    Public edDescr As New NTSTextBoxStr With {.Name = "edDescr", .Location = New Point(80, 40)}
+    Public ckAttivo As New NTSCheckBox With {.Name = "ckAttivo", .Text = "Attivo", .Location = New Point(10, 70)}
+    Public WithEvents cbTipo As New NTSComboBox With {.Name = "cbTipo", .Location = New Point(80, 70)}
+    Public lbStato As New NTSLabel With {.Name = "lbStato", .Text = "Stato", .Location = New Point(10, 100)}
+    Public pnDati As New NTSPanel With {.Name = "pnDati", .Location = New Point(10, 130)}
+    Public tbDati As New NTSTabControl With {.Name = "tbDati", .Location = New Point(10, 160)}
+    Public tpDue As New NTSTabPage With {.Name = "tpDue", .Text = "Due"}
+    Public WithEvents cmdCambia As New NTSButton With {.Name = "cmdCambia", .Text = "Cambia", .Location = New Point(10, 260)}
+    Public WithEvents cmdAvvisa As New NTSButton With {.Name = "cmdAvvisa", .Text = "Avvisa", .Location = New Point(100, 260)}
+    Public ReadOnly lstEventi As New List(Of String)
+
+    Public Overloads Function Init(ByRef Menu As CLE__MENU, ByRef Param As CLE__CLDP, Optional ByVal Ditta As String = "", Optional ByRef SharedControls As CLE__EVNT = Nothing) As Boolean
+        MyBase.Init(Menu, Param, Ditta)
+        Name = Me.GetType.Name
+        Dim dtt As New DataTable
+        dtt.Columns.Add("cod") : dtt.Columns.Add("val")
+        dtt.Rows.Add("A", "Alfa") : dtt.Rows.Add("B", "Beta")
+        cbTipo.DataSource = dtt : cbTipo.ValueMember = "cod" : cbTipo.DisplayMember = "val"
+        tbDati.TabPages.AddRange(New NTSTabPage() {New NTSTabPage With {.Name = "tpUno", .Text = "Uno"}, tpDue})
+        Controls.AddRange(New Control() {edCodice, edDescr, ckAttivo, cbTipo, lbStato, pnDati, tbDati, cmdCambia, cmdAvvisa})
+        For Each oCtrl As Control In New Control() {edCodice, edDescr, ckAttivo}
+            Dim strNome As String = oCtrl.Name
+            AddHandler oCtrl.Enter, Sub() lstEventi.Add(strNome & ".Enter")
+            AddHandler oCtrl.Leave, Sub() lstEventi.Add(strNome & ".Leave")
+            AddHandler oCtrl.Validating, Sub() lstEventi.Add(strNome & ".Validating")
+            AddHandler oCtrl.Validated, Sub() lstEventi.Add(strNome & ".Validated")
+        Next
+        Return True
+    End Function
+
+    Private Sub cmdCambia_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCambia.Click
+        edDescr.Text = "Nuova"
+        lbStato.Text = "Fatto"
+        ckAttivo.Checked = True
+        cbTipo.SelectedValue = "B"
+        pnDati.Visible = False
+        lbStato.BackColor = Color.Red
+        tbDati.SelectedTabPage = tpDue
+    End Sub
+
+    Private Sub cmdAvvisa_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdAvvisa.Click
+        oApp.MsgBoxInfo("Avviso")
+    End Sub
+
+    Private Sub cbTipo_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cbTipo.SelectedIndexChanged
+        lstEventi.Add("cbTipo.SelectedIndexChanged")
+    End Sub
+End Class
