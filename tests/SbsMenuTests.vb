@@ -14,7 +14,7 @@ Public Class SbsMenuTests
     Private ReadOnly f As DbFixture
     Private ReadOnly oBus As New SBS_MENU
     ' What the server pushes to the client during a modal loop (message boxes)
-    Private ReadOnly lstPush As New List(Of String)
+    Friend ReadOnly lstPush As New List(Of String)
     ' the shared session's values the login changes, put back afterwards
     Private ReadOnly strSoType As String, bNetOnly As Boolean
 
@@ -60,7 +60,7 @@ Public Class SbsMenuTests
         Return strDa.Substring(0, strDa.IndexOf("CTRL:"))
     End Function
 
-    Private Function Richiesta(ByVal strReq As String) As String
+    Friend Function Richiesta(ByVal strReq As String) As String
         Dim strRisp As String = ""
         oBus.ProcessMessage(strReq, strRisp)
         Return strRisp

@@ -42,7 +42,7 @@ CREATE TABLE operat (
   OpDatscad DATETIME, OpAzienda TEXT COLLATE NOCASE, OpRuolo TEXT, OpCodling INTEGER,
   OpLoginsql TEXT, OpPasssql TEXT, OpGruppo INTEGER, OpSulimiti TEXT, OpDatulac DATETIME,
   OpLoginErrati INTEGER, OpTipoAuth TEXT, OpDominio TEXT, OpFiduciario TEXT COLLATE NOCASE,
-  OpPwdtmp TEXT, OpSumail TEXT COLLATE NOCASE);
+  OpPwdtmp TEXT, OpSumail TEXT COLLATE NOCASE, OpDescont TEXT, OpDescont2 TEXT);
 
 -- Company databases (CLD__MENU.LegDbParam): az_adoconnect is the connect string of each.
 CREATE TABLE aziende (
@@ -134,3 +134,15 @@ CREATE TABLE menuopc (
 
 -- Passwords an operator had (CLD__MENU.SaveOperatorePwd, CheckOldPassword, with GDPR active).
 CREATE TABLE pwdsto (ps_user TEXT COLLATE NOCASE NOT NULL, ps_password TEXT, ps_dtorcambio DATETIME);
+
+-- What the forms keep per program, form and control (CLD__MENU.GetGctlConfig, GctlSaveConfigGrid,
+-- GctlSaveFastvis, GetGctlControlExtended): ' ' in ui_db, ui_ditta, ui_tipodoc, ui_opnome and
+-- ui_ruolo stands for any; ui_progr numbers the rows.
+CREATE TABLE uiconf (
+  ui_progr INTEGER PRIMARY KEY, ui_db TEXT COLLATE NOCASE NOT NULL DEFAULT ' ',
+  ui_ditta TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', ui_tipodoc TEXT COLLATE NOCASE NOT NULL DEFAULT ' ',
+  ui_child TEXT COLLATE NOCASE NOT NULL, ui_form TEXT COLLATE NOCASE NOT NULL,
+  ui_opnome TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', ui_ruolo TEXT COLLATE NOCASE NOT NULL DEFAULT ' ',
+  ui_codling INTEGER NOT NULL DEFAULT 0, ui_ctrltype TEXT COLLATE NOCASE, ui_ctrlname TEXT COLLATE NOCASE,
+  ui_gridcol TEXT COLLATE NOCASE, ui_comboitem TEXT COLLATE NOCASE, ui_nomprop TEXT COLLATE NOCASE,
+  ui_valprop TEXT, ui_usascript TEXT NOT NULL DEFAULT 'N', ui_script TEXT, ui_parent TEXT);

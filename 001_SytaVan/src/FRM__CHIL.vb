@@ -527,7 +527,7 @@ Partial Public Class FRM__CHIL
 
     Public CHILD_IS_ZOOM As Boolean
 
-    Private NTSGetDataAutocompletamento_Tipork As String
+    Private NTSGetDataAutocompletamento_Tipork As String = ""
 
     Public bNoRipristinoPosizioneDimensioniForm As Boolean
 

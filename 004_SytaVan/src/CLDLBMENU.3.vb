@@ -116,7 +116,7 @@ Partial Public Class CLDLBMENU
             cp.GenerateExecutable = False
             cp.IncludeDebugInformation = True
             cp.ReferencedAssemblies.Add("mscorlib.dll")
-            cp.ReferencedAssemblies.Add("system.dll")
+            cp.ReferencedAssemblies.Add("System.dll")
             cp.ReferencedAssemblies.Add("Microsoft.VisualBasic.dll")
             strCode = "Imports Microsoft.VisualBasic" & vbCrLf &
                       "Imports System" & vbCrLf &

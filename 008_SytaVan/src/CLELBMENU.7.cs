@@ -117,6 +117,7 @@ namespace SytaVan
 			
 			try
 			{
+				strError = "";
                 //--- Routine che calcola il codice fiscale partendo dai seguenti valori 
                 //   Cognome
                 //   Nome
