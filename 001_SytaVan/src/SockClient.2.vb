@@ -172,8 +172,9 @@ Partial Public Class SockClient
                 Else
                     Do
                         Try
-                            If Not bDebugMode Then
-                                Process.GetProcessById(pBusnet.Id)
+                            ' Mono still finds an exited child by its id.
+                            If Not bDebugMode AndAlso pBusnet.HasExited Then
+                                Throw New InvalidOperationException("SBS ended")
                             End If
                         Catch ex As Exception
                             SendMsg = "9|Sul server il processo SBS/SBS64 in modalità CORE è stato interrotto. Impossibile proseguire."
@@ -216,52 +217,54 @@ Partial Public Class SockClient
                                 End If
                             Next
                             strParams = strParams.Substring(0, strParams.Length - 1)
-                            nSessionID = GetNewSessionID()
-                            sRet += "|" & nSessionID
+                            SyncLock sckListen.arConn
+                                nSessionID = GetNewSessionID()
+                                sRet += "|" & nSessionID
 
 
-                            If d(0) = "1" Then
-                                For n = sckListen.arConn.Rows.Count - 1 To 0 Step -1
-                                    If CType(sckListen.arConn.Rows(n)("SckCli"), SockClient).strUser = strUser And
-                                        CType(sckListen.arConn.Rows(n)("SckCli"), SockClient).strDeviceName = strDeviceName And
-                                        CType(sckListen.arConn.Rows(n)("SckCli"), SockClient).strParams = strParams Then
-                                        sckListen.arConn.Rows(n)("ResetSessPrec") = "S"
-                                        sckListen.Logon_ChiudiConn(sckListen.arConn.Rows(n))
-                                    End If
-                                Next n
-                            End If
+                                If d(0) = "1" Then
+                                    For n = sckListen.arConn.Rows.Count - 1 To 0 Step -1
+                                        If CType(sckListen.arConn.Rows(n)("SckCli"), SockClient).strUser = strUser And
+                                            CType(sckListen.arConn.Rows(n)("SckCli"), SockClient).strDeviceName = strDeviceName And
+                                            CType(sckListen.arConn.Rows(n)("SckCli"), SockClient).strParams = strParams Then
+                                            sckListen.arConn.Rows(n)("ResetSessPrec") = "S"
+                                            sckListen.Logon_ChiudiConn(sckListen.arConn.Rows(n))
+                                        End If
+                                    Next n
+                                End If
 
-                            If strDeviceName.StartsWith("ANDROID-") Or strDeviceName.StartsWith("IOS-") Then
-                                Dim rList() As System.Data.DataRow = sckListen.arConn.Select("ResetSessPrec = 'N'")
-                                Dim nr As System.Data.DataRow
-                                For Each nr In rList
-                                    If CType(nr("SckCli"), SockClient).strUser = strUser And
-                                        CType(nr("SckCli"), SockClient).strDeviceName = strDeviceName And
-                                        CType(nr("SckCli"), SockClient).bConnLost = False Then
+                                If strDeviceName.StartsWith("ANDROID-") Or strDeviceName.StartsWith("IOS-") Then
+                                    Dim rList() As System.Data.DataRow = sckListen.arConn.Select("ResetSessPrec = 'N'")
+                                    Dim nr As System.Data.DataRow
+                                    For Each nr In rList
+                                        If CType(nr("SckCli"), SockClient).strUser = strUser And
+                                            CType(nr("SckCli"), SockClient).strDeviceName = strDeviceName And
+                                            CType(nr("SckCli"), SockClient).bConnLost = False Then
 
-                                        CType(nr("SckCli"), SockClient).sockCli.Client.Disconnect(False)
-                                    End If
+                                            CType(nr("SckCli"), SockClient).sockCli.Client.Disconnect(False)
+                                        End If
+                                    Next
+
+                                End If
+                                If sckListen.arConn.Select("ResetSessPrec = 'N'").Length > sckListen.nConnMax Then
+                                    SendMsg = "9|SUPERATO NUMERO DI ACCESSI CONSENTITI. Se l'utente era già loggato, provate ad effettuare il login con il reset (la sessione precedente verrà persa)"
+                                    pBusnet.Close()
+                                    pBusnet = Nothing
+                                    Exit Do
+                                End If
+
+
+                                n = 0
+                                For nn = 0 To 4
+                                    n = sRet.IndexOf("|", n + 1)
                                 Next
-
-                            End If
-                            If sckListen.arConn.Select("ResetSessPrec = 'N'").Length > sckListen.nConnMax Then
-                                SendMsg = "9|SUPERATO NUMERO DI ACCESSI CONSENTITI. Se l'utente era già loggato, provate ad effettuare il login con il reset (la sessione precedente verrà persa)"
-                                pBusnet.Close()
-                                pBusnet = Nothing
-                                Exit Do
-                            End If
-
-
-                            n = 0
-                            For nn = 0 To 4
-                                n = sRet.IndexOf("|", n + 1)
-                            Next
-                            strTemp = sRet.Substring(n + 1)
-                            strTemp = strTemp.Replace("|SBC_IP:" & sockCli.Client.RemoteEndPoint.ToString, "")
-                            If d(2).Contains("§§§§§") Then
-                                strDevModalInCarica = d(2).Substring(7, d(2).IndexOf("§§§§§") - 7)
-                            End If
-                            sckListen.arConn.Rows.Add(Me, "N", "N", sockCli.Client.RemoteEndPoint.ToString, strTemp, strDevModalInCarica)
+                                strTemp = sRet.Substring(n + 1)
+                                strTemp = strTemp.Replace("|SBC_IP:" & sockCli.Client.RemoteEndPoint.ToString, "")
+                                If d(2).Contains("§§§§§") Then
+                                    strDevModalInCarica = d(2).Substring(7, d(2).IndexOf("§§§§§") - 7)
+                                End If
+                                sckListen.arConn.Rows.Add(Me, "N", "N", sockCli.Client.RemoteEndPoint.ToString, strTemp, strDevModalInCarica)
+                            End SyncLock
                         ElseIf sRet.ToUpper.StartsWith("CAMBIA_SESSIONE|") Then
                             CambiaSessione(sRet, SendMsg)
                             Exit Do
@@ -514,13 +517,7 @@ Partial Public Class SockClient
 
 
                             If Not SendMsg.StartsWith("0|OK|") Then
-                                For n = sckListen.arConn.Rows.Count - 1 To 0 Step -1
-                                    If CType(sckListen.arConn.Rows(n)("SckCli"), SockClient).Equals(Me) Then
-                                        sckListen.arConn.Rows(n).Delete()
-                                        sckListen.arConn.AcceptChanges()
-                                        Exit For
-                                    End If
-                                Next n
+                                sckListen.RimuoviConn(Me)
                             Else
                                 sckListen.SetConnesso()
                             End If

@@ -158,7 +158,7 @@ Partial Public Class SockClient
                     strWebResource = strWebResource.Replace("/", "\").Replace("\..", "")
 
                     If Directory.Exists(strWebRootdir) AndAlso IsInsideWebRoot(strWebRootdir & strWebResource) AndAlso File.Exists(strWebRootdir & strWebResource) Then
-                        strRespond = "file: " & strWebRootdir & strWebResource
+                        strRespond = "file:" & strWebRootdir & strWebResource
                         Exit Sub
                     Else
                         strRespond = "<html><head><meta http-equiv=""Content-Type"" content=""text/html; charset=utf-8""></head><body><h2>SBS Web Server</h2><div>404 - Not Found</div></body></html>"

@@ -22,14 +22,7 @@ Partial Public Class SockClient
             End If
             ForceClose()
         End If
-        SyncLock sckListen.arConn
-            For n As Integer = sckListen.arConn.Rows.Count - 1 To 0 Step -1
-                If sckListen.arConn.Rows(n)("SckCli") Is Me Then
-                    sckListen.arConn.Rows(n).Delete()
-                End If
-            Next
-            sckListen.arConn.AcceptChanges()
-        End SyncLock
+        sckListen.RimuoviConn(Me)
     End Sub
 
     ''' <summary>

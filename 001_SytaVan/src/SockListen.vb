@@ -1,8 +1,9 @@
 Imports System.Text
 
 ''' <summary>
-''' The gateway's listener: the table of the client connections (one row per logged-in
-''' SockClient), the connection counters and the listener log.
+''' The gateway's listener: it accepts the client connections (one SockClient each) and holds the
+''' table of the connections (one row per logged-in SockClient), the connection counters and the
+''' listener log.
 ''' </summary>
 Public Class SockListen
 
@@ -26,7 +27,24 @@ Public Class SockListen
         arConn.Columns.Add("RemoteIp", GetType(String))
         arConn.Columns.Add("SbcVers", GetType(String))
         arConn.Columns.Add("DevModal", GetType(String))
-        AddHandler arConn.RowChanged, AddressOf arConn_RowChanged
+    End Sub
+
+    ''' <summary>
+    ''' Accepts the client connections on strIp:nPorta, each served by its own SockClient, which
+    ''' gives SBS its address as SOCK_IP/SOCK_PORT and serves the files of strWebRootdir. Does not
+    ''' return.
+    ''' </summary>
+    Public Sub Listen(ByVal strIp As String, ByVal nPorta As Integer, ByVal strWebRootdir As String)
+        If Not strWebRootdir.EndsWith(IO.Path.DirectorySeparatorChar) Then strWebRootdir &= IO.Path.DirectorySeparatorChar
+        Dim oListener As New Net.Sockets.TcpListener(Net.IPAddress.Parse(strIp), nPorta)
+        oListener.Start()
+        Do
+            Dim oCli As New SockClient(Me, oListener.AcceptTcpClient())
+            AddHandler oCli.SockCliWriteMessageLog, AddressOf ScriviLog
+            oCli.strServerIp = strIp
+            oCli.nPorta = nPorta
+            oCli.strWebRootdir = strWebRootdir
+        Loop
     End Sub
 
     Public Sub SetConnesso()
@@ -38,12 +56,13 @@ Public Class SockListen
     End Sub
 
     ''' <summary>
-    ''' Closes the connection of a row (login with reset of the previous session): its SBS process
-    ''' ends and its thread stops, removing the row.
+    ''' Closes the connection of a row (login with reset of the previous session): the row leaves
+    ''' the table, its SBS process ends and its thread stops.
     ''' </summary>
     Public Sub Logon_ChiudiConn(ByVal dr As DataRow)
         Dim oCli As SockClient = CType(dr("SckCli"), SockClient)
         dr("ChiudiConn") = "S"
+        RimuoviConn(oCli)
         Try
             oCli.SbsLogClose()
             oCli.pBusnet.Kill()
@@ -63,10 +82,16 @@ Public Class SockListen
         Return strFile
     End Function
 
-    Private Sub arConn_RowChanged(ByVal sender As Object, ByVal e As DataRowChangeEventArgs)
-        If e.Action = DataRowAction.Add Then
-            AddHandler CType(e.Row("SckCli"), SockClient).SockCliWriteMessageLog, AddressOf ScriviLog
-        End If
+    ''' <summary>
+    ''' Removes the rows of a connection from arConn. The threads of the connections add, read and
+    ''' remove rows while holding the lock of arConn.
+    ''' </summary>
+    Public Sub RimuoviConn(ByVal oCli As SockClient)
+        SyncLock arConn
+            For n As Integer = arConn.Rows.Count - 1 To 0 Step -1
+                If arConn.Rows(n)("SckCli") Is oCli Then arConn.Rows.RemoveAt(n)
+            Next
+        End SyncLock
     End Sub
 
     Private Sub ScriviLog(ByVal strCtrl As String, ByVal strMsg As String)
