@@ -278,10 +278,10 @@ Public Class CleMenuSessioneTests
                       End Function
         For Each strSQL As String In {"INSERT INTO anagra (an_conto, an_descr1) VALUES (7001, 'Rossi Srl')",
                                       "INSERT INTO anagra (an_conto, an_descr1) VALUES (7002, 'Bianchi Spa')",
-                                      "INSERT INTO testmag VALUES ('DITTA1', 'B', 2024, ' ', 1, '2024-03-05', 7001)",
-                                      "INSERT INTO testmag VALUES ('DITTA1', 'B', 2024, ' ', 2, '2024-03-06', 7002)",
-                                      "INSERT INTO testmag VALUES ('DITTA1', 'M', 2024, ' ', 3, '2024-03-05', 7001)",
-                                      "INSERT INTO testmag VALUES ('DITTA1', 'A', 2024, ' ', 4, '2024-03-05', 7001)"}
+                                      "INSERT INTO testmag (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_datdoc, tm_conto) VALUES ('DITTA1', 'B', 2024, ' ', 1, '2024-03-05', 7001)",
+                                      "INSERT INTO testmag (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_datdoc, tm_conto) VALUES ('DITTA1', 'B', 2024, ' ', 2, '2024-03-06', 7002)",
+                                      "INSERT INTO testmag (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_datdoc, tm_conto) VALUES ('DITTA1', 'M', 2024, ' ', 3, '2024-03-05', 7001)",
+                                      "INSERT INTO testmag (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_datdoc, tm_conto) VALUES ('DITTA1', 'A', 2024, ' ', 4, '2024-03-05', 7001)"}
             Sql(strSQL, DBTIPO.DBAZI)
         Next
         Try

@@ -60,7 +60,7 @@ Public Class SbsMenuTests
         Return strDa.Substring(0, strDa.IndexOf("CTRL:"))
     End Function
 
-    Private Function Richiesta(ByVal strReq As String) As String
+    Friend Function Richiesta(ByVal strReq As String) As String
         Dim strRisp As String = ""
         oBus.ProcessMessage(strReq, strRisp)
         Return strRisp

@@ -211,11 +211,28 @@ CREATE TABLE comuni (
   co_codcomu INTEGER NOT NULL PRIMARY KEY, co_denom TEXT, co_prov TEXT, co_codcom4 TEXT COLLATE NOCASE);
 CREATE TABLE tabstat (tb_codstat INTEGER NOT NULL PRIMARY KEY, tb_desstat TEXT, tb_codpercf TEXT COLLATE NOCASE);
 
--- Document headers (CLD__MENU.SocialRicercaDocumenti), dates stored 'yyyy-MM-dd'.
+-- Document headers (CLD__MENU.SocialRicercaDocumenti), dates stored 'yyyy-MM-dd'; currency
+-- (0 the company's), prices with VAT (tm_scorpo 'S'), agent and destination read by the PDF of
+-- the document (CLDLBMENU.RitornaDatiDocPerPDF, RitornaDataTablePerPDF).
 CREATE TABLE testmag (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tm_tipork TEXT NOT NULL, tm_anno INTEGER NOT NULL,
   tm_serie TEXT NOT NULL, tm_numdoc INTEGER NOT NULL, tm_datdoc DATETIME, tm_conto INTEGER NOT NULL DEFAULT 0,
-  PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
+  tm_valuta INTEGER NOT NULL DEFAULT 0, tm_scorpo TEXT NOT NULL DEFAULT 'N', tm_codagen INTEGER NOT NULL DEFAULT 0,
+  tm_coddest INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
+
+-- Attachments (CLDLBMENU.SalvaAllole, GetAllole, SovrascriviAllole, CancellaAllolePDF): the file
+-- ao_nomedoc in ao_cartella linked to a document (ao_tipo 'M' warehouse, 'O' order, '!' offer)
+-- or to an item, account, job, lot; ao_progress numbered by tabnuma 'OO'.
+CREATE TABLE allole (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ao_tipo TEXT NOT NULL, ao_codice INTEGER NOT NULL DEFAULT 0,
+  ao_progress INTEGER NOT NULL, ao_strcod TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', ao_tipodoc TEXT NOT NULL DEFAULT ' ',
+  ao_annodoc INTEGER NOT NULL DEFAULT 0, ao_seriedoc TEXT NOT NULL DEFAULT ' ', ao_numdoc INTEGER NOT NULL DEFAULT 0,
+  ao_rigadoc INTEGER NOT NULL DEFAULT 0, ao_commeca INTEGER NOT NULL DEFAULT 0, ao_lotto INTEGER NOT NULL DEFAULT 0,
+  ao_matric TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', ao_descr TEXT, ao_classe TEXT, ao_classeole TEXT, ao_descr2 TEXT,
+  ao_argom TEXT, ao_ultagg DATETIME, ao_datins DATETIME, ao_ubicaz TEXT, ao_autore TEXT, ao_redattore TEXT,
+  ao_progresl INTEGER, ao_cartella TEXT, ao_nomedoc TEXT COLLATE NOCASE, ao_tipork TEXT, ao_controp INTEGER NOT NULL DEFAULT 0,
+  ao_codlead INTEGER NOT NULL DEFAULT 0, ao_codoppo INTEGER NOT NULL DEFAULT 0, ao_codchia INTEGER NOT NULL DEFAULT 0,
+  ao_numcontr INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, ao_progress));
 
 -- CRM rights of the operators (CLD__MENU.CercaAccessiCrmDaLead): on a lead (acclead), on the
 -- leads of another operator (acccrm, opcr_alopnome), on the company (accdito).

@@ -10,7 +10,7 @@ pc=$(uname -n); pc=${pc%%.*}            # as Mono's Environment.MachineName give
 q() { printf "'%s'" "${1//\'/\'\'}"; }  # an SQL string literal
 
 rm -f "$out/arcproc.db" "$out/azienda.db"
-mkdir -p "$out/Rpt" "$out/Office" "$out/busagg/SBC/Windows" "$out/busagg/SBC/Android"
+mkdir -p "$out/Rpt" "$out/Office" "$out/ASC" "$out/busagg/SBC/Windows" "$out/busagg/SBC/Android"
 tpl=$(<"$here/profile.cfg")
 printf '%s' "${tpl//@DIR@/$out}" > "$out/$profile.cfg"   # no line end: the code reads the whole text
 sqlite3 -bail "$out/arcproc.db" <<SQL
