@@ -239,7 +239,9 @@ CREATE TABLE comuni (
   co_codcom4 TEXT COLLATE NOCASE);
 CREATE TABLE tabstat (tb_codstat TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, tb_desstat TEXT, tb_codpercf TEXT COLLATE NOCASE);
 
--- Document headers (CLD__MENU.SocialRicercaDocumenti), dates stored 'yyyy-MM-dd'.
+-- Document headers (CLD__MENU.SocialRicercaDocumenti), dates stored 'yyyy-MM-dd'; currency
+-- (0 the company's), prices with VAT (tm_scorpo 'S'), agent and destination read by the PDF of
+-- the document (CLDLBMENU.RitornaDatiDocPerPDF, RitornaDataTablePerPDF).
 CREATE TABLE testmag (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tm_tipork TEXT NOT NULL, tm_anno INTEGER NOT NULL,
   tm_serie TEXT NOT NULL, tm_numdoc INTEGER NOT NULL, tm_datdoc DATETIME, tm_conto INTEGER NOT NULL DEFAULT 0,
