@@ -1,4 +1,4 @@
-' CLEXXWMAI (mail) as CLE__MENU.InitWmai makes it: a draft stored, read back and deleted; a mail sent over SMTP to aiosmtpd on 127.0.0.1, and the sends that fail.
+' CLEXXWMAI (mail) as CLE__MENU.InitWmai makes it: a draft stored, read back and deleted; a mail sent over SMTP to aiosmtpd on 127.0.0.1 (plain, with STARTTLS, with its copy in the Sent folder of a Dovecot IMAP server), and the sends that fail.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -8,6 +8,8 @@ Public Class CleXxwmaiTests
     Private ReadOnly f As DbFixture
     Private ReadOnly strDir As String = Path.Combine(DbFixture.Dir, "wmai")
     Private ReadOnly lstEventi As New List(Of String)
+    ' a binary attachment: every byte value
+    Private Shared ReadOnly bytAllegato As Byte() = Enumerable.Range(0, 256).Select(Function(i) CByte(i)).ToArray
 
     Public Sub New(ByVal fix As DbFixture)
         f = fix
@@ -47,7 +49,7 @@ Public Class CleXxwmaiTests
 
     Private Function Allegato() As ArrayList
         Dim strFile As String = Path.Combine(strDir, "listino.pdf")
-        File.WriteAllText(strFile, "prezzi")
+        File.WriteAllBytes(strFile, bytAllegato)
         Return New ArrayList(New Object() {strFile})
     End Function
 
@@ -80,6 +82,11 @@ Public Class CleXxwmaiTests
             Assert.Equal("P", .Item("ema_tipoall"))
             Dim strCartella As String = Path.Combine(strDir, "allegati", CStr(.Item("ema_folder")).Replace("\", "/"))
             Assert.True(File.Exists(Path.Combine(strCartella, "0")))
+            ' read back as the mail form opens it, byte for byte
+            Dim strLetto As String = Path.Combine(f.App.Dir, "allegati", "listino.pdf")
+            File.Delete(strLetto)
+            Assert.True(wm.DecodificaAllegato(CStr(.Item("ema_folder")), 0, "listino.pdf"))
+            Assert.Equal(bytAllegato, File.ReadAllBytes(strLetto))
 
             Assert.True(wm.oCldWmai.DeleteMail("DITTA1", "mario@example.com", lId, strCartella))
             Assert.False(Directory.Exists(strCartella))
@@ -112,8 +119,7 @@ Public Class CleXxwmaiTests
             Assert.Contains("Subject: Offerta", strMsg)
             Assert.Contains("X-BNETCodditt: DITTA1", strMsg)
             Assert.Contains("Buongiorno", strMsg)
-            Assert.Contains("filename = ""listino.pdf""", strMsg)
-            Assert.Contains(Convert.ToBase64String(Text.Encoding.Default.GetBytes("prezzi")), strMsg)
+            Assert.Equal(bytAllegato, AllegatoRicevuto(strMsg))
 
             ' Stored as sent, and the dialogue logged.
             Dim dtt As DataTable = f.Cld.OpenRecordset("SELECT em_tipo, em_cartella FROM emails WHERE em_id = " & wm.lBozza)
@@ -154,6 +160,78 @@ Public Class CleXxwmaiTests
         Assert.Equal("B", f.Cld.OpenRecordset("SELECT em_tipo FROM emails WHERE em_id = " & wm2.lBozza).Rows(0)("em_tipo"))
     End Sub
 
+    ''' <summary>
+    ''' STARTTLS (option UsaTls) with a certificate made here for 127.0.0.1, localhost and the name
+    ''' the server greets with, trusted by Mono for this test only: the certificate is checked
+    ''' against the server's name and the mail arrives (aiosmtpd takes no mail before STARTTLS).
+    ''' </summary>
+    <Fact>
+    Public Sub InvioStarttls()
+        Dim strTls As String = Path.Combine(strDir, "tls")
+        If Directory.Exists(strTls) Then Directory.Delete(strTls, True)
+        Directory.CreateDirectory(strTls)
+        Dim strCert As String = Path.Combine(strTls, "cert.pem")
+        Dim strKey As String = Path.Combine(strTls, "key.pem")
+        Dim strNome As String = DbFixture.Esegui(strPython, "-c ""import socket; print(socket.getfqdn())""").Trim   ' aiosmtpd's greeting
+        DbFixture.Esegui("openssl", "req -x509 -newkey ec -pkeyopt ec_paramgen_curve:P-256 -nodes -days 1 -subj /CN=sbs-test-" & Guid.NewGuid.ToString("N") & " -keyout """ & strKey & """ -out """ & strCert &
+                         """ -addext subjectAltName=IP:127.0.0.1,DNS:localhost,DNS:" & strNome)
+        ' Mono's TLS trusts the certificates in the user's .mono/new-certs/Trust, named by OpenSSL subject hash.
+        Dim strFidati As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "new-certs", "Trust")
+        Directory.CreateDirectory(strFidati)
+        Dim strFidato As String = Path.Combine(strFidati, DbFixture.Esegui("openssl", "x509 -noout -hash -in """ & strCert & """").Trim & ".0")
+        Dim nPorta As Integer = 0
+        Dim srv As Process = ServerSmtp(Path.Combine(strTls, "posta"), "--tlscert """ & strCert & """ --tlskey """ & strKey & """", nPorta)
+        Try
+            File.Copy(strCert, strFidato)
+            f.Cld.SaveSettingBus("BSXXWMAI", "OPZIONI", ".", "UsaTls", "-1", " ", "NNN", "NNN", "NNN")
+            Account(nPorta)
+            Dim wm As CLEXXWMAI = NuovaWmai()
+            Assert.True(Invia(wm, "anna@example.com", "", New ArrayList), String.Join("|", lstEventi))
+            Assert.Equal(2, wm.lFineThread)
+            Assert.Contains("Subject: Offerta", File.ReadAllText(Directory.GetFiles(Path.Combine(strTls, "posta", "new")).Single))
+        Finally
+            Ferma(srv)
+            File.Delete(strFidato)
+            f.Cld.SaveSettingBus("BSXXWMAI", "OPZIONI", ".", "UsaTls", "0", " ", "NNN", "NNN", "NNN")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' An IMAP account (em_useimap) with its Sent folder set: the mail sent over SMTP is copied
+    ''' there by APPEND, on a private Dovecot, and the draft is deleted.
+    ''' </summary>
+    <Fact>
+    Public Sub InvioConCopiaImap()
+        Dim nSmtp, nImap As Integer
+        Dim strPosta As String = Path.Combine(strDir, "postaimap")
+        If Directory.Exists(strPosta) Then Directory.Delete(strPosta, True)
+        Dim strImap As String = Path.Combine(Path.GetTempPath, "sbsimap" & Guid.NewGuid.ToString("N"))
+        Dim srv As Process = ServerSmtp(strPosta, "", nSmtp)
+        Dim imap As Process = Nothing
+        Try
+            imap = ServerImap(strImap, nImap)
+            Account(nSmtp)
+            Dim strPwd As String = "segreta"
+            CLN__STD.Codifica(strPwd)
+            f.Cld.Execute("UPDATE emailconf SET em_useimap = 'S', em_nomeserv = '127.0.0.1', em_portaserv = " & nImap & ", em_securec = 'N', em_pwdmail = " & CLN__STD.CStrSQL(strPwd))
+            f.Cld.SaveSettingBusDitt("DITTA1", "BSEMGMAI", "OPZIONI", ".", "ImapPostaInviata_mario@example.com", "Sent", " ", "NNN", "NNN", "NNN")
+            Dim wm As CLEXXWMAI = NuovaWmai()
+            Assert.True(Invia(wm, "anna@example.com", "", Allegato()), String.Join("|", lstEventi))
+            Assert.Equal(2, wm.lFineThread)
+            Assert.Empty(lstEventi)
+            Dim strCopia As String = File.ReadAllText(Directory.GetFiles(strImap & "-mario@example.com/Maildir/.Sent/cur").Single)
+            Assert.Contains("X-BNETCodditt: DITTA1", strCopia)
+            Assert.Equal(bytAllegato, AllegatoRicevuto(strCopia))
+            Assert.Equal(0, f.Cld.OpenRecordset("SELECT em_id FROM emails WHERE em_id = " & wm.lBozza).Rows.Count)
+        Finally
+            Ferma(srv)
+            If imap IsNot Nothing Then Ferma(imap)
+            For Each strCartella As String In {strImap, strImap & "-mario@example.com"}
+                If Directory.Exists(strCartella) Then Directory.Delete(strCartella, True)
+            Next
+        End Try
+    End Sub
+
     ''' <summary>SpedisciEmail as the mail form calls it, without its thread; at most 60 s.</summary>
     Private Function Invia(ByVal wm As CLEXXWMAI, ByVal strA As String, ByVal strCcn As String, ByVal arAllegati As ArrayList) As Boolean
         Dim t As Task(Of Boolean) = Task.Run(Function() wm.SpedisciEmail("mario@example.com - DITTA1", strA, "", strCcn, "", "Buongiorno", arAllegati, "", True))
@@ -161,17 +239,60 @@ Public Class CleXxwmaiTests
         Return t.Result
     End Function
 
+    ''' <summary>The bytes of the (only) attachment of a message as received.</summary>
+    Private Shared Function AllegatoRicevuto(ByVal strMsg As String) As Byte()
+        Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(strMsg, "filename = ""[^""]*""\r?\n\r?\n([A-Za-z0-9+/=\r\n]*)")
+        Assert.True(m.Success, strMsg)
+        Return Convert.FromBase64String(m.Groups(1).Value)
+    End Function
+
+    Private Shared ReadOnly strPython As String = If(File.Exists("/usr/bin/python3"), "/usr/bin/python3", "python3")
+
     ''' <summary>
     ''' aiosmtpd (Debian package python3-aiosmtpd) on a free port of 127.0.0.1, keeping what it
     ''' receives in the maildir strPosta; Ferma stops it.
     ''' </summary>
     Private Function ServerSmtp(ByVal strPosta As String, ByVal strOpzioni As String, ByRef nPorta As Integer) As Process
+        nPorta = PortaLibera()
+        Return Attendi(Process.Start(New ProcessStartInfo(strPython, "-m aiosmtpd -n " & strOpzioni & " -l 127.0.0.1:" & nPorta & " -c aiosmtpd.handlers.Mailbox """ & strPosta & """") With {.UseShellExecute = False}), nPorta)
+    End Function
+
+    ''' <summary>
+    ''' A private Dovecot (Debian package dovecot-imapd) on a free port of 127.0.0.1 with its own
+    ''' configuration in strImap: one passwd-file account mario@example.com / segreta, its mail in
+    ''' the maildir strImap-&lt;account&gt;, the folder Sent made at login. Its processes run as the
+    ''' user running the tests, or as nobody under root (Dovecot refuses root for them).
+    ''' </summary>
+    Private Function ServerImap(ByVal strImap As String, ByRef nPorta As Integer) As Process
+        Directory.CreateDirectory(Path.Combine(strImap, "run"))
+        Dim strUtente As String = If(Environment.UserName = "root", "nobody", Environment.UserName)
+        Dim strGruppo As String = If(strUtente = "nobody", "nogroup", DbFixture.Esegui("id", "-gn").Trim)
+        File.WriteAllText(Path.Combine(strImap, "utenti"), "mario@example.com:{PLAIN}segreta" & vbLf)
+        nPorta = PortaLibera()
+        File.WriteAllText(Path.Combine(strImap, "dovecot.conf"), String.Join(vbLf,
+            "base_dir = " & strImap & "/run", "state_dir = " & strImap & "/run", "log_path = " & strImap & "/dovecot.log",
+            "protocols = imap", "listen = 127.0.0.1", "ssl = no", "disable_plaintext_auth = no",
+            "default_internal_user = " & strUtente, "default_login_user = " & strUtente, "default_internal_group = " & strGruppo,
+            "passdb {", "driver = passwd-file", "args = " & strImap & "/utenti", "}",
+            "userdb {", "driver = static", "args = uid=" & strUtente & " gid=" & strGruppo & " home=" & strImap & "-%u", "}",
+            "mail_location = maildir:~/Maildir",
+            "namespace inbox {", "inbox = yes", "separator = .", "mailbox Sent {", "auto = create", "}", "}",
+            "service anvil {", "chroot =", "}",
+            "service imap-login {", "chroot =", "inet_listener imap {", "address = 127.0.0.1", "port = " & nPorta, "}",
+            "inet_listener imaps {", "port = 0", "}", "}", ""))
+        Return Attendi(Process.Start(New ProcessStartInfo("/usr/sbin/dovecot", "-F -c """ & Path.Combine(strImap, "dovecot.conf") & """") With {.UseShellExecute = False}), nPorta)
+    End Function
+
+    Private Shared Function PortaLibera() As Integer
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
-        nPorta = CType(l.LocalEndpoint, IPEndPoint).Port
+        PortaLibera = CType(l.LocalEndpoint, IPEndPoint).Port
         l.Stop()
-        Dim strPy As String = If(File.Exists("/usr/bin/python3"), "/usr/bin/python3", "python3")
-        Dim p As Process = Process.Start(New ProcessStartInfo(strPy, "-m aiosmtpd -n " & strOpzioni & " -l 127.0.0.1:" & nPorta & " -c aiosmtpd.handlers.Mailbox """ & strPosta & """") With {.UseShellExecute = False})
+    End Function
+
+    ''' <summary>The server p once it takes connections on nPorta (at most 10 s).</summary>
+    Private Function Attendi(ByVal p As Process, ByVal nPorta As Integer) As Process
+        Dim strNome As String = p.StartInfo.FileName
         For i As Integer = 1 To 100
             Try
                 Using c As New TcpClient("127.0.0.1", nPorta)
@@ -182,11 +303,12 @@ Public Class CleXxwmaiTests
             End Try
         Next
         Ferma(p)
-        Throw New Exception("aiosmtpd did not start")
+        Throw New Exception(strNome & " did not start")
     End Function
 
+    ''' <summary>Stops a server by its process id with SIGTERM, so that it also ends the processes it started.</summary>
     Private Sub Ferma(ByVal p As Process)
-        If Not p.HasExited Then p.Kill()
+        If Not p.HasExited Then Process.Start("kill", p.Id.ToString).WaitForExit()
         p.WaitForExit(5000)
         p.Dispose()
     End Sub

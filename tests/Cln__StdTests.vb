@@ -17,7 +17,7 @@ Public Class Cln__StdTests
         Assert.Equal("select re_valprop from regedit where re_pc = 'PC(1), A' and ifnull(re_user, '')<> '' and length(re_nomprop)> 2 and re_detail = 'x' || re_profil and re_data >= '2008-03-05' limit 1 ;",
                      CLN__STD.ParseSql("SELECT TOP 1 re_valprop FROM regedit WHERE re_pc = 'PC(1), A' AND ISNULL(re_user, '') <> '' AND LEN(re_nomprop) > 2 AND re_detail = 'x' + re_profil AND re_data >= " & CLN__STD.CDataSQL(New Date(2008, 3, 5)), 1))
         ' CLD__MENU's cleanup of stale connections: DATEDIFF in seconds and GETDATE
-        Assert.Equal("delete from conness where cn_ultagg <> '2099-12-31' and(strftime('%s',  current_timestamp) - strftime('%s',  cn_ultagg))> 40;",
+        Assert.Equal("delete from conness where cn_ultagg <> '2099-12-31' and(strftime('%s',  datetime('now','localtime')) - strftime('%s',  cn_ultagg))> 40;",
                      CLN__STD.ParseSql("DELETE FROM CONNESS WHERE cn_ultagg <> '2099-12-31' AND DATEDIFF(ss, cn_ultagg, GETDATE()) > 40", 1))
         ' SQL Server (0) and *NOPARSE* are left alone
         Assert.Equal("SELECT TOP 1 a FROM b", CLN__STD.ParseSql("SELECT TOP 1 a FROM b", 0))

@@ -42,13 +42,15 @@ Public Class DbFixture
         Esegui("bash", """" & CreateSh() & """ """ & strDir & """")
     End Sub
 
-    Public Shared Sub Esegui(ByVal strComando As String, ByVal strArgomenti As String)
+    ''' <summary>Runs a command and gives back what it writes on standard output; throws when it fails.</summary>
+    Public Shared Function Esegui(ByVal strComando As String, ByVal strArgomenti As String) As String
         Using pr As Process = Process.Start(New ProcessStartInfo(strComando, strArgomenti) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            pr.StandardOutput.ReadToEnd()
+            Dim strOut As String = pr.StandardOutput.ReadToEnd()
             pr.WaitForExit()
             If pr.ExitCode <> 0 Then Throw New Exception(strComando & " " & strArgomenti & " failed")
+            Return strOut
         End Using
-    End Sub
+    End Function
 
     'create.sh beside this source file's folder (found the same wherever the tests are built)
     Private Shared Function CreateSh(<Runtime.CompilerServices.CallerFilePath> Optional ByVal strQui As String = "") As String

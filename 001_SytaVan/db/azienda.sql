@@ -179,7 +179,7 @@ CREATE TABLE organig (
 CREATE TABLE leads (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', le_codlead INTEGER NOT NULL, le_descr1 TEXT,
   le_descr2 TEXT, le_email TEXT COLLATE NOCASE, le_conto INTEGER NOT NULL DEFAULT 0,
-  le_coddest INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, le_codlead));
+  le_coddest INTEGER NOT NULL DEFAULT 0, le_servdeleted TEXT NOT NULL DEFAULT 'N', PRIMARY KEY (codditt, le_codlead));
 CREATE TABLE destdiv (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', dd_conto INTEGER NOT NULL,
   dd_coddest INTEGER NOT NULL, PRIMARY KEY (codditt, dd_conto, dd_coddest));
@@ -228,3 +228,37 @@ CREATE TABLE acccrm (
 CREATE TABLE accdito (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', opdi_opnome TEXT COLLATE NOCASE NOT NULL,
   opdi_abilit TEXT, opdi_crmvis TEXT, opdi_crmmod TEXT, opdi_amm TEXT, PRIMARY KEY (codditt, opdi_opnome));
+
+-- Stock by article, phase and warehouse, the warehouses, and the order rows (movord) with their
+-- keys by delivery date (keyord): the future availability (CLD__MENU.GetDisponFutura).
+CREATE TABLE artpro (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ap_codart TEXT COLLATE NOCASE NOT NULL,
+  ap_fase INTEGER NOT NULL DEFAULT 0, ap_magaz INTEGER NOT NULL, ap_esist REAL NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, ap_codart, ap_fase, ap_magaz));
+CREATE TABLE tabmaga (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codmaga INTEGER NOT NULL, tb_desmaga TEXT,
+  PRIMARY KEY (codditt, tb_codmaga));
+CREATE TABLE movord (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mo_tipork TEXT NOT NULL, mo_anno INTEGER NOT NULL,
+  mo_serie TEXT NOT NULL, mo_numord INTEGER NOT NULL, mo_riga INTEGER NOT NULL, mo_quant REAL NOT NULL DEFAULT 0,
+  mo_quaeva REAL NOT NULL DEFAULT 0, mo_flevas TEXT NOT NULL DEFAULT 'N',
+  PRIMARY KEY (codditt, mo_tipork, mo_anno, mo_serie, mo_numord, mo_riga));
+CREATE TABLE keyord (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ko_tipork TEXT NOT NULL, ko_anno INTEGER NOT NULL,
+  ko_serie TEXT NOT NULL, ko_numord INTEGER NOT NULL, ko_riga INTEGER NOT NULL, ko_codart TEXT COLLATE NOCASE NOT NULL,
+  ko_fase INTEGER NOT NULL DEFAULT 0, ko_magaz INTEGER NOT NULL, ko_datcons DATETIME,
+  ko_ordin REAL NOT NULL DEFAULT 0, ko_impeg REAL NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, ko_tipork, ko_anno, ko_serie, ko_numord, ko_riga));
+
+-- Files linked to articles, documents, leads... (CLDLBMENU.SalvaAllole, GetAllole,
+-- CancellaAllolePDF); ao_progress from the "OO" numbering.
+CREATE TABLE allole (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ao_progress INTEGER NOT NULL, ao_tipo TEXT,
+  ao_codice INTEGER NOT NULL DEFAULT 0, ao_strcod TEXT COLLATE NOCASE, ao_tipodoc TEXT, ao_annodoc INTEGER NOT NULL DEFAULT 0,
+  ao_seriedoc TEXT, ao_numdoc INTEGER NOT NULL DEFAULT 0, ao_rigadoc INTEGER NOT NULL DEFAULT 0,
+  ao_commeca INTEGER NOT NULL DEFAULT 0, ao_lotto INTEGER NOT NULL DEFAULT 0, ao_matric TEXT, ao_descr TEXT,
+  ao_classe TEXT, ao_classeole TEXT, ao_descr2 TEXT, ao_argom TEXT, ao_ultagg DATETIME, ao_datins DATETIME,
+  ao_ubicaz TEXT, ao_autore TEXT, ao_redattore TEXT, ao_progresl INTEGER, ao_cartella TEXT, ao_nomedoc TEXT,
+  ao_tipork TEXT, ao_controp INTEGER NOT NULL DEFAULT 0, ao_codlead INTEGER NOT NULL DEFAULT 0,
+  ao_codoppo INTEGER NOT NULL DEFAULT 0, ao_codchia INTEGER NOT NULL DEFAULT 0, ao_numcontr INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, ao_progress));

@@ -369,9 +369,9 @@ Partial Public Class CLEXXWMAI
 
             End If
 
-            ' The file is read as text in the system default encoding, and ConvertiInBase64 turns
-            ' it back into bytes with the same encoding, so the two must stay matched.
-            reader = New StreamReader(strPercorso, Encoding.Default)
+            ' The file is read as text one byte per character, and ConvertiInBase64 turns it back
+            ' into the same bytes with the same encoding, so the two must stay matched.
+            reader = New StreamReader(strPercorso, encByte)
             strFile = reader.ReadToEnd()
 
             ' Conversione file in formato Base64 '
@@ -425,7 +425,7 @@ Partial Public Class CLEXXWMAI
         Try
 
             ' Conversione testo in Base64 '
-            strRistoCod = Convert.ToBase64String(Encoding.Default.GetBytes( _
+            strRistoCod = Convert.ToBase64String(encByte.GetBytes( _
             strTesto.ToCharArray()))
 
             ' Lo divide per righe di lunghezza non superiore a 76 '

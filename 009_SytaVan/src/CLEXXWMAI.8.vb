@@ -41,9 +41,10 @@ Partial Public Class CLEXXWMAI
                     'TS20111006
                     strRispostaSplit = strMsg.Split(" "c)
                     If strRispostaSplit.Length >= 2 Then
-                        If strRispostaSplit(0) = "220" Then
-                            ' The second word of a "220 name ..." greeting is kept as the server
-                            ' name.
+                        If strRispostaSplit(0) = "220" And lCod = 220 Then
+                            ' The second word of the "220 name ..." greeting is kept as the server
+                            ' name; the 220 that answers STARTTLS ("220 Ready to start TLS") is not
+                            ' a greeting.
                             strServer = strRispostaSplit(1)
                         End If
                     End If
@@ -255,12 +256,12 @@ Partial Public Class CLEXXWMAI
 
             ' The writer appends, so an existing file with the same name gets the new content
             ' added after it.
-            fsOut = New StreamWriter(strFileDes, True, Encoding.Default)
+            fsOut = New StreamWriter(strFileDes, True, encByte)
 
             Try
 
                 bytBase64 = Convert.FromBase64String(strLine.ToString)
-                fsOut.Write(Encoding.Default.GetChars(bytBase64))
+                fsOut.Write(encByte.GetChars(bytBase64))
 
             Catch ex As Exception
                 ' Content that is not valid Base64 is written unchanged.

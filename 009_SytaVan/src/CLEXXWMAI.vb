@@ -122,6 +122,8 @@ Partial Public Class CLEXXWMAI
 #End Region
 
     Public bNoCodificaBase64 As Boolean = False
+    'un byte per carattere (ISO-8859-1): i byte degli allegati passano per le stringhe senza cambiare
+    Private Shared ReadOnly encByte As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
     Public dicInvioSMTP As New Dictionary(Of String, String)
 
 #End Region

@@ -214,7 +214,8 @@ Partial Public Class CLN__STD
                     If Not bQuotation Then
                         stCurrWord = stCurrWord & strIn.Substring(nApice, nScan - nApice).ToLower
                     Else
-                        stCurrWord = stCurrWord & strIn.Substring(nApice, nScan - nApice).Replace("(", "╠").Replace(")", "╦").Replace(",", "╬").Replace("+", "╪")
+                        'nei letterali ogni spazio e' seguito da ╥ e gli a capo sono ╤ ╧: il testo tra apici resta com'e'
+                        stCurrWord = stCurrWord & strIn.Substring(nApice, nScan - nApice).Replace("(", "╠").Replace(")", "╦").Replace(",", "╬").Replace("+", "╪").Replace(" ", " ╥").Replace(vbCr, "╤").Replace(vbLf, "╧")
                     End If
                     bQuotation = Not bQuotation
                     nApice = nScan
@@ -268,6 +269,7 @@ Partial Public Class CLN__STD
                     strIn = strIn.Replace("  ", " ")
                 End While
 
+                strIn = strIn.Replace(" with ( nolock ) ", " ")       'xsqlite
 
                 If strIn.Substring(0, strIn.IndexOf(" "c)) = "delete" And nDBOut = 1 Then
                     If strIn.IndexOf(" join ") > -1 Then
@@ -288,7 +290,7 @@ Partial Public Class CLN__STD
                     Case "len"
                         vParser(nScan) = "length"               'xsqlite
                     Case "+"
-                        If vParser(nScan - 1).Contains("'") Or vParser(nScan + 1).Contains("'") Then
+                        If vParser(nScan - 1).Contains("'") Or vParser(nScan + 1).Contains("'") Or vParser(nScan + 1) = "isnull" Or vParser(nScan + 1) = "cast" Then
                             vParser(nScan) = "||"               'xsqlite
                         End If
 
@@ -299,7 +301,7 @@ Partial Public Class CLN__STD
                         vParser(nScan) = "substr"               'xsqlite
 
                     Case "getdate"
-                        vParser(nScan) = "current_timestamp"    'xsqlite
+                        vParser(nScan) = "datetime('now','localtime')"    'xsqlite: ora locale come sql server
                         vParser(nScan + 1) = ""                 'xsqlite
                         vParser(nScan + 2) = ""                 'xsqlite
 
@@ -459,6 +461,7 @@ Partial Public Class CLN__STD
                                         vParser(nEnd) = strCast & vParser(nEnd)
 
                                 End Select
+                                If strCast.Contains("char") AndAlso vParser(nEnd + 1) = "+" Then vParser(nEnd + 1) = "||"
 
                             Else
                                 If vParser(nScan) = "convert" Then
@@ -492,7 +495,12 @@ Partial Public Class CLN__STD
                 strParsed = strParsed & ";"
 
                 strParsed = strParsed.Replace(" ( ", "(").Replace(" ) ", ")").Replace(" ,", ",")
-                strParsed = strParsed.Replace("╦", ")").Replace("╠", "(").Replace("╬", ",").Replace("╪", "+")
+                'left(s, n), right(s, n), dateadd(parte, n, data): argomenti con parentesi bilanciate
+                Const strArg As String = "((?>[^(),]+|\((?<l>)|\)(?<-l>)|(?(l),|(?!)))*(?(l)(?!)))"
+                strParsed = RegularExpressions.Regex.Replace(strParsed, "\bleft\(" & strArg & ",", "substr($1, 1,")
+                strParsed = RegularExpressions.Regex.Replace(strParsed, "\bright\(" & strArg & "," & strArg & "\)", "substr($1, -($2))")
+                strParsed = RegularExpressions.Regex.Replace(strParsed, "\bdateadd\((\w+)," & strArg & "," & strArg & "\)", "datetime($3, $2 || ' $1')")
+                strParsed = strParsed.Replace("╦", ")").Replace("╠", "(").Replace("╬", ",").Replace("╪", "+").Replace(" ╥", " ").Replace("╤", vbCr).Replace("╧", vbLf)
 
                 'Faccio il replace di tip da mssql a sqlite
                 '---------------------------------------------------------------------------------------------
