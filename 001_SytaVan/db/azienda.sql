@@ -201,6 +201,7 @@ CREATE TABLE leads (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', le_codlead INTEGER NOT NULL, le_descr1 TEXT,
   le_descr2 TEXT, le_email TEXT COLLATE NOCASE, le_conto INTEGER NOT NULL DEFAULT 0,
   le_coddest INTEGER NOT NULL DEFAULT 0, le_ultagg DATETIME, le_privacy TEXT NOT NULL DEFAULT 'N',
+  le_servdeleted TEXT NOT NULL DEFAULT 'N',
   PRIMARY KEY (codditt, le_codlead));
 CREATE TABLE destdiv (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', dd_conto INTEGER NOT NULL,
@@ -491,3 +492,17 @@ CREATE TABLE tabaext (
   tb_helpcom3_M TEXT, tb_helpcom3_N TEXT, tb_helpcom3_O TEXT, tb_helpcom3_P TEXT, tb_helpcom3_Q TEXT,
   tb_helpcom3_R TEXT, tb_helpcom3_S TEXT, tb_helpcom3_T TEXT, tb_helpcom3_U TEXT, tb_helpcom3_V TEXT,
   PRIMARY KEY (codditt, tb_tipork));
+
+-- The order rows (movord) with their keys by delivery date (keyord): the future availability
+-- (CLD__MENU.GetDisponFutura, with artpro and tabmaga).
+CREATE TABLE movord (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mo_tipork TEXT NOT NULL, mo_anno INTEGER NOT NULL,
+  mo_serie TEXT NOT NULL, mo_numord INTEGER NOT NULL, mo_riga INTEGER NOT NULL, mo_quant REAL NOT NULL DEFAULT 0,
+  mo_quaeva REAL NOT NULL DEFAULT 0, mo_flevas TEXT NOT NULL DEFAULT 'N',
+  PRIMARY KEY (codditt, mo_tipork, mo_anno, mo_serie, mo_numord, mo_riga));
+CREATE TABLE keyord (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ko_tipork TEXT NOT NULL, ko_anno INTEGER NOT NULL,
+  ko_serie TEXT NOT NULL, ko_numord INTEGER NOT NULL, ko_riga INTEGER NOT NULL, ko_codart TEXT COLLATE NOCASE NOT NULL,
+  ko_fase INTEGER NOT NULL DEFAULT 0, ko_magaz INTEGER NOT NULL, ko_datcons DATETIME,
+  ko_ordin REAL NOT NULL DEFAULT 0, ko_impeg REAL NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, ko_tipork, ko_anno, ko_serie, ko_numord, ko_riga));
