@@ -81,9 +81,10 @@ Public Class ReportTests
     ' CLELBMENU.CreazionePDFDocumento for a delivery note (B), PDF allowed for it: AvviaStampa with the
     ' report and selection formula NomeReportPerPDF chose, the file named by CalcolaNomefile in
     ' AscDir\Pdf, and the attachment of the document (allole, ao_tipo M).
-    <Fact(Skip:="CancellaAllolePDF and GetAllole need ParseSql's LEFT/RIGHT for SQLite (issue 21)")>
+    <Fact>
     Public Sub PdfDelDocumentoRegistratoComeAllegato()
         s.Richiesta("UI:BNSBSTST.FRMSBSRPT")
+        f.Cld.Execute("DELETE FROM allole", DBTIPO.DBAZI)
         f.Cld.Execute("INSERT INTO testmag (tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_conto) VALUES ('B', 2024, 'A', 15, 1001)", DBTIPO.DBAZI)
         f.Menu.SaveSettingBus("OPZIONI", ".", ".", "ElencoDocumentiPDF", "B", " ", "NNN", "NNN", "NNN")
         Dim strPdf As String = Path.Combine(f.App.AscDir, "Pdf", "DDTEmesso2024A0000151001.PDF")
