@@ -152,7 +152,7 @@ Public Class CleMenuSessioneTests
     <Fact>
     Public Sub CambioDittaEDatabase()
         Dim strErr As String = ""
-        Sql("INSERT INTO tabanaz VALUES ('DITTA2', 'Seconda')", DBTIPO.DBAZI)
+        Sql("INSERT INTO tabanaz (codditt, tb_azrags1) VALUES ('DITTA2', 'Seconda')", DBTIPO.DBAZI)
         Try
             Assert.True(m.SetAziendaDitta("AZIENDA", "DITTA2", strErr))
             Assert.Equal("DITTA2", f.App.Ditta)
@@ -245,7 +245,7 @@ Public Class CleMenuSessioneTests
         Dim Dati = Function(strCf As String) m.GetDatiFromCodFiscEx(strCf, strCodcomu, strComune, strProv, strStato, strSesso, strDtNasc) & " " &
                                                String.Join(" ", strSesso, strDtNasc, strCodcomu, strComune, strProv, strStato)
         Sql("INSERT INTO comuni VALUES (15146, 'Milano', 'MI', 'F205')", DBTIPO.DBAZI)
-        Sql("INSERT INTO tabstat VALUES (215, 'Svizzera', 'Z133')", DBTIPO.DBAZI)
+        Sql("INSERT INTO tabstat (tb_codstat, tb_desstat, tb_codpercf) VALUES (215, 'Svizzera', 'Z133')", DBTIPO.DBAZI)
         Assert.Equal("True M 05/08/80 15146 Milano MI ", Dati("RSSMRA80M05F205X"))
         ' women have 40 added to the day; a foreign state gives the state only
         Assert.Equal("True F 05/12/80    215", Dati("RSSMRA80T45Z133X"))

@@ -1,5 +1,6 @@
 ' The jobs of CLELBMENU (part 008, BELBMENU.DLL) and CLDLBMENU (part 004) on the databases create.sh makes, and the
-' framework's tables (uiconf, eszoom) through SBS_MENU.ProcessMessage; the tests make rows, never tables or columns.
+' framework's tables (uiconf, eszoom, ttkeys), partly through SBS_MENU.ProcessMessage; the tests make rows, never tables or
+' columns.
 Imports System.IO
 Imports SytaVan.CLE__APP
 
@@ -25,7 +26,7 @@ Public Class LbmenuJobsTests
 
     Private Sub Sql(ByVal ParamArray arSql() As String)
         For Each strSql As String In arSql
-            f.Cld.Execute(strSql, If(strSql.Contains(" regprop") Or strSql.Contains(" operat") Or strSql.Contains(" gdprconf"), DBTIPO.DBPRC, DBTIPO.DBAZI))
+            f.Cld.Execute(strSql, If({" regprop", " operat", " gdprconf", " abi", " proced"}.Any(Function(t) strSql.Contains(t)), DBTIPO.DBPRC, DBTIPO.DBAZI))
         Next
     End Sub
 
@@ -128,6 +129,32 @@ Public Class LbmenuJobsTests
             Assert.Single(lstErr) ' the warning that no lot was given
         Finally
             Sql("DELETE FROM artico WHERE ar_codart = 'LOTART'", "DELETE FROM lotcpro", "DELETE FROM analotti")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Lot ids made by the program (anaditac.ac_lotti2 'S'): numbered for the company by TABNUMA 'LX', found again
+    ''' by article and lot code; a lot code is the company's only once.
+    ''' </summary>
+    <Fact>
+    Public Sub IdDeiLottiDellaDitta()
+        Sql("INSERT INTO anaditac (ac_lotti2) VALUES ('S')",
+            "INSERT INTO artico (ar_codart, ar_descr, ar_geslotti) VALUES ('LXA', 'Primo', 'S'), ('LXB', 'Secondo', 'S')")
+        Try
+            Dim lId As Integer, strErr As String = "", strData As String = New Date(2024, 3, 15).ToShortDateString
+            Assert.True(cld.CreaAnalottiDaLottox("DITTA1", "LXA", strData, "L-7", "IT", lId, strErr))
+            Assert.True(cld.CreaAnalottiDaLottox("DITTA1", "LXB", strData, "L-8", "IT", lId, strErr))
+            Assert.Equal("LXA:1:L-7 LXB:2:L-8", String.Join(" ", Leggi("SELECT alo_codart, alo_lotto, alo_lottox FROM analotti ORDER BY alo_lotto").Rows.Cast(Of DataRow).Select(
+                Function(r) String.Join(":", r.ItemArray))))
+            Assert.True(cld.LottoxGetID("DITTA1", "LXB", "L-8", lId))
+            Assert.Equal(2, lId)
+            Assert.False(cld.LottoxGetID("DITTA1", "LXA", "L-8", lId))
+            Dim strCodart As String = ""
+            Assert.True(cld.LottoxCheckLottoUnivoco("DITTA1", "LXA", "L-7", strCodart))
+            Assert.False(cld.LottoxCheckLottoUnivoco("DITTA1", "LXA", "L-8", strCodart))
+            Assert.Equal("LXB", strCodart)
+        Finally
+            Sql("DELETE FROM anaditac", "DELETE FROM artico WHERE ar_codart IN ('LXA', 'LXB')", "DELETE FROM analotti", "DELETE FROM tabnuma WHERE tb_numtipo = 'LX'")
         End Try
     End Sub
 
@@ -294,7 +321,54 @@ Public Class LbmenuJobsTests
         End Try
     End Sub
 
-    ''' <summary>A program with a grid that applies the form rules (uiconf) when it starts: opened and closed without an error box; Autocomplete of a zoom (eszoom).</summary>
+    ''' <summary>
+    ''' The data-warehouse analysis of the sales scenario: the saved analysis with its dimensions (the customer, the
+    ''' description of the article's class), its measure (packs, summed) and a filter on the measure (HAVING), run on
+    ''' the fact rows.
+    ''' </summary>
+    <Fact>
+    Public Sub AnalisiDelDataWarehouse()
+        Sql("INSERT INTO tabdime (tb_coddimd, tb_desdimd, tb_scenario, tb_alias, tb_fieldname, tb_tipo, tb_gruppo) VALUES " &
+            "(1, 'Cliente', 1, 'Cliente_forn', 'anagra.an_descr1', 'S', 1), (400, 'Colli', 1, 'Colli', 'dwarehe.dw_colli', 'N', 5), " &
+            "(120, 'Classe', 1, 'Classificazione_art_liv1', 'busvw_artico_cla1.ar_codcla1', 'S', 1)",
+            "UPDATE tabdime SET tb_flcombo = 'S', tb_fieldnamd = 'busvw_artico_cla1.acl_descla1' WHERE tb_coddimd = 120",
+            "INSERT INTO artclas1 (acl_codcla1, acl_descla1) VALUES ('C1', 'Viteria')",
+            "INSERT INTO dwselect (ds_coddwim, ds_coddimd, ds_valcombo) VALUES (4, 120, 'D')",
+            "INSERT INTO tabdwim (tb_coddwim, tb_desdwim, tb_dwscenario) VALUES (4, 'Colli per cliente', 1)",
+            "INSERT INTO dwfilt (fi_coddwim, fi_coddimd, fi_progr, fi_tipocond, fi_val1) VALUES (4, 400, 1, '>', '3')",
+            "INSERT INTO anagra (an_conto, an_descr1) VALUES (5, 'Alfa'), (6, 'Beta')",
+            "INSERT INTO artico (ar_codart, ar_descr, ar_codcla1) VALUES ('DWA', 'A', 'C1'), ('DWB', 'B', 'C1')",
+            "INSERT INTO dwarehe (dw_scenario, dw_codart, dw_conto, dw_colli) VALUES (1, 'DWA', 5, 2), (1, 'DWB', 5, 3), (1, 'DWA', 6, 1), (2, 'DWA', 6, 9)")
+        Try
+            Dim ds As DataSet = Nothing, dsTmp As DataSet = Nothing
+            Assert.True(cld.GetTabdwim("DITTA1", 4, 1, False, dsTmp))
+            Assert.Equal("Colli per cliente", dsTmp.Tables("TABDWIM").Rows(0)("tb_desdwim"))
+            Assert.True(cld.GetTabdime(1, ds))
+            For Each dtr As DataRow In ds.Tables("TABDIME").Rows : dtr("xx_selez") = "S" : Next
+            Assert.True(cld.GetDwselect("DITTA1", 4, dsTmp))
+            ds.Tables.Add(dsTmp.Tables("DWSELECT").Copy)
+            Assert.True(cld.CaricaFiltri("DITTA1", 4, dsTmp))
+            ds.Tables.Add(dsTmp.Tables("DWFILT").Copy)
+            Dim dttPar As New DataTable
+            dttPar.Columns.Add("nome") : dttPar.Columns.Add("valore")
+            For Each strPar As String In {"nTipoScenario=1", "strDitta=DITTA1", "lCoddwim=4", "bCellDblClick=0", "strAlimSolofsel=S", "bEscludiValZero=0",
+                                          "bTop0=0", "strAlimMultid=N", "bGestAnaextC=0", "bGestJoinMov=0", "bGestJoinMov2=0"}
+                cld.ScrividttPar(dttPar, strPar.Split("="c)(0), strPar.Split("="c)(1))
+            Next
+            Dim dsOut As DataSet = Nothing
+            Assert.True(cld.CreaQuery(ds, dsOut, dttPar))
+            Assert.Equal("Alfa:Viteria:5", String.Join(" ", dsOut.Tables("DWAREHE").Rows.Cast(Of DataRow).Select(
+                Function(r) r("Cliente_forn").ToString & ":" & r("Classificazione_art_liv1").ToString & ":" & CLN__STD.NTSCDec(r("Colli")).ToString("0"))))
+        Finally
+            Sql("DELETE FROM tabdime", "DELETE FROM tabdwim", "DELETE FROM dwfilt", "DELETE FROM anagra WHERE an_conto IN (5, 6)",
+                "DELETE FROM artico WHERE ar_codart IN ('DWA', 'DWB')", "DELETE FROM dwarehe", "DELETE FROM artclas1", "DELETE FROM dwselect")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A program with a grid that applies the form rules (uiconf) when it starts: opened and closed without an error box,
+    ''' the close saving the grid's settings (uiconf); Autocomplete of a zoom (eszoom).
+    ''' </summary>
     <Fact>
     Public Sub GrigliaEAutocompletamento()
         Using ui As New SbsMenuTests(f)
@@ -308,14 +382,307 @@ Public Class LbmenuJobsTests
                 Assert.DoesNotContain("Paia", strRisp)
                 Assert.Contains("§FRMLBGRID.1|FRMLBGRID|FORM|CLOSE|", ui.Richiesta("FRMLBGRID.1.cmdChiudi.Click."))
                 Assert.Empty(ui.lstPush)
+                ' the close saved the grid's settings for the program and the operator
+                Assert.Equal("FRMLBGRID grvRighe F2HEIGHT admin", String.Join(" ", Leggi("SELECT ui_form, ui_ctrlname, ui_nomprop, ui_opnome FROM uiconf ORDER BY ui_progr", DBTIPO.DBPRC).Rows(0).ItemArray))
             Finally
                 Sql("DELETE FROM tabumis WHERE tb_codumis IN ('PZ', 'PA', 'KG')", "DELETE FROM eszoom")
+                f.Cld.Execute("DELETE FROM uiconf", DBTIPO.DBPRC)
             End Try
         End Using
     End Sub
+    ''' <summary>
+    ''' The checks before a journal entry is deleted: due dates that another entry settled, definitive VAT rows,
+    ''' analytic rows of a closed period; the declaration of intent it closed reopened. (The deletion itself, CancellaRegistrazione, updates testmag with an
+    ''' UPDATE ... FROM ... JOIN on testmag and deletes without FROM, which ParseSql does not translate.)
+    ''' </summary>
+    <Fact>
+    Public Sub ControlliPrimaDellaCancellazioneRegistrazione()
+        Dim strData As String = New Date(2024, 3, 10).ToShortDateString
+        Sql("INSERT INTO scaden (sc_conto, sc_annpar, sc_alfpar, sc_numpar, sc_numrata, sc_datreg, sc_numreg, sc_flsaldato, sc_dtsaldato, sc_rgsaldato) " &
+            "VALUES (100, 2024, 'A', 7, 1, '2024-03-10', 5, 'S', '2024-03-10', 5), (100, 2024, 'A', 7, 2, '2024-03-10', 5, 'N', NULL, 0)",
+            "INSERT INTO moviva (mi_datreg, mi_numreg, mi_integr, mi_riga, mi_prodef) VALUES ('2024-03-10', 5, 'N', 1, 'P')",
+            "INSERT INTO priana2 (pa2_progr, pa2_datreg, pa2_numreg) VALUES (3, '2024-03-10', 5)")
+        Try
+            ' the due date settled by the entry itself does not stop it
+            Dim dtt As DataTable = Nothing
+            Assert.False(cld.TestPreCancellaRegInScaden("DITTA1", strData, 5, dtt))
+            Sql("UPDATE scaden SET sc_flsaldato = 'S', sc_dtsaldato = '2024-04-01', sc_rgsaldato = 9 WHERE sc_numrata = 2")
+            Assert.True(cld.TestPreCancellaRegInScaden("DITTA1", strData, 5, dtt))
+            Assert.Equal(New Object() {2}, dtt.Rows.Cast(Of DataRow).Select(Function(r) CObj(CLN__STD.NTSCInt(r("sc_numrata")))).ToArray)
+            Assert.False(cld.TestPreCancellaRegInRI("DITTA1", strData, 5, "N"))
+            Sql("UPDATE moviva SET mi_prodef = 'D'")
+            Assert.True(cld.TestPreCancellaRegInRI("DITTA1", strData, 5, "N"))
+            Assert.False(cld.TestPreCancellaRegInPriana2("DITTA1", strData, 5))
+            Sql("UPDATE tabanaz SET tb_dtulaca = '2024-06-30'")
+            Assert.True(cld.TestPreCancellaRegInPriana2("DITTA1", strData, 5))
+            ' the declaration of intent the entry closed is reopened
+            Sql("INSERT INTO dichint (di_tipo, di_anno, di_numero, di_chiusa) VALUES ('C', 2024, 1, 'S')")
+            Assert.True(cld.GestisciFlagChiusura("C", "DITTA1", "C", 2024, 1, Nothing))
+            Assert.Equal("N", Leggi("SELECT di_chiusa FROM dichint").Rows(0)(0))
+        Finally
+            Sql("DELETE FROM scaden", "DELETE FROM moviva", "DELETE FROM priana2", "UPDATE tabanaz SET tb_dtulaca = NULL", "DELETE FROM dichint")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A bank list of payments: its due dates grouped by account and date with their bank details, the rows of each group,
+    ''' the 770 code of a foreign supplier's state.
+    ''' </summary>
+    <Fact>
+    Public Sub DistintaDiPagamento()
+        Sql("INSERT INTO scaden (sc_conto, sc_annpar, sc_alfpar, sc_numpar, sc_numrata, sc_integr, sc_datsca, sc_importoda, sc_fldis, sc_tippaga, " &
+            "sc_anndist, sc_numdist, sc_abi, sc_cab, sc_numdoc) VALUES (900, 2024, 'F', 1, 1, 'N', '2024-05-31', 100, 'S', 2, 2024, 3, 1005, 3200, 11), " &
+            "(900, 2024, 'F', 2, 1, 'N', '2024-05-31', 50, 'S', 2, 2024, 3, 1005, 3200, 12), (901, 2024, 'F', 3, 1, 'N', '2024-05-31', 70, 'S', 2, 2024, 4, 0, 0, 13)",
+            "INSERT INTO anagra (an_conto, an_tipo, an_descr1, an_stato) VALUES (900, 'F', 'Fornitore', 'CH')",
+            "INSERT INTO tabstat (tb_codstat, tb_desstat, tb_cod770) VALUES ('CH', 'Svizzera', 71)")
+        Try
+            Dim dtt As DataTable = Nothing, dttRighe As DataTable = Nothing
+            Assert.True(cld.GetDataScadenDistinta("DITTA1", "2", 2024, 3, "N", True, dtt))
+            Assert.Equal("2 900 150", String.Join(" ", dtt.Rows(0)("nrec"), dtt.Rows(0)("sc_conto"), CLN__STD.NTSCDec(dtt.Rows(0)("sc_importoda")).ToString("0")))
+            Assert.True(cld.GetAbiBonifSepaRiferim("DITTA1", True, 2024, 3, "N", dtt.Rows(0), dttRighe))
+            Assert.Equal("11 12", String.Join(" ", dttRighe.Rows.Cast(Of DataRow).Select(Function(r) r("sc_numdoc").ToString).OrderBy(Function(n) n)))
+            Assert.Equal(71, cld.GenAnagraCod770BonifEst("DITTA1", 900))
+        Finally
+            Sql("DELETE FROM scaden", "DELETE FROM anagra WHERE an_conto = 900", "DELETE FROM tabstat WHERE tb_codstat = 'CH'")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The weighted average cost from the last closing: the stock is valued first on the loads since then, the rest at
+    ''' the value of the closing stock (artdefx).
+    ''' </summary>
+    <Fact>
+    Public Sub CostoMedioPonderatoDallaChiusura()
+        Dim bNoStorico As Boolean = f.App.oGvar.bCostoMedioPondNoStorico
+        Sql("UPDATE tabanaz SET tb_dtulap = '2024-01-01'", "INSERT INTO tabmaga (tb_codmaga, tb_desmaga) VALUES (1, 'Sede')",
+            "INSERT INTO tabcaum (tb_codcaum, tb_descaum, tb_valoriz, tb_vvaloriz) VALUES (1, 'Carico', 1, 1)",
+            "INSERT INTO artpro (ap_codart, ap_magaz, ap_esist) VALUES ('CMART', 1, 10)",
+            "INSERT INTO keymag (km_tipork, km_anno, km_serie, km_numdoc, km_riga, km_codart, km_magaz, km_causale, km_carscar, km_aammgg) " &
+            "VALUES ('C', 2024, 'A', 1, 1, 'CMART', 1, 1, 1, '2024-05-01')",
+            "INSERT INTO movmag (mm_tipork, mm_anno, mm_serie, mm_numdoc, mm_riga, mm_codart, mm_quant, mm_valore) VALUES ('C', 2024, 'A', 1, 1, 'CMART', 4, 28)",
+            "INSERT INTO artdefx (adx_codart, adx_esist, adx_valesi) VALUES ('CMART', 10, 50)")
+        Try
+            f.App.oGvar.bCostoMedioPondNoStorico = True
+            ' (4 * 7 + 6 * 5) / 10
+            Assert.Equal(5.8D, cld.CercaCostoMedioPond("DITTA1", "CMART", 0, 0, 1D))
+        Finally
+            f.App.oGvar.bCostoMedioPondNoStorico = bNoStorico
+            Sql("UPDATE tabanaz SET tb_dtulap = NULL", "DELETE FROM tabmaga", "DELETE FROM tabcaum", "DELETE FROM artpro", "DELETE FROM keymag",
+                "DELETE FROM movmag", "DELETE FROM artdefx")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Picking: delivery notes gathered under a picking id, the barcodes of their articles, the lines saved under
+    ''' the list (tabpick made once) numbered one after the other, then the list removed.
+    ''' </summary>
+    <Fact>
+    Public Sub Picking()
+        Sql("INSERT INTO artico (ar_codart, ar_descr, ar_unmis, ar_gestmatr) VALUES ('PKART', 'Pannello', 'PZ', 'S')",
+            "INSERT INTO barcode (bc_code, bc_codart, bc_unmis, bc_datins) VALUES ('800123', 'PKART', 'PZ', '2024-01-01')",
+            "INSERT INTO tabvett (tb_codvett, tb_desvett) VALUES (2, 'Corriere')",
+            "INSERT INTO testprb (tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_vettor) VALUES ('B', 2024, 'A', 1, 2)",
+            "INSERT INTO movprb (mm_tipork, mm_anno, mm_serie, mm_numdoc, mm_riga, mm_codart) VALUES ('B', 2024, 'A', 1, 1, 'PKART')",
+            "INSERT INTO movmatr (mma_tipork, mma_anno, mma_serie, mma_numdoc, mma_riga, mma_matric) VALUES ('B', 2024, 'A', 1, 1, 'SN1')")
+        Try
+            Dim dtt As DataTable = Nothing
+            Assert.True(cld.CreaPickingAggIdpickNota("DITTA1", "B", 2024, "A", 1, 77))
+            Assert.True(cld.CreaPickingLeggiNota("DITTA1", "B", 2024, "A", 1, dtt))
+            Assert.Equal("77 T Corriere", String.Join(" ", dtt.Rows(0)("tm_idpick"), dtt.Rows(0)("tm_vistato"), dtt.Rows(0)("tb_desvett")))
+            Assert.True(cld.CreaPickingLeggiRigheNota("DITTA1", "B", 2024, "A", 1, dtt))
+            Assert.Equal("PKART S", dtt.Rows(0)("mm_codart").ToString & " " & dtt.Rows(0)("ar_gestmatr").ToString)
+            Assert.True(cld.CreaPickingGetMatricole("DITTA1", "B", 2024, "A", 1, 1, dtt))
+            Assert.Equal("SN1", dtt.Rows(0)("mma_matric"))
+            ' the article's barcodes and its code itself
+            Assert.True(cld.CreaPickingGetAllBarcode("DITTA1", 77, dtt))
+            Assert.Equal("800123 PKART", String.Join(" ", dtt.Rows.Cast(Of DataRow).Select(Function(r) r("bc_code").ToString).OrderBy(Function(c) c)))
+            Dim dttTp As New DataTable, dttMp As New DataTable
+            For Each strCol As String In {"codditt", "tp_idpick", "tp_rigapick"} : dttTp.Columns.Add(strCol) : Next
+            For Each strCol As String In {"codditt", "mp_idpick", "mp_rigapick"} : dttMp.Columns.Add(strCol) : Next
+            dttTp.Rows.Add("DITTA1", 77, 0) : dttMp.Rows.Add("DITTA1", 77, 0)
+            Assert.True(cld.CreaPickingSalvaDati("DITTA1", 77, "admin", dttTp, dttMp))
+            Assert.True(cld.CreaPickingSalvaDati("DITTA1", 77, "admin", dttTp, dttMp))
+            Assert.Equal("1 2", String.Join(" ", Leggi("SELECT mp_rigapick FROM movpic ORDER BY mp_rigapick").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+            Assert.Equal("G admin", String.Join(" ", Leggi("SELECT tb_chiuso, tb_opnomest FROM tabpick").Rows(0).ItemArray))
+            Assert.True(cld.CreaPickingCancellaVecchio("DITTA1", 77))
+            Assert.True(cld.CreaPickingControllaEsiste("DITTA1", 77, dtt))
+            Assert.Equal(0, dtt.Rows.Count + Leggi("SELECT * FROM movpic").Rows.Count)
+        Finally
+            Sql("DELETE FROM artico WHERE ar_codart = 'PKART'", "DELETE FROM barcode", "DELETE FROM tabvett", "DELETE FROM testprb", "DELETE FROM movprb",
+                "DELETE FROM movmatr", "DELETE FROM tabpick", "DELETE FROM testpic", "DELETE FROM movpic")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' An article made from a supplier's catalogue: its code from the supplier's initials and code, barcode,
+    ''' supplier's code and list price; the same row a second time is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub ArticoloDaCatalogoFornitore()
+        Sql("INSERT INTO artest (ae_codartf, ae_forn, ae_codmarc, ae_siglaforn, ae_descr, ae_descrl1, ae_unmis, ae_codeump, ae_prezzopu, ae_dataggpu) " &
+            "VALUES ('X-100', 300, 0, 'AB', 'Vite', 'Screw', 'PZ', '8000000000017', 2.5, '2024-01-01')")
+        Try
+            Dim strCodart As String = "", strErr As String = ""
+            Assert.True(cld.CreaArticoDaArtest("DITTA1", "X-100", "300", "0", strCodart, strErr, 0, 0, 0, 0, 0, 0, 1, 2))
+            Assert.Equal("ABX-100", strCodart)
+            Assert.Equal("Vite 300 S", String.Join(" ", Leggi("SELECT ar_descr, ar_forn, ar_stalist FROM artico WHERE ar_codart = 'ABX-100'").Rows(0).ItemArray))
+            Assert.Equal("ABX-100", Leggi("SELECT bc_codart FROM barcode WHERE bc_code = '8000000000017'").Rows(0)(0))
+            Assert.Equal(2.5D, CLN__STD.NTSCDec(Leggi("SELECT lc_prezzo FROM listini WHERE lc_codart = 'ABX-100' AND lc_listino = 1").Rows(0)(0)))
+            Assert.Equal("ABX-100", cld.TrovaCodartDaCodarfo("X-100", 300, "DITTA1", strErr))
+            Dim strDescr As String = "", strDesint As String = "", strNote As String = ""
+            Assert.True(cld.TrovaCodartDescrLingua("DITTA1", "ABX-100", 1, strDescr, strDesint, strNote))
+            Assert.Equal("Screw", strDescr)
+            Assert.False(cld.CreaArticoDaArtest("DITTA1", "X-100", "300", "0", strCodart, strErr, 0, 0, 0, 0, 0, 0, 1, 2))
+            Assert.Contains("già importato", strErr)
+        Finally
+            Sql("DELETE FROM artest", "DELETE FROM artico WHERE ar_codart = 'ABX-100'", "DELETE FROM barcode", "DELETE FROM codarfo", "DELETE FROM artval",
+                "DELETE FROM listini")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Commissions: a new one closes the earlier the day before; an agent gets his by article and customer, an
+    ''' agent paid by discount bands the band of the net discount on the last cost.
+    ''' </summary>
+    <Fact>
+    Public Sub ProvvigioniDegliAgenti()
+        Sql("INSERT INTO tabcage (tb_codcage, tb_descage, tb_tiptab) VALUES (1, 'Rossi', ' '), (2, 'Bianchi', 'T')",
+            "INSERT INTO tabscpr (tb_codscpr, tb_dasco_1, tb_asco_1, tb_pprov_1, tb_dasco_2, tb_asco_2, tb_pprov_2) VALUES (3, 0, 5, 5, 5.01, 15, 2)",
+            "INSERT INTO artprox (apx_codart, apx_ultcos) VALUES ('PVART', 100)")
+        Try
+            Assert.True(cld.ScriviProvvig("DITTA1", "PVART", 1, 5, 0, 0, 0, New Date(2024, 1, 1), Date.MinValue, 3D, 0D, "PZ", False, 0))
+            Assert.True(cld.ScriviProvvig("DITTA1", "PVART", 1, 5, 0, 0, 0, New Date(2024, 7, 1), Date.MinValue, 4D, 0D, "PZ", False, 0))
+            Assert.Equal(New Date(2024, 6, 30), CDate(Leggi("SELECT per_datscad FROM perprov WHERE per_provv = 3").Rows(0)(0)).Date)
+            Dim oCond As New NTSCondCommerciali
+            With oCond.Input
+                .strDitta = "DITTA1" : .strCodart = "PVART" : .lConto = 5 : .nCodage1 = 1 : .nCodage2 = 2 : .dtDatdoc = New Date(2024, 6, 15)
+                .dPrezzo = 100D : .dSconto1 = 10D : .nClprar = 3 : .strTipoval = ""
+            End With
+            Assert.True(cld.CercaCondCommerciali_CercaProvvigioni(oCond))
+            Assert.Equal("3 A", oCond.OutputProvvAgente1.dProvv.ToString("0") & " " & oCond.OutputProvvAgente1.strTipoval)
+            Assert.Equal("2 ", oCond.OutputProvvAgente2.dProvv.ToString("0") & " " & oCond.OutputProvvAgente2.strError)
+        Finally
+            Sql("DELETE FROM tabcage", "DELETE FROM tabscpr", "DELETE FROM artprox", "DELETE FROM perprov")
+        End Try
+    End Sub
+
+    ''' <summary>The stock of one size of an article: the column of the size's place in its scale.</summary>
+    <Fact>
+    Public Sub EsistenzaPerTaglia()
+        Sql("INSERT INTO artico (ar_codart, ar_descr, ar_codtagl) VALUES ('TCART', 'Maglia', 5)",
+            "INSERT INTO tabtagl (tb_codtagl, tb_destagl, tb_dest01, tb_dest02) VALUES (5, 'Taglie', 'S', 'M')",
+            "INSERT INTO artprotc (apt_codart, apt_magaz, apt_esist01, apt_esist02, apt_ordin02) VALUES ('TCART', 1, 4, 7, 2)")
+        Try
+            Dim dOrdin As Decimal
+            Assert.Equal(7D, cld.TrovaEsistDaXproTC("DITTA1", "TCART", 1, "M", dOrdin:=dOrdin))
+            Assert.Equal(2D, dOrdin)
+        Finally
+            Sql("DELETE FROM artico WHERE ar_codart = 'TCART'", "DELETE FROM tabtagl", "DELETE FROM artprotc")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' CRM: a new activity numbered by TABNUMA 'C7' with who works it, in the operator's next activities; who may see it through the lead and the
+    ''' operator in charge; a relation between two users, made both ways and made active again.
+    ''' </summary>
+    <Fact>
+    Public Sub AttivitaERelazioniCrm()
+        Sql("INSERT INTO accdito (opdi_opnome, opdi_abilit, opdi_crmvis, opdi_crmmod) VALUES ('admin', 'S', 'S', 'S')",
+            "INSERT INTO acccrm (opcr_opnome, opcr_alopnome, opcr_crmvis, opcr_crmmod) VALUES ('admin', 'mario', 'S', 'N')",
+            "INSERT INTO acclead (opcr_opnome, opcr_codlead, opcr_crmvis, opcr_crmmod) VALUES ('mario', 8, 'S', 'S')",
+            "INSERT INTO tabtaco (tb_codtaco, tb_destaco, tb_color) VALUES (1, 'Telefonata', 255)", "INSERT INTO operat (OpNome, OpSuTipoUser) VALUES ('mario', 'S')", "UPDATE operat SET OpSuTipoUser = 'S' WHERE OpNome = 'admin'")
+        Try
+            Dim dttCract As New DataTable
+            For Each strCol As String In {"codditt", "ca_codcrac", "ca_codlead", "ca_opnome", "ca_opnomeinc", "ca_oggetto", "ca_codtaco", "ca_status", "ca_dataes", "ca_oraes", "ca_dataprev"}
+                dttCract.Columns.Add(strCol, If(strCol.StartsWith("ca_data"), GetType(Date), GetType(String)))
+            Next
+            dttCract.Rows.Add("DITTA1", 0, 8, "admin", "mario", "Telefonata", 1, "D", New Date(2024, 5, 2), "10.3", Date.Today.AddDays(2))
+            Assert.True(cld.SalvaNuovaAttivita(dttCract))
+            Dim lAtt As Integer = CLN__STD.NTSCInt(dttCract.Rows(0)("ca_codcrac"))
+            Assert.Equal(lAtt, cld.LegNuma("DITTA1", "C7", " ", 0, False, Nothing) - 1)
+            Assert.Equal("admin E", String.Join(" ", Leggi("SELECT cap_opcrmincpr, cap_status FROM cractopp WHERE cap_codcrac = " & lAtt).Rows(0).ItemArray))
+            ' among the operator's next activities, with the colour of its kind
+            Dim dtt As DataTable = Nothing
+            Assert.True(f.Cld.SocialListaProssimeAttivit(dtt))
+            Assert.Equal("Telefonata 255", dtt.Rows(0)("ca_oggetto").ToString & " " & dtt.Rows(0)("tb_color").ToString)
+            ' admin sees mario's activities but may not change them
+            Dim bMod As Boolean = True
+            Assert.True(f.Cld.CercaAccessiCrmDaCract("DITTA1", lAtt, bMod))
+            Assert.False(bMod)
+            Assert.True(cld.CreaRelazione("admin", "mario"))
+            Assert.Equal("admin>mario mario>admin", String.Join(" ", Leggi("SELECT sur_opnome || '>' || sur_opnome2 FROM surelaz ORDER BY sur_relid").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+            Sql("UPDATE surelaz SET sur_attiva = 'N'")
+            Assert.True(cld.CreaRelazione("mario", "admin"))
+            Assert.Equal(2, Leggi("SELECT * FROM surelaz WHERE sur_attiva = 'S'").Rows.Count)
+            Assert.False(cld.CreaRelazione("admin", "nessuno"))
+        Finally
+            Sql("DELETE FROM accdito", "DELETE FROM acccrm", "DELETE FROM acclead", "DELETE FROM operat WHERE OpNome = 'mario'",
+                "UPDATE operat SET OpSuTipoUser = 'N'", "DELETE FROM tabtaco", "DELETE FROM cract", "DELETE FROM cractopp", "DELETE FROM surelaz",
+                "DELETE FROM tabnuma WHERE tb_numtipo = 'C7'")
+        End Try
+    End Sub
+
+    ''' <summary>The keys a session marked (ttkeys) are removed when it ends: only those of the operator and of this process.</summary>
+    <Fact>
+    Public Sub ChiaviDellaSessione()
+        Dim nPid As Integer = Process.GetCurrentProcess.Id
+        Sql("INSERT INTO ttkeys (instid, ke_codart, ke_rigaa) VALUES (-1, 'admin', " & nPid & "), (-1, 'admin', " & (nPid + 1) & "), (-1, 'mario', " & nPid & ")")
+        Try
+            Assert.True(f.Cld.ResetTtkeys())
+            Assert.Equal("admin mario", String.Join(" ", Leggi("SELECT ke_codart FROM ttkeys ORDER BY ke_codart").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+        Finally
+            Sql("DELETE FROM ttkeys")
+        End Try
+    End Sub
+
+    ''' <summary>The model budget of the job kind copied to a new job.</summary>
+    <Fact>
+    Public Sub BudgetDellaCommessa()
+        Sql("INSERT INTO probudget (pb_tipork, pb_riga, pb_conto, pb_darave, pb_unmis) VALUES ('C', 1, 400, 'D', 'H'), ('C', 2, 500, 'A', 'H')",
+            "INSERT INTO probudgetd (pbd_tipork, pbd_riga, pbd_rigaa, pbd_codart, pbd_desart) VALUES ('C', 1, 1, 'ORE', 'Ore uomo')")
+        Try
+            Assert.True(cld.GeneraNumcommeca_CreaBudget("DITTA1", 12))
+            Assert.Equal("12:400 12:500", String.Join(" ", Leggi("SELECT bu_commeca, bu_conto FROM budget ORDER BY bu_riga").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & ":" & r(1).ToString)))
+            Assert.Equal("12 ORE", String.Join(" ", Leggi("SELECT bud_commeca, bud_codart FROM budgetd").Rows(0).ItemArray))
+        Finally
+            Sql("DELETE FROM probudget", "DELETE FROM probudgetd", "DELETE FROM budget", "DELETE FROM budgetd")
+        End Try
+    End Sub
+
+    ''' <summary>Lookups the document programs make: a bank's BIC by ABI and CAB (else by ABI), a customer's payment by kind of document, the location of an article in a warehouse, the scripts to preload, a person of the organization with the kind of contact.</summary>
+    <Fact>
+    Public Sub RicercheDiAppoggio()
+        Sql("INSERT INTO abicab (AbcAbi, AbcCab, AbcSwift) VALUES (1005, 3200, 'BNLIITRR')",
+            "INSERT INTO abi (AbiAbi, AbiCodalf) VALUES (1005, 'BNLIITRRXXX'), (3069, 'BCITITMM')",
+            "INSERT INTO clitipb (ctp_conto, ctp_codtpbf, ctp_codpaga) VALUES (5, 2, 30)",
+            "INSERT INTO artico (ar_codart, ar_descr) VALUES ('UBART', 'Scaffalato')",
+            "INSERT INTO artmaga (am_codart, am_codmaga, am_ubicaz) VALUES ('UBART', 1, 'A-01')",
+            "INSERT INTO proced (pr_testo, pr_preload) VALUES ('Sub A()', 'S'), ('Sub B()', 'N')",
+            "INSERT INTO confproc (pr_context, pr_testo) VALUES ('F', 'Sub C()')",
+            "INSERT INTO organig (og_progr, og_descont, og_codcont) VALUES (3, 'Verdi', 2)", "INSERT INTO tabcont (tb_codcont, tb_descont) VALUES (2, 'Acquisti')")
+        Try
+            Assert.Equal("BNLIITRR BCITITMM ", cld.GenAbiBIC(1005, 3200) & " " & cld.GenAbiBIC(3069, 1) & " " & cld.GenAbiBIC(9999, 1))
+            Assert.Equal(30, cld.LeggiCodpagaCltipb("DITTA1", 5, 2))
+            Assert.Equal("A-01", cld.TrovaUbicazionePerMagazzino("DITTA1", "UBART", 1))
+            Dim dtt As DataTable = Nothing
+            Assert.True(cld.GetProcedPreload(dtt))
+            Assert.Equal("Sub A()", String.Join(" ", dtt.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+            Assert.True(cld.GetConfPrcPreload("DITTA1", dtt))
+            Assert.Equal("Sub C()", dtt.Rows(0)(0))
+            Dim ds As DataSet = Nothing
+            Assert.True(cld.LegOrgaDitt("DITTA1", "3", False, "", "", ds))
+            Assert.Equal("Verdi Acquisti", ds.Tables("ORGANIG").Rows(0)("og_descont").ToString & " " & ds.Tables("ORGANIG").Rows(0)("tb_descont").ToString)
+        Finally
+            Sql("DELETE FROM abicab", "DELETE FROM abi", "DELETE FROM clitipb", "DELETE FROM artico WHERE ar_codart = 'UBART'", "DELETE FROM artmaga",
+                "DELETE FROM proced", "DELETE FROM confproc", "DELETE FROM organig", "DELETE FROM tabcont")
+        End Try
+    End Sub
 End Class
 
-''' <summary>A child program with a grid and a zoom text box, that applies the form rules (GctlSetRoules) when it starts.</summary>
+''' <summary>
+''' A child program with a grid, registered as child programs register theirs (NTSSetParam), and a zoom text box; it
+''' applies the form rules (GctlSetRoules) when it starts.
+''' </summary>
 Public Class FRMLBGRID
     Inherits FRMSBSTST
 
@@ -329,6 +696,7 @@ Public Class FRMLBGRID
         grRighe.ViewCollection.Add(grvRighe)
         edUm.NTSSetParamZoom("ZOOMTABUMIS")
         Controls.AddRange(New Control() {grRighe, edUm})
+        grvRighe.NTSSetParam(oMenu, "Righe")
         GctlSetRoules()
         Return True
     End Function

@@ -36,13 +36,15 @@ CREATE TABLE dalconf (
   dl_perditta TEXT, dl_prefisso TEXT, dl_campichiave TEXT, dl_tipocampichiave TEXT,
   dl_descampo TEXT, dl_db TEXT);
 
--- Operators (CLD__MENU.CheckOperatore).
+-- Operators (CLD__MENU.CheckOperatore); OpSuTipoUser 'N' not a user of the social features
+-- (CLDLBMENU.CreaRelazione).
 CREATE TABLE operat (
   OpNome TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, OpPasswd TEXT, OpAbil TEXT,
   OpDatscad DATETIME, OpAzienda TEXT COLLATE NOCASE, OpRuolo TEXT, OpCodling INTEGER,
   OpLoginsql TEXT, OpPasssql TEXT, OpGruppo INTEGER, OpSulimiti TEXT, OpDatulac DATETIME,
   OpLoginErrati INTEGER, OpTipoAuth TEXT, OpDominio TEXT, OpFiduciario TEXT COLLATE NOCASE,
-  OpPwdtmp TEXT, OpSumail TEXT COLLATE NOCASE, OpDescont TEXT, OpDescont2 TEXT);
+  OpPwdtmp TEXT, OpSumail TEXT COLLATE NOCASE, OpDescont TEXT, OpDescont2 TEXT,
+  OpSuTipoUser TEXT NOT NULL DEFAULT 'N');
 
 -- Company databases (CLD__MENU.LegDbParam): az_adoconnect is the connect string of each.
 CREATE TABLE aziende (
@@ -90,6 +92,13 @@ CREATE TABLE actlog (
 -- Instance ids of the work tables of this database (CLDLBBASE.GetTblInstId, ResetTblInstId).
 CREATE TABLE tblinstid (
   ti_nomtab TEXT COLLATE NOCASE NOT NULL, ti_instid INTEGER NOT NULL, PRIMARY KEY (ti_nomtab, ti_instid));
+
+-- Scripts loaded at start (proced, CLDLBMENU.GetProcedPreload).
+CREATE TABLE proced (pr_testo TEXT, pr_preload TEXT NOT NULL DEFAULT 'N', pr_scriptnet TEXT NOT NULL DEFAULT 'N');
+
+-- Banks by ABI and CAB code with their SWIFT code (abicab), and by ABI alone (abi; CLDLBMENU.GenAbiBIC).
+CREATE TABLE abicab (AbcAbi INTEGER NOT NULL, AbcCab INTEGER NOT NULL, AbcSwift TEXT, PRIMARY KEY (AbcAbi, AbcCab));
+CREATE TABLE abi (AbiAbi INTEGER NOT NULL PRIMARY KEY, AbiCodalf TEXT);
 
 -- This machine: SystemInst 1 (settings per machine, not per Windows user), the folders of the
 -- profile, no Windows locale check (kernel32 is absent under Mono), the client update folder.

@@ -2,9 +2,11 @@
 -- in SQLite form: the tables the login reads and one company, DITTA1. The default of codditt is
 -- the only company of the database (CLD__MENU.GetDefCodditt reads it).
 
--- Companies (CLD__MENU.DittaEsistente, CLD__BASE.LegInstDitt).
+-- Companies (CLD__MENU.DittaEsistente, CLD__BASE.LegInstDitt); the last stock closing tb_dtulap
+-- (CLDLBMENU.CercaCostoMedioPond) and analytic closing tb_dtulaca (TestPreCancellaRegInPriana2).
 CREATE TABLE tabanaz (
-  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1' PRIMARY KEY, tb_azrags1 TEXT);
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1' PRIMARY KEY, tb_azrags1 TEXT, tb_dtulap DATETIME,
+  tb_dtulaca DATETIME);
 
 -- Installation data of the company (CLD__BASE.LegInstDitt reads every column).
 CREATE TABLE tabinst (
@@ -76,7 +78,9 @@ CREATE TABLE tabciva (
 -- ar_unmis the main one, ar_confez2 a pack of ar_qtacon2 of it, ar_unmis2 with ar_conver of it per
 -- main unit, ar_um4 by formula ar_formula of the measures a, b, c (n pieces, k ar_conver); lots
 -- (ar_geslotti, ar_codtlox a TABLOTX rule), jobs (ar_gescomm), variants (ar_gesvar, ar_prevar:
--- discounts on the root ar_codroot 'N', the first variant '1', the article 'S').
+-- discounts on the root ar_codroot 'N', the first variant '1', the article 'S'). The others are those
+-- CLDLBMENU.CreaArticoDaArtest writes, with the values it gives them as defaults, the classes ar_codcla1-5
+-- (RiempiTTStMats, busvw_artico_cla1-5) and the combos ar_xcombo1-3 of the extensions (ComponiCaseArtiext).
 CREATE TABLE artico (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ar_codart TEXT COLLATE NOCASE NOT NULL,
   ar_descr TEXT, ar_unmis TEXT COLLATE NOCASE, ar_confez2 TEXT COLLATE NOCASE, ar_qtacon2 REAL NOT NULL DEFAULT 0,
@@ -86,6 +90,38 @@ CREATE TABLE artico (
   ar_codtagl INTEGER NOT NULL DEFAULT 0, ar_ultfase INTEGER NOT NULL DEFAULT 0,
   ar_geslotti TEXT NOT NULL DEFAULT 'N', ar_codtlox INTEGER NOT NULL DEFAULT 0, ar_gescomm TEXT NOT NULL DEFAULT 'N',
   ar_gesvar TEXT NOT NULL DEFAULT 'N', ar_prevar TEXT, ar_codroot TEXT COLLATE NOCASE, ar_codvar1 TEXT COLLATE NOCASE,
+  ar_codvar2 TEXT COLLATE NOCASE, ar_codvar3 TEXT COLLATE NOCASE, ar_codalt TEXT COLLATE NOCASE, ar_desint TEXT, ar_tipo TEXT,
+  ar_forn INTEGER NOT NULL DEFAULT 0, ar_forn2 INTEGER NOT NULL DEFAULT 0, ar_codiva INTEGER NOT NULL DEFAULT 0,
+  ar_controp INTEGER NOT NULL DEFAULT 0, ar_controa INTEGER NOT NULL DEFAULT 0, ar_contros INTEGER NOT NULL DEFAULT 0,
+  ar_catlifo INTEGER NOT NULL DEFAULT 0, ar_claprov INTEGER NOT NULL DEFAULT 0, ar_clascon INTEGER NOT NULL DEFAULT 0,
+  ar_ubicaz TEXT COLLATE NOCASE, ar_scomin REAL NOT NULL DEFAULT 0, ar_scomax REAL NOT NULL DEFAULT 0,
+  ar_minord REAL NOT NULL DEFAULT 0, ar_ggrior INTEGER NOT NULL DEFAULT 0, ar_sostit TEXT COLLATE NOCASE,
+  ar_sostituito TEXT COLLATE NOCASE, ar_reparto INTEGER NOT NULL DEFAULT 0, ar_stalist TEXT NOT NULL DEFAULT 'S',
+  ar_ultagg DATETIME, ar_contriva TEXT, ar_oragg INTEGER NOT NULL DEFAULT 0, ar_datins DATETIME,
+  ar_orins INTEGER NOT NULL DEFAULT 0, ar_tipprom INTEGER NOT NULL DEFAULT 0, ar_numecr INTEGER NOT NULL DEFAULT 0,
+  ar_areacm3 REAL NOT NULL DEFAULT 0, ar_codvuo INTEGER NOT NULL DEFAULT 0, ar_flricmar TEXT NOT NULL DEFAULT 'R',
+  ar_codpdon INTEGER NOT NULL DEFAULT 0, ar_ricar1 REAL NOT NULL DEFAULT 0, ar_ricar2 REAL NOT NULL DEFAULT 0,
+  ar_garacq INTEGER NOT NULL DEFAULT 0, ar_garven INTEGER NOT NULL DEFAULT 0, ar_prorig TEXT, ar_percvst REAL NOT NULL DEFAULT 0,
+  ar_codnomc TEXT, ar_pesolor REAL NOT NULL DEFAULT 0, ar_pesonet REAL NOT NULL DEFAULT 0, ar_paeorig TEXT,
+  ar_livmindb INTEGER NOT NULL DEFAULT 0, ar_coddb TEXT COLLATE NOCASE, ar_stainv TEXT NOT NULL DEFAULT 'S',
+  ar_consmrp TEXT NOT NULL DEFAULT 'S', ar_stasche TEXT NOT NULL DEFAULT 'S', ar_inesaur TEXT NOT NULL DEFAULT 'N', ar_note TEXT,
+  ar_tipoopz TEXT NOT NULL DEFAULT ' ', ar_polriord TEXT NOT NULL DEFAULT 'G', ar_fpfence INTEGER NOT NULL DEFAULT 0,
+  ar_rrfence INTEGER NOT NULL DEFAULT 0, ar_critico TEXT NOT NULL DEFAULT 'N', ar_nummisure INTEGER NOT NULL DEFAULT 0,
+  ar_pesoca REAL NOT NULL DEFAULT 1, ar_gestmatr TEXT NOT NULL DEFAULT 'N', ar_umdapr TEXT NOT NULL DEFAULT 'P',
+  ar_umdapra TEXT NOT NULL DEFAULT 'P', ar_magstock INTEGER NOT NULL DEFAULT 0, ar_magprod INTEGER NOT NULL DEFAULT 0,
+  ar_magvend INTEGER NOT NULL DEFAULT 0, ar_codappr INTEGER NOT NULL DEFAULT 0, ar_codmarc INTEGER NOT NULL DEFAULT 0,
+  ar_tipokit TEXT NOT NULL DEFAULT ' ', ar_fcorrlt INTEGER NOT NULL DEFAULT 0, ar_magnoconf INTEGER NOT NULL DEFAULT 0,
+  ar_codtipa INTEGER NOT NULL DEFAULT 0, ar_verdb INTEGER NOT NULL DEFAULT 0, ar_blocco TEXT NOT NULL DEFAULT 'N',
+  ar_opnome TEXT COLLATE NOCASE, ar_gif1 TEXT, ar_gif2 TEXT, ar_ggant INTEGER NOT NULL DEFAULT 0,
+  ar_ggpost INTEGER NOT NULL DEFAULT 0, ar_gescon TEXT NOT NULL DEFAULT 'N', ar_flmod TEXT, ar_codimba INTEGER NOT NULL DEFAULT 0,
+  ar_misura1 REAL NOT NULL DEFAULT 0, ar_misura2 REAL NOT NULL DEFAULT 0, ar_misura3 REAL NOT NULL DEFAULT 0,
+  ar_gesubic TEXT NOT NULL DEFAULT 'N', ar_gesfasi TEXT NOT NULL DEFAULT 'N', ar_volume REAL NOT NULL DEFAULT 0,
+  ar_makebuy TEXT NOT NULL DEFAULT ' ', ar_sublotto REAL NOT NULL DEFAULT 0, ar_maxlotto REAL NOT NULL DEFAULT 0,
+  ar_ggragg INTEGER NOT NULL DEFAULT 1, ar_ripriord TEXT NOT NULL DEFAULT 'N', ar_perragg TEXT NOT NULL DEFAULT 'G',
+  ar_gestser TEXT NOT NULL DEFAULT 'N', ar_tipitemcp3 TEXT NOT NULL DEFAULT 'R', ar_anno INTEGER NOT NULL DEFAULT 0,
+  ar_codstag INTEGER NOT NULL DEFAULT 0, ar_cartric TEXT, ar_cartcanas TEXT, ar_cartcanol TEXT, ar_scosic REAL NOT NULL DEFAULT 0,
+  ar_codcla1 TEXT COLLATE NOCASE, ar_codcla2 TEXT COLLATE NOCASE, ar_codcla3 TEXT COLLATE NOCASE, ar_codcla4 TEXT COLLATE NOCASE,
+  ar_codcla5 TEXT COLLATE NOCASE, ar_xcombo1 TEXT, ar_xcombo2 TEXT, ar_xcombo3 TEXT,
   PRIMARY KEY (codditt, ar_codart));
 
 -- Version of the archives (CLD__MENU.GetVerDB).
@@ -111,13 +147,17 @@ CREATE TABLE cambi (
   cb_codvalu INTEGER NOT NULL, cb_data DATETIME NOT NULL, cb_cambio REAL NOT NULL DEFAULT 0,
   PRIMARY KEY (cb_codvalu, cb_data));
 
--- Accounts, customers and suppliers (an_tipo).
+-- Accounts, customers and suppliers (an_tipo), with the state, zone, category, channel, classes and
+-- agents that the data-warehouse dimensions join.
 CREATE TABLE anagra (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', an_conto INTEGER NOT NULL,
   an_tipo TEXT COLLATE NOCASE NOT NULL DEFAULT 'C', an_descr1 TEXT, an_descr2 TEXT,
   an_codmast INTEGER NOT NULL DEFAULT 0, an_citta TEXT, an_email TEXT,
   an_pariva TEXT COLLATE NOCASE, an_codfis TEXT COLLATE NOCASE, an_codanag INTEGER NOT NULL DEFAULT 0,
   an_codcontr INTEGER NOT NULL DEFAULT 0, an_contfatt INTEGER NOT NULL DEFAULT 0, an_ultagg DATETIME,
+  an_codpcon TEXT COLLATE NOCASE, an_stato TEXT COLLATE NOCASE, an_zona INTEGER NOT NULL DEFAULT 0,
+  an_categ INTEGER NOT NULL DEFAULT 0, an_codcana INTEGER NOT NULL DEFAULT 0, an_claprov INTEGER NOT NULL DEFAULT 0,
+  an_clascon INTEGER NOT NULL DEFAULT 0, an_agente INTEGER NOT NULL DEFAULT 0, an_agente2 INTEGER NOT NULL DEFAULT 0,
   PRIMARY KEY (codditt, an_conto));
 
 -- Accounting years of the company.
@@ -142,7 +182,7 @@ CREATE TABLE tblinstid (
   ti_nomtab TEXT COLLATE NOCASE NOT NULL, ti_instid INTEGER NOT NULL, PRIMARY KEY (ti_nomtab, ti_instid));
 
 INSERT INTO release (rel_sw, rel_maior, rel_minor) VALUES ('Business', 21, 26);
-INSERT INTO tabanaz VALUES ('DITTA1', 'Ditta di prova');
+INSERT INTO tabanaz (codditt, tb_azrags1) VALUES ('DITTA1', 'Ditta di prova');
 INSERT INTO tabinst (codditt, tb_codinst, tb_denom) VALUES ('DITTA1', 1, 'Ditta di prova');
 INSERT INTO tabinsg (tb_codinsg, tb_opz_1, tb_maxlencodart, tb_seriemaxlen) VALUES (1, 'E', 18, 1);
 INSERT INTO anazmod (codditt, am_modulo)
@@ -195,12 +235,16 @@ CREATE TABLE organig (
   og_nomeserv TEXT, og_portaserv INTEGER NOT NULL DEFAULT 0, og_securec TEXT NOT NULL DEFAULT 'N',
   og_nomeservu TEXT, og_portaservu INTEGER NOT NULL DEFAULT 0, og_securecu TEXT NOT NULL DEFAULT 'N',
   og_configu TEXT, og_exchuser TEXT, og_pwdmail TEXT, og_exchuseru TEXT, og_pwdmailu TEXT, og_authsecure TEXT,
-  og_useimap TEXT NOT NULL DEFAULT 'N', og_ultaggmail DATETIME, og_firmamail TEXT,
+  og_useimap TEXT NOT NULL DEFAULT 'N', og_ultaggmail DATETIME, og_firmamail TEXT, og_codcont INTEGER NOT NULL DEFAULT 0,
   PRIMARY KEY (codditt, og_progr));
 CREATE TABLE leads (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', le_codlead INTEGER NOT NULL, le_descr1 TEXT,
   le_descr2 TEXT, le_email TEXT COLLATE NOCASE, le_conto INTEGER NOT NULL DEFAULT 0,
   le_coddest INTEGER NOT NULL DEFAULT 0, le_ultagg DATETIME, le_privacy TEXT NOT NULL DEFAULT 'N',
+  le_stato TEXT COLLATE NOCASE, le_zona INTEGER NOT NULL DEFAULT 0, le_categ INTEGER NOT NULL DEFAULT 0,
+  le_codcana INTEGER NOT NULL DEFAULT 0, le_clascon INTEGER NOT NULL DEFAULT 0, le_agente INTEGER NOT NULL DEFAULT 0,
+  le_agente2 INTEGER NOT NULL DEFAULT 0, le_codperv INTEGER NOT NULL DEFAULT 0, le_opinc INTEGER NOT NULL DEFAULT 0,
+  le_codcptr INTEGER NOT NULL DEFAULT 0, le_codpartn INTEGER NOT NULL DEFAULT 0,
   PRIMARY KEY (codditt, le_codlead));
 CREATE TABLE destdiv (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', dd_conto INTEGER NOT NULL,
@@ -237,14 +281,19 @@ CREATE TABLE listsel (
 CREATE TABLE comuni (
   co_codcomu TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, co_denom TEXT COLLATE NOCASE, co_prov TEXT COLLATE NOCASE,
   co_codcom4 TEXT COLLATE NOCASE);
-CREATE TABLE tabstat (tb_codstat TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, tb_desstat TEXT, tb_codpercf TEXT COLLATE NOCASE);
+CREATE TABLE tabstat (tb_codstat TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, tb_desstat TEXT, tb_codpercf TEXT COLLATE NOCASE,
+  tb_cod770 INTEGER NOT NULL DEFAULT 0);
 
--- Document headers (CLD__MENU.SocialRicercaDocumenti), dates stored 'yyyy-MM-dd'.
+-- Document headers (CLD__MENU.SocialRicercaDocumenti), dates stored 'yyyy-MM-dd'; the journal entries that
+-- booked them (invoice tm_datregef/tm_numregef, collection tm_datregin/tm_numrgin, tm_flcont 'S' booked).
 CREATE TABLE testmag (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tm_tipork TEXT NOT NULL, tm_anno INTEGER NOT NULL,
   tm_serie TEXT NOT NULL, tm_numdoc INTEGER NOT NULL, tm_datdoc DATETIME, tm_conto INTEGER NOT NULL DEFAULT 0,
   tm_valuta INTEGER NOT NULL DEFAULT 0, tm_scorpo TEXT NOT NULL DEFAULT 'N', tm_codagen INTEGER NOT NULL DEFAULT 0,
-  tm_coddest INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
+  tm_coddest INTEGER NOT NULL DEFAULT 0, tm_flcont TEXT NOT NULL DEFAULT 'N', tm_datregef DATETIME,
+  tm_numregef INTEGER NOT NULL DEFAULT 0, tm_datregin DATETIME, tm_numrgin INTEGER NOT NULL DEFAULT 0,
+  tm_datregom DATETIME, tm_numregom INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
 
 -- CRM rights of the operators (CLD__MENU.CercaAccessiCrmDaLead): on a lead (acclead), on the
 -- leads of another operator (acccrm, opcr_alopnome), on the company (accdito).
@@ -256,7 +305,8 @@ CREATE TABLE acccrm (
   opcr_alopnome TEXT COLLATE NOCASE NOT NULL, opcr_crmvis TEXT, opcr_crmmod TEXT, PRIMARY KEY (codditt, opcr_opnome, opcr_alopnome));
 CREATE TABLE accdito (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', opdi_opnome TEXT COLLATE NOCASE NOT NULL,
-  opdi_abilit TEXT, opdi_crmvis TEXT, opdi_crmmod TEXT, opdi_amm TEXT, PRIMARY KEY (codditt, opdi_opnome));
+  opdi_abilit TEXT, opdi_crmvis TEXT, opdi_crmmod TEXT, opdi_amm TEXT, opdi_codcage INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, opdi_opnome));
 
 -- Zoom restricted per table, company, operator and role ('*' any): es_cods the codes shown
 -- (es_escludi 'N') or hidden (CLD__MENU.GetDataAutocompletamento).
@@ -336,11 +386,12 @@ CREATE TABLE anaditac (
   ac_lotti2 TEXT NOT NULL DEFAULT 'N');
 
 -- Barcodes of the articles (CLDLBMENU.TrovaCodartDaBarcode, TrovaBarcodeEAN14): unit, quantity,
--- phase, size; bc_tipo 'U' a pack of bc_quant.
+-- phase, size; bc_tipo 'U' a pack of bc_quant; when made and changed (CLDLBMENU.CreaArticoDaArtest).
 CREATE TABLE barcode (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', bc_code TEXT COLLATE NOCASE NOT NULL,
   bc_codart TEXT COLLATE NOCASE NOT NULL, bc_unmis TEXT COLLATE NOCASE, bc_quant REAL NOT NULL DEFAULT 1,
   bc_fase INTEGER NOT NULL DEFAULT 0, bc_tipo TEXT NOT NULL DEFAULT ' ', bc_tagl TEXT, bc_divisore REAL NOT NULL DEFAULT 1,
+  bc_datins DATETIME, bc_orins INTEGER NOT NULL DEFAULT 0, bc_datagg DATETIME, bc_oragg INTEGER NOT NULL DEFAULT 0,
   PRIMARY KEY (codditt, bc_code));
 
 -- Warehouses (tb_flclavo 'F'/'X' of a subcontractor, 'C'/'X' on account) and their stock per
@@ -376,6 +427,7 @@ CREATE TABLE movmag (
   mm_numpac REAL NOT NULL DEFAULT 0, mm_perqta REAL NOT NULL DEFAULT 1, mm_stasino TEXT NOT NULL DEFAULT 'S',
   mm_codrepr1 INTEGER NOT NULL DEFAULT 0, mm_codrepr2 INTEGER NOT NULL DEFAULT 0, mm_codrepr3 INTEGER NOT NULL DEFAULT 0,
   mm_codrepr4 INTEGER NOT NULL DEFAULT 0, mm_codrepr5 INTEGER NOT NULL DEFAULT 0, mm_codrepr6 INTEGER NOT NULL DEFAULT 0,
+  mm_ump TEXT COLLATE NOCASE,
   PRIMARY KEY (codditt, mm_tipork, mm_anno, mm_serie, mm_numdoc, mm_riga));
 
 -- Discounts (CLDLBMENU.ScriviSconto, CercaCondCommerciali_RitornaListaSconti): of an article (' '
@@ -389,10 +441,11 @@ CREATE TABLE sconti (
   so_scont4 REAL NOT NULL DEFAULT 0, so_scont5 REAL NOT NULL DEFAULT 0, so_scont6 REAL NOT NULL DEFAULT 0,
   PRIMARY KEY (codditt, so_codart, so_conto, so_coddest, so_clscan, so_clscar, so_codtpro, so_daquant, so_datagg));
 
--- Agents (tb_agetipodir the kind of agent, CLDLBMENU.CercaCondCommerciali_CercaAgenteTipo).
+-- Agents (tb_agetipodir the kind of agent, CLDLBMENU.CercaCondCommerciali_CercaAgenteTipo; tb_tiptab 'T'
+-- paid by discount bands, tabscpr).
 CREATE TABLE tabcage (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcage INTEGER NOT NULL, tb_descage TEXT,
-  tb_agetipodir INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, tb_codcage));
+  tb_agetipodir INTEGER NOT NULL DEFAULT 0, tb_tiptab TEXT NOT NULL DEFAULT ' ', PRIMARY KEY (codditt, tb_codcage));
 
 -- Promotions (CLDLBMENU.CaricaPromoDaTipoTessera, CaricaPromoSpecificheCliente, TrovaNumeroUsiPromo,
 -- CLELBMENU.CalcolaPromozioni): kind tb_tipopr (V points per tb_valric of value, Q per tb_qtaric
@@ -435,6 +488,9 @@ CREATE TABLE listsar (
   lsa_note TEXT, PRIMARY KEY (codditt, lsa_codlsar, lsa_riga));
 CREATE TABLE tabtagl (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtagl INTEGER NOT NULL, tb_destagl TEXT,
+  tb_dest01 TEXT, tb_dest02 TEXT, tb_dest03 TEXT, tb_dest04 TEXT, tb_dest05 TEXT, tb_dest06 TEXT, tb_dest07 TEXT, tb_dest08 TEXT,
+  tb_dest09 TEXT, tb_dest10 TEXT, tb_dest11 TEXT, tb_dest12 TEXT, tb_dest13 TEXT, tb_dest14 TEXT, tb_dest15 TEXT, tb_dest16 TEXT,
+  tb_dest17 TEXT, tb_dest18 TEXT, tb_dest19 TEXT, tb_dest20 TEXT, tb_dest21 TEXT, tb_dest22 TEXT, tb_dest23 TEXT, tb_dest24 TEXT,
   PRIMARY KEY (codditt, tb_codtagl));
 CREATE TABLE testmagc (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tm_tipork TEXT NOT NULL, tm_anno INTEGER NOT NULL,
@@ -453,6 +509,8 @@ CREATE TABLE testoff (
   td_serie TEXT NOT NULL, td_numord INTEGER NOT NULL, td_vers INTEGER NOT NULL DEFAULT 0,
   td_conto INTEGER NOT NULL DEFAULT 0, td_codlead INTEGER NOT NULL DEFAULT 0, td_valuta INTEGER NOT NULL DEFAULT 0,
   td_scorpo TEXT NOT NULL DEFAULT 'N', td_codagen INTEGER NOT NULL DEFAULT 0, td_coddest INTEGER NOT NULL DEFAULT 0,
+  td_opnomeinc TEXT COLLATE NOCASE, td_codoppo INTEGER NOT NULL DEFAULT 0, td_opinc INTEGER NOT NULL DEFAULT 0,
+  td_codagen2 INTEGER NOT NULL DEFAULT 0, td_tipobf INTEGER NOT NULL DEFAULT 0, td_codcfam TEXT COLLATE NOCASE,
   PRIMARY KEY (codditt, td_tipork, td_anno, td_serie, td_numord, td_vers));
 
 -- Attached files (CLDLBMENU.SalvaAllole, GetAllole, SovrascriviAllole, CancellaAllolePDF): of a
@@ -468,14 +526,16 @@ CREATE TABLE allole (
   ao_ubicaz TEXT, ao_autore TEXT, ao_redattore TEXT, ao_progresl INTEGER NOT NULL DEFAULT 0, ao_cartella TEXT,
   ao_nomedoc TEXT COLLATE NOCASE, ao_tipork TEXT NOT NULL DEFAULT ' ', ao_controp INTEGER NOT NULL DEFAULT 0,
   ao_codlead INTEGER NOT NULL DEFAULT 0, ao_codoppo INTEGER NOT NULL DEFAULT 0, ao_codchia INTEGER NOT NULL DEFAULT 0,
-  ao_numcontr INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, ao_progress));
+  ao_numcontr INTEGER NOT NULL DEFAULT 0, ao_datregpn DATETIME, ao_numregpn INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, ao_progress));
 
 -- Data warehouse: the dimensions of each scenario (tabdime: column tb_fieldname, its description
--- tb_fieldnamd, alias, kind), the scenarios (tabscen), the descriptions of the values of the
+-- tb_fieldnamd, alias, kind, group: 5 the measures), the scenarios (tabscen), the descriptions of the values of the
 -- extension combos (tabaext, tb_helpcom<combo>_<letter>, CLDLBMENU.ComponiCaseAnaext).
 CREATE TABLE tabdime (
-  tb_coddimd INTEGER NOT NULL PRIMARY KEY, tb_desdimd TEXT, tb_scenario INTEGER NOT NULL DEFAULT 1,
-  tb_alias TEXT, tb_fieldname TEXT, tb_fieldnamd TEXT, tb_tipo TEXT, tb_flcombo TEXT NOT NULL DEFAULT 'N');
+  tb_coddimd INTEGER NOT NULL, tb_desdimd TEXT, tb_scenario INTEGER NOT NULL DEFAULT 1,
+  tb_alias TEXT, tb_fieldname TEXT, tb_fieldnamd TEXT, tb_tipo TEXT, tb_flcombo TEXT NOT NULL DEFAULT 'N',
+  tb_gruppo INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (tb_scenario, tb_coddimd));
 CREATE TABLE tabscen (
   tb_codscen INTEGER NOT NULL PRIMARY KEY, tb_desscen TEXT, tb_elabora TEXT NOT NULL DEFAULT 'S',
   tb_da INTEGER NOT NULL DEFAULT 0, tb_a INTEGER NOT NULL DEFAULT 0, tb_order TEXT);
@@ -489,3 +549,448 @@ CREATE TABLE tabaext (
   tb_helpcom3_M TEXT, tb_helpcom3_N TEXT, tb_helpcom3_O TEXT, tb_helpcom3_P TEXT, tb_helpcom3_Q TEXT,
   tb_helpcom3_R TEXT, tb_helpcom3_S TEXT, tb_helpcom3_T TEXT, tb_helpcom3_U TEXT, tb_helpcom3_V TEXT,
   PRIMARY KEY (codditt, tb_tipork));
+
+-- Journal entries (prinot, one row per line) and what CLDLBMENU.CancellaRegistrazione deletes or
+-- reopens with them: due dates (scaden: settled by sc_dtsaldato/sc_rgsaldato, in a bank list
+-- sc_anndist/sc_numdist, unpaid sc_insolu), VAT rows (moviva), the notes of the spreading
+-- (princomp, pnnote), analytic rows (priana, priana2 with their pria2comp), the documents booked
+-- (testmag, testpar), the declarations of intent (dichint, di_chiusa); the journal parameters
+-- (tabpecg row 1: effects and rates accounts, the correction causal) and causals (tabcauc,
+-- tb_tipmov 'I' unpaid). TestPreCancellaRegIn* look in ritenut, pagcomp, movcesp, prfatt,
+-- princpag, movusat for rows that stop the deletion.
+CREATE TABLE prinot (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pn_datreg DATETIME NOT NULL, pn_numreg INTEGER NOT NULL,
+  pn_integr TEXT NOT NULL DEFAULT 'N', pn_riga INTEGER NOT NULL, pn_conto INTEGER NOT NULL DEFAULT 0,
+  pn_controp INTEGER NOT NULL DEFAULT 0, pn_contocf INTEGER NOT NULL DEFAULT 0, pn_causale INTEGER NOT NULL DEFAULT 0,
+  pn_codiva INTEGER NOT NULL DEFAULT 0, pn_scadenz TEXT NOT NULL DEFAULT 'N', pn_annpar INTEGER NOT NULL DEFAULT 0,
+  pn_alfpar TEXT NOT NULL DEFAULT ' ', pn_numpar INTEGER NOT NULL DEFAULT 0, pn_datdoc DATETIME,
+  pn_alfdoc TEXT NOT NULL DEFAULT ' ', pn_numdoc INTEGER NOT NULL DEFAULT 0, pn_nregiva INTEGER NOT NULL DEFAULT 0,
+  pn_alfpro TEXT NOT NULL DEFAULT ' ', pn_numpro INTEGER NOT NULL DEFAULT 0, pn_tmtipork TEXT NOT NULL DEFAULT ' ',
+  pn_tmanno INTEGER NOT NULL DEFAULT 0, pn_tmserie TEXT NOT NULL DEFAULT ' ', pn_tmnumdoc INTEGER NOT NULL DEFAULT 0,
+  pn_tmtipreg TEXT NOT NULL DEFAULT ' ', pn_dianno INTEGER NOT NULL DEFAULT 0, pn_dinumero INTEGER NOT NULL DEFAULT 0,
+  pn_fllg TEXT NOT NULL DEFAULT 'N', PRIMARY KEY (codditt, pn_datreg, pn_numreg, pn_integr, pn_riga));
+CREATE TABLE scaden (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', sc_conto INTEGER NOT NULL, sc_annpar INTEGER NOT NULL,
+  sc_alfpar TEXT NOT NULL DEFAULT ' ', sc_numpar INTEGER NOT NULL, sc_numrata INTEGER NOT NULL, sc_integr TEXT NOT NULL DEFAULT 'N',
+  sc_datreg DATETIME, sc_numreg INTEGER NOT NULL DEFAULT 0, sc_causale INTEGER NOT NULL DEFAULT 0, sc_darave TEXT NOT NULL DEFAULT 'D',
+  sc_controp INTEGER NOT NULL DEFAULT 0, sc_datsca DATETIME, sc_importo REAL NOT NULL DEFAULT 0, sc_importoda REAL NOT NULL DEFAULT 0,
+  sc_impval REAL NOT NULL DEFAULT 0, sc_impvalda REAL NOT NULL DEFAULT 0, sc_flsaldato TEXT NOT NULL DEFAULT 'N',
+  sc_dtsaldato DATETIME, sc_rgsaldato INTEGER NOT NULL DEFAULT 0, sc_insolu TEXT NOT NULL DEFAULT 'N',
+  sc_anneff INTEGER NOT NULL DEFAULT 0, sc_numeff INTEGER NOT NULL DEFAULT 0, sc_numratarif INTEGER NOT NULL DEFAULT 0,
+  sc_fldis TEXT NOT NULL DEFAULT 'N', sc_opdist TEXT COLLATE NOCASE, sc_dtdist DATETIME, sc_anndist INTEGER NOT NULL DEFAULT 0,
+  sc_numdist INTEGER NOT NULL DEFAULT 0, sc_tippaga INTEGER NOT NULL DEFAULT 0, sc_codincdiff INTEGER NOT NULL DEFAULT 0,
+  sc_datdoc DATETIME, sc_alfdoc TEXT NOT NULL DEFAULT ' ', sc_numdoc INTEGER NOT NULL DEFAULT 0, sc_alfpro TEXT NOT NULL DEFAULT ' ',
+  sc_numprot INTEGER NOT NULL DEFAULT 0, sc_descr TEXT, sc_codpaga INTEGER NOT NULL DEFAULT 0, sc_codcage INTEGER NOT NULL DEFAULT 0,
+  sc_codbanc INTEGER NOT NULL DEFAULT 0, sc_codstpg INTEGER NOT NULL DEFAULT 0, sc_codnaut INTEGER NOT NULL DEFAULT 0,
+  sc_coddest INTEGER NOT NULL DEFAULT 0, sc_abi INTEGER NOT NULL DEFAULT 0, sc_cab INTEGER NOT NULL DEFAULT 0,
+  sc_banc1 TEXT NOT NULL DEFAULT ' ', sc_banc2 TEXT NOT NULL DEFAULT ' ', sc_numcc TEXT NOT NULL DEFAULT ' ',
+  sc_cin TEXT NOT NULL DEFAULT ' ', sc_prefiban TEXT NOT NULL DEFAULT ' ', sc_swift TEXT NOT NULL DEFAULT ' ', sc_iban TEXT,
+  sc_cig TEXT, sc_cup TEXT, PRIMARY KEY (codditt, sc_conto, sc_annpar, sc_alfpar, sc_numpar, sc_numrata, sc_integr));
+CREATE TABLE scadenec (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', sc_progr INTEGER NOT NULL, sc_causale INTEGER NOT NULL DEFAULT 0,
+  sc_codnaut INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, sc_progr));
+CREATE TABLE moviva (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mi_datreg DATETIME NOT NULL, mi_numreg INTEGER NOT NULL,
+  mi_integr TEXT NOT NULL DEFAULT 'N', mi_riga INTEGER NOT NULL DEFAULT 0, mi_prodef TEXT NOT NULL DEFAULT 'P',
+  PRIMARY KEY (codditt, mi_datreg, mi_numreg, mi_integr, mi_riga));
+CREATE TABLE princomp (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pnc_datreg DATETIME NOT NULL, pnc_numreg INTEGER NOT NULL);
+CREATE TABLE pnnote (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', py_datreg DATETIME NOT NULL, py_numreg INTEGER NOT NULL);
+CREATE TABLE priana (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pa_progr INTEGER NOT NULL, pa_datreg DATETIME,
+  pa_numreg INTEGER NOT NULL DEFAULT 0, pa_integr TEXT NOT NULL DEFAULT 'N', pa_contocg INTEGER NOT NULL DEFAULT 0,
+  pa_pmtaskid INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, pa_progr));
+CREATE TABLE priana2 (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pa2_progr INTEGER NOT NULL, pa2_rigarg INTEGER NOT NULL DEFAULT 0,
+  pa2_riga INTEGER NOT NULL DEFAULT 0, pa2_datreg DATETIME, pa2_numreg INTEGER NOT NULL DEFAULT 0,
+  pa2_mmtipork TEXT NOT NULL DEFAULT ' ', pa2_mmtiporkt TEXT NOT NULL DEFAULT ' ', pa2_mmanno INTEGER NOT NULL DEFAULT 0,
+  pa2_mmserie TEXT NOT NULL DEFAULT ' ', pa2_mmnumdoc INTEGER NOT NULL DEFAULT 0, pa2_idwbs INTEGER NOT NULL DEFAULT 0,
+  pa2_idlavmano INTEGER NOT NULL DEFAULT 0, pa2_idrigacontrop INTEGER NOT NULL DEFAULT 0, pa2_contocg INTEGER NOT NULL DEFAULT 0,
+  pa2_conto INTEGER NOT NULL DEFAULT 0, pa2_codcena INTEGER NOT NULL DEFAULT 0, pa2_commeca INTEGER NOT NULL DEFAULT 0,
+  pa2_subcommeca TEXT NOT NULL DEFAULT ' ', pa2_codcfam TEXT COLLATE NOCASE, pa2_coddivi INTEGER NOT NULL DEFAULT 0,
+  pa2_codstab INTEGER NOT NULL DEFAULT 0, pa2_codcli INTEGER NOT NULL DEFAULT 0, pa2_codart TEXT COLLATE NOCASE,
+  pa2_fase INTEGER NOT NULL DEFAULT 0, pa2_codcaca INTEGER NOT NULL DEFAULT 0, pa2_codvalu INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, pa2_progr, pa2_rigarg));
+CREATE TABLE pria2comp (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pac_progr INTEGER NOT NULL);
+CREATE TABLE testpar (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tm_tipork TEXT NOT NULL, tm_anno INTEGER NOT NULL,
+  tm_serie TEXT NOT NULL, tm_numdoc INTEGER NOT NULL, tm_flcont TEXT NOT NULL DEFAULT 'N', tm_datregef DATETIME,
+  tm_numregef INTEGER NOT NULL DEFAULT 0, tm_datregin DATETIME, tm_numrgin INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
+CREATE TABLE dichint (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', di_tipo TEXT NOT NULL, di_anno INTEGER NOT NULL,
+  di_numero INTEGER NOT NULL, di_tipodich TEXT NOT NULL DEFAULT '1', di_chiusa TEXT NOT NULL DEFAULT 'N',
+  PRIMARY KEY (codditt, di_tipo, di_anno, di_numero, di_tipodich));
+CREATE TABLE tabpecg (
+  tb_codpecg INTEGER NOT NULL PRIMARY KEY, tb_contreff INTEGER NOT NULL DEFAULT 0, tb_coneff INTEGER NOT NULL DEFAULT 0,
+  tb_conclabpd INTEGER NOT NULL DEFAULT 0, tb_conclrb INTEGER NOT NULL DEFAULT 0, tb_caupref INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE tabcauc (tb_codcauc INTEGER NOT NULL PRIMARY KEY, tb_descauc TEXT, tb_tipmov TEXT NOT NULL DEFAULT ' ');
+CREATE TABLE ritenut (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', rt_datreg DATETIME, rt_numreg INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE pagcomp (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', rtp_datreg DATETIME, rtp_numreg INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE movcesp (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', me_datregpn DATETIME, me_numregpn INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE prfatt (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', rx_datreg DATETIME, rx_numreg INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE princpag (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', rxp_datreg DATETIME, rxp_numreg INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE movusat (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mu_progr INTEGER NOT NULL, mu_codusat INTEGER NOT NULL DEFAULT 0,
+  mu_descr TEXT, mu_datregr DATETIME, mu_numregr INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, mu_progr, mu_codusat));
+
+-- Picking (CLDLBMENU.CreaPicking*): the delivery notes to prepare (testprb, rows movprb, their
+-- extra data movmagtc and serial numbers movmatr; carriers tabvett), gathered into a picking list
+-- tm_idpick (tabpick) whose saved lines are testpic/movpic numbered by tp_rigapick.
+CREATE TABLE testprb (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tm_tipork TEXT NOT NULL, tm_anno INTEGER NOT NULL,
+  tm_serie TEXT NOT NULL, tm_numdoc INTEGER NOT NULL, tm_vettor INTEGER NOT NULL DEFAULT 0, tm_idpick INTEGER NOT NULL DEFAULT 0,
+  tm_vistato TEXT NOT NULL DEFAULT ' ', PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
+CREATE TABLE movprb (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mm_tipork TEXT NOT NULL, mm_anno INTEGER NOT NULL,
+  mm_serie TEXT NOT NULL, mm_numdoc INTEGER NOT NULL, mm_riga INTEGER NOT NULL, mm_codart TEXT COLLATE NOCASE,
+  PRIMARY KEY (codditt, mm_tipork, mm_anno, mm_serie, mm_numdoc, mm_riga));
+CREATE TABLE movmagtc (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mm_tipork TEXT NOT NULL, mm_anno INTEGER NOT NULL,
+  mm_serie TEXT NOT NULL, mm_numdoc INTEGER NOT NULL, mm_riga INTEGER NOT NULL,
+  PRIMARY KEY (codditt, mm_tipork, mm_anno, mm_serie, mm_numdoc, mm_riga));
+CREATE TABLE movmatr (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mma_tipork TEXT NOT NULL, mma_anno INTEGER NOT NULL,
+  mma_serie TEXT NOT NULL, mma_numdoc INTEGER NOT NULL, mma_riga INTEGER NOT NULL, mma_matric TEXT COLLATE NOCASE NOT NULL,
+  mma_quant REAL NOT NULL DEFAULT 1, PRIMARY KEY (codditt, mma_tipork, mma_anno, mma_serie, mma_numdoc, mma_riga, mma_matric));
+CREATE TABLE tabvett (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codvett INTEGER NOT NULL, tb_desvett TEXT,
+  PRIMARY KEY (codditt, tb_codvett));
+CREATE TABLE tabpick (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codpick INTEGER NOT NULL, tb_despick TEXT,
+  tb_chiuso TEXT NOT NULL DEFAULT 'G', tb_opnomest TEXT COLLATE NOCASE, PRIMARY KEY (codditt, tb_codpick));
+CREATE TABLE testpic (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tp_idpick INTEGER NOT NULL, tp_rigapick INTEGER NOT NULL,
+  PRIMARY KEY (codditt, tp_idpick, tp_rigapick));
+CREATE TABLE movpic (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mp_idpick INTEGER NOT NULL, mp_rigapick INTEGER NOT NULL);
+
+-- Articles from a supplier's catalogue (artest, keyed by the supplier's code, supplier and brand;
+-- ae_codart the article made from it by CLDLBMENU.CreaArticoDaArtest, with its phase artfasi, the
+-- supplier's code codarfo, descriptions in other languages artval, barcodes and prices).
+CREATE TABLE artest (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ae_codartf TEXT COLLATE NOCASE NOT NULL,
+  ae_forn INTEGER NOT NULL DEFAULT 0, ae_codmarc INTEGER NOT NULL DEFAULT 0, ae_codart TEXT COLLATE NOCASE, ae_siglaforn TEXT,
+  ae_descr TEXT, ae_desint TEXT, ae_descrl1 TEXT, ae_desintl1 TEXT, ae_descrl2 TEXT, ae_desintl2 TEXT, ae_descrl3 TEXT,
+  ae_desintl3 TEXT, ae_unmis TEXT COLLATE NOCASE, ae_confez2 TEXT COLLATE NOCASE, ae_qtacon2 REAL NOT NULL DEFAULT 0,
+  ae_codiva INTEGER NOT NULL DEFAULT 0, ae_gruppo INTEGER NOT NULL DEFAULT 0, ae_sotgru INTEGER NOT NULL DEFAULT 0,
+  ae_famprod TEXT COLLATE NOCASE, ae_clascon INTEGER NOT NULL DEFAULT 0, ae_minordin REAL NOT NULL DEFAULT 0,
+  ae_sostit TEXT COLLATE NOCASE, ae_sostituito TEXT COLLATE NOCASE, ae_status TEXT NOT NULL DEFAULT ' ', ae_codnomc TEXT,
+  ae_pesolor REAL NOT NULL DEFAULT 0, ae_pesonet REAL NOT NULL DEFAULT 0, ae_volume REAL NOT NULL DEFAULT 0,
+  ae_sublotto REAL NOT NULL DEFAULT 0, ae_rrfence INTEGER NOT NULL DEFAULT 0, ae_note TEXT, ae_codeump TEXT COLLATE NOCASE,
+  ae_codeconf TEXT COLLATE NOCASE, ae_prezzopu REAL NOT NULL DEFAULT 0, ae_dataggpu DATETIME, ae_prezzogr REAL NOT NULL DEFAULT 0,
+  ae_datagggr DATETIME, ae_ultagg DATETIME, PRIMARY KEY (codditt, ae_codartf, ae_forn, ae_codmarc));
+CREATE TABLE artfasi (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', af_codart TEXT COLLATE NOCASE NOT NULL, af_fase INTEGER NOT NULL,
+  af_descr TEXT, af_codlavo INTEGER NOT NULL DEFAULT 0, af_ultagg DATETIME, af_opnome TEXT COLLATE NOCASE,
+  af_livmindb INTEGER NOT NULL DEFAULT 0, af_rrfence INTEGER NOT NULL DEFAULT 0, af_fcorrlt INTEGER NOT NULL DEFAULT 0,
+  af_makebuy TEXT NOT NULL DEFAULT ' ', PRIMARY KEY (codditt, af_codart, af_fase));
+CREATE TABLE codarfo (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', caf_conto INTEGER NOT NULL, caf_codart TEXT COLLATE NOCASE NOT NULL,
+  caf_codarfo TEXT COLLATE NOCASE NOT NULL, caf_desnote TEXT, caf_rrfence INTEGER NOT NULL DEFAULT 0,
+  caf_fcorrlt INTEGER NOT NULL DEFAULT 0, caf_ultagg DATETIME, caf_opnome TEXT COLLATE NOCASE, caf_percrip REAL NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, caf_conto, caf_codart, caf_codarfo));
+CREATE TABLE artval (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ax_codart TEXT COLLATE NOCASE NOT NULL, ax_codvalu INTEGER NOT NULL,
+  ax_descr TEXT, ax_desint TEXT, ax_note TEXT, ax_ultagg DATETIME, PRIMARY KEY (codditt, ax_codart, ax_codvalu));
+
+-- Stock of an article per warehouse and size (artprotc: apt_esist01-24 ... the 24 sizes of its
+-- TABTAGL scale, CLDLBMENU.TrovaEsistDaXproTC), location per warehouse (artmaga), stock at the
+-- last closing per warehouse and summed (artdef, artdefx; adx_lesist the goods of one's own,
+-- CercaCostoMedioPond).
+CREATE TABLE artprotc (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', apt_codart TEXT COLLATE NOCASE NOT NULL, apt_magaz INTEGER NOT NULL,
+  apt_esist01 REAL NOT NULL DEFAULT 0, apt_esist02 REAL NOT NULL DEFAULT 0, apt_esist03 REAL NOT NULL DEFAULT 0, apt_esist04 REAL NOT NULL DEFAULT 0, apt_esist05 REAL NOT NULL DEFAULT 0, apt_esist06 REAL NOT NULL DEFAULT 0, apt_esist07 REAL NOT NULL DEFAULT 0, apt_esist08 REAL NOT NULL DEFAULT 0, apt_esist09 REAL NOT NULL DEFAULT 0, apt_esist10 REAL NOT NULL DEFAULT 0, apt_esist11 REAL NOT NULL DEFAULT 0, apt_esist12 REAL NOT NULL DEFAULT 0,
+  apt_esist13 REAL NOT NULL DEFAULT 0, apt_esist14 REAL NOT NULL DEFAULT 0, apt_esist15 REAL NOT NULL DEFAULT 0, apt_esist16 REAL NOT NULL DEFAULT 0, apt_esist17 REAL NOT NULL DEFAULT 0, apt_esist18 REAL NOT NULL DEFAULT 0, apt_esist19 REAL NOT NULL DEFAULT 0, apt_esist20 REAL NOT NULL DEFAULT 0, apt_esist21 REAL NOT NULL DEFAULT 0, apt_esist22 REAL NOT NULL DEFAULT 0, apt_esist23 REAL NOT NULL DEFAULT 0, apt_esist24 REAL NOT NULL DEFAULT 0,
+  apt_ordin01 REAL NOT NULL DEFAULT 0, apt_ordin02 REAL NOT NULL DEFAULT 0, apt_ordin03 REAL NOT NULL DEFAULT 0, apt_ordin04 REAL NOT NULL DEFAULT 0, apt_ordin05 REAL NOT NULL DEFAULT 0, apt_ordin06 REAL NOT NULL DEFAULT 0, apt_ordin07 REAL NOT NULL DEFAULT 0, apt_ordin08 REAL NOT NULL DEFAULT 0, apt_ordin09 REAL NOT NULL DEFAULT 0, apt_ordin10 REAL NOT NULL DEFAULT 0, apt_ordin11 REAL NOT NULL DEFAULT 0, apt_ordin12 REAL NOT NULL DEFAULT 0,
+  apt_ordin13 REAL NOT NULL DEFAULT 0, apt_ordin14 REAL NOT NULL DEFAULT 0, apt_ordin15 REAL NOT NULL DEFAULT 0, apt_ordin16 REAL NOT NULL DEFAULT 0, apt_ordin17 REAL NOT NULL DEFAULT 0, apt_ordin18 REAL NOT NULL DEFAULT 0, apt_ordin19 REAL NOT NULL DEFAULT 0, apt_ordin20 REAL NOT NULL DEFAULT 0, apt_ordin21 REAL NOT NULL DEFAULT 0, apt_ordin22 REAL NOT NULL DEFAULT 0, apt_ordin23 REAL NOT NULL DEFAULT 0, apt_ordin24 REAL NOT NULL DEFAULT 0,
+  apt_impeg01 REAL NOT NULL DEFAULT 0, apt_impeg02 REAL NOT NULL DEFAULT 0, apt_impeg03 REAL NOT NULL DEFAULT 0, apt_impeg04 REAL NOT NULL DEFAULT 0, apt_impeg05 REAL NOT NULL DEFAULT 0, apt_impeg06 REAL NOT NULL DEFAULT 0, apt_impeg07 REAL NOT NULL DEFAULT 0, apt_impeg08 REAL NOT NULL DEFAULT 0, apt_impeg09 REAL NOT NULL DEFAULT 0, apt_impeg10 REAL NOT NULL DEFAULT 0, apt_impeg11 REAL NOT NULL DEFAULT 0, apt_impeg12 REAL NOT NULL DEFAULT 0,
+  apt_impeg13 REAL NOT NULL DEFAULT 0, apt_impeg14 REAL NOT NULL DEFAULT 0, apt_impeg15 REAL NOT NULL DEFAULT 0, apt_impeg16 REAL NOT NULL DEFAULT 0, apt_impeg17 REAL NOT NULL DEFAULT 0, apt_impeg18 REAL NOT NULL DEFAULT 0, apt_impeg19 REAL NOT NULL DEFAULT 0, apt_impeg20 REAL NOT NULL DEFAULT 0, apt_impeg21 REAL NOT NULL DEFAULT 0, apt_impeg22 REAL NOT NULL DEFAULT 0, apt_impeg23 REAL NOT NULL DEFAULT 0, apt_impeg24 REAL NOT NULL DEFAULT 0,
+  apt_prenot01 REAL NOT NULL DEFAULT 0, apt_prenot02 REAL NOT NULL DEFAULT 0, apt_prenot03 REAL NOT NULL DEFAULT 0, apt_prenot04 REAL NOT NULL DEFAULT 0, apt_prenot05 REAL NOT NULL DEFAULT 0, apt_prenot06 REAL NOT NULL DEFAULT 0, apt_prenot07 REAL NOT NULL DEFAULT 0, apt_prenot08 REAL NOT NULL DEFAULT 0, apt_prenot09 REAL NOT NULL DEFAULT 0, apt_prenot10 REAL NOT NULL DEFAULT 0, apt_prenot11 REAL NOT NULL DEFAULT 0, apt_prenot12 REAL NOT NULL DEFAULT 0,
+  apt_prenot13 REAL NOT NULL DEFAULT 0, apt_prenot14 REAL NOT NULL DEFAULT 0, apt_prenot15 REAL NOT NULL DEFAULT 0, apt_prenot16 REAL NOT NULL DEFAULT 0, apt_prenot17 REAL NOT NULL DEFAULT 0, apt_prenot18 REAL NOT NULL DEFAULT 0, apt_prenot19 REAL NOT NULL DEFAULT 0, apt_prenot20 REAL NOT NULL DEFAULT 0, apt_prenot21 REAL NOT NULL DEFAULT 0, apt_prenot22 REAL NOT NULL DEFAULT 0, apt_prenot23 REAL NOT NULL DEFAULT 0, apt_prenot24 REAL NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, apt_codart, apt_magaz));
+CREATE TABLE artmaga (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', am_codart TEXT COLLATE NOCASE NOT NULL, am_codmaga INTEGER NOT NULL,
+  am_fase INTEGER NOT NULL DEFAULT 0, am_ubicaz TEXT COLLATE NOCASE, PRIMARY KEY (codditt, am_codart, am_codmaga, am_fase));
+CREATE TABLE artdef (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ad_codart TEXT COLLATE NOCASE NOT NULL, ad_magaz INTEGER NOT NULL,
+  ad_fase INTEGER NOT NULL DEFAULT 0, ad_esist REAL NOT NULL DEFAULT 0, ad_valesi REAL NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, ad_codart, ad_magaz, ad_fase));
+CREATE TABLE artdefx (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', adx_codart TEXT COLLATE NOCASE NOT NULL, adx_fase INTEGER NOT NULL DEFAULT 0,
+  adx_esist REAL NOT NULL DEFAULT 0, adx_valesi REAL NOT NULL DEFAULT 0, adx_lesist REAL NOT NULL DEFAULT 0,
+  adx_lvalesi REAL NOT NULL DEFAULT 0, PRIMARY KEY (codditt, adx_codart, adx_fase));
+
+-- Contacts of the organization by kind (tabcont, CLDLBMENU.LegOrgaDitt).
+CREATE TABLE tabcont (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcont INTEGER NOT NULL, tb_descont TEXT, tb_descont2 TEXT,
+  PRIMARY KEY (codditt, tb_codcont));
+
+-- Payment of a customer by kind of document (clitipb, CLDLBMENU.LeggiCodpagaCltipb).
+CREATE TABLE clitipb (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ctp_conto INTEGER NOT NULL, ctp_codtpbf INTEGER NOT NULL,
+  ctp_codpaga INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, ctp_conto, ctp_codtpbf));
+
+-- Commissions (CLDLBMENU.ScriviProvvig, CercaCondCommerciali_CercaProvvigioni): per agent (0 all),
+-- article (' ' all) or commission class of article and customer, account and destination, promotion,
+-- from per_datagg to per_datscad; per_provv a percentage, per_vprovv an amount. Agents paid by
+-- discount bands (tabcage.tb_tiptab 'T') read tabscpr: band n from tb_dasco_n to tb_asco_n % of
+-- discount gives tb_pprov_n %, less tb_pripa_n across the band; tb_lisscpr the price list compared.
+CREATE TABLE perprov (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', per_codcage INTEGER NOT NULL DEFAULT 0,
+  per_codart TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', per_conto INTEGER NOT NULL DEFAULT 0, per_coddest INTEGER NOT NULL DEFAULT 0,
+  per_clpran INTEGER NOT NULL DEFAULT 0, per_clprar INTEGER NOT NULL DEFAULT 0, per_codtpro INTEGER NOT NULL DEFAULT 0,
+  per_datagg DATETIME NOT NULL, per_datscad DATETIME NOT NULL DEFAULT '2099-12-31', per_provv REAL NOT NULL DEFAULT 0,
+  per_vprovv REAL NOT NULL DEFAULT 0, per_unmis TEXT COLLATE NOCASE, per_ultagg DATETIME,
+  PRIMARY KEY (codditt, per_codcage, per_codart, per_conto, per_coddest, per_clpran, per_clprar, per_codtpro, per_datagg));
+CREATE TABLE tabscpr (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codscpr INTEGER NOT NULL, tb_desscpr TEXT,
+  tb_lisscpr INTEGER NOT NULL DEFAULT 0,
+  tb_dasco_1 REAL NOT NULL DEFAULT 0, tb_dasco_2 REAL NOT NULL DEFAULT 0, tb_dasco_3 REAL NOT NULL DEFAULT 0, tb_dasco_4 REAL NOT NULL DEFAULT 0, tb_dasco_5 REAL NOT NULL DEFAULT 0, tb_dasco_6 REAL NOT NULL DEFAULT 0, tb_dasco_7 REAL NOT NULL DEFAULT 0, tb_dasco_8 REAL NOT NULL DEFAULT 0, tb_dasco_9 REAL NOT NULL DEFAULT 0, tb_dasco_10 REAL NOT NULL DEFAULT 0, tb_dasco_11 REAL NOT NULL DEFAULT 0, tb_dasco_12 REAL NOT NULL DEFAULT 0,
+  tb_asco_1 REAL NOT NULL DEFAULT 0, tb_asco_2 REAL NOT NULL DEFAULT 0, tb_asco_3 REAL NOT NULL DEFAULT 0, tb_asco_4 REAL NOT NULL DEFAULT 0, tb_asco_5 REAL NOT NULL DEFAULT 0, tb_asco_6 REAL NOT NULL DEFAULT 0, tb_asco_7 REAL NOT NULL DEFAULT 0, tb_asco_8 REAL NOT NULL DEFAULT 0, tb_asco_9 REAL NOT NULL DEFAULT 0, tb_asco_10 REAL NOT NULL DEFAULT 0, tb_asco_11 REAL NOT NULL DEFAULT 0, tb_asco_12 REAL NOT NULL DEFAULT 0,
+  tb_pprov_1 REAL NOT NULL DEFAULT 0, tb_pprov_2 REAL NOT NULL DEFAULT 0, tb_pprov_3 REAL NOT NULL DEFAULT 0, tb_pprov_4 REAL NOT NULL DEFAULT 0, tb_pprov_5 REAL NOT NULL DEFAULT 0, tb_pprov_6 REAL NOT NULL DEFAULT 0, tb_pprov_7 REAL NOT NULL DEFAULT 0, tb_pprov_8 REAL NOT NULL DEFAULT 0, tb_pprov_9 REAL NOT NULL DEFAULT 0, tb_pprov_10 REAL NOT NULL DEFAULT 0, tb_pprov_11 REAL NOT NULL DEFAULT 0, tb_pprov_12 REAL NOT NULL DEFAULT 0,
+  tb_pripa_1 REAL NOT NULL DEFAULT 0, tb_pripa_2 REAL NOT NULL DEFAULT 0, tb_pripa_3 REAL NOT NULL DEFAULT 0, tb_pripa_4 REAL NOT NULL DEFAULT 0, tb_pripa_5 REAL NOT NULL DEFAULT 0, tb_pripa_6 REAL NOT NULL DEFAULT 0, tb_pripa_7 REAL NOT NULL DEFAULT 0, tb_pripa_8 REAL NOT NULL DEFAULT 0, tb_pripa_9 REAL NOT NULL DEFAULT 0, tb_pripa_10 REAL NOT NULL DEFAULT 0, tb_pripa_11 REAL NOT NULL DEFAULT 0, tb_pripa_12 REAL NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, tb_codscpr));
+
+-- CRM: activities (cract, numbered by TABNUMA 'C7', of a lead, an opportunity, a campaign; the
+-- operator who made it, ca_opnomeinc the one in charge, planned and done on ca_dataprev/ca_dataes)
+-- with who works them (cractopp), their kinds (tabtaco, tb_color), the opportunities (opportun) and
+-- the relations between users of the social features (surelaz, CLDLBMENU.CreaRelazione).
+CREATE TABLE cract (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ca_codcrac INTEGER NOT NULL, ca_codlead INTEGER NOT NULL DEFAULT 0,
+  ca_codoppo INTEGER NOT NULL DEFAULT 0, ca_codcamp INTEGER NOT NULL DEFAULT 0, ca_codtaco INTEGER NOT NULL DEFAULT 0,
+  ca_oggetto TEXT, ca_opnome TEXT COLLATE NOCASE, ca_opnomeinc TEXT COLLATE NOCASE, ca_opinc INTEGER NOT NULL DEFAULT 0,
+  ca_opinc2 INTEGER NOT NULL DEFAULT 0, ca_opinc3 INTEGER NOT NULL DEFAULT 0, ca_opinc4 INTEGER NOT NULL DEFAULT 0,
+  ca_status TEXT NOT NULL DEFAULT 'D', ca_dataprev DATETIME, ca_oraprev REAL NOT NULL DEFAULT 0, ca_dataes DATETIME,
+  ca_oraes REAL NOT NULL DEFAULT 0, PRIMARY KEY (codditt, ca_codcrac));
+CREATE TABLE cractopp (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', cap_codcrac INTEGER NOT NULL, cap_opcrmincpr TEXT COLLATE NOCASE NOT NULL,
+  cap_status TEXT NOT NULL DEFAULT ' ', cap_dataes DATETIME, cap_oraes REAL NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, cap_codcrac, cap_opcrmincpr));
+CREATE TABLE tabtaco (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtaco INTEGER NOT NULL, tb_destaco TEXT, tb_color INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, tb_codtaco));
+CREATE TABLE opportun (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', op_codoppo INTEGER NOT NULL, op_codlead INTEGER NOT NULL DEFAULT 0,
+  op_oggetto TEXT, op_opnomeinc TEXT COLLATE NOCASE, op_opinc INTEGER NOT NULL DEFAULT 0, op_conseg INTEGER NOT NULL DEFAULT 0,
+  op_codpartn INTEGER NOT NULL DEFAULT 0, op_agente INTEGER NOT NULL DEFAULT 0, op_agente2 INTEGER NOT NULL DEFAULT 0,
+  op_codcptr INTEGER NOT NULL DEFAULT 0, op_codcamp INTEGER NOT NULL DEFAULT 0, op_codperv INTEGER NOT NULL DEFAULT 0,
+  op_codtopp INTEGER NOT NULL DEFAULT 0, op_codmsos INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, op_codoppo));
+CREATE TABLE surelaz (
+  sur_relid INTEGER NOT NULL PRIMARY KEY, sur_opnome TEXT COLLATE NOCASE NOT NULL, sur_opnome2 TEXT COLLATE NOCASE NOT NULL,
+  sur_attiva TEXT NOT NULL DEFAULT 'S');
+-- Keys marked by a session (instid -1, the operator in ke_codart, its process in ke_rigaa), removed
+-- at its end (CLD__MENU.ResetTtkeys).
+CREATE TABLE ttkeys (instid INTEGER NOT NULL, ke_codart TEXT COLLATE NOCASE, ke_rigaa INTEGER NOT NULL DEFAULT 0);
+
+-- Budgets of a job: the model rows of the job kind (probudget, probudgetd) copied to a new job
+-- (budget, budgetd, CLDLBMENU.GeneraNumcommeca_CreaBudget).
+CREATE TABLE probudget (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pb_tipork TEXT NOT NULL, pb_riga REAL NOT NULL,
+  pb_subcommeca TEXT NOT NULL DEFAULT ' ', pb_conto INTEGER NOT NULL DEFAULT 0, pb_origine TEXT, pb_darave TEXT, pb_unmis TEXT,
+  PRIMARY KEY (codditt, pb_tipork, pb_riga));
+CREATE TABLE probudgetd (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pbd_tipork TEXT NOT NULL, pbd_riga REAL NOT NULL, pbd_rigaa INTEGER NOT NULL,
+  pbd_codart TEXT COLLATE NOCASE, pbd_desart TEXT, pbd_codlavo INTEGER NOT NULL DEFAULT 0, pbd_deslavo TEXT, pbd_unmis TEXT,
+  PRIMARY KEY (codditt, pbd_tipork, pbd_riga, pbd_rigaa));
+CREATE TABLE budget (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', bu_tipork TEXT NOT NULL, bu_escomp INTEGER NOT NULL,
+  bu_commeca INTEGER NOT NULL, bu_codcena INTEGER NOT NULL, bu_codcfam TEXT NOT NULL, bu_riga REAL NOT NULL,
+  bu_subcommeca TEXT NOT NULL DEFAULT ' ', bu_conto INTEGER NOT NULL DEFAULT 0, bu_origine TEXT, bu_darave TEXT, bu_unmis TEXT,
+  PRIMARY KEY (codditt, bu_tipork, bu_escomp, bu_commeca, bu_codcena, bu_codcfam, bu_riga));
+CREATE TABLE budgetd (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', bud_tipork TEXT NOT NULL, bud_escomp INTEGER NOT NULL,
+  bud_commeca INTEGER NOT NULL, bud_codcena INTEGER NOT NULL, bud_codcfam TEXT NOT NULL, bud_riga REAL NOT NULL,
+  bud_rigaa INTEGER NOT NULL, bud_codart TEXT COLLATE NOCASE, bud_desart TEXT, bud_codlavo INTEGER NOT NULL DEFAULT 0,
+  bud_deslavo TEXT, bud_unmis TEXT, PRIMARY KEY (codditt, bud_tipork, bud_escomp, bud_commeca, bud_codcena, bud_codcfam, bud_riga, bud_rigaa));
+
+-- Scripts the company loads when a form opens (confproc, pr_context 'F'; CLDLBMENU.GetConfPrcPreload).
+CREATE TABLE confproc (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pr_context TEXT NOT NULL, pr_scriptnet TEXT NOT NULL DEFAULT 'N', pr_testo TEXT);
+
+-- Data warehouse (CLDLBMENU.CreaQuery, QueryGenerica, QueryGenericaWhere): the fact rows of each
+-- scenario (dwarehe, dw_scenario; sales 1 by article and account), the saved analyses (tabdwim,
+-- of a scenario), their dimensions (dwselect, ds_valcombo C code, D description, E both, F
+-- description and code), filters (dwfilt), shown dimensions (dwselvis), calculated fields
+-- (dwcamcal), user rights (dwcrus), layout (dwlayoute), the saved history (dwimsto, dwselsto),
+-- the import runs (dwimpsce); the tables their dimensions join: the roots of variants (artroot),
+-- the extensions of accounts (anaext), jobs (commess, subcomm), the CRM, the analytic and the
+-- following decode tables.
+CREATE TABLE dwarehe (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', dw_scenario INTEGER NOT NULL, dw_sceprogr INTEGER NOT NULL DEFAULT 0,
+  dw_tipork TEXT NOT NULL DEFAULT ' ', dw_anno INTEGER NOT NULL DEFAULT 0, dw_serie TEXT NOT NULL DEFAULT ' ',
+  dw_numdoc INTEGER NOT NULL DEFAULT 0, dw_riga INTEGER NOT NULL DEFAULT 0, dw_rigaoff INTEGER NOT NULL DEFAULT 0,
+  dw_datmov DATETIME, dw_annotco INTEGER NOT NULL DEFAULT 0, dw_integr TEXT NOT NULL DEFAULT 'N',
+  dw_codart TEXT COLLATE NOCASE, dw_fase INTEGER NOT NULL DEFAULT 0, dw_lotto INTEGER NOT NULL DEFAULT 0,
+  dw_conto INTEGER NOT NULL DEFAULT 0, dw_coddest INTEGER NOT NULL DEFAULT 0, dw_coddest2 INTEGER NOT NULL DEFAULT 0,
+  dw_codcli INTEGER NOT NULL DEFAULT 0, dw_controp INTEGER NOT NULL DEFAULT 0, dw_contocontr INTEGER NOT NULL DEFAULT 0,
+  dw_commeca INTEGER NOT NULL DEFAULT 0, dw_subcommeca TEXT NOT NULL DEFAULT ' ', dw_codcena INTEGER NOT NULL DEFAULT 0,
+  dw_codcfam TEXT COLLATE NOCASE, dw_codcope INTEGER NOT NULL DEFAULT 0, dw_codlavo INTEGER NOT NULL DEFAULT 0,
+  dw_codmaca INTEGER NOT NULL DEFAULT 0, dw_coddivi INTEGER NOT NULL DEFAULT 0, dw_codstab INTEGER NOT NULL DEFAULT 0,
+  dw_livrib INTEGER NOT NULL DEFAULT 0, dw_idpriana2 INTEGER NOT NULL DEFAULT 0, dw_idrigarg INTEGER NOT NULL DEFAULT 0,
+  dw_codvalu INTEGER NOT NULL DEFAULT 0, dw_codcage INTEGER NOT NULL DEFAULT 0, dw_codcage2 INTEGER NOT NULL DEFAULT 0,
+  dw_causale INTEGER NOT NULL DEFAULT 0, dw_magaz INTEGER NOT NULL DEFAULT 0, dw_codpaga INTEGER NOT NULL DEFAULT 0,
+  dw_codpaga2 INTEGER NOT NULL DEFAULT 0, dw_tipobf INTEGER NOT NULL DEFAULT 0, dw_codtpro INTEGER NOT NULL DEFAULT 0,
+  dw_codstag INTEGER NOT NULL DEFAULT 0, dw_codtes INTEGER NOT NULL DEFAULT 0, dw_codrepc TEXT COLLATE NOCASE,
+  dw_codrepr1 INTEGER NOT NULL DEFAULT 0, dw_codrepr2 INTEGER NOT NULL DEFAULT 0, dw_codrepr3 INTEGER NOT NULL DEFAULT 0,
+  dw_codrepr4 INTEGER NOT NULL DEFAULT 0, dw_codrepr5 INTEGER NOT NULL DEFAULT 0, dw_codrepr6 INTEGER NOT NULL DEFAULT 0,
+  dw_motipork TEXT NOT NULL DEFAULT ' ', dw_moanno INTEGER NOT NULL DEFAULT 0, dw_moserie TEXT NOT NULL DEFAULT ' ',
+  dw_monumord INTEGER NOT NULL DEFAULT 0, dw_moriga INTEGER NOT NULL DEFAULT 0, dw_origca TEXT NOT NULL DEFAULT ' ',
+  dw_tipore TEXT NOT NULL DEFAULT ' ', dw_colli REAL NOT NULL DEFAULT 0, dw_quantfatt REAL NOT NULL DEFAULT 0);
+CREATE TABLE tabdwim (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_coddwim INTEGER NOT NULL, tb_desdwim TEXT,
+  tb_dwscenario INTEGER NOT NULL DEFAULT 1, PRIMARY KEY (codditt, tb_coddwim));
+CREATE TABLE dwselect (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ds_coddwim INTEGER NOT NULL, ds_coddimd INTEGER NOT NULL,
+  ds_valcombo TEXT NOT NULL DEFAULT 'C', PRIMARY KEY (codditt, ds_coddwim, ds_coddimd));
+CREATE TABLE dwfilt (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', fi_coddwim INTEGER NOT NULL, fi_coddimd INTEGER NOT NULL,
+  fi_progr INTEGER NOT NULL, fi_alias TEXT, fi_not TEXT NOT NULL DEFAULT 'N', fi_null TEXT NOT NULL DEFAULT 'N',
+  fi_tipocond TEXT, fi_val1 TEXT, fi_val2 TEXT, PRIMARY KEY (codditt, fi_coddwim, fi_coddimd, fi_progr));
+CREATE TABLE dwselvis (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', dsv_coddwim INTEGER NOT NULL, dsv_coddimd INTEGER NOT NULL,
+  PRIMARY KEY (codditt, dsv_coddwim, dsv_coddimd));
+CREATE TABLE dwcamcal (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', cc_coddwim INTEGER NOT NULL);
+CREATE TABLE dwcrus (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', dd_coddwim INTEGER NOT NULL, dd_alias TEXT NOT NULL,
+  dd_conto INTEGER NOT NULL DEFAULT 0, dd_coddest INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE dwlayoute (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', dl_coddwim INTEGER NOT NULL);
+CREATE TABLE dwimsto (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_coddwim INTEGER NOT NULL, tb_dataora DATETIME NOT NULL,
+  PRIMARY KEY (codditt, tb_coddwim, tb_dataora));
+CREATE TABLE dwselsto (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ds_coddwim INTEGER NOT NULL, ds_dataora DATETIME NOT NULL,
+  ds_coddimd INTEGER NOT NULL, ds_valcombo TEXT NOT NULL DEFAULT 'C', PRIMARY KEY (codditt, ds_coddwim, ds_dataora, ds_coddimd));
+CREATE TABLE dwimpsce (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', sce_codscen INTEGER NOT NULL, sce_progr INTEGER NOT NULL,
+  PRIMARY KEY (codditt, sce_codscen, sce_progr));
+CREATE TABLE artroot (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', arr_codroot TEXT COLLATE NOCASE NOT NULL, PRIMARY KEY (codditt, arr_codroot));
+CREATE TABLE anaext (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ax_conto INTEGER NOT NULL, ax_coddest INTEGER NOT NULL DEFAULT 0,
+  ax_combo1 TEXT, ax_combo2 TEXT, ax_combo3 TEXT, PRIMARY KEY (codditt, ax_conto, ax_coddest));
+CREATE TABLE commess (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', co_comme INTEGER NOT NULL, co_descr1 TEXT, co_conto INTEGER NOT NULL DEFAULT 0,
+  co_codarea INTEGER NOT NULL DEFAULT 0, co_codseta INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, co_comme));
+CREATE TABLE subcomm (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', sco_commeca INTEGER NOT NULL, sco_subcommeca TEXT NOT NULL,
+  PRIMARY KEY (codditt, sco_commeca, sco_subcommeca));
+CREATE TABLE lavmano (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', lcm_progr INTEGER NOT NULL, lcm_commeca INTEGER NOT NULL DEFAULT 0,
+  lcm_codlavo INTEGER NOT NULL DEFAULT 0, lcm_codcope INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, lcm_progr));
+CREATE TABLE anagca (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ac_conto INTEGER NOT NULL, ac_descr1 TEXT, ac_codpcca TEXT COLLATE NOCASE,
+  PRIMARY KEY (codditt, ac_conto));
+CREATE TABLE anagca2 (ac_conto INTEGER NOT NULL PRIMARY KEY, ac_descr1 TEXT);
+CREATE TABLE movoff (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mo_tipork TEXT NOT NULL, mo_anno INTEGER NOT NULL,
+  mo_serie TEXT NOT NULL, mo_numord INTEGER NOT NULL, mo_vers INTEGER NOT NULL DEFAULT 0, mo_riga INTEGER NOT NULL,
+  mo_codart TEXT COLLATE NOCASE, mo_codforn INTEGER NOT NULL DEFAULT 0, mo_codcfam TEXT COLLATE NOCASE,
+  mo_codtpro INTEGER NOT NULL DEFAULT 0, mo_codmsos INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, mo_tipork, mo_anno, mo_serie, mo_numord, mo_vers, mo_riga));
+-- Order rows: joined by the sales scenario, and to deliver mo_quant less mo_quaeva unless closed
+-- (mo_flevas 'S'; CLD__MENU.12 future availability, the zoom of open orders).
+CREATE TABLE movord (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mo_tipork TEXT NOT NULL, mo_anno INTEGER NOT NULL,
+  mo_serie TEXT NOT NULL, mo_numord INTEGER NOT NULL, mo_riga INTEGER NOT NULL, mo_fase INTEGER NOT NULL DEFAULT 0,
+  mo_quant REAL NOT NULL DEFAULT 0, mo_quaeva REAL NOT NULL DEFAULT 0, mo_flevas TEXT NOT NULL DEFAULT 'C',
+  PRIMARY KEY (codditt, mo_tipork, mo_anno, mo_serie, mo_numord, mo_riga));
+-- The order rows by article, warehouse and delivery date, ordered (ko_ordin) or committed (ko_impeg)
+-- (CLD__MENU.12 future availability).
+CREATE TABLE keyord (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ko_tipork TEXT NOT NULL, ko_anno INTEGER NOT NULL,
+  ko_serie TEXT NOT NULL, ko_numord INTEGER NOT NULL, ko_riga INTEGER NOT NULL, ko_codart TEXT COLLATE NOCASE,
+  ko_fase INTEGER NOT NULL DEFAULT 0, ko_magaz INTEGER NOT NULL DEFAULT 0, ko_datcons DATETIME, ko_ordin INTEGER NOT NULL DEFAULT 0,
+  ko_impeg INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, ko_tipork, ko_anno, ko_serie, ko_numord, ko_riga));
+CREATE TABLE nnchiam (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', op_codchia INTEGER NOT NULL, op_codlead INTEGER NOT NULL DEFAULT 0,
+  op_codart TEXT COLLATE NOCASE, op_commeca INTEGER NOT NULL DEFAULT 0, op_codcena INTEGER NOT NULL DEFAULT 0,
+  op_codmsos INTEGER NOT NULL DEFAULT 0, op_codperv INTEGER NOT NULL DEFAULT 0, op_codtchi INTEGER NOT NULL DEFAULT 0,
+  op_opinc INTEGER NOT NULL DEFAULT 0, op_opresp INTEGER NOT NULL DEFAULT 0, op_opricc INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (codditt, op_codchia));
+CREATE TABLE attconsc (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ac_codattc INTEGER NOT NULL, ac_codchia INTEGER NOT NULL DEFAULT 0,
+  ac_codtaco INTEGER NOT NULL DEFAULT 0, ac_opinc INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, ac_codattc));
+CREATE TABLE attconscd (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', acd_codattc INTEGER NOT NULL, acd_riga INTEGER NOT NULL,
+  acd_codart TEXT COLLATE NOCASE, acd_contoca INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, acd_codattc, acd_riga));
+-- The decode tables of the dimensions: code tb_cod<name>, description tb_des<name>; per company but
+-- for those DALCONF has for all (payments, general contra accounts) and those joined without company.
+CREATE TABLE tabcate (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcate INTEGER NOT NULL, tb_descate TEXT, PRIMARY KEY (codditt, tb_codcate));
+CREATE TABLE tabcana (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcana INTEGER NOT NULL, tb_descana TEXT, PRIMARY KEY (codditt, tb_codcana));
+CREATE TABLE tabcpcl (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcpcl INTEGER NOT NULL, tb_descpcl TEXT, PRIMARY KEY (codditt, tb_codcpcl));
+CREATE TABLE tabcscl (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcscl INTEGER NOT NULL, tb_descscl TEXT, PRIMARY KEY (codditt, tb_codcscl));
+CREATE TABLE tabperv (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codperv INTEGER NOT NULL, tb_desperv TEXT, PRIMARY KEY (codditt, tb_codperv));
+CREATE TABLE tabcptr (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcptr INTEGER NOT NULL, tb_descptr TEXT, PRIMARY KEY (codditt, tb_codcptr));
+CREATE TABLE tabtpbf (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtpbf INTEGER NOT NULL, tb_destpbf TEXT, PRIMARY KEY (codditt, tb_codtpbf));
+CREATE TABLE tabtpro (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtpro INTEGER NOT NULL, tb_destpro TEXT, PRIMARY KEY (codditt, tb_codtpro));
+CREATE TABLE tabstag (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codstag INTEGER NOT NULL, tb_desstag TEXT, PRIMARY KEY (codditt, tb_codstag));
+CREATE TABLE tabgmer (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codgmer INTEGER NOT NULL, tb_desgmer TEXT, PRIMARY KEY (codditt, tb_codgmer));
+CREATE TABLE tabsgme (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codsgme INTEGER NOT NULL, tb_dessgme TEXT, PRIMARY KEY (codditt, tb_codsgme));
+CREATE TABLE tabtipa (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtipa INTEGER NOT NULL, tb_destipa TEXT, PRIMARY KEY (codditt, tb_codtipa));
+CREATE TABLE tabmarc (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codmarc INTEGER NOT NULL, tb_desmarc TEXT, PRIMARY KEY (codditt, tb_codmarc));
+CREATE TABLE tabcpar (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcpar INTEGER NOT NULL, tb_descpar TEXT, PRIMARY KEY (codditt, tb_codcpar));
+CREATE TABLE tabcsar (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcsar INTEGER NOT NULL, tb_descsar TEXT, PRIMARY KEY (codditt, tb_codcsar));
+CREATE TABLE tabappr (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codappr INTEGER NOT NULL, tb_desappr TEXT, PRIMARY KEY (codditt, tb_codappr));
+CREATE TABLE tablavo (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codlavo INTEGER NOT NULL, tb_deslavo TEXT, PRIMARY KEY (codditt, tb_codlavo));
+CREATE TABLE tabzone (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codzone INTEGER NOT NULL, tb_deszone TEXT, PRIMARY KEY (codditt, tb_codzone));
+CREATE TABLE tabdivi (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_coddivi INTEGER NOT NULL, tb_desdivi TEXT, PRIMARY KEY (codditt, tb_coddivi));
+CREATE TABLE tabcena (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcena INTEGER NOT NULL, tb_descena TEXT, PRIMARY KEY (codditt, tb_codcena));
+CREATE TABLE tabcope (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcope INTEGER NOT NULL, tb_descope TEXT, PRIMARY KEY (codditt, tb_codcope));
+CREATE TABLE tabmaca (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codmaca INTEGER NOT NULL, tb_desmaca TEXT, PRIMARY KEY (codditt, tb_codmaca));
+CREATE TABLE tabarea (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codarea INTEGER NOT NULL, tb_desarea TEXT, PRIMARY KEY (codditt, tb_codarea));
+CREATE TABLE tabseta (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codseta INTEGER NOT NULL, tb_desseta TEXT, PRIMARY KEY (codditt, tb_codseta));
+CREATE TABLE tabcamp (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcamp INTEGER NOT NULL, tb_descamp TEXT, PRIMARY KEY (codditt, tb_codcamp));
+CREATE TABLE tabtopp (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtopp INTEGER NOT NULL, tb_destopp TEXT, PRIMARY KEY (codditt, tb_codtopp));
+CREATE TABLE tabmsos (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codmsos INTEGER NOT NULL, tb_desmsos TEXT, PRIMARY KEY (codditt, tb_codmsos));
+CREATE TABLE tabtchi (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtchi INTEGER NOT NULL, tb_destchi TEXT, PRIMARY KEY (codditt, tb_codtchi));
+CREATE TABLE tabbanc (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codbanc INTEGER NOT NULL, tb_desbanc TEXT, PRIMARY KEY (codditt, tb_codbanc));
+CREATE TABLE tabcove (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcove INTEGER NOT NULL, tb_descove TEXT,
+  tb_concove INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, tb_codcove));
+CREATE TABLE tabcfam (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcfam TEXT COLLATE NOCASE NOT NULL, tb_descfam TEXT, PRIMARY KEY (codditt, tb_codcfam));
+CREATE TABLE tabpaga (tb_codpaga INTEGER NOT NULL PRIMARY KEY, tb_despaga TEXT);
+CREATE TABLE tabcovg (tb_codcovg INTEGER NOT NULL PRIMARY KEY, tb_descovg TEXT);
+CREATE TABLE tabcaca (tb_codcaca INTEGER NOT NULL PRIMARY KEY, tb_descaca TEXT);
+CREATE TABLE tabstpg (tb_codstpg INTEGER NOT NULL PRIMARY KEY, tb_desstpg TEXT);
+CREATE TABLE tabnaut (tb_codnaut INTEGER NOT NULL PRIMARY KEY, tb_desnaut TEXT);
+CREATE TABLE tabmast (tb_codpcon TEXT COLLATE NOCASE NOT NULL, tb_codmast INTEGER NOT NULL, tb_desmast TEXT,
+  PRIMARY KEY (tb_codpcon, tb_codmast));
+CREATE TABLE tabmac2 (tb_codpcca TEXT COLLATE NOCASE NOT NULL, tb_codmac2 INTEGER NOT NULL, tb_desmac2 TEXT,
+  PRIMARY KEY (tb_codpcca, tb_codmac2));
+-- The classes of the articles, level 1 to 5 (artclas1-5: the code of a level under those above it,
+-- as DALCONF keys them) and the views of each article's class and its description (the dimensions
+-- Classificazione_art_liv1-5).
+CREATE TABLE artclas1 (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', acl_descla1 TEXT,
+  acl_codcla1 TEXT COLLATE NOCASE NOT NULL,
+  PRIMARY KEY (codditt, acl_codcla1));
+CREATE TABLE artclas2 (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', acl_descla2 TEXT,
+  acl_codcla1 TEXT COLLATE NOCASE NOT NULL, acl_codcla2 TEXT COLLATE NOCASE NOT NULL,
+  PRIMARY KEY (codditt, acl_codcla1, acl_codcla2));
+CREATE TABLE artclas3 (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', acl_descla3 TEXT,
+  acl_codcla1 TEXT COLLATE NOCASE NOT NULL, acl_codcla2 TEXT COLLATE NOCASE NOT NULL, acl_codcla3 TEXT COLLATE NOCASE NOT NULL,
+  PRIMARY KEY (codditt, acl_codcla1, acl_codcla2, acl_codcla3));
+CREATE TABLE artclas4 (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', acl_descla4 TEXT,
+  acl_codcla1 TEXT COLLATE NOCASE NOT NULL, acl_codcla2 TEXT COLLATE NOCASE NOT NULL, acl_codcla3 TEXT COLLATE NOCASE NOT NULL,
+  acl_codcla4 TEXT COLLATE NOCASE NOT NULL,
+  PRIMARY KEY (codditt, acl_codcla1, acl_codcla2, acl_codcla3, acl_codcla4));
+CREATE TABLE artclas5 (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', acl_descla5 TEXT,
+  acl_codcla1 TEXT COLLATE NOCASE NOT NULL, acl_codcla2 TEXT COLLATE NOCASE NOT NULL, acl_codcla3 TEXT COLLATE NOCASE NOT NULL,
+  acl_codcla4 TEXT COLLATE NOCASE NOT NULL, acl_codcla5 TEXT COLLATE NOCASE NOT NULL,
+  PRIMARY KEY (codditt, acl_codcla1, acl_codcla2, acl_codcla3, acl_codcla4, acl_codcla5));
+CREATE VIEW busvw_artico_cla1 AS SELECT artico.codditt, ar_codart, ar_codcla1, acl_descla1
+  FROM artico LEFT JOIN artclas1 ON artclas1.codditt = artico.codditt AND acl_codcla1 = ar_codcla1;
+CREATE VIEW busvw_artico_cla2 AS SELECT artico.codditt, ar_codart, ar_codcla2, acl_descla2
+  FROM artico LEFT JOIN artclas2 ON artclas2.codditt = artico.codditt AND acl_codcla1 = ar_codcla1 AND acl_codcla2 = ar_codcla2;
+CREATE VIEW busvw_artico_cla3 AS SELECT artico.codditt, ar_codart, ar_codcla3, acl_descla3
+  FROM artico LEFT JOIN artclas3 ON artclas3.codditt = artico.codditt AND acl_codcla1 = ar_codcla1 AND acl_codcla2 = ar_codcla2 AND acl_codcla3 = ar_codcla3;
+CREATE VIEW busvw_artico_cla4 AS SELECT artico.codditt, ar_codart, ar_codcla4, acl_descla4
+  FROM artico LEFT JOIN artclas4 ON artclas4.codditt = artico.codditt AND acl_codcla1 = ar_codcla1 AND acl_codcla2 = ar_codcla2 AND acl_codcla3 = ar_codcla3
+    AND acl_codcla4 = ar_codcla4;
+CREATE VIEW busvw_artico_cla5 AS SELECT artico.codditt, ar_codart, ar_codcla5, acl_descla5
+  FROM artico LEFT JOIN artclas5 ON artclas5.codditt = artico.codditt AND acl_codcla1 = ar_codcla1 AND acl_codcla2 = ar_codcla2 AND acl_codcla3 = ar_codcla3
+    AND acl_codcla4 = ar_codcla4 AND acl_codcla5 = ar_codcla5;

@@ -316,4 +316,48 @@ Partial Public Class CLDLBBASE
     End Function
 #End Region
 
+#Region " Lotti (analotti, database azienda) "
+    'Con anaditac.ac_lotti2 = 'S' l'ID del lotto (alo_lotto) non e' il codice del lotto ma un progressivo della
+    'ditta, dal numeratore TABNUMA 'LX'; alo_lottox e' il codice scritto sull'etichetta
+    Public Overridable Function LottoxCreaID(ByVal strDitta As String, ByRef lId As Integer, ByRef dbConn As DbConnection) As Boolean
+        Try
+            lId = LegNuma(strDitta, "LX", " ", 0, True, dbConn)
+            lId = AggNuma(strDitta, "LX", " ", 0, lId, True, False, "", dbConn)
+            Return True
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>L'ID del lotto strLottox dell'articolo; falso (lId 0) se l'articolo non ha quel lotto.</summary>
+    Public Overridable Function LottoxGetID(ByVal strDitta As String, ByVal strCodart As String, ByVal strLottox As String, ByRef lId As Integer, ByRef dbConn As DbConnection) As Boolean
+        Dim dttLotto As DataTable = Nothing
+        Try
+            lId = 0
+            dttLotto = oCld.OpenRecordsetParConn("SELECT alo_lotto FROM analotti WHERE codditt = @p0 AND alo_codart = @p1 AND alo_lottox = @p2", DBTIPO.DBAZI, dbConn,
+                                                 strDitta, strCodart, strLottox)
+            If dttLotto.Rows.Count = 0 Then Return False
+            lId = NTSCInt(dttLotto.Rows(0)("alo_lotto"))
+            Return True
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
+    ''' <summary>Falso se il codice lotto e' gia' di un altro articolo della ditta, che torna in strCodartOut.</summary>
+    Public Overridable Function LottoxCheckLottoUnivoco(ByVal strDitta As String, ByVal strCodart As String, ByVal strLottox As String, ByRef strCodartOut As String) As Boolean
+        Dim dttLotto As DataTable = Nothing
+        Try
+            strCodartOut = ""
+            dttLotto = oCld.OpenRecordsetPar("SELECT alo_codart FROM analotti WHERE codditt = @p0 AND alo_lottox = @p1 AND alo_codart <> @p2 ORDER BY alo_codart",
+                                             DBTIPO.DBAZI, strDitta, strLottox, strCodart)
+            If dttLotto.Rows.Count = 0 Then Return True
+            strCodartOut = NTSCStr(dttLotto.Rows(0)("alo_codart"))
+            Return False
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+#End Region
+
 End Class

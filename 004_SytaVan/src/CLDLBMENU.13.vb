@@ -383,7 +383,7 @@ Partial Public Class CLDLBMENU
                          " AND pn_datreg = " & CDataSQL(strDatreg) & _
                          " AND pn_numreg = " & lNumreg.ToString & _
                          IIf(bRegTmagAnticipo = True, "", " AND pn_tmnumdoc <> 0").ToString & _
-                         "AND pn_tmtipreg = "
+                         " AND pn_tmtipreg = "
                 If lr = 1 Then
                     mySql += "'F'"
                 Else
