@@ -861,7 +861,7 @@ Public Class SBS_MENU
                                 Case "SytaVan.NTSTextBoxData"
                                     CType(objV, NTSTextBoxData).IS_NTSClick()
                                 Case "SytaVan.NTSMemoBox"
-                                    CType(objV, NTSTextBoxData).IS_NTSClick()
+                                    CType(objV, NTSMemoBox).IS_NTSClick()
                                 Case "SytaVan.NTSPictureBox"
                                     CType(objV, NTSPictureBox).IS_NTSClick()
                                 Case "SytaVan.NTSRichTextBox"
@@ -929,7 +929,7 @@ Public Class SBS_MENU
                                 Case "SytaVan.NTSMemoBox"
                                     bInAggServerFromClient = True
                                     If CType(objV, NTSMemoBox).Text <> strVal And strVal <> "ç" Then
-                                        If Not CType(objV, NTSMemoBox).ContainsFocus Then CType(objV, NTSTextBox).Focus()
+                                        If Not CType(objV, NTSMemoBox).ContainsFocus Then CType(objV, NTSMemoBox).Focus()
                                         CType(objV, NTSMemoBox).IS_SimulateTextAsKeydown()
                                         CType(objV, NTSMemoBox).Text = strVal
                                         Dim aRowDelete() As DataRow = oFrmSource.IS_dttTextSend.Select("name = " & CStrSQL(CType(objV, Control).Name))
@@ -945,7 +945,7 @@ Public Class SBS_MENU
                                 Case "SytaVan.NTSRichTextBox"
                                     bInAggServerFromClient = True
                                     If CType(objV, NTSRichTextBox).Text <> strVal And strVal <> "ç" Then
-                                        If Not CType(objV, NTSRichTextBox).ContainsFocus Then CType(objV, NTSTextBox).Focus()
+                                        If Not CType(objV, NTSRichTextBox).ContainsFocus Then CType(objV, NTSRichTextBox).Focus()
                                         CType(objV, NTSRichTextBox).Text = strVal
                                         Dim aRowDelete() As DataRow = oFrmSource.IS_dttTextSend.Select("name = " & CStrSQL(CType(objV, Control).Name))
                                         If aRowDelete.Length > 0 Then
@@ -1048,6 +1048,8 @@ Public Class SBS_MENU
                         Case "GetTreeViewNode"
 
                             oFrmSource.IS_NTSUIcontrol_NTSTreeView_NodeChanged(CType(objV, NTSTreeView), Nothing)
+                            ' Under Mono the tree sees the program's changes of its nodes only once it has its handle
+                            If Not CType(objV, NTSTreeView).IsHandleCreated Then Call CType(objV, NTSTreeView).Handle.ToInt64()
 
                         Case "GetGridData"
                             oFrmSource.IS_NTSUIcontrol_NTSGrid_DataSourceListChanged(CType(objV, NTSGrid).DataSource, Nothing)
@@ -1226,6 +1228,8 @@ Public Class SBS_MENU
                         ' one wins. The "?" part is required.
                         Case "TreeViewAfterSelect"
                             Dim aDef As String() = strVal.Split("?"c)
+                            ' Under Mono a tree raises AfterSelect only once it has its handle (Enter makes it in SetCtrlFocus)
+                            If Not CType(objV, NTSTreeView).IsHandleCreated Then Call CType(objV, NTSTreeView).Handle.ToInt64()
                             'Entry Standard
                             Dim aNode() As TreeNode = CType(objV, NTSTreeView).Nodes.Find(aDef(0), True)
                             If aNode.Length = 0 AndAlso CType(objV, NTSTreeView).Name = "trMenu" Then
@@ -1239,11 +1243,15 @@ Public Class SBS_MENU
                                     CType(objV, NTSTreeView).IS_strLastNodeFocus = CType(objV, NTSTreeView).IS_GetNodeName(CType(objV, NTSTreeView).SelectedNode)
                                 End If
                             Next
-                        ' The value is "key?button". An empty key clears the selection, and an
-                        ' unrecognised button name leaves MouseButtons.None. The click handler
-                        ' then runs with whichever node is selected.
+                        ' The value is the node name (IS_GetNodeName, "key?parentç") then
+                        ' "?button"; a root may leave out its empty parent part ("key?button").
+                        ' An empty key clears the selection, and an unrecognised button name
+                        ' leaves MouseButtons.None. The click handler then runs with whichever
+                        ' node is selected.
                         Case "TreeViewNodeMouseClick"
                             Dim aDef As String() = strVal.Split("?"c)
+                            Dim strBottone As String = aDef(aDef.Length - 1)
+                            If aDef.Length = 2 Then aDef(1) = ""
                             If aDef(0) = "" Then
                                 CType(objV, NTSTreeView).SelectedNode = Nothing
                             Else
@@ -1258,7 +1266,7 @@ Public Class SBS_MENU
                             End If
                             Dim mb As MouseButtons
 
-                            Select Case aDef(1)
+                            Select Case strBottone
                                 Case "Left"
                                     mb = Windows.Forms.MouseButtons.Left
                                 Case "Right"
@@ -1283,7 +1291,8 @@ Public Class SBS_MENU
 
                                 aNode(0).Expand()
 
-                                If aNode(0).IsExpanded = False Then
+                                ' Under Mono a leaf too reports IsExpanded after Expand
+                                If aNode(0).IsExpanded = False OrElse aNode(0).Nodes.Count = 0 Then
                                     'Non sono riuscito ad espandere
                                     'Provo a recuperare i dati
                                     oFrmSource.IS_NTSUIcontrol_NTSTreeView_AfterCollapse(objV, New System.Windows.Forms.TreeViewEventArgs(aNode(0)))

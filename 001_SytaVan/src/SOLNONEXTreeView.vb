@@ -105,6 +105,21 @@ Public Class NTSTreeView
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
 
         MyBase.WndProc(m)
+        ' These message filters also test m.Result, which is only set after MyBase.WndProc
+        ' has processed the message, so the base call must stay first.
+        IS_ControllaNodi((m.Msg = &H110F And m.WParam = 0 And m.LParam = 0 And m.Result = 0) Or _
+                (m.Msg = &H1101 And m.WParam = 0 And m.Result = 1) Or _
+                (m.Msg = &HB And m.WParam = 0 And m.LParam = 0 And m.Result = 0) Or _
+                (m.Msg = &H113F And m.WParam = 0 And m.LParam <> 0 And m.Result = 1))
+    End Sub
+
+    ' Mono's TreeView gets none of those messages: it repaints after each change of its nodes
+    Protected Overrides Sub OnInvalidated(ByVal e As System.Windows.Forms.InvalidateEventArgs)
+        MyBase.OnInvalidated(e)
+        IS_ControllaNodi(True)
+    End Sub
+
+    Private Sub IS_ControllaNodi(ByVal bNodiCambiati As Boolean)
         If (Not CLN__STD.IsBis()) Then Exit Sub
 
         Dim x As Integer = 0 : Dim i As Integer = 0
@@ -126,12 +141,7 @@ Public Class NTSTreeView
                     bNodeChange = True
                 End If
             Else
-                ' These message filters also test m.Result, which is only set after MyBase.WndProc
-                ' has processed the message, so the base call must stay first.
-                If (m.Msg = &H110F And m.WParam = 0 And m.LParam = 0 And m.Result = 0) Or _
-                        (m.Msg = &H1101 And m.WParam = 0 And m.Result = 1) Or _
-                        (m.Msg = &HB And m.WParam = 0 And m.LParam = 0 And m.Result = 0) Or _
-                        (m.Msg = &H113F And m.WParam = 0 And m.LParam <> 0 And m.Result = 1) Then
+                If bNodiCambiati Then
 
                     'Controllo aggiunta di un NODE
                     If Me.Nodes.Count > Me.oNodeRootTmp.Count Then

@@ -1,0 +1,126 @@
+' SBS_MENU.ProcessMessage on a child program with a grid, a tree and a memo box, in the session SbsMenuTests builds (behind the licence check).
+
+Partial Public Class SbsMenuTests
+    ' The client's answers to the memo form the program opens; with none left it ends the modal loop, as a lost client does
+    Private ReadOnly qRisposteMemo As New Queue(Of String)
+
+    Private Sub ClienteMemo(ByRef strRequest As String, ByRef strRespond As String)
+        strRespond = If(qRisposteMemo.Count > 0, qRisposteMemo.Dequeue, "***CHIUDI***")
+    End Sub
+
+    Private Function ApriAlbero() As FRMSBSALB
+        Assert.StartsWith("CTRL:FORM;PARENT:;NAME:FRMSBSALB|", Richiesta("UI:BNSBSTST.FRMSBSALB"))
+        Return CType(oBus.GetCurrentForm, FRMSBSALB)
+    End Function
+
+    <Fact>
+    Public Sub TestoDelMemo()
+        Dim frm As FRMSBSALB = ApriAlbero()
+        ' the text typed in memo boxes that the server has not focused
+        Richiesta("FRMSBSALB.1.edNote.Leave.Riga uno")
+        Assert.Equal("Riga uno", frm.edNote.Text)
+        Richiesta("FRMSBSALB.1.edTesto.Leave.Riga due")
+        Assert.Equal("Riga due", frm.edTesto.Text)
+        Richiesta("FRMSBSALB.1.edNote.Click.")
+        Assert.Equal(1, frm.nClickNote)
+        ' the memo form the program opens: the client types in it and closes it with OK
+        AddHandler oBus.SentToSockClient, AddressOf ClienteMemo
+        qRisposteMemo.Enqueue("FRM__MEMO.1.edMemo.Leave.Testo lungo")
+        qRisposteMemo.Enqueue("FRM__MEMO.1.cmdOk.Click.")
+        Richiesta("FRMSBSALB.1.cmdMemo.Click.")
+        Assert.Contains("§FRM__MEMO.1|FRM__MEMO|UIMODAL|CTRL:FORM;PARENT:;NAME:FRM__MEMO|", lstPush(0))
+        Assert.Contains("|FRM__MEMO|FORM|CLOSE|", lstPush(lstPush.Count - 1))
+        Assert.Equal("Testo lungo", frm.strMemo)
+    End Sub
+
+    <Fact>
+    Public Sub SelezioneEClickSuiNodi()
+        Dim frm As FRMSBSALB = ApriAlbero()
+        ' a select before any Enter on the tree: the program's AfterSelect runs, the client is told
+        Assert.Contains("§FRMSBSALB.1|trAlbero|TREECURRNODE|B1?A1ç", Richiesta("FRMSBSALB.1.trAlbero.TreeViewAfterSelect.B1?A1ç"))
+        Assert.Equal("B1", frm.strNodoSel)
+        ' a click names the node ("key?parentç", a root may leave out its empty parent part) and then the button
+        Richiesta("FRMSBSALB.1.trAlbero.TreeViewNodeMouseClick.A1?Middle")
+        Assert.Equal("A1 Middle", frm.strNodoClick)
+        Richiesta("FRMSBSALB.1.trAlbero.TreeViewNodeMouseClick.B1?A1ç?Right")
+        Assert.Equal("B1 Right", frm.strNodoClick)
+    End Sub
+
+    <Fact>
+    Public Sub NodiDelProgramma()
+        ApriAlbero()
+        Assert.Equal("§FRMSBSALB.1|trAlbero|TREEDATA|RESET§FRMSBSALB.1|trAlbero|TREEDATA|NODEADDED?^0??A1??Radice?-1?-1§FRMSBSALB.1|trAlbero|TREEDATA|NODEADDED?A1??B1?A1ç?Figlio?-1?-1", Richiesta("FRMSBSALB.1.trAlbero.GetTreeViewNode."))
+        ' a node the program adds reaches the client with the reply
+        Assert.Contains("§FRMSBSALB.1|trAlbero|TREEDATA|NODEADDED?A1??B2?A1ç?Nuovo?-1?-1", Richiesta("FRMSBSALB.1.cmdNodo.Click."))
+        ' a leaf does not stay expanded on the client
+        Assert.Contains("§FRMSBSALB.1|trAlbero|TREENODECOLLAPSE|B2?A1ç", Richiesta("FRMSBSALB.1.trAlbero.CTRL_TreeView_AfterExpand.B2?A1ç"))
+    End Sub
+
+    <Fact>
+    Public Sub DatiEModificaDellaGriglia()
+        Dim frm As FRMSBSALB = ApriAlbero()
+        Assert.Equal("§FRMSBSALB.1|grRighe|DATA|RESET§FRMSBSALB.1|grRighe|DATA|ROWADDED:0|xx_codice:R1|xx_descr:Prima§FRMSBSALB.1|grRighe|DATA|ROWADDED:1|xx_codice:R2|xx_descr:Seconda§FRMSBSALB.1|grRighe|CURRENTCELL|0:xx_codice", Richiesta("FRMSBSALB.1.grRighe.GetGridData."))
+        Richiesta("FRMSBSALB.1.grRighe.Enter.")
+        Assert.Contains("§FRMSBSALB.1|grRighe|DATA|ROWCHANGED:1|xx_descr:Nuova", Richiesta("FRMSBSALB.1.grRighe.CellValueChanged.1.xx_descr.Nuova"))
+        Assert.Equal("Nuova", frm.dttRighe.Rows(1)!xx_descr)
+    End Sub
+End Class
+
+''' <summary>The child program of these tests: a grid on a DataTable, a tree, a memo box, a rich text box, a button that opens the memo form and one that adds a node.</summary>
+Public Class FRMSBSALB
+    Inherits FRM__CHIL
+
+    Public grRighe As New NTSGrid With {.Name = "grRighe", .Location = New Point(10, 10), .Size = New Size(300, 120)}
+    Public grvRighe As New NTSGridView With {.Name = "grvRighe"}
+    Public xx_codice As New NTSGridColumn With {.Name = "xx_codice", .Caption = "Codice", .Visible = True, .VisibleIndex = 0}
+    Public xx_descr As New NTSGridColumn With {.Name = "xx_descr", .Caption = "Descrizione", .Visible = True, .VisibleIndex = 1}
+    Public WithEvents trAlbero As New NTSTreeView With {.Name = "trAlbero", .Location = New Point(10, 140), .Size = New Size(200, 100)}
+    Public WithEvents edNote As New NTSMemoBox With {.Name = "edNote", .Location = New Point(220, 140), .Size = New Size(200, 60)}
+    Public edTesto As New NTSRichTextBox With {.Name = "edTesto", .Location = New Point(220, 210), .Size = New Size(200, 30)}
+    Public WithEvents cmdMemo As New NTSButton With {.Name = "cmdMemo", .Text = "Note", .Location = New Point(10, 250)}
+    Public WithEvents cmdNodo As New NTSButton With {.Name = "cmdNodo", .Text = "Nodo", .Location = New Point(100, 250)}
+    Public dttRighe As New DataTable
+    Public strMemo As String = "", strNodoSel As String = "", strNodoClick As String = "", nClickNote As Integer = 0
+
+    Public Overloads Function Init(ByRef Menu As CLE__MENU, ByRef Param As CLE__CLDP, Optional ByVal Ditta As String = "", Optional ByRef SharedControls As CLE__EVNT = Nothing) As Boolean
+        MyBase.Init(Menu, Param, Ditta)
+        Name = Me.GetType.Name
+        Text = "Albero"
+        grRighe.MainView = grvRighe
+        grRighe.ViewCollection.Add(grvRighe)
+        grvRighe.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {xx_codice, xx_descr})
+        Controls.AddRange(New Control() {grRighe, trAlbero, edNote, edTesto, cmdMemo, cmdNodo})
+        dttRighe.Columns.Add("xx_codice", GetType(String))
+        dttRighe.Columns.Add("xx_descr", GetType(String))
+        dttRighe.Rows.Add("R1", "Prima")
+        dttRighe.Rows.Add("R2", "Seconda")
+        dttRighe.AcceptChanges()
+        grvRighe.NTSSetParam(oMenu, "Righe")
+        xx_codice.NTSSetParamSTR(oMenu, "Codice", 10)
+        xx_descr.NTSSetParamSTR(oMenu, "Descrizione", 40)
+        grRighe.DataSource = New BindingSource With {.DataSource = dttRighe}
+        edNote.NTSSetParam(oMenu, "Note", 0)
+        trAlbero.Nodes.Add("A1", "Radice").Nodes.Add("B1", "Figlio")
+        Return True
+    End Function
+
+    Private Sub trAlbero_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles trAlbero.AfterSelect
+        strNodoSel = e.Node.Name
+    End Sub
+
+    Private Sub trAlbero_NodeMouseClick(ByVal sender As Object, ByVal e As TreeNodeMouseClickEventArgs) Handles trAlbero.NodeMouseClick
+        strNodoClick = e.Node.Name & " " & e.Button.ToString
+    End Sub
+
+    Private Sub edNote_Click(ByVal sender As Object, ByVal e As EventArgs) Handles edNote.Click
+        nClickNote += 1
+    End Sub
+
+    Private Sub cmdMemo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdMemo.Click
+        strMemo = NTSBigBox("", "Note", 0, True, False, False)
+    End Sub
+
+    Private Sub cmdNodo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdNodo.Click
+        trAlbero.Nodes(0).Nodes.Add("B2", "Nuovo")
+    End Sub
+End Class
