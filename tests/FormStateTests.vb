@@ -1,48 +1,8 @@
 ' The form's state on the client, through SBS_MENU.ProcessMessage after LOGIN (behind the licence
 ' check): what the form's code changes reaches the reply, combo and focus events from the client,
 ' the resume after a connection lost during a message box.
-Imports System.IO
-Imports System.Reflection
 
-<Collection("Db")>
-Public Class FormStateTests
-    Implements IDisposable
-
-    Private ReadOnly f As DbFixture
-    Private ReadOnly oBus As New SBS_MENU
-    Private ReadOnly strSoType As String, bNetOnly As Boolean
-    ' What the client answers to what the server pushes during a message box
-    Private strRispostaClient As String = ""
-
-    ''' <summary>The session as SbsMenuTests builds it, with the test child program in NetDir.</summary>
-    Public Sub New(ByVal fix As DbFixture)
-        f = fix
-        ImpostaBis(True)
-        File.Copy(GetType(FRMSBSSTA).Assembly.Location, Path.Combine(f.App.NetDir, "BNSBSTST.DLL"), True)
-        oBus.Start("", "127.0.0.1", 8085, 7, "2017.1", "2017.1", "", "127.0.0.1", "")
-        Campo("oMenu").SetValue(oBus, f.Menu)
-        Campo("oApp").SetValue(oBus, f.App)
-        strSoType = f.App.SO_TYPE : bNetOnly = f.App.User.NetOnly
-        f.Menu.oBusnet_IS = oBus : f.App.oBusIS = oBus
-        f.App.SO_TYPE = "WIN" : f.App.User.NetOnly = True
-        f.Menu.oCld = New CLE__GESC
-        f.Menu.oChildModal.Clear()
-        AddHandler oBus.SentToSockClient, Sub(ByRef strReq As String, ByRef strResp As String) strResp = strRispostaClient
-    End Sub
-
-    Private Shared Function Campo(ByVal strNome As String) As FieldInfo
-        Return GetType(SBS_MENU).GetField(strNome, BindingFlags.Instance Or BindingFlags.NonPublic)
-    End Function
-
-    Private Shared Sub ImpostaBis(ByVal bVal As Boolean)
-        GetType(CLN__STD).GetField("BUSIS", BindingFlags.Static Or BindingFlags.NonPublic).SetValue(Nothing, bVal)
-    End Sub
-
-    Private Function Richiesta(ByVal strReq As String) As String
-        Dim strRisp As String = ""
-        oBus.ProcessMessage(strReq, strRisp)
-        Return strRisp
-    End Function
+Partial Public Class SbsMenuTests
 
     Private Function ApriForm() As FRMSBSSTA
         Richiesta("UI:BNSBSTST.FRMSBSSTA")
@@ -90,17 +50,10 @@ Public Class FormStateTests
     <Fact>
     Public Sub RipresaDopoConnessionePersaInUnMessaggio()
         ApriForm()
-        strRispostaClient = "***CHIUDI***"
+        ' the client is gone: it answers the message box with the end of the connection
+        AddHandler oBus.SentToSockClient, Sub(ByRef strReq As String, ByRef strResp As String) strResp = "***CHIUDI***"
         Richiesta("FRMSBSSTA.1.cmdAvvisa.Click.")
         Assert.StartsWith("0|CTRL:FORM;PARENT:;NAME:FRMSBSSTA|", Richiesta("CAMBIA_SESSIONE_GETLAYOUT|"))
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each oRow As DataRow In CType(Campo("dttForm").GetValue(oBus), DataTable).Rows
-            CType(oRow("frm"), FRM__CHIL).Dispose()
-        Next
-        ImpostaBis(False)
-        f.App.SO_TYPE = strSoType : f.App.User.NetOnly = bNetOnly : f.App.oBusIS = Nothing : f.Menu.oBusnet_IS = Nothing
     End Sub
 End Class
 
