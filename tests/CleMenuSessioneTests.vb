@@ -349,4 +349,48 @@ Public Class CleMenuSessioneTests
         Sql("UPDATE accdito SET opdi_abilit = 'N'", DBTIPO.DBAZI)
         Assert.Equal("False False", Lead(10))
     End Sub
+    ''' <summary>The lead of an account and destination, with the CRM module of the company (extended 32 or supplementary 8); none without it.</summary>
+    <Fact>
+    Public Sub LeadDelConto()
+        For Each strSQL As String In {"INSERT INTO leads (le_codlead, le_descr1, le_conto, le_coddest) VALUES (8, 'Rossi', 5, 0), (9, 'Rossi filiale', 5, 2)",
+                                      "INSERT INTO anagra (an_conto, an_tipo, an_descr1) VALUES (5, 'C', 'Rossi')"}
+            Sql(strSQL, DBTIPO.DBAZI)
+        Next
+        Try
+            Assert.Equal(9, f.Cld.CercaLeadDaConto("DITTA1", "", 5, 2, 0, 32))
+            Assert.Equal(8, f.Cld.CercaLeadDaConto("DITTA1", "C", 5, 0, 0, 0, 8))
+            Assert.Equal(0, f.Cld.CercaLeadDaConto("DITTA1", "F", 5, 0, 0, 32))
+            ' the session's company has no CRM module
+            Assert.Equal(0, m.CercaLeadDaConto("DITTA1", 5, 0))
+        Finally
+            Sql("DELETE FROM leads WHERE le_codlead IN (8, 9)", DBTIPO.DBAZI)
+            Sql("DELETE FROM anagra WHERE an_conto = 5", DBTIPO.DBAZI)
+        End Try
+    End Sub
+
+    ''' <summary>The agenda of a user: the activities planned in the days asked that the user made, has in charge or works, in the states asked.</summary>
+    <Fact>
+    Public Sub AgendaDellUtente()
+        For Each strSQL As String In {"INSERT INTO tabtaco (tb_codtaco, tb_destaco, tb_color) VALUES (1, 'Visita', 255)",
+                                      "INSERT INTO cract (ca_codcrac, ca_codtaco, ca_oggetto, ca_opnome, ca_opnomeinc, ca_status, ca_dataprev, ca_oraprev) VALUES " &
+                                      "(1, 1, 'Mia', 'admin', 'admin', 'D', '2024-05-02', 10), (2, 1, 'In carico', 'mario', 'admin', 'E', '2024-05-03', 9), " &
+                                      "(3, 1, 'Lavorata', 'mario', 'mario', 'A', '2024-05-04', 9), (4, 1, 'Di altri', 'mario', 'mario', 'D', '2024-05-02', 8), " &
+                                      "(5, 1, 'Dopo', 'admin', 'admin', 'D', '2024-06-01', 8)",
+                                      "INSERT INTO cractopp (cap_codcrac, cap_opcrmincpr) VALUES (3, 'admin'), (4, 'luca')"}
+            Sql(strSQL, DBTIPO.DBAZI)
+        Next
+        Try
+            Dim dtt As DataTable = Nothing
+            Dim Agenda = Function(bAnnullate As Boolean) As String
+                             Assert.True(m.SocialGetDataAgenda("DITTA1", New Date(2024, 5, 1).ToShortDateString, New Date(2024, 5, 31).ToShortDateString, "admin", True, True, bAnnullate, dtt))
+                             Return String.Join(" ", dtt.Rows.Cast(Of DataRow).Select(Function(r) r("ca_oggetto").ToString & ":" & r("tb_color").ToString))
+                         End Function
+            Assert.Equal("Mia:255 In carico:255", Agenda(False))
+            Assert.Equal("Mia:255 In carico:255 Lavorata:255", Agenda(True))
+        Finally
+            Sql("DELETE FROM tabtaco", DBTIPO.DBAZI)
+            Sql("DELETE FROM cract", DBTIPO.DBAZI)
+            Sql("DELETE FROM cractopp", DBTIPO.DBAZI)
+        End Try
+    End Sub
 End Class

@@ -392,8 +392,7 @@ Public Class LbmenuJobsTests
     End Sub
     ''' <summary>
     ''' The checks before a journal entry is deleted: due dates that another entry settled, definitive VAT rows,
-    ''' analytic rows of a closed period; the declaration of intent it closed reopened. (The deletion itself, CancellaRegistrazione, updates testmag with an
-    ''' UPDATE ... FROM ... JOIN on testmag and deletes without FROM, which ParseSql does not translate.)
+    ''' analytic rows of a closed period; the declaration of intent it closed reopened.
     ''' </summary>
     <Fact>
     Public Sub ControlliPrimaDellaCancellazioneRegistrazione()
@@ -421,6 +420,37 @@ Public Class LbmenuJobsTests
             Assert.Equal("N", Leggi("SELECT di_chiusa FROM dichint").Rows(0)(0))
         Finally
             Sql("DELETE FROM scaden", "DELETE FROM moviva", "DELETE FROM priana2", "UPDATE tabanaz SET tb_dtulaca = NULL", "DELETE FROM dichint")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A normal entry deleted: its rows, VAT and analytic rows, the due date it made; the one it settled reopened, the
+    ''' document and the supplier's document it booked no longer booked, the VAT settlements from its month on not valid.
+    ''' </summary>
+    <Fact>
+    Public Sub CancellaRegistrazioneNormale()
+        Sql("INSERT INTO tabpecg (tb_codpecg) VALUES (1)", "INSERT INTO tabcauc (tb_codcauc, tb_descauc) VALUES (10, 'Fattura')",
+            "INSERT INTO prinot (pn_datreg, pn_numreg, pn_riga, pn_conto, pn_causale, pn_scadenz, pn_annpar, pn_alfpar, pn_numpar, pn_tmtipork, pn_tmanno, " &
+            "pn_tmserie, pn_tmnumdoc, pn_tmtipreg) VALUES ('2024-03-10', 5, 1, 100, 10, 'S', 2024, 'A', 7, 'A', 2024, 'A', 1, 'F'), " &
+            "('2024-03-10', 5, 2, 200, 10, 'N', 0, ' ', 0, 'A', 2024, 'A', 2, 'I')",
+            "INSERT INTO scaden (sc_conto, sc_annpar, sc_alfpar, sc_numpar, sc_numrata, sc_causale, sc_datreg, sc_numreg, sc_flsaldato, sc_dtsaldato, sc_rgsaldato) " &
+            "VALUES (100, 2024, 'A', 7, 1, 10, '2024-03-10', 5, 'N', NULL, 0), (100, 2024, 'A', 7, 2, 10, '2024-02-01', 3, 'S', '2024-03-10', 5)",
+            "INSERT INTO moviva (mi_datreg, mi_numreg, mi_riga) VALUES ('2024-03-10', 5, 1)",
+            "INSERT INTO priana2 (pa2_progr, pa2_datreg, pa2_numreg) VALUES (3, '2024-03-10', 5)", "INSERT INTO pria2comp (pac_progr) VALUES (3)",
+            "INSERT INTO testmag (tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_flcont, tm_datregef, tm_numregef) VALUES ('A', 2024, 'A', 1, 'S', '2024-03-10', 5)",
+            "INSERT INTO testpar (tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_flcont, tm_datregin, tm_numrgin) VALUES ('A', 2024, 'A', 2, 'S', '2024-03-10', 5)",
+            "INSERT INTO liqiva (lq_anno, lq_periodo) VALUES (2024, 2), (2024, 3), (2024, 6)")
+        Try
+            Assert.True(cld.CancellaRegistrazione("DITTA1", New Date(2024, 3, 10).ToShortDateString, 5, "N", False))
+            Assert.Equal(0, Leggi("SELECT * FROM prinot").Rows.Count + Leggi("SELECT * FROM moviva").Rows.Count + Leggi("SELECT * FROM priana2").Rows.Count +
+                         Leggi("SELECT * FROM pria2comp").Rows.Count)
+            Assert.Equal("2:N:0", String.Join(" ", Leggi("SELECT sc_numrata, sc_flsaldato, sc_rgsaldato FROM scaden").Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray))))
+            Assert.Equal("N 0", String.Join(" ", Leggi("SELECT tm_flcont, tm_numregef FROM testmag").Rows(0).ItemArray))
+            Assert.Equal("N 0", String.Join(" ", Leggi("SELECT tm_flcont, tm_numrgin FROM testpar").Rows(0).ItemArray))
+            Assert.Equal("2:S 3:N 6:N", String.Join(" ", Leggi("SELECT lq_periodo, lq_valida FROM liqiva ORDER BY lq_periodo").Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray))))
+        Finally
+            Sql("DELETE FROM tabpecg", "DELETE FROM tabcauc", "DELETE FROM prinot", "DELETE FROM scaden", "DELETE FROM moviva", "DELETE FROM priana2", "DELETE FROM pria2comp",
+                "DELETE FROM testmag", "DELETE FROM testpar", "DELETE FROM liqiva")
         End Try
     End Sub
 

@@ -83,6 +83,28 @@ Public Class ParseSqlTests
         End With
     End Sub
 
+    ''' <summary>
+    ''' The deletion of an advance's journal entry (CLDLBMENU.CancellaRegistrazione): UPDATE testmag ... FROM prinot INNER JOIN
+    ''' testmag on the entry's date and number (tm_datregef, tm_numregef), and DELETE priana2 without FROM.
+    ''' </summary>
+    <Fact>
+    Public Sub CancellazioneDiUnAnticipo()
+        Dim cld As CLDLBMENU = CType(f.NuovaCld("BDLBMENU"), CLDLBMENU)
+        Sql("INSERT INTO tabpecg (tb_codpecg) VALUES (1)",
+            "INSERT INTO prinot (pn_datreg, pn_numreg, pn_riga, pn_conto, pn_tmtipork, pn_tmtipreg) VALUES ('2024-04-02', 8, 1, 100, 'C', 'F')",
+            "INSERT INTO testmag (tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_flcont, tm_datregef, tm_numregef) VALUES ('C', 2024, 'A', 4, 'S', '2024-04-02', 8), " &
+            "('C', 2024, 'A', 5, 'S', '2024-04-02', 9)",
+            "INSERT INTO priana2 (pa2_progr, pa2_datreg, pa2_numreg) VALUES (4, '2024-04-02', 8), (5, '2024-04-02', 9)")
+        Try
+            Assert.True(cld.CancellaRegistrazione("DITTA1", New Date(2024, 4, 2).ToShortDateString, 8, "N", False))
+            Assert.Equal("4:N:0 5:S:9", String.Join(" ", f.Cld.OpenRecordset("SELECT tm_numdoc, tm_flcont, tm_numregef FROM testmag ORDER BY tm_numdoc").Rows.Cast(Of DataRow).Select(
+                Function(r) String.Join(":", r.ItemArray))))
+            Assert.Equal(5, CLN__STD.NTSCInt(f.Cld.OpenRecordset("SELECT pa2_progr FROM priana2").Rows.Cast(Of DataRow).Single()(0)))
+        Finally
+            Sql("DELETE FROM tabpecg", "DELETE FROM prinot", "DELETE FROM testmag", "DELETE FROM priana2")
+        End Try
+    End Sub
+
     ''' <summary>Files linked to a document (CLDLBMENU): found by LEFT(ao_redattore, 9), the "_save.pdf" ones deleted by RIGHT(ao_nomedoc, 9).</summary>
     <Fact>
     Public Sub AllegatiDelDocumento()

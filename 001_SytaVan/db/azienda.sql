@@ -637,6 +637,12 @@ CREATE TABLE princpag (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', rx
 CREATE TABLE movusat (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', mu_progr INTEGER NOT NULL, mu_codusat INTEGER NOT NULL DEFAULT 0,
   mu_descr TEXT, mu_datregr DATETIME, mu_numregr INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, mu_progr, mu_codusat));
+-- VAT settlements of the company per period (lq_periodo the last month of the period settled: 1-12 monthly, 3, 6, 9,
+-- 12 quarterly): CLDLBBASE.InvalidaLiqIVA marks them not valid (lq_valida 'N') from the period of a journal entry
+-- that CancellaRegistrazione deletes on.
+CREATE TABLE liqiva (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', lq_anno INTEGER NOT NULL, lq_periodo INTEGER NOT NULL,
+  lq_valida TEXT NOT NULL DEFAULT 'S', PRIMARY KEY (codditt, lq_anno, lq_periodo));
 
 -- Picking (CLDLBMENU.CreaPicking*): the delivery notes to prepare (testprb, rows movprb, their
 -- extra data movmagtc and serial numbers movmatr; carriers tabvett), gathered into a picking list

@@ -52,7 +52,7 @@ Partial Public Class CLDLBBASE
     End Function
 #End Region
 
-#Region " Valute e IVA (cambi, tabvalu, tabciva: database azienda) "
+#Region " Valute e IVA (cambi, tabvalu, tabciva, liqiva: database azienda) "
     ''' <summary>Cambio della valuta valido alla data (l'ultimo registrato fino a quella data); 0 se manca.</summary>
     Public Overridable Function CercaCambioDiOggi(ByVal nCodVal As Integer, ByVal dtDataValidita As String) As Decimal
         Dim dttCambi As DataTable = Nothing
@@ -128,6 +128,21 @@ Partial Public Class CLDLBBASE
             Return 0
         End If
         Return ArrDbl(dImportoin / dCambiout, CInt(IIf(bPrzun, TrovaNdecSuPrzUn(0), TrovaNdec(0))))
+    End Function
+
+    ''' <summary>
+    ''' Le liquidazioni IVA della ditta (liqiva) dal periodo della data di registrazione in poi non valgono piu' (lq_valida 'N'): una
+    ''' registrazione cambiata o cancellata va liquidata di nuovo. lq_periodo e' l'ultimo mese del periodo liquidato.
+    ''' </summary>
+    Public Overridable Function InvalidaLiqIVA(ByVal strDitta As String, ByVal strDatreg As String, ByVal dbConn As DbConnection) As Boolean
+        Dim dtDatreg As Date = NTSCDate(strDatreg)
+        Try
+            oCld.ExecuteParConn("UPDATE liqiva SET lq_valida = 'N' WHERE codditt = @p0 AND (lq_anno > @p1 OR (lq_anno = @p1 AND lq_periodo >= @p2))", DBTIPO.DBAZI, dbConn,
+                                strDitta, dtDatreg.Year, dtDatreg.Month)
+            Return True
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
     End Function
 
     ''' <summary>Decimali degli importi della valuta (0 = valuta di conto).</summary>
@@ -218,6 +233,28 @@ Partial Public Class CLDLBBASE
         End Try
     End Function
 
+    ''' <summary>
+    ''' Lead legato al conto lConto e alla sua destinazione lCoddest1 (leads.le_conto, le_coddest); 0 se non c'e' o se la ditta
+    ''' non ha il CRM (modulo esteso 32 o supplementare 8, come CLE__MENU.IsCrmUser). Con strTipoconto il conto deve essere di quel tipo.
+    ''' </summary>
+    Public Overridable Function CercaLeadDaConto(ByVal strDitta As String, ByVal strTipoconto As String, ByVal lConto As Integer, ByVal lCoddest1 As Integer, ByVal lModuliDittaDitt As Integer, ByVal lModuliExtDittaDitt As Integer) As Integer
+        Return CercaLeadDaConto(strDitta, strTipoconto, lConto, lCoddest1, lModuliDittaDitt, lModuliExtDittaDitt, 0)
+    End Function
+
+    Public Overridable Function CercaLeadDaConto(ByVal strDitta As String, ByVal strTipoconto As String, ByVal lConto As Integer, ByVal lCoddest1 As Integer, ByVal lModuliDittaDitt As Integer, ByVal lModuliExtDittaDitt As Integer, ByVal lModuliSupDittaDitt As Integer) As Integer
+        Dim dttLead As DataTable = Nothing
+        Try
+            If (lModuliExtDittaDitt And 32) = 0 And (lModuliSupDittaDitt And 8) = 0 Then Return 0
+            If NTSCStr(strTipoconto).Trim <> "" AndAlso RitornaTipoConto(lConto, strDitta) <> strTipoconto Then Return 0
+            dttLead = oCld.OpenRecordsetPar("SELECT le_codlead FROM leads WHERE codditt = @p0 AND le_conto = @p1 AND le_coddest = @p2 ORDER BY le_codlead", DBTIPO.DBAZI,
+                                            strDitta, lConto, lCoddest1)
+            If dttLead.Rows.Count = 0 Then Return 0
+            Return NTSCInt(dttLead.Rows(0)("le_codlead"))
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
+    End Function
+
     ''' <summary>Esercizio contabile (tabella esercizi) che contiene dtDate.</summary>
     Public Overridable Function EscompFromDate(ByVal strDitta As String, ByVal dtDate As Date, ByRef nEscomp As Integer, ByRef dttEscomp As DataTable) As Boolean
         Try
@@ -269,6 +306,28 @@ Partial Public Class CLDLBBASE
         Dim strMsg As String = ""
         Dim lNum As Integer = LegNuma(strCodditt, "RC", " ", nAnno, True, dbConn)
         Return AggNuma(strCodditt, "RC", " ", nAnno, lNum, True, False, strMsg, dbConn)
+    End Function
+#End Region
+
+#Region " Agenda (cract, database azienda) "
+    ''' <summary>
+    ''' Le attivita' del CRM (cract, con il tipo tabtaco) previste (ca_dataprev) da strDataStart a strDataEnd che strBusUser ha
+    ''' inserito, ha in carico o lavora (cractopp), negli stati chiesti: da eseguire 'D', eseguite 'E', annullate 'A'; in ordine di
+    ''' data e ora previste. bDaAgenda (l'utente non e' del CRM) non cambia le righe lette.
+    ''' </summary>
+    Public Overridable Function GetDataAgendaSTD(ByVal strDitta As String, ByVal strDataStart As String, ByVal strDataEnd As String, ByVal strBusUser As String, ByVal bDaAgenda As Boolean,
+                                                 ByRef bDaeseguire As Boolean, ByRef bEseguito As Boolean, ByRef bAnnullato As Boolean, ByRef dttOut As DataTable) As Boolean
+        Try
+            dttOut = oCld.OpenRecordsetPar("SELECT cract.*, tb_destaco, tb_color FROM cract LEFT JOIN tabtaco ON cract.codditt = tabtaco.codditt AND ca_codtaco = tb_codtaco " &
+                                           "WHERE cract.codditt = @p0 AND ca_dataprev >= @p1 AND ca_dataprev < @p2 AND ca_status IN (@p3, @p4, @p5) " &
+                                           "AND (ca_opnome = @p6 OR ca_opnomeinc = @p6 OR EXISTS (SELECT cap_codcrac FROM cractopp " &
+                                           "WHERE cractopp.codditt = cract.codditt AND cap_codcrac = ca_codcrac AND cap_opcrmincpr = @p6)) ORDER BY ca_dataprev, ca_oraprev",
+                                           DBTIPO.DBAZI, strDitta, ParData(NTSCDate(strDataStart), DBTIPO.DBAZI, False), ParData(NTSCDate(strDataEnd).AddDays(1), DBTIPO.DBAZI, False),
+                                           If(bDaeseguire, "D", ""), If(bEseguito, "E", ""), If(bAnnullato, "A", ""), strBusUser)
+            Return True
+        Catch ex As Exception
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        End Try
     End Function
 #End Region
 

@@ -276,7 +276,11 @@ Partial Public Class CLN__STD
                         nScan = strIn.IndexOf(" from ")
                         strIn = strIn.Substring(0, nScan) & " where rowid in ( select rowid " & strIn.Substring(nScan) & " ) "
                     End If
+                    'delete tabella where ...: sqlite vuole il from
+                    If Not strIn.StartsWith("delete from ") Then strIn = "delete from " & strIn.Substring(7)
                 End If
+                'update t set ... from a inner join t on ... where ...: in sqlite t non torna nel from, il join va nel where
+                If strIn.StartsWith("update ") And nDBOut = 1 Then strIn = RegularExpressions.Regex.Replace(strIn, "^update (\w+) set (.*?) from (\w+) inner join \1 on (.*?) where (.*)$", "update $1 set $2 from $3 where $4 and ( $5 )")
 
             End If
 
