@@ -349,20 +349,34 @@ Public Class CleMenuSessioneTests
         Sql("UPDATE accdito SET opdi_abilit = 'N'", DBTIPO.DBAZI)
         Assert.Equal("False False", Lead(10))
     End Sub
-    ''' <summary>The lead of an account and destination, with the CRM module of the company (extended 32 or supplementary 8); none without it.</summary>
+    ''' <summary>
+    ''' The lead of an account and destination in a company with the CRM (module 36 of the company, bought as extended module 32),
+    ''' whose operator is a CRM user unless OpIscrmus is 'N'; none without the CRM.
+    ''' </summary>
     <Fact>
-    Public Sub LeadDelConto()
+    Public Sub LeadDelContoConIlCrm()
+        ' CLE__ACTK takes only its first InitActKey: the purchased modules are set and put back as they were
+        Dim fiModuliExt As Reflection.FieldInfo = GetType(CLE__ACTK).GetField("xModuliExtAcquistati", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Dim nModuliExt As Integer = f.App.ActKey.ModuliExtAcquistati
         For Each strSQL As String In {"INSERT INTO leads (le_codlead, le_descr1, le_conto, le_coddest) VALUES (8, 'Rossi', 5, 0), (9, 'Rossi filiale', 5, 2)",
                                       "INSERT INTO anagra (an_conto, an_tipo, an_descr1) VALUES (5, 'C', 'Rossi')"}
             Sql(strSQL, DBTIPO.DBAZI)
         Next
         Try
-            Assert.Equal(9, f.Cld.CercaLeadDaConto("DITTA1", "", 5, 2, 0, 32))
+            Assert.Equal(0, m.CercaLeadDaConto("DITTA1", 5, 2))
+            fiModuliExt.SetValue(f.App.ActKey, nModuliExt Or 32)
+            Sql("UPDATE anazmod SET am_abilit = 'S' WHERE am_modulo = 36", DBTIPO.DBAZI)
+            Assert.Equal(9, m.CercaLeadDaConto("DITTA1", 5, 2))
+            Assert.True(m.IsCrmUser("DITTA1"))
+            Sql("UPDATE operat SET OpIscrmus = 'N' WHERE OpNome = 'admin'")
+            Assert.False(m.IsCrmUser("DITTA1"))
+            ' the supplementary module 8 of the other form; an account of another kind
             Assert.Equal(8, f.Cld.CercaLeadDaConto("DITTA1", "C", 5, 0, 0, 0, 8))
             Assert.Equal(0, f.Cld.CercaLeadDaConto("DITTA1", "F", 5, 0, 0, 32))
-            ' the session's company has no CRM module
-            Assert.Equal(0, m.CercaLeadDaConto("DITTA1", 5, 0))
         Finally
+            fiModuliExt.SetValue(f.App.ActKey, nModuliExt)
+            Sql("UPDATE anazmod SET am_abilit = 'N' WHERE am_modulo = 36", DBTIPO.DBAZI)
+            Sql("UPDATE operat SET OpIscrmus = 'S'")
             Sql("DELETE FROM leads WHERE le_codlead IN (8, 9)", DBTIPO.DBAZI)
             Sql("DELETE FROM anagra WHERE an_conto = 5", DBTIPO.DBAZI)
         End Try

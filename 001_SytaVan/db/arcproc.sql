@@ -26,9 +26,11 @@ CREATE TABLE regprop (
 -- Only probed for its existence (CLD__MENU.IsDbValid).
 CREATE TABLE valprop (vp_nomprop TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, vp_valprop TEXT);
 
--- Version of the archives (CLD__MENU.GetVerDB): rel_sw 'Business', CLE__APP.BUSNET_VERSIONDB.
+-- Version of the archives (CLD__MENU.GetVerDB): rel_sw 'Business', CLE__APP.BUSNET_VERSIONDB; rel_dbpers 'S' a
+-- customized database (CLE__MENU.GetPersDB).
 CREATE TABLE release (
-  rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER, rel_pers TEXT);
+  rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER, rel_pers TEXT,
+  rel_dbpers TEXT NOT NULL DEFAULT 'N');
 
 -- Table definitions read by CLE__MENU.RiempiDalConf; the code adds its own built-in rows.
 CREATE TABLE dalconf (
@@ -37,14 +39,17 @@ CREATE TABLE dalconf (
   dl_descampo TEXT, dl_db TEXT);
 
 -- Operators (CLD__MENU.CheckOperatore); OpSuTipoUser 'N' not a user of the social features
--- (CLDLBMENU.CreaRelazione).
+-- (CLDLBMENU.CreaRelazione), OpSuImage their picture there (CLD__MENU.SocialSaveUserImage); OpIscrmus 'N'
+-- not a CRM user of a company with the CRM (CLE__MENU.IsCrmUser); OpPalmare 'S' works on a handheld
+-- (CLD__MENU.GetUserPalmari).
 CREATE TABLE operat (
   OpNome TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, OpPasswd TEXT, OpAbil TEXT,
   OpDatscad DATETIME, OpAzienda TEXT COLLATE NOCASE, OpRuolo TEXT, OpCodling INTEGER,
   OpLoginsql TEXT, OpPasssql TEXT, OpGruppo INTEGER, OpSulimiti TEXT, OpDatulac DATETIME,
   OpLoginErrati INTEGER, OpTipoAuth TEXT, OpDominio TEXT, OpFiduciario TEXT COLLATE NOCASE,
   OpPwdtmp TEXT, OpSumail TEXT COLLATE NOCASE, OpDescont TEXT, OpDescont2 TEXT,
-  OpSuTipoUser TEXT NOT NULL DEFAULT 'N');
+  OpSuTipoUser TEXT NOT NULL DEFAULT 'N', OpSuImage TEXT, OpIscrmus TEXT NOT NULL DEFAULT 'S',
+  OpPalmare TEXT NOT NULL DEFAULT 'N');
 
 -- Company databases (CLD__MENU.LegDbParam): az_adoconnect is the connect string of each.
 CREATE TABLE aziende (
@@ -120,7 +125,7 @@ INSERT INTO aziende (AzCodaz, AzDescr, az_adoconnect, AzSubdatatype)
 
 -- The menu (CLD__MENU.LegMenu): entries (mnprogr '.' a folder; mnlungdescr 0/2 desktop, 3 web, 4/5
 -- both), their translations, and the programs bound to a module of TABINSG (accmoduli), or
--- enabled per operator group (accoper) and per operator (accopeu); recents, visits of the guide.
+-- enabled per operator group (accoper) and per operator (accopeu).
 CREATE TABLE menupop (
   mnlivello INTEGER NOT NULL, mnliv1 INTEGER NOT NULL, mnliv2 INTEGER NOT NULL, mnliv3 INTEGER NOT NULL,
   mndescr TEXT, mnprogr TEXT COLLATE NOCASE, mnparam TEXT COLLATE NOCASE, mncodstringa INTEGER,
@@ -134,7 +139,22 @@ CREATE TABLE accoper (
   mnop_gruppo INTEGER NOT NULL, mnop_nomprog TEXT COLLATE NOCASE NOT NULL, mnop_abilit TEXT, PRIMARY KEY (mnop_gruppo, mnop_nomprog));
 CREATE TABLE accopeu (
   mnou_opnome TEXT COLLATE NOCASE NOT NULL, mnou_nomprog TEXT COLLATE NOCASE NOT NULL, mnou_abilit TEXT, PRIMARY KEY (mnou_opnome, mnou_nomprog));
-CREATE TABLE recents (rt_ultagg DATETIME);
+
+-- Values last typed in a field of a form (CLD__MENU.ControlRecentsSave, ControlRecentsGet: the text
+-- boxes and grid cells with recents) per database, company, operator, program, form, control, grid
+-- column and the value of the field before it; kept two months (rt_ultagg, CLD__MENU.LegMenu).
+CREATE TABLE recents (
+  rt_db TEXT COLLATE NOCASE NOT NULL, rt_ditta TEXT COLLATE NOCASE NOT NULL, rt_opnome TEXT COLLATE NOCASE NOT NULL,
+  rt_child TEXT COLLATE NOCASE NOT NULL, rt_form TEXT COLLATE NOCASE NOT NULL, rt_ctrlname TEXT COLLATE NOCASE NOT NULL,
+  rt_gridcol TEXT COLLATE NOCASE NOT NULL, rt_filterprec TEXT NOT NULL, rt_cods TEXT NOT NULL, rt_ultagg DATETIME);
+
+-- The operator's dock menu (CLD__MENU.*MenuDock): headers (MnoLivellopr 1, MnoLiv2pr 0) of the menus
+-- 1-2 and the quick starts 3-4, the entries (MnoLivellopr 2, MnoLiv2pr their place) of menus 1-2;
+-- MnoLivello, MnoLiv1-3 the menupop entry.
+CREATE TABLE menuop (
+  MnoOperat TEXT COLLATE NOCASE NOT NULL, MnoLivellopr INTEGER NOT NULL, MnoLiv1pr INTEGER NOT NULL,
+  MnoLiv2pr INTEGER NOT NULL, MnoDescr TEXT, MnoLivello INTEGER, MnoLiv1 INTEGER, MnoLiv2 INTEGER, MnoLiv3 INTEGER,
+  PRIMARY KEY (MnoOperat, MnoLivellopr, MnoLiv1pr, MnoLiv2pr));
 
 -- The operator's own menu (CLD__MENU.GetMnuOperatCustom, SetMnuOperatCustom), in order of MncRiga.
 CREATE TABLE menuopc (

@@ -3,10 +3,11 @@
 -- the only company of the database (CLD__MENU.GetDefCodditt reads it).
 
 -- Companies (CLD__MENU.DittaEsistente, CLD__BASE.LegInstDitt); the last stock closing tb_dtulap
--- (CLDLBMENU.CercaCostoMedioPond) and analytic closing tb_dtulaca (TestPreCancellaRegInPriana2).
+-- (CLDLBMENU.CercaCostoMedioPond) and analytic closing tb_dtulaca (TestPreCancellaRegInPriana2); the
+-- chart of accounts tb_azcodpcon (CLD__MENU.GetDataAutocompletamento of accounts, masters, causals).
 CREATE TABLE tabanaz (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1' PRIMARY KEY, tb_azrags1 TEXT, tb_dtulap DATETIME,
-  tb_dtulaca DATETIME);
+  tb_dtulaca DATETIME, tb_azcodpcon TEXT COLLATE NOCASE);
 
 -- Installation data of the company (CLD__BASE.LegInstDitt reads every column).
 CREATE TABLE tabinst (
@@ -124,9 +125,10 @@ CREATE TABLE artico (
   ar_codcla5 TEXT COLLATE NOCASE, ar_xcombo1 TEXT, ar_xcombo2 TEXT, ar_xcombo3 TEXT,
   PRIMARY KEY (codditt, ar_codart));
 
--- Version of the archives (CLD__MENU.GetVerDB).
+-- Version of the archives (CLD__MENU.GetVerDB); rel_dbpers 'S' a customized database (CLE__MENU.GetPersDB).
 CREATE TABLE release (
-  rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER, rel_pers TEXT);
+  rel_sw TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, rel_maior INTEGER, rel_minor INTEGER, rel_pers TEXT,
+  rel_dbpers TEXT NOT NULL DEFAULT 'N');
 
 -- Numbering per company (tabnuma) and general (tabnumg): tb_numprog is the last number used
 -- (CLDLBBASE.LegNuma, AggNuma, DelNuma, LegNumg, AggNumg, LegAggRegcDitt).
@@ -148,7 +150,8 @@ CREATE TABLE cambi (
   PRIMARY KEY (cb_codvalu, cb_data));
 
 -- Accounts, customers and suppliers (an_tipo), with the state, zone, category, channel, classes and
--- agents that the data-warehouse dimensions join.
+-- agents that the data-warehouse dimensions join; the acronym an_siglaric and address an_indir that
+-- Autocomplete searches too (CLD__MENU.GetDataAutocompletamento by nAutocompleteAnagraSuCod), as of leads.
 CREATE TABLE anagra (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', an_conto INTEGER NOT NULL,
   an_tipo TEXT COLLATE NOCASE NOT NULL DEFAULT 'C', an_descr1 TEXT, an_descr2 TEXT,
@@ -158,7 +161,7 @@ CREATE TABLE anagra (
   an_codpcon TEXT COLLATE NOCASE, an_stato TEXT COLLATE NOCASE, an_zona INTEGER NOT NULL DEFAULT 0,
   an_categ INTEGER NOT NULL DEFAULT 0, an_codcana INTEGER NOT NULL DEFAULT 0, an_claprov INTEGER NOT NULL DEFAULT 0,
   an_clascon INTEGER NOT NULL DEFAULT 0, an_agente INTEGER NOT NULL DEFAULT 0, an_agente2 INTEGER NOT NULL DEFAULT 0,
-  PRIMARY KEY (codditt, an_conto));
+  an_siglaric TEXT COLLATE NOCASE, an_indir TEXT, PRIMARY KEY (codditt, an_conto));
 
 -- Accounting years of the company.
 CREATE TABLE esercizi (
@@ -236,7 +239,7 @@ CREATE TABLE organig (
   og_nomeservu TEXT, og_portaservu INTEGER NOT NULL DEFAULT 0, og_securecu TEXT NOT NULL DEFAULT 'N',
   og_configu TEXT, og_exchuser TEXT, og_pwdmail TEXT, og_exchuseru TEXT, og_pwdmailu TEXT, og_authsecure TEXT,
   og_useimap TEXT NOT NULL DEFAULT 'N', og_ultaggmail DATETIME, og_firmamail TEXT, og_codcont INTEGER NOT NULL DEFAULT 0,
-  PRIMARY KEY (codditt, og_progr));
+  og_codcage INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, og_progr));
 CREATE TABLE leads (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', le_codlead INTEGER NOT NULL, le_descr1 TEXT,
   le_descr2 TEXT, le_email TEXT COLLATE NOCASE, le_conto INTEGER NOT NULL DEFAULT 0,
@@ -246,7 +249,7 @@ CREATE TABLE leads (
   le_codcana INTEGER NOT NULL DEFAULT 0, le_clascon INTEGER NOT NULL DEFAULT 0, le_agente INTEGER NOT NULL DEFAULT 0,
   le_agente2 INTEGER NOT NULL DEFAULT 0, le_codperv INTEGER NOT NULL DEFAULT 0, le_opinc INTEGER NOT NULL DEFAULT 0,
   le_codcptr INTEGER NOT NULL DEFAULT 0, le_codpartn INTEGER NOT NULL DEFAULT 0,
-  PRIMARY KEY (codditt, le_codlead));
+  le_siglaric TEXT COLLATE NOCASE, le_indir TEXT, le_citta TEXT, PRIMARY KEY (codditt, le_codlead));
 CREATE TABLE destdiv (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', dd_conto INTEGER NOT NULL,
   dd_coddest INTEGER NOT NULL, PRIMARY KEY (codditt, dd_conto, dd_coddest));
@@ -288,15 +291,16 @@ CREATE TABLE tabstat (tb_codstat TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, tb_de
 -- Document headers (CLD__MENU.SocialRicercaDocumenti), dates stored 'yyyy-MM-dd'; currency
 -- (0 the company's), prices with VAT (tm_scorpo 'S'), agent and destination read by the PDF of
 -- the document (CLDLBMENU.RitornaDatiDocPerPDF, RitornaDataTablePerPDF); the journal entries that
--- booked them (invoice tm_datregef/tm_numregef, collection tm_datregin/tm_numrgin, tm_flcont 'S' booked).
+-- booked them (invoice tm_datregef/tm_numregef, collection tm_datregin/tm_numrgin, tm_flcont 'S' booked);
+-- delivery date, delivered flag and reference that the documents' zoom of the mail filters (CLDXXWMAI.ZoomSedo).
 CREATE TABLE testmag (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tm_tipork TEXT NOT NULL, tm_anno INTEGER NOT NULL,
   tm_serie TEXT NOT NULL, tm_numdoc INTEGER NOT NULL, tm_datdoc DATETIME, tm_conto INTEGER NOT NULL DEFAULT 0,
   tm_valuta INTEGER NOT NULL DEFAULT 0, tm_scorpo TEXT NOT NULL DEFAULT 'N', tm_codagen INTEGER NOT NULL DEFAULT 0,
   tm_coddest INTEGER NOT NULL DEFAULT 0, tm_flcont TEXT NOT NULL DEFAULT 'N', tm_datregef DATETIME,
   tm_numregef INTEGER NOT NULL DEFAULT 0, tm_datregin DATETIME, tm_numrgin INTEGER NOT NULL DEFAULT 0,
-  tm_datregom DATETIME, tm_numregom INTEGER NOT NULL DEFAULT 0,
-  PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
+  tm_datregom DATETIME, tm_numregom INTEGER NOT NULL DEFAULT 0, tm_datcons DATETIME, tm_flevas TEXT NOT NULL DEFAULT 'N',
+  tm_riferim TEXT, PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
 
 -- CRM rights of the operators (CLD__MENU.CercaAccessiCrmDaLead): on a lead (acclead), on the
 -- leads of another operator (acccrm, opcr_alopnome), on the company (accdito).
@@ -501,12 +505,14 @@ CREATE TABLE testmagc (
   PRIMARY KEY (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc));
 
 -- Headers of orders (testord) and offers (testoff, in versions), read to name a document's PDF
--- (CLDLBMENU.RitornaDataTablePerPDF).
+-- (CLDLBMENU.RitornaDataTablePerPDF); the dates, subject, delivered flag and reference the zooms of the
+-- mail filter (CLDXXWMAI.ZoomSedo, ZoomSeor).
 CREATE TABLE testord (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', td_tipork TEXT NOT NULL, td_anno INTEGER NOT NULL,
   td_serie TEXT NOT NULL, td_numord INTEGER NOT NULL, td_conto INTEGER NOT NULL DEFAULT 0,
   td_valuta INTEGER NOT NULL DEFAULT 0, td_scorpo TEXT NOT NULL DEFAULT 'N', td_codagen INTEGER NOT NULL DEFAULT 0,
-  td_coddest INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, td_tipork, td_anno, td_serie, td_numord));
+  td_coddest INTEGER NOT NULL DEFAULT 0, td_datord DATETIME, td_datcons DATETIME, td_flevas TEXT NOT NULL DEFAULT 'N',
+  td_riferim TEXT, PRIMARY KEY (codditt, td_tipork, td_anno, td_serie, td_numord));
 CREATE TABLE testoff (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', td_tipork TEXT NOT NULL, td_anno INTEGER NOT NULL,
   td_serie TEXT NOT NULL, td_numord INTEGER NOT NULL, td_vers INTEGER NOT NULL DEFAULT 0,
@@ -514,7 +520,7 @@ CREATE TABLE testoff (
   td_scorpo TEXT NOT NULL DEFAULT 'N', td_codagen INTEGER NOT NULL DEFAULT 0, td_coddest INTEGER NOT NULL DEFAULT 0,
   td_opnomeinc TEXT COLLATE NOCASE, td_codoppo INTEGER NOT NULL DEFAULT 0, td_opinc INTEGER NOT NULL DEFAULT 0,
   td_codagen2 INTEGER NOT NULL DEFAULT 0, td_tipobf INTEGER NOT NULL DEFAULT 0, td_codcfam TEXT COLLATE NOCASE,
-  PRIMARY KEY (codditt, td_tipork, td_anno, td_serie, td_numord, td_vers));
+  td_datord DATETIME, td_datcons DATETIME, td_oggetto TEXT, PRIMARY KEY (codditt, td_tipork, td_anno, td_serie, td_numord, td_vers));
 
 -- Attached files (CLDLBMENU.SalvaAllole, GetAllole, SovrascriviAllole, CancellaAllolePDF): of a
 -- document (ao_tipo 'M' stock, 'O' orders, '!' offers; ao_tipork 'F' a file), article, job, lot or
@@ -559,7 +565,7 @@ CREATE TABLE tabaext (
 -- (princomp, pnnote), analytic rows (priana, priana2 with their pria2comp), the documents booked
 -- (testmag, testpar), the declarations of intent (dichint, di_chiusa); the journal parameters
 -- (tabpecg row 1: effects and rates accounts, the correction causal) and causals (tabcauc,
--- tb_tipmov 'I' unpaid). TestPreCancellaRegIn* look in ritenut, pagcomp, movcesp, prfatt,
+-- tb_tipmov 'I' unpaid; of the chart of accounts tb_codpcon, ' ' of all, as Autocomplete offers them). TestPreCancellaRegIn* look in ritenut, pagcomp, movcesp, prfatt,
 -- princpag, movusat for rows that stop the deletion.
 CREATE TABLE prinot (
   codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pn_datreg DATETIME NOT NULL, pn_numreg INTEGER NOT NULL,
@@ -628,7 +634,8 @@ CREATE TABLE dichint (
 CREATE TABLE tabpecg (
   tb_codpecg INTEGER NOT NULL PRIMARY KEY, tb_contreff INTEGER NOT NULL DEFAULT 0, tb_coneff INTEGER NOT NULL DEFAULT 0,
   tb_conclabpd INTEGER NOT NULL DEFAULT 0, tb_conclrb INTEGER NOT NULL DEFAULT 0, tb_caupref INTEGER NOT NULL DEFAULT 0);
-CREATE TABLE tabcauc (tb_codcauc INTEGER NOT NULL PRIMARY KEY, tb_descauc TEXT, tb_tipmov TEXT NOT NULL DEFAULT ' ');
+CREATE TABLE tabcauc (tb_codcauc INTEGER NOT NULL PRIMARY KEY, tb_descauc TEXT, tb_tipmov TEXT NOT NULL DEFAULT ' ',
+  tb_codpcon TEXT COLLATE NOCASE NOT NULL DEFAULT ' ');
 CREATE TABLE ritenut (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', rt_datreg DATETIME, rt_numreg INTEGER NOT NULL DEFAULT 0);
 CREATE TABLE pagcomp (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', rtp_datreg DATETIME, rtp_numreg INTEGER NOT NULL DEFAULT 0);
 CREATE TABLE movcesp (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', me_datregpn DATETIME, me_numregpn INTEGER NOT NULL DEFAULT 0);
@@ -925,13 +932,15 @@ CREATE TABLE attconscd (
   acd_codart TEXT COLLATE NOCASE, acd_contoca INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, acd_codattc, acd_riga));
 -- The decode tables of the dimensions: code tb_cod<name>, description tb_des<name>; per company but
 -- for those DALCONF has for all (payments, general contra accounts) and those joined without company.
+-- The document kinds (tabtpbf) carry the document types they take (tb_tiporkok, Autocomplete keeps those of the form's type).
 CREATE TABLE tabcate (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcate INTEGER NOT NULL, tb_descate TEXT, PRIMARY KEY (codditt, tb_codcate));
 CREATE TABLE tabcana (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcana INTEGER NOT NULL, tb_descana TEXT, PRIMARY KEY (codditt, tb_codcana));
 CREATE TABLE tabcpcl (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcpcl INTEGER NOT NULL, tb_descpcl TEXT, PRIMARY KEY (codditt, tb_codcpcl));
 CREATE TABLE tabcscl (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcscl INTEGER NOT NULL, tb_descscl TEXT, PRIMARY KEY (codditt, tb_codcscl));
 CREATE TABLE tabperv (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codperv INTEGER NOT NULL, tb_desperv TEXT, PRIMARY KEY (codditt, tb_codperv));
 CREATE TABLE tabcptr (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codcptr INTEGER NOT NULL, tb_descptr TEXT, PRIMARY KEY (codditt, tb_codcptr));
-CREATE TABLE tabtpbf (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtpbf INTEGER NOT NULL, tb_destpbf TEXT, PRIMARY KEY (codditt, tb_codtpbf));
+CREATE TABLE tabtpbf (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtpbf INTEGER NOT NULL, tb_destpbf TEXT, tb_tiporkok TEXT,
+  PRIMARY KEY (codditt, tb_codtpbf));
 CREATE TABLE tabtpro (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codtpro INTEGER NOT NULL, tb_destpro TEXT, PRIMARY KEY (codditt, tb_codtpro));
 CREATE TABLE tabstag (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codstag INTEGER NOT NULL, tb_desstag TEXT, PRIMARY KEY (codditt, tb_codstag));
 CREATE TABLE tabgmer (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codgmer INTEGER NOT NULL, tb_desgmer TEXT, PRIMARY KEY (codditt, tb_codgmer));
@@ -1003,3 +1012,58 @@ CREATE VIEW busvw_artico_cla4 AS SELECT artico.codditt, ar_codart, ar_codcla4, a
 CREATE VIEW busvw_artico_cla5 AS SELECT artico.codditt, ar_codart, ar_codcla5, acl_descla5
   FROM artico LEFT JOIN artclas5 ON artclas5.codditt = artico.codditt AND acl_codcla1 = ar_codcla1 AND acl_codcla2 = ar_codcla2 AND acl_codcla3 = ar_codcla3
     AND acl_codcla4 = ar_codcla4 AND acl_codcla5 = ar_codcla5;
+
+-- Companies an operator may not open (opdi_abilit 'N') for a module (accditm) or a program (accditt)
+-- of the company (CLD__MENU.GetDitteAbilitatePrg, CLE__MENU.GetDitteAbilitate).
+CREATE TABLE accditm (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', opdi_opnome TEXT COLLATE NOCASE NOT NULL, opdi_modulo INTEGER NOT NULL,
+  opdi_abilit TEXT NOT NULL DEFAULT 'S', PRIMARY KEY (codditt, opdi_opnome, opdi_modulo));
+CREATE TABLE accditt (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', opdi_opnome TEXT COLLATE NOCASE NOT NULL,
+  opdi_nomprog TEXT COLLATE NOCASE NOT NULL, opdi_abilit TEXT NOT NULL DEFAULT 'S', PRIMARY KEY (codditt, opdi_opnome, opdi_nomprog));
+
+-- What Autocomplete (CLD__MENU.GetDataAutocompletamento) reads beside the simple tables: payees of
+-- withholdings (d7percip) named by their general registry (anagen) or account; the accounts of each
+-- chart of accounts (anagpc); the articles with a bill of materials (distbas); the accounts a company
+-- leaves out of its lists (esconti).
+CREATE TABLE anagen (ag_codanag INTEGER NOT NULL PRIMARY KEY, ag_descr1 TEXT);
+CREATE TABLE d7percip (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', pe_7codperc INTEGER NOT NULL, pe_7codanag INTEGER NOT NULL DEFAULT 0,
+  pe_7conto INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (codditt, pe_7codperc));
+CREATE TABLE anagpc (
+  pc_codpcon TEXT COLLATE NOCASE NOT NULL, pc_conto INTEGER NOT NULL, pc_descr1 TEXT, pc_descr2 TEXT, PRIMARY KEY (pc_codpcon, pc_conto));
+CREATE TABLE distbas (codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', db_coddb TEXT COLLATE NOCASE NOT NULL, PRIMARY KEY (codditt, db_coddb));
+CREATE TABLE esconti (
+  es_codpco TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', es_conto INTEGER NOT NULL, es_coddit TEXT COLLATE NOCASE NOT NULL,
+  PRIMARY KEY (es_codpco, es_conto, es_coddit));
+
+-- Proposals of orders of an article and phase (CLD__MENU.GetPropOrd, the grid's "P.O" jump): ol_tipork
+-- 'O' to a supplier, 'H' production, 'Y' commitment of production, else a transfer.
+CREATE TABLE ordlist (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', ol_tipork TEXT COLLATE NOCASE NOT NULL, ol_codart TEXT COLLATE NOCASE NOT NULL,
+  ol_fase INTEGER NOT NULL DEFAULT 0, ol_unmis TEXT, ol_colli REAL NOT NULL DEFAULT 0, ol_ump TEXT, ol_quant REAL NOT NULL DEFAULT 0,
+  ol_datcons DATETIME, ol_conto INTEGER NOT NULL DEFAULT 0, ol_magaz INTEGER NOT NULL DEFAULT 0, ol_magaz2 INTEGER NOT NULL DEFAULT 0,
+  ol_commeca INTEGER NOT NULL DEFAULT 0, ol_prezzo REAL NOT NULL DEFAULT 0, ol_scont1 REAL NOT NULL DEFAULT 0,
+  ol_scont2 REAL NOT NULL DEFAULT 0, ol_scont3 REAL NOT NULL DEFAULT 0, ol_scont4 REAL NOT NULL DEFAULT 0,
+  ol_scont5 REAL NOT NULL DEFAULT 0, ol_scont6 REAL NOT NULL DEFAULT 0);
+
+-- The social features (CLD__MENU.Social*, CLE__MENU.Social*): each user's preferences (sudefault, the
+-- defaults of CLE__MENU.SocialLeggiDefault), the lists of users (tabsuli, private tb_listapriv 'S' to
+-- their owner tb_coperat) and the relations in each (suliste), the news (sunotiz, by user and kind),
+-- the role of the organization rows made for the internet users (tabruaz 'PEOP').
+CREATE TABLE sudefault (
+  spt_coperat TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, spt_cancomm TEXT NOT NULL DEFAULT 'S', spt_canilike TEXT NOT NULL DEFAULT 'S',
+  spt_canmodi TEXT NOT NULL DEFAULT 'S', spt_notifypost TEXT NOT NULL DEFAULT 'S', spt_notifycomm TEXT NOT NULL DEFAULT 'S',
+  spt_notifymsg TEXT NOT NULL DEFAULT 'S', spt_notifylike TEXT NOT NULL DEFAULT 'N', spt_notifyfile TEXT NOT NULL DEFAULT 'N');
+CREATE TABLE tabsuli (
+  tb_codsuli INTEGER NOT NULL PRIMARY KEY, tb_dessuli TEXT, tb_listapriv TEXT NOT NULL DEFAULT 'S', tb_coperat TEXT COLLATE NOCASE);
+CREATE TABLE suliste (sul_codsuli INTEGER NOT NULL, sul_relid INTEGER NOT NULL, PRIMARY KEY (sul_codsuli, sul_relid));
+CREATE TABLE sunotiz (sun_id INTEGER NOT NULL PRIMARY KEY, sun_opnome TEXT COLLATE NOCASE NOT NULL, sun_tipo TEXT, sun_dtins DATETIME);
+CREATE TABLE tabruaz (tb_codruaz TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, tb_desruaz TEXT);
+
+-- Selection lists of articles (tablsar, rows in listsar) made from a grid (CLD__MENU.GeneraListaSel 'A');
+-- provinces (CLD__MENU.GetProvince).
+CREATE TABLE tablsar (
+  codditt TEXT COLLATE NOCASE NOT NULL DEFAULT 'DITTA1', tb_codlsar INTEGER NOT NULL, tb_deslsar TEXT, tb_dtcomp DATETIME,
+  PRIMARY KEY (codditt, tb_codlsar));
+CREATE TABLE tabprov (tb_codprov TEXT COLLATE NOCASE NOT NULL PRIMARY KEY, tb_desprov TEXT);
