@@ -295,6 +295,8 @@ Public Class TabelleDelFrameworkTests
             "INSERT INTO testoff (td_tipork, td_anno, td_serie, td_numord, td_conto, td_datord, td_oggetto) VALUES ('!', 2024, 'A', 7, 8800, '2024-03-01', 'Fornitura pompe')")
         Try
             Assert.Equal("1", Righe(c.ZoomSedo("B", 2024, "A", 8800, 8800, "", "", "", "", "", "cantiere", "DITTA1").Tables("TESTMAG"), "tm_numdoc"))
+            ' a range of dates holds its first and its last day
+            Assert.Equal("1", Righe(c.ZoomSedo("B", 2024, "A", 0, 0, "", "", "2024-05-03", "2024-05-03", "", "", "DITTA1").Tables("TESTMAG"), "tm_numdoc"))
             Assert.Equal("6", Righe(c.ZoomSedo("R", 2024, "", 0, 0, "", "", "", "", "N", "", "DITTA1").Tables("TESTORD"), "td_numord"))
             Assert.Equal("7", Righe(c.ZoomSeor(0, "", 0, 0, "", "", "", "", "pompe", "DITTA1").Tables("TESTOFF"), "td_numord"))
         Finally

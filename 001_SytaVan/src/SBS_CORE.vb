@@ -210,6 +210,8 @@ Public Module SBS_CORE
             If Not oBusnet Is Nothing Then
                 oBusnet.SbsLogClose()
             End If
+            ' Under Mono an exit with the timer still running can hang in the runtime's shutdown
+            CType(sender, Timers.Timer).Dispose()
             Environment.Exit(1)
         End Try
     End Sub

@@ -353,7 +353,7 @@ Partial Public Class CLDLBBASE
 
     'Valore di parametro: le date come le vuole ParData
     Protected Function ParValore(ByVal oVal As Object, ByVal tipoDb As DBTIPO) As Object
-        If TypeOf oVal Is DateTime Then Return ParData(CDate(oVal), tipoDb, CDate(oVal).TimeOfDay.Ticks <> 0)
+        If TypeOf oVal Is DateTime Then Return oCld.ParData(CDate(oVal), tipoDb, CDate(oVal).TimeOfDay.Ticks <> 0)
         Return oVal
     End Function
 

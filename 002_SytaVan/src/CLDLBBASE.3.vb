@@ -32,7 +32,7 @@ Partial Public Class CLDLBBASE
                                       ByVal strSqlwhere As String, ByVal strTipoop As String, ByVal strTipoogg As String, ByVal strDesogglog As String, ByVal strNomePC As String) As Boolean
         oCld.ExecutePar("INSERT INTO actlog (al_data, al_opnome, al_database, al_codditt, al_nomprog, al_nomogglog, al_nomtab, al_sqlwhere, " &
                         "al_tipoop, al_tipoogg, al_desogglog, al_nomepc, al_progtrans) VALUES (" & SegnaPar(13) & ")", DBTIPO.DBPRC,
-                        ParData(Now, DBTIPO.DBPRC, True), Blank(oApp.User.Nome), Blank(strDatabase), Blank(strDitta), Blank(strNomprog), Blank(strNomogglog),
+                        oCld.ParData(Now, DBTIPO.DBPRC, True), Blank(oApp.User.Nome), Blank(strDatabase), Blank(strDitta), Blank(strNomprog), Blank(strNomogglog),
                         Blank(strNomtab), Blank(strSqlwhere), Blank(strTipoop), Blank(strTipoogg), Blank(strDesogglog), Blank(strNomePC), lProgrTransActLog)
         Return True
     End Function
@@ -58,7 +58,7 @@ Partial Public Class CLDLBBASE
         Dim dttCambi As DataTable = Nothing
         Try
             dttCambi = oCld.OpenRecordsetPar("SELECT cb_cambio FROM cambi WHERE cb_codvalu = @p0 AND cb_data <= @p1 ORDER BY cb_data DESC", DBTIPO.DBAZI,
-                                             nCodVal, ParData(NTSCDate(dtDataValidita), DBTIPO.DBAZI, False))
+                                             nCodVal, oCld.ParData(NTSCDate(dtDataValidita), DBTIPO.DBAZI, False))
             If dttCambi.Rows.Count = 0 Then Return 0
             Return NTSCDec(dttCambi.Rows(0)("cb_cambio"))
         Catch ex As Exception
@@ -69,7 +69,7 @@ Partial Public Class CLDLBBASE
     Public Overridable Sub AggiornaCambio(ByVal nCodVal As Integer, ByVal dtDataValidita As String, ByVal dCambio As Decimal, ByVal bSovrascrivi As Boolean)
         Dim oData As Object = Nothing
         Try
-            oData = ParData(NTSCDate(dtDataValidita), DBTIPO.DBAZI, False)
+            oData = oCld.ParData(NTSCDate(dtDataValidita), DBTIPO.DBAZI, False)
             If oCld.OpenRecordsetPar("SELECT cb_cambio FROM cambi WHERE cb_codvalu = @p0 AND cb_data = @p1", DBTIPO.DBAZI, nCodVal, oData).Rows.Count = 0 Then
                 oCld.ExecutePar("INSERT INTO cambi (cb_codvalu, cb_data, cb_cambio) VALUES (@p0, @p1, @p2)", DBTIPO.DBAZI, nCodVal, oData, dCambio)
             ElseIf bSovrascrivi Then
@@ -259,7 +259,7 @@ Partial Public Class CLDLBBASE
     Public Overridable Function EscompFromDate(ByVal strDitta As String, ByVal dtDate As Date, ByRef nEscomp As Integer, ByRef dttEscomp As DataTable) As Boolean
         Try
             dttEscomp = oCld.OpenRecordsetPar("SELECT * FROM esercizi WHERE codditt = @p0 AND es_dtinizio <= @p1 AND es_dtfine >= @p1 ORDER BY es_escomp", DBTIPO.DBAZI,
-                                              strDitta, ParData(dtDate, DBTIPO.DBAZI, False))
+                                              strDitta, oCld.ParData(dtDate, DBTIPO.DBAZI, False))
             nEscomp = 0
             If dttEscomp.Rows.Count = 0 Then Return False
             nEscomp = NTSCInt(dttEscomp.Rows(0)("es_escomp"))
@@ -322,7 +322,7 @@ Partial Public Class CLDLBBASE
                                            "WHERE cract.codditt = @p0 AND ca_dataprev >= @p1 AND ca_dataprev < @p2 AND ca_status IN (@p3, @p4, @p5) " &
                                            "AND (ca_opnome = @p6 OR ca_opnomeinc = @p6 OR EXISTS (SELECT cap_codcrac FROM cractopp " &
                                            "WHERE cractopp.codditt = cract.codditt AND cap_codcrac = ca_codcrac AND cap_opcrmincpr = @p6)) ORDER BY ca_dataprev, ca_oraprev",
-                                           DBTIPO.DBAZI, strDitta, ParData(NTSCDate(strDataStart), DBTIPO.DBAZI, False), ParData(NTSCDate(strDataEnd).AddDays(1), DBTIPO.DBAZI, False),
+                                           DBTIPO.DBAZI, strDitta, oCld.ParData(NTSCDate(strDataStart), DBTIPO.DBAZI, False), oCld.ParData(NTSCDate(strDataEnd).AddDays(1), DBTIPO.DBAZI, False),
                                            If(bDaeseguire, "D", ""), If(bEseguito, "E", ""), If(bAnnullato, "A", ""), strBusUser)
             Return True
         Catch ex As Exception
@@ -337,7 +337,7 @@ Partial Public Class CLDLBBASE
 
     Public Overridable Function DocumentLockAdd(ByVal strDitta As String, ByVal dtControllaConcorrenzaOggettiDataLock As Date, ByVal strTipork As String, ByVal nAnno As Integer,
                                                 ByVal strSerie As String, ByVal lNumdoc As Integer, ByVal lVers As Integer) As Boolean
-        Dim oData As Object = ParData(dtControllaConcorrenzaOggettiDataLock, DBTIPO.DBAZI, True)
+        Dim oData As Object = oCld.ParData(dtControllaConcorrenzaOggettiDataLock, DBTIPO.DBAZI, True)
         Try
             oCld.ExecutePar("DELETE FROM doclock WHERE " & SQLLOCKDOC & " AND dk_datalock = @p1", DBTIPO.DBAZI, strDitta, oData, strTipork, nAnno, Blank(strSerie), lNumdoc, lVers)
             oCld.ExecutePar("INSERT INTO doclock (codditt, dk_datalock, dk_tipork, dk_anno, dk_serie, dk_numdoc, dk_vers, dk_opnome) VALUES (" & SegnaPar(8) & ")",
@@ -355,7 +355,7 @@ Partial Public Class CLDLBBASE
         Try
             strMsgOut = ""
             dttLock = oCld.OpenRecordsetPar("SELECT dk_opnome FROM doclock WHERE " & SQLLOCKDOC & " AND dk_datalock <> @p1", DBTIPO.DBAZI,
-                                            strDitta, ParData(dtControllaConcorrenzaOggettiDataLock, DBTIPO.DBAZI, True), strTipork, nAnno, Blank(strSerie), lNumdoc, lVers)
+                                            strDitta, oCld.ParData(dtControllaConcorrenzaOggettiDataLock, DBTIPO.DBAZI, True), strTipork, nAnno, Blank(strSerie), lNumdoc, lVers)
             If dttLock.Rows.Count = 0 Then Return True
             strMsgOut = "Il documento |" & strTipork & " " & nAnno.ToString & "/" & strSerie & "/" & lNumdoc.ToString & "| e' in modifica da parte dell'operatore |" &
                         NTSCStr(dttLock.Rows(0)("dk_opnome")).Trim & "|"
@@ -367,7 +367,7 @@ Partial Public Class CLDLBBASE
 
     Public Overridable Function DocumentLockRemove(ByVal strDitta As String, ByVal dtControllaConcorrenzaOggettiDataLock As Date) As Boolean
         Try
-            oCld.ExecutePar("DELETE FROM doclock WHERE codditt = @p0 AND dk_datalock = @p1", DBTIPO.DBAZI, strDitta, ParData(dtControllaConcorrenzaOggettiDataLock, DBTIPO.DBAZI, True))
+            oCld.ExecutePar("DELETE FROM doclock WHERE codditt = @p0 AND dk_datalock = @p1", DBTIPO.DBAZI, strDitta, oCld.ParData(dtControllaConcorrenzaOggettiDataLock, DBTIPO.DBAZI, True))
             Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))

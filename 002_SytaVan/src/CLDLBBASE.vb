@@ -32,15 +32,6 @@ Partial Public Class CLDLBBASE
         Return strIn
     End Function
 
-    'Data come la confrontano le colonne: DateTime per SQL Server, testo 'yyyy-MM-dd[ HH:mm:ss]' per SQLite
-    '(lo stesso formato che ParseSql da' ai letterali data)
-    Protected Function ParData(ByVal dtIn As Date, ByVal tipoDb As DBTIPO, ByVal bConOra As Boolean) As Object
-        Dim strTipo As String = CType(IIf(tipoDb = DBTIPO.DBAZI, oApp.Db.Tipo, oApp.DbAp.Tipo), String)
-        If Not bConOra Then dtIn = dtIn.Date
-        If strTipo = "SQLServer" Then Return dtIn
-        Return dtIn.ToString(IIf(bConOra, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd").ToString, Globalization.CultureInfo.InvariantCulture)
-    End Function
-
     ''' <summary>
     ''' Definizione della tabella in oApp.DbAp.dttDalconf (come CLD__MENU.GetZoom: i nomi TABxxxx
     ''' senza riga propria usano la riga 'TAB', con tb_codxxxx / tb_desxxxx).

@@ -88,6 +88,15 @@ Partial Public Class CLD__BASE
         Return "@p" & (lstPar.Count - 1).ToString
     End Function
 
+    'Data come la confrontano le colonne: DateTime per SQL Server, testo 'yyyy-MM-dd[ HH:mm:ss]' per SQLite
+    '(lo stesso formato che ParseSql da' ai letterali data)
+    Public Function ParData(ByVal dtIn As Date, ByVal tipoDb As CLE__APP.DBTIPO, ByVal bConOra As Boolean) As Object
+        Dim strTipo As String = CType(IIf(tipoDb = CLE__APP.DBTIPO.DBAZI, oApp.Db.Tipo, oApp.DbAp.Tipo), String)
+        If Not bConOra Then dtIn = dtIn.Date
+        If strTipo = "SQLServer" Then Return dtIn
+        Return dtIn.ToString(IIf(bConOra, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd").ToString, Globalization.CultureInfo.InvariantCulture)
+    End Function
+
     ''' <summary>
     ''' Comando (non ancora connesso) della classe del provider di tipoDb, con il testo tradotto
     ''' come in OpenRecordset_P/Execute_P e i parametri @p0, @p1, ... (Nothing -> DBNull).

@@ -641,8 +641,8 @@ Public Class CLDXXWMAI
     End Function
     Private Function ZoomWhereData(ByVal strCampo As String, ByVal strDa As String, ByVal strA As String, ByVal lstPar As List(Of Object)) As String
         ZoomWhereData = ""
-        If strDa.Trim <> "" Then ZoomWhereData &= " AND " & strCampo & " >= " & Par(lstPar, NTSCDate(strDa))
-        If strA.Trim <> "" Then ZoomWhereData &= " AND " & strCampo & " <= " & Par(lstPar, NTSCDate(strA))
+        If strDa.Trim <> "" Then ZoomWhereData &= " AND " & strCampo & " >= " & Par(lstPar, ParData(NTSCDate(strDa), DBTIPO.DBAZI, False))
+        If strA.Trim <> "" Then ZoomWhereData &= " AND " & strCampo & " <= " & Par(lstPar, ParData(NTSCDate(strA), DBTIPO.DBAZI, False))
     End Function
 
     ''' <summary>
