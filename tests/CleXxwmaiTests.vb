@@ -8,8 +8,8 @@ Public Class CleXxwmaiTests
     Private ReadOnly f As DbFixture
     Private ReadOnly strDir As String = Path.Combine(DbFixture.Dir, "wmai")
     Private ReadOnly lstEventi As New List(Of String)
-    ' a binary attachment: every byte value
-    Private Shared ReadOnly bytAllegato As Byte() = Enumerable.Range(0, 256).Select(Function(i) CByte(i)).ToArray
+    ' a binary attachment: a UTF-8 byte-order mark, then every byte value
+    Private Shared ReadOnly bytAllegato As Byte() = New Byte() {&HEF, &HBB, &HBF}.Concat(Enumerable.Range(0, 256).Select(Function(i) CByte(i))).ToArray
 
     Public Sub New(ByVal fix As DbFixture)
         f = fix

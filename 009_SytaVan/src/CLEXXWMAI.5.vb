@@ -370,8 +370,9 @@ Partial Public Class CLEXXWMAI
             End If
 
             ' The file is read as text one byte per character, and ConvertiInBase64 turns it back
-            ' into the same bytes with the same encoding, so the two must stay matched.
-            reader = New StreamReader(strPercorso, encByte)
+            ' into the same bytes with the same encoding, so the two must stay matched: a
+            ' byte-order mark at its start must not choose another encoding.
+            reader = New StreamReader(strPercorso, encByte, False)
             strFile = reader.ReadToEnd()
 
             ' Conversione file in formato Base64 '
