@@ -30,6 +30,9 @@ Public Class GatewayTests
                     Dim strRisp As String = Richiesta(c, "0|LOGIN|2017.1 WIN-TEST|admin|admin|DEMO|AZIENDA|DITTA1")
                     Assert.StartsWith("9|", strRisp)
                     Assert.Contains("non abilitato", strRisp)
+                    ' SBS ends after the refusal, and the gateway closes the connection
+                    c.ReceiveTimeout = 10000
+                    Assert.Equal(0, c.GetStream.Read(New Byte(0) {}, 0, 1))
                 End Using
                 ' a file in a subfolder of the web folder, and the connection closed after it
                 Using c As TcpClient = Connetti(nPorta)

@@ -518,17 +518,21 @@ Partial Public Class SockClient
 
                             If Not SendMsg.StartsWith("0|OK|") Then
                                 sckListen.RimuoviConn(Me)
+                                ' SBS ends after a "9|" reply to a LOGIN: the check below sees it ended
+                                If SendMsg.StartsWith("9|") AndAlso Not bDebugMode Then pBusnet.WaitForExit(10000)
                             Else
                                 sckListen.SetConnesso()
                             End If
 
                         End If
                         Try
-                            If Not bDebugMode Then
-                                Process.GetProcessById(pBusnet.Id)
+                            ' Mono still finds an exited child by its id.
+                            If Not bDebugMode AndAlso pBusnet.HasExited Then
+                                Throw New InvalidOperationException("SBS ended")
                             End If
                         Catch ex As Exception
-                            SendMsg = "9|Sul server il processo SBS/SBS64 in modalità CORE è stato interrotto. Impossibile proseguire."
+                            ' a "9|" reply that SBS gave before it ended goes to the client
+                            If Not SendMsg.StartsWith("9|") Then SendMsg = "9|Sul server il processo SBS/SBS64 in modalità CORE è stato interrotto. Impossibile proseguire."
                             SbsLogClose()
                             pBusnet.Close()
                             pBusnet = Nothing

@@ -83,8 +83,9 @@ Public Class SockListen
     End Function
 
     ''' <summary>
-    ''' Removes the rows of a connection from arConn. The threads of the connections add, read and
-    ''' remove rows while holding the lock of arConn.
+    ''' Removes the rows of a connection from arConn. The threads of the connections add and remove
+    ''' rows, and a LOGIN reads them, while holding the lock of arConn; the administrator's ADM 5, 6
+    ''' and 8, ElencaSessioni and CambiaSessione read the table without it.
     ''' </summary>
     Public Sub RimuoviConn(ByVal oCli As SockClient)
         SyncLock arConn
