@@ -36,6 +36,9 @@ Partial Public Class SbsMenuTests
     <Fact>
     Public Sub SelezioneEClickSuiNodi()
         Dim frm As FRMSBSALB = ApriAlbero()
+        ' a select by the program before any request on the tree: its AfterSelect runs, the client is told
+        Assert.Contains("§FRMSBSALB.1|trAlbero|TREECURRNODE|A1?", Richiesta("FRMSBSALB.1.cmdSeleziona.Click."))
+        Assert.Equal("A1", frm.strNodoSel)
         ' a select before any Enter on the tree: the program's AfterSelect runs, the client is told
         Assert.Contains("§FRMSBSALB.1|trAlbero|TREECURRNODE|B1?A1ç", Richiesta("FRMSBSALB.1.trAlbero.TreeViewAfterSelect.B1?A1ç"))
         Assert.Equal("B1", frm.strNodoSel)
@@ -52,6 +55,8 @@ Partial Public Class SbsMenuTests
         Assert.Equal("§FRMSBSALB.1|trAlbero|TREEDATA|RESET§FRMSBSALB.1|trAlbero|TREEDATA|NODEADDED?^0??A1??Radice?-1?-1§FRMSBSALB.1|trAlbero|TREEDATA|NODEADDED?A1??B1?A1ç?Figlio?-1?-1", Richiesta("FRMSBSALB.1.trAlbero.GetTreeViewNode."))
         ' a node the program adds reaches the client with the reply
         Assert.Contains("§FRMSBSALB.1|trAlbero|TREEDATA|NODEADDED?A1??B2?A1ç?Nuovo?-1?-1", Richiesta("FRMSBSALB.1.cmdNodo.Click."))
+        ' and so does a node it removes under a collapsed node
+        Assert.Contains("§FRMSBSALB.1|trAlbero|TREEDATA|NODEDELETE?B1?A1ç", Richiesta("FRMSBSALB.1.cmdTogli.Click."))
         ' a leaf does not stay expanded on the client
         Assert.Contains("§FRMSBSALB.1|trAlbero|TREENODECOLLAPSE|B2?A1ç", Richiesta("FRMSBSALB.1.trAlbero.CTRL_TreeView_AfterExpand.B2?A1ç"))
     End Sub
@@ -64,9 +69,23 @@ Partial Public Class SbsMenuTests
         Assert.Contains("§FRMSBSALB.1|grRighe|DATA|ROWCHANGED:1|xx_descr:Nuova", Richiesta("FRMSBSALB.1.grRighe.CellValueChanged.1.xx_descr.Nuova"))
         Assert.Equal("Nuova", frm.dttRighe.Rows(1)!xx_descr)
     End Sub
+
+    <Fact>
+    Public Sub ImpostazioniDellaGrigliaAOgniChiusura()
+        ' each close replaces the grid's settings the last one saved
+        For n As Integer = 1 To 2
+            ApriAlbero()
+            Assert.Contains("|FRMSBSALB|FORM|CLOSE|", Richiesta("FRMSBSALB." & n & ".cmdChiudi.Click."))
+        Next
+        Try
+            Assert.Equal(1, CInt(f.Cld.OpenRecordset("SELECT count(*) FROM uiconf WHERE ui_nomprop = 'F2HEIGHT'", CLE__APP.DBTIPO.DBPRC).Rows(0)(0)))
+        Finally
+            f.Cld.Execute("DELETE FROM uiconf", CLE__APP.DBTIPO.DBPRC)
+        End Try
+    End Sub
 End Class
 
-''' <summary>The child program of these tests: a grid on a DataTable, a tree, a memo box, a rich text box, a button that opens the memo form and one that adds a node.</summary>
+''' <summary>The child program of these tests: a grid on a DataTable, a tree, a memo box, a rich text box, a button that opens the memo form, buttons that add, remove and select a node, one that closes the form.</summary>
 Public Class FRMSBSALB
     Inherits FRM__CHIL
 
@@ -79,6 +98,9 @@ Public Class FRMSBSALB
     Public edTesto As New NTSRichTextBox With {.Name = "edTesto", .Location = New Point(220, 210), .Size = New Size(200, 30)}
     Public WithEvents cmdMemo As New NTSButton With {.Name = "cmdMemo", .Text = "Note", .Location = New Point(10, 250)}
     Public WithEvents cmdNodo As New NTSButton With {.Name = "cmdNodo", .Text = "Nodo", .Location = New Point(100, 250)}
+    Public WithEvents cmdTogli As New NTSButton With {.Name = "cmdTogli", .Text = "Togli", .Location = New Point(190, 250)}
+    Public WithEvents cmdSeleziona As New NTSButton With {.Name = "cmdSeleziona", .Text = "Seleziona", .Location = New Point(280, 250)}
+    Public WithEvents cmdChiudi As New NTSButton With {.Name = "cmdChiudi", .Text = "Chiudi", .Location = New Point(370, 250)}
     Public dttRighe As New DataTable
     Public strMemo As String = "", strNodoSel As String = "", strNodoClick As String = "", nClickNote As Integer = 0
 
@@ -89,7 +111,7 @@ Public Class FRMSBSALB
         grRighe.MainView = grvRighe
         grRighe.ViewCollection.Add(grvRighe)
         grvRighe.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {xx_codice, xx_descr})
-        Controls.AddRange(New Control() {grRighe, trAlbero, edNote, edTesto, cmdMemo, cmdNodo})
+        Controls.AddRange(New Control() {grRighe, trAlbero, edNote, edTesto, cmdMemo, cmdNodo, cmdTogli, cmdSeleziona, cmdChiudi})
         dttRighe.Columns.Add("xx_codice", GetType(String))
         dttRighe.Columns.Add("xx_descr", GetType(String))
         dttRighe.Rows.Add("R1", "Prima")
@@ -122,5 +144,17 @@ Public Class FRMSBSALB
 
     Private Sub cmdNodo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdNodo.Click
         trAlbero.Nodes(0).Nodes.Add("B2", "Nuovo")
+    End Sub
+
+    Private Sub cmdTogli_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdTogli.Click
+        trAlbero.Nodes(0).Nodes("B1").Remove()
+    End Sub
+
+    Private Sub cmdSeleziona_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdSeleziona.Click
+        trAlbero.SelectedNode = trAlbero.Nodes(0)
+    End Sub
+
+    Private Sub cmdChiudi_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdChiudi.Click
+        Me.Close()
     End Sub
 End Class

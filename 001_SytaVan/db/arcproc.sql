@@ -166,10 +166,11 @@ CREATE TABLE pwdsto (ps_user TEXT COLLATE NOCASE NOT NULL, ps_password TEXT, ps_
 
 -- What the forms keep per program, form and control (CLD__MENU.GetGctlConfig, GctlSaveConfigGrid,
 -- GctlSaveFastvis, GetGctlControlExtended): ' ' in ui_db, ui_ditta, ui_tipodoc, ui_opnome and
--- ui_ruolo stands for any; ui_progr numbers the rows.
+-- ui_ruolo stands for any; ui_progr numbers the rows. ui_tipodoc ignores trailing blanks as SQL Server
+-- does: GctlSaveConfigGrid writes ' ' for no document type and deletes with ''.
 CREATE TABLE uiconf (
   ui_progr INTEGER PRIMARY KEY, ui_db TEXT COLLATE NOCASE NOT NULL DEFAULT ' ',
-  ui_ditta TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', ui_tipodoc TEXT COLLATE NOCASE NOT NULL DEFAULT ' ',
+  ui_ditta TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', ui_tipodoc TEXT COLLATE RTRIM NOT NULL DEFAULT ' ',
   ui_child TEXT COLLATE NOCASE NOT NULL, ui_form TEXT COLLATE NOCASE NOT NULL,
   ui_opnome TEXT COLLATE NOCASE NOT NULL DEFAULT ' ', ui_ruolo TEXT COLLATE NOCASE NOT NULL DEFAULT ' ',
   ui_codling INTEGER NOT NULL DEFAULT 0, ui_ctrltype TEXT COLLATE NOCASE, ui_ctrlname TEXT COLLATE NOCASE,

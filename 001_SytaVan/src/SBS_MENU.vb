@@ -1048,8 +1048,6 @@ Public Class SBS_MENU
                         Case "GetTreeViewNode"
 
                             oFrmSource.IS_NTSUIcontrol_NTSTreeView_NodeChanged(CType(objV, NTSTreeView), Nothing)
-                            ' Under Mono the tree sees the program's changes of its nodes only once it has its handle
-                            If Not CType(objV, NTSTreeView).IsHandleCreated Then Call CType(objV, NTSTreeView).Handle.ToInt64()
 
                         Case "GetGridData"
                             oFrmSource.IS_NTSUIcontrol_NTSGrid_DataSourceListChanged(CType(objV, NTSGrid).DataSource, Nothing)
@@ -1228,8 +1226,6 @@ Public Class SBS_MENU
                         ' one wins. The "?" part is required.
                         Case "TreeViewAfterSelect"
                             Dim aDef As String() = strVal.Split("?"c)
-                            ' Under Mono a tree raises AfterSelect only once it has its handle (Enter makes it in SetCtrlFocus)
-                            If Not CType(objV, NTSTreeView).IsHandleCreated Then Call CType(objV, NTSTreeView).Handle.ToInt64()
                             'Entry Standard
                             Dim aNode() As TreeNode = CType(objV, NTSTreeView).Nodes.Find(aDef(0), True)
                             If aNode.Length = 0 AndAlso CType(objV, NTSTreeView).Name = "trMenu" Then

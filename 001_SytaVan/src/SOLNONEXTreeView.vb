@@ -113,10 +113,15 @@ Public Class NTSTreeView
                 (m.Msg = &H113F And m.WParam = 0 And m.LParam <> 0 And m.Result = 1))
     End Sub
 
-    ' Mono's TreeView gets none of those messages: it repaints after each change of its nodes
+    ' Mono's TreeView gets none of those messages: it repaints after each change of its nodes but the removal
+    ' of one out of sight (under a collapsed node), which it tells only its UI Automation, by an internal event
     Protected Overrides Sub OnInvalidated(ByVal e As System.Windows.Forms.InvalidateEventArgs)
         MyBase.OnInvalidated(e)
         IS_ControllaNodi(True)
+    End Sub
+
+    Public Sub New()
+        Events.AddHandler(GetType(System.Windows.Forms.TreeView).GetField("UIACollectionChangedEvent", System.Reflection.BindingFlags.Static Or System.Reflection.BindingFlags.NonPublic).GetValue(Nothing), New System.ComponentModel.CollectionChangeEventHandler(Sub() IS_ControllaNodi(True)))
     End Sub
 
     Private Sub IS_ControllaNodi(ByVal bNodiCambiati As Boolean)

@@ -65,7 +65,7 @@ Namespace DevExpress.XtraExport
                 sb.AppendLine("</tr>")
             Next
             sb.AppendLine("</table></body></html>")
-            File.WriteAllText(_fileName, sb.ToString(), Encoding.UTF8)
+            File.WriteAllText(_fileName, sb.ToString(), New UTF8Encoding(False))
         End Sub
     End Class
 
