@@ -121,7 +121,7 @@ Public Class NTSTreeView
     End Sub
 
     Public Sub New()
-        Events.AddHandler(GetType(System.Windows.Forms.TreeView).GetField("UIACollectionChangedEvent", System.Reflection.BindingFlags.Static Or System.Reflection.BindingFlags.NonPublic).GetValue(Nothing), New System.ComponentModel.CollectionChangeEventHandler(Sub() IS_ControllaNodi(True)))
+        Events.AddHandler(GetType(System.Windows.Forms.TreeView).GetField("UIACollectionChangedEvent", System.Reflection.BindingFlags.Static Or System.Reflection.BindingFlags.NonPublic)?.GetValue(Nothing), New System.ComponentModel.CollectionChangeEventHandler(Sub() IS_ControllaNodi(True)))
     End Sub
 
     Private Sub IS_ControllaNodi(ByVal bNodiCambiati As Boolean)
