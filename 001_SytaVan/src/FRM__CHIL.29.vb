@@ -270,7 +270,6 @@ Partial Public Class FRM__CHIL : Inherits DevExpress.XtraEditors.XtraForm
         Dim ctlTree As NTSTreeView
         Dim strPrefix As String
         Dim nRow As Integer
-        Dim nRowTmp As Integer
 
         If oMenu Is Nothing Then
             Exit Sub
@@ -322,12 +321,9 @@ Partial Public Class FRM__CHIL : Inherits DevExpress.XtraEditors.XtraForm
                 ctlTree.IS_SuspendEvent = False
             Next
             'oNodeRootTmp is used in order to detect changes and refresh the treeview in the client
-            ctlTree.oNodeRootTmp.Clear()
             ' The snapshot is taken after sending, so it holds clones of the roots as the client
             ' now has them.
-            For nRowTmp = 0 To ctlTree.Nodes.Count - 1
-                ctlTree.oNodeRootTmp.Add(ctlTree.Nodes(nRowTmp).Clone)
-            Next
+            ctlTree.IS_AggiornaNodiTmp()
         Else
             If e.Clicks = 1 Then
                 Call IS_ChildRespondSBAppend(Me, strPrefix & "|" & "TREEDATA|NODETEXT?" & CType(e.Node.TreeView, NTSTreeView).IS_GetNodeName(e.Node) & "?" & CType(e.Node.TreeView, NTSTreeView).IS_GetNodeText(e.Node))

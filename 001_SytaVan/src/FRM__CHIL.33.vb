@@ -335,10 +335,7 @@ Partial Public Class FRM__CHIL
             frm.IS_AttachHandler(oCtrl, "AfterCollapse", "IS_NTSUIcontrol_NTSTreeView_AfterCollapse")
             ' Under Mono a tree raises AfterSelect and sees the program's changes of its nodes only once it has
             ' its handle: it gets it here, after the snapshot of the nodes, as GetTreeViewNode leaves it
-            CType(oCtrl, NTSTreeView).oNodeRootTmp.Clear()
-            For Each oNodo As TreeNode In CType(oCtrl, NTSTreeView).Nodes
-                CType(oCtrl, NTSTreeView).oNodeRootTmp.Add(oNodo.Clone)
-            Next
+            CType(oCtrl, NTSTreeView).IS_AggiornaNodiTmp()
             If Not CType(oCtrl, NTSTreeView).IsHandleCreated Then Call CType(oCtrl, NTSTreeView).Handle.ToInt64()
         ElseIf strTipo = "SytaVan.NTSGrid" Then
             Dim grv As NTSGridView = TryCast(CType(oCtrl, NTSGrid).DefaultView, NTSGridView)

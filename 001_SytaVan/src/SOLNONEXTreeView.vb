@@ -124,6 +124,17 @@ Public Class NTSTreeView
         Events.AddHandler(GetType(System.Windows.Forms.TreeView).GetField("UIACollectionChangedEvent", System.Reflection.BindingFlags.Static Or System.Reflection.BindingFlags.NonPublic)?.GetValue(Nothing), New System.ComponentModel.CollectionChangeEventHandler(Sub() IS_ControllaNodi(True)))
     End Sub
 
+    ''' <summary>
+    ''' Takes the snapshot of the root nodes. It holds clones, so later edits to the live nodes
+    ''' show up as differences against it.
+    ''' </summary>
+    Friend Sub IS_AggiornaNodiTmp()
+        Me.oNodeRootTmp.Clear()
+        For x As Integer = 0 To Me.Nodes.Count - 1
+            Me.oNodeRootTmp.Add(Me.Nodes(x).Clone)
+        Next
+    End Sub
+
     Private Sub IS_ControllaNodi(ByVal bNodiCambiati As Boolean)
         If (Not CLN__STD.IsBis()) Then Exit Sub
 
@@ -192,12 +203,7 @@ Public Class NTSTreeView
 
 AggiornaNodi:
             If bNodeChange Then
-                Me.oNodeRootTmp.Clear()
-                For x = 0 To Me.Nodes.Count - 1
-                    ' The snapshot holds clones, so later edits to the live nodes show up as
-                    ' differences against it.
-                    Me.oNodeRootTmp.Add(Me.Nodes(x).Clone)
-                Next
+                Me.IS_AggiornaNodiTmp()
             End If
 
         Catch ex As Exception
