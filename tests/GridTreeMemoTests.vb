@@ -72,20 +72,25 @@ Partial Public Class SbsMenuTests
 
     <Fact>
     Public Sub ImpostazioniDellaGrigliaAOgniChiusura()
-        ' each close replaces the grid's settings the last one saved
+        ' each close replaces the grid's settings the last one saved; a sort the client sends before a close comes back at each later open
         For n As Integer = 1 To 2
             ApriAlbero()
+            If n = 1 Then Richiesta("FRMSBSALB.1.grRighe.GridColumnSort.xx_descr-DESC:xx_codice-ASC:")
             Assert.Contains("|FRMSBSALB|FORM|CLOSE|", Richiesta("FRMSBSALB." & n & ".cmdChiudi.Click."))
         Next
         Try
             Assert.Equal(1, CInt(f.Cld.OpenRecordset("SELECT count(*) FROM uiconf WHERE ui_nomprop = 'F2HEIGHT'", CLE__APP.DBTIPO.DBPRC).Rows(0)(0)))
+            Assert.Equal(2, CInt(f.Cld.OpenRecordset("SELECT count(*) FROM uiconf WHERE ui_nomprop = 'F2SORT'", CLE__APP.DBTIPO.DBPRC).Rows(0)(0)))
+            Dim strLayout As String = Richiesta("UI:BNSBSTST.FRMSBSALB")
+            Assert.Matches("xx_descr;[^\r\n]*;SORT:0-2\r", strLayout)
+            Assert.Matches("xx_codice;[^\r\n]*;SORT:0-1\r", strLayout)
         Finally
             f.Cld.Execute("DELETE FROM uiconf", CLE__APP.DBTIPO.DBPRC)
         End Try
     End Sub
 End Class
 
-''' <summary>The child program of these tests: a grid on a DataTable, a tree, a memo box, a rich text box, a button that opens the memo form, buttons that add, remove and select a node, one that closes the form.</summary>
+''' <summary>The child program of these tests: a grid on a DataTable, a tree, a memo box, a rich text box, a button that opens the memo form, buttons that add, remove and select a node, one that closes the form; its Init applies the user's settings (GctlSetRoules) as a child program does.</summary>
 Public Class FRMSBSALB
     Inherits FRM__CHIL
 
@@ -123,6 +128,7 @@ Public Class FRMSBSALB
         grRighe.DataSource = New BindingSource With {.DataSource = dttRighe}
         edNote.NTSSetParam(oMenu, "Note", 0)
         trAlbero.Nodes.Add("A1", "Radice").Nodes.Add("B1", "Figlio")
+        GctlSetRoules()
         Return True
     End Function
 

@@ -139,9 +139,10 @@ Partial Public Class FRM__CHIL
                 dtt.Rows.Add("SytaVan.NTSGridView", grv.Name, ".", "F2HEIGHT", grv.RowHeight.ToString)
                 If Not oGrid.xxMenu Is Nothing Then dtt.Rows.Add("SytaVan.NTSGridView", grv.Name, ".", "F2VISMEN", IIf(oGrid.xxMenu.bVisibile, "-1", "0").ToString)
                 If IsBis() Then
-                    ' The client's sort, "col-n-dir:" entries
+                    ' The client's sort, "col-ASC:"/"col-DESC:" entries, or "col-0-n:" as GctlSetConfigGrid_P
+                    ' rebuilds it, is stored as the number of the sort order that it reads (1 ASC, 2 DESC)
                     For Each strSort As String In grv.IS_ColumnSort.Split(":"c)
-                        If strSort.IndexOf("-") > 0 Then dtt.Rows.Add("SytaVan.NTSGridView", grv.Name, strSort.Substring(0, strSort.IndexOf("-")), "F2SORT", strSort.Substring(strSort.LastIndexOf("-") + 1))
+                        If strSort.IndexOf("-") > 0 Then dtt.Rows.Add("SytaVan.NTSGridView", grv.Name, strSort.Substring(0, strSort.IndexOf("-")), "F2SORT", strSort.Substring(strSort.LastIndexOf("-") + 1).Replace("DESC", "2").Replace("ASC", "1"))
                     Next
                 Else
                     For Each oCol As NTSGridColumn In grv.Columns
