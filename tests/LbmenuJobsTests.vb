@@ -171,6 +171,9 @@ Public Class LbmenuJobsTests
             Assert.Equal("GSART CF LOT1", Dato("Articolo") & " " & Dato("UnitaMisura") & " " & Dato("Lotto"))
             ' a GTIN with no barcode
             Assert.False(o.TrascodificaBarcodeEan128("DITTA1", "BSVEBOLL", "0112345678901231", "0112345678901231", dtt))
+            ' the article's own code after 241, last in the code, so no separator follows it
+            Assert.True(o.TrascodificaBarcodeEan128("DITTA1", "BSVEBOLL", "241GSART", "2§4§1§G§S§A§R§T", dtt))
+            Assert.Equal("GSART PZ", Dato("Articolo") & " " & Dato("UnitaMisura"))
             Assert.Empty(lstErr)
         Finally
             Sql("DELETE FROM artico WHERE ar_codart = 'GSART'", "DELETE FROM barcode")

@@ -370,7 +370,12 @@ namespace SytaVan
 					else if (strBarcodeEAN128.StartsWith("241") && strEAN128Parts != null)
 					{
 						// identificativo articolo custom
-						strBarcode = strBarcodeEAN128.Substring(3, (TrascodificaBarcodeEan128_TrovaFineMarcatore(strEAN128Parts, 3) - 3));
+						int nFineMarcatore = TrascodificaBarcodeEan128_TrovaFineMarcatore(strEAN128Parts, 3);
+						if (nFineMarcatore < 0)
+						{
+							nFineMarcatore = strBarcodeEAN128.Length;
+						}
+						strBarcode = strBarcodeEAN128.Substring(3, (nFineMarcatore - 3));
 					}
 
 					if ((Operators.CompareString(strBarcode, "", false) != 0))
