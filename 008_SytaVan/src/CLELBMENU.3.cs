@@ -63,7 +63,9 @@ namespace SytaVan
 								continue;
 							}
 						}
-						CalcolaPromozioni_FiltroPromozione(dtrPromo, ref strSql, oPromozioni);
+						if (!CalcolaPromozioni_FiltroPromozione(dtrPromo, ref strSql, oPromozioni)) {
+							continue;
+						}
 						if (strCausaliEscluse != "") {
 							strSql = strSql + " AND ec_causale NOT IN (" + strCausaliEscluse + ")";
 						}
@@ -278,7 +280,7 @@ namespace SytaVan
                     // Points promotions (V, Q) never exclude gift-card lines.
                     if (CLN__STD.NTSCStr(dtrPromo["tb_tipopr"]) == "V" || CLN__STD.NTSCStr(dtrPromo["tb_tipopr"]) == "Q") {
 			        //Ignora
-                    } else if (strConsideraGiftCardInPromoPunti != "-1") {
+                    } else if (strConsideraGiftCardInPromoPunti == "-1") {
                     } else {
                         // Non ha senso considerare le gift cards attivazioni
 						strSelect = strSelect + " AND xxo_gift = 'N' ";
