@@ -290,8 +290,8 @@ namespace SytaVan
                     }
                 }
 
-                // ReportbPDF is reset only on success; an exception or an early return leaves it
-                // set to true.
+                // ReportbPDF is reset here and again in finally, so an exception or an early
+                // return does not leave it set to true.
                 oMenu.GetType().GetProperty("ReportbPDF").SetValue(oMenu, false, System.Reflection.BindingFlags.SetProperty, null, null, null);
                 AvviaStampaRet = true;
             }
@@ -309,6 +309,7 @@ namespace SytaVan
                 dttFormule.Clear();
                 dttFormule.Dispose();
                 oMenu.GetType().GetProperty("ChiamatoPerSalva").SetValue(oMenu, false, System.Reflection.BindingFlags.SetProperty, null, null, null);
+                oMenu.GetType().GetProperty("ReportbPDF").SetValue(oMenu, false, System.Reflection.BindingFlags.SetProperty, null, null, null);
             }
 
             return AvviaStampaRet;
