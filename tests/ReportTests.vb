@@ -101,6 +101,12 @@ Public Class ReportTests
             Assert.Contains("Selezione: {TESTMAG.codditt} = 'DITTA1' And {TESTMAG.tm_tipork} = 'B' And {TESTMAG.tm_anno} = 2024 And {TESTMAG.tm_serie} = 'A' And {TESTMAG.tm_numdoc} = 15", strTesto.Replace(vbLf, ""))
             Dim dtt As DataTable = f.Cld.OpenRecordset("SELECT ao_tipo, ao_tipodoc, ao_annodoc, ao_seriedoc, ao_numdoc, ao_codice, ao_tipork, ao_nomedoc FROM allole", DBTIPO.DBAZI)
             Assert.Equal(New Object() {"M", "B", 2024L, "A", 15L, 1001L, "F", "DDTEmesso2024A0000151001.PDF"}, Assert.Single(dtt.Rows).ItemArray)
+            ' an invoice (S) with prices including VAT (tm_scorpo S): its own report, and a selection that finds it
+            f.Cld.Execute("INSERT INTO testmag (tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_conto, tm_scorpo) VALUES ('S', 2024, 'A', 16, 1001, 'S')", DBTIPO.DBAZI)
+            Dim strReport As String = "", strReportsX As String = "", strCrpe As String = ""
+            Assert.True(oTmp.NomeReportPerPDF("DITTA1", "S", 2024, "A", 16, 0, strReport, strReportsX, strCrpe))
+            Assert.Equal("BSVEFRFC.RPT Reports2", strReport & " " & strReportsX)
+            Assert.DoesNotContain("{TESTMAG.tm_scorpo} = 'N'", strCrpe)
         Finally
             f.Cld.Execute("DELETE FROM testmag", DBTIPO.DBAZI)
             f.Cld.Execute("DELETE FROM allole", DBTIPO.DBAZI)

@@ -124,10 +124,10 @@ namespace SytaVan
 								string tempRefParam6 = (strTipork ?? "");
 								if ((tempRefParam6 == "S"))
 								{
-									// For type S the first test checks only valuta. When valuta is
-									// 0 and scorpo is 'S', this block appends scorpo = 'N' and
-									// then the scorpo block below appends scorpo = 'S' as well.
-									if (CLN__STD.NTSCInt(oRow["valuta"]) == 0)
+									// For type S the first test checks valuta = 0 together with
+									// scorpo = 'N', so a document with scorpo 'S' is handled only
+									// by the scorpo block below.
+									if ((CLN__STD.NTSCInt(oRow["valuta"]) == 0) && ((CLN__STD.NTSCStr(oRow["scorpo"]) ?? "") == "N"))
 									{
 										strCrpe += " And {TESTMAG.tm_valuta} = 0 And {TESTMAG.tm_scorpo} = 'N'";
 										strReportName = "BSVEFRFI.RPT";
