@@ -68,6 +68,7 @@ namespace SytaVan
 					
 					dttFormule.AcceptChanges();
 				}
+				SettaDataTableFormulePDFRet = true;
 
 			}
 			catch (Exception exc)
