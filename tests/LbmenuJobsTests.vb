@@ -275,10 +275,7 @@ Public Class LbmenuJobsTests
         End Try
     End Sub
 
-    ''' <summary>
-    ''' A document's PDF attached to it, numbered by TABNUMA 'OO', then the link moved to another file. (CLELBMENU.ScriviAllole
-    ''' and CancellaAllolePDF go through SQL with LEFT and RIGHT, which ParseSql does not translate yet: issue 21.)
-    ''' </summary>
+    ''' <summary>A document's PDF attached to it, numbered by TABNUMA 'OO', then the link moved to another file.</summary>
     <Fact>
     Public Sub AllegatiDelDocumento()
         Sql("DELETE FROM allole")
