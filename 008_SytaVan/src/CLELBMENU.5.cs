@@ -66,18 +66,17 @@ namespace SytaVan
 
 				return bRet;
 			}
-			catch (Exception tmpException)
+			catch (Exception ex)
 			{
-				Exception ex = tmpException;
 				ProjectData.SetProjectError(ex);
-				object listaParametri = this;
+				object oThis = this;
 				if (CLN__STD.GestErrorCallThrow())
 				{
-					throw new NTSException(CLN__STD.GestError(ex, ref listaParametri, "", oApp.InfoError, "", false));
+					throw new NTSException(CLN__STD.GestError(ex, ref oThis, "", oApp.InfoError, "", false));
 				}
 
-				listaParametri = this;
-				var args = new NTSEventArgs("", CLN__STD.GestError(ex, ref listaParametri, "", oApp.InfoError, "", false));
+				oThis = this;
+				var args = new NTSEventArgs("", CLN__STD.GestError(ex, ref oThis, "", oApp.InfoError, "", false));
 				ThrowRemoteEvent(ref args);
 				bRet = false;
 				ProjectData.ClearProjectError();
@@ -176,18 +175,17 @@ namespace SytaVan
 
 				return true;
 			}
-			catch (Exception tmpException)
+			catch (Exception ex)
 			{
-				Exception ex = tmpException;
 				ProjectData.SetProjectError(ex);
-				object listaParametri = this;
+				object oThis = this;
 				if (CLN__STD.GestErrorCallThrow())
 				{
-					throw new NTSException(CLN__STD.GestError(ex, ref listaParametri, "", oApp.InfoError, "", false));
+					throw new NTSException(CLN__STD.GestError(ex, ref oThis, "", oApp.InfoError, "", false));
 				}
 
-				listaParametri = this;
-				var args1 = new NTSEventArgs("", CLN__STD.GestError(ex, ref listaParametri, "", oApp.InfoError, "", false));
+				oThis = this;
+				var args1 = new NTSEventArgs("", CLN__STD.GestError(ex, ref oThis, "", oApp.InfoError, "", false));
 				ThrowRemoteEvent(ref args1);
 				ProjectData.ClearProjectError();
 			}
@@ -232,18 +230,17 @@ namespace SytaVan
 
 				return strRet;
 			}
-			catch (Exception tmpException)
+			catch (Exception ex)
 			{
-				Exception ex = tmpException;
 				ProjectData.SetProjectError(ex);
-				object listaParametri = this;
+				object oThis = this;
 				if (CLN__STD.GestErrorCallThrow())
 				{
-					throw new NTSException(CLN__STD.GestError(ex, ref listaParametri, "", oApp.InfoError, "", false));
+					throw new NTSException(CLN__STD.GestError(ex, ref oThis, "", oApp.InfoError, "", false));
 				}
 
-				listaParametri = this;
-				var args = new NTSEventArgs("", CLN__STD.GestError(ex, ref listaParametri, "", oApp.InfoError, "", false));
+				oThis = this;
+				var args = new NTSEventArgs("", CLN__STD.GestError(ex, ref oThis, "", oApp.InfoError, "", false));
 				ThrowRemoteEvent(ref args);
 				strRet = "";
 				ProjectData.ClearProjectError();
@@ -367,18 +364,17 @@ namespace SytaVan
 
 				return strRet;
 			}
-			catch (Exception tmpException)
+			catch (Exception ex)
 			{
-				Exception ex = tmpException;
 				ProjectData.SetProjectError(ex);
-				object listaParametri = this;
+				object oThis = this;
 				if (CLN__STD.GestErrorCallThrow())
 				{
-					throw new NTSException(CLN__STD.GestError(ex, ref listaParametri, "", oApp.InfoError, "", false));
+					throw new NTSException(CLN__STD.GestError(ex, ref oThis, "", oApp.InfoError, "", false));
 				}
 
-				listaParametri = this;
-				var args1 = new NTSEventArgs("", CLN__STD.GestError(ex, ref listaParametri, "", oApp.InfoError, "", false));
+				oThis = this;
+				var args1 = new NTSEventArgs("", CLN__STD.GestError(ex, ref oThis, "", oApp.InfoError, "", false));
 				ThrowRemoteEvent(ref args1);
 				strRet = "";
 				ProjectData.ClearProjectError();

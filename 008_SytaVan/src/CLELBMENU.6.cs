@@ -21,24 +21,21 @@ namespace SytaVan
 					return returnValue;
 				// Only the first returned row is read, for its valuta and scorpo values.
 				DataRow oRow = TbRitorno.Rows[0];
-				string tempRefParam = (strTipork ?? "");
 				// FATTURA
-				if ((tempRefParam == "A") || (tempRefParam == "B") || (tempRefParam == "C") || (tempRefParam == "D") || (tempRefParam == "E") || (tempRefParam == "F") || (tempRefParam == "I") || (tempRefParam == "N") || (tempRefParam == "S"))
+				if ((strTipork == "A") || (strTipork == "B") || (strTipork == "C") || (strTipork == "D") || (strTipork == "E") || (strTipork == "F") || (strTipork == "I") || (strTipork == "N") || (strTipork == "S"))
 				{
 					strReportName = "BSVEBOLL.RPT";
 					// Base filter shared by every type in this branch. The branches below only
 					// append to it, so each appended piece must start with its own " And ".
 					strCrpe = "{TESTMAG.codditt} = " + CLN__STD.ConvStrRpt(strDitta) + " And {TESTMAG.tm_tipork} = " + CLN__STD.ConvStrRpt(strTipork) + " And {TESTMAG.tm_anno} = " + Conversions.ToString(nAnno) + " And {TESTMAG.tm_serie} = " + CLN__STD.ConvStrRpt(strSerie) + " And {TESTMAG.tm_numdoc} = " + Conversions.ToString(lNumero) + " And {MOVMAG.mm_stasino} <> 'N'";
-					string tempRefParam2 = (strTipork ?? "");
 					// Types P and £ never reach this outer branch, so here only D gets this
 					// clause. The D/£ branch further down adds the same clause again, so type D
 					// carries it twice.
-					if ((tempRefParam2 == "D") || (tempRefParam2 == "P") || (tempRefParam2 == "£"))
+					if ((strTipork == "D") || (strTipork == "P") || (strTipork == "£"))
 					{
 						strCrpe += " And {movmag.mm_stasino} <> 'B'";
 					}
-					string tempRefParam3 = (strTipork ?? "");
-					if ((tempRefParam3 == "A") || (tempRefParam3 == "C") || (tempRefParam3 == "E") || (tempRefParam3 == "N"))
+					if ((strTipork == "A") || (strTipork == "C") || (strTipork == "E") || (strTipork == "N"))
 					{
 						// The three checks below are separate ifs, not else-ifs, so the last one
 						// that matches decides the report. If valuta is nonzero and scorpo is 'S',
@@ -67,8 +64,7 @@ namespace SytaVan
 					}
 					else
 					{
-						string tempRefParam4 = (strTipork ?? "");
-						if ((tempRefParam4 == "B"))
+						if ((strTipork == "B"))
 						{
 							if ((strTipork ?? "") == "B")
 								//Solo per le bolle
@@ -97,8 +93,7 @@ namespace SytaVan
 						}
 						else
 						{
-							string tempRefParam5 = (strTipork ?? "");
-							if ((tempRefParam5 == "F") || (tempRefParam5 == "I"))
+							if ((strTipork == "F") || (strTipork == "I"))
 							{
 								if ((CLN__STD.NTSCInt(oRow["valuta"]) == 0) && ((CLN__STD.NTSCStr(oRow["scorpo"]) ?? "") == "N"))
 								{
@@ -121,8 +116,7 @@ namespace SytaVan
 							}
 							else
 							{
-								string tempRefParam6 = (strTipork ?? "");
-								if ((tempRefParam6 == "S"))
+								if ((strTipork == "S"))
 								{
 									// For type S the first test checks valuta = 0 together with
 									// scorpo = 'N', so a document with scorpo 'S' is handled only
@@ -148,10 +142,9 @@ namespace SytaVan
 								}
 								else
 								{
-									string tempRefParam7 = (strTipork ?? "");
 									// Type £ is never in the outer type list, so this test can
 									// only match D.
-									if ((tempRefParam7 == "D") || (tempRefParam7 == "£"))
+									if ((strTipork == "D") || (strTipork == "£"))
 									{
 										strCrpe += " AND {movmag.mm_stasino} <> 'B'";
 										if ((CLN__STD.NTSCInt(oRow["valuta"]) == 0) && ((CLN__STD.NTSCStr(oRow["scorpo"]) ?? "") == "N"))
@@ -175,9 +168,8 @@ namespace SytaVan
 									}
 									else
 									{
-										string tempRefParam8 = (strTipork ?? "");
 										// Type P is not in the outer type list either.
-										if ((tempRefParam8 == "P"))
+										if ((strTipork == "P"))
 										{
 											if ((CLN__STD.NTSCInt(oRow["valuta"]) == 0) && ((CLN__STD.NTSCStr(oRow["scorpo"]) ?? "") == "N"))
 											{
@@ -205,7 +197,7 @@ namespace SytaVan
 					}
 					//ORDINE CLIENTE
 				}
-				else if ((tempRefParam ?? "") == "V" || (tempRefParam ?? "") == "R" || (tempRefParam ?? "") == "Q" || (tempRefParam ?? "") == "#")
+				else if (strTipork == "V" || strTipork == "R" || strTipork == "Q" || strTipork == "#")
 				{
 					strReportName = "BSORGSOR.RPT";
 					strReportsX = "Reports1";
@@ -221,7 +213,7 @@ namespace SytaVan
 					strCrpe = "{TESTORD.codditt} = " + CLN__STD.ConvStrRpt(strDitta) + " And {TESTORD.td_tipork} = " + CLN__STD.ConvStrRpt(strTipork) + " And {TESTORD.td_anno} = " + Conversions.ToString(nAnno) + " And {TESTORD.td_serie} = " + CLN__STD.ConvStrRpt(strSerie) + " And {TESTORD.td_numord} = " + Conversions.ToString(lNumero) + " And {MOVORD.mo_stasino} <> 'N' And {TESTORD.td_magaz2} <> {KEYORD.ko_magaz}";
 					//PREVENTIVO VENDITA
 				}
-				else if ((tempRefParam ?? "") == "!")
+				else if (strTipork == "!")
 				{
 					// For quote type "!" the version is part of the key, so lVers is used only
 					// here.

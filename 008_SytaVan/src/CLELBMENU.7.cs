@@ -53,9 +53,9 @@ namespace SytaVan
 						// document swaps the two. Rows[0] assumes the header query returned the
 						// document.
 						if (CLN__STD.NTSCInt(dttTestata.Rows[0]["valuta"]) == 0)
-							strNumClientePVR = Conversions.ToString((Operators.CompareString(oApp.ValutaCorrente, "EUR", false) == 0 ? "03" : "01")) + strNumClientePVR;
+							strNumClientePVR = (Operators.CompareString(oApp.ValutaCorrente, "EUR", false) == 0 ? "03" : "01") + strNumClientePVR;
 						else
-							strNumClientePVR = Conversions.ToString((Operators.CompareString(oApp.ValutaCorrente, "EUR", false) == 0 ? "01" : "03")) + strNumClientePVR;
+							strNumClientePVR = (Operators.CompareString(oApp.ValutaCorrente, "EUR", false) == 0 ? "01" : "03") + strNumClientePVR;
 
 						// The check digit is computed over prefix plus number, so it must be
 						// appended after the prefix. For example, 01 + 001234 is 8 digits and
@@ -75,10 +75,8 @@ namespace SytaVan
 			{
 				// Errors either propagate as NTSException or are reported through a remote event,
 				// depending on GestErrorCallThrow; in the second case the method returns normally.
-				bool hThrowRemote = false;
 				object hThis = this;
-				hThrowRemote = CLN__STD.GestErrorCallThrow();
-				if (hThrowRemote == true)
+				if (CLN__STD.GestErrorCallThrow())
 					throw new NTSException(CLN__STD.GestError(exc, ref hThis, "", oApp.InfoError, "", false));
 				NTSEventArgs evArgs = new NTSEventArgs("", CLN__STD.GestError(exc, ref hThis, "", oApp.InfoError, "", false));
 				ThrowRemoteEvent(ref evArgs);
@@ -459,10 +457,8 @@ namespace SytaVan
 			}
 			catch (Exception exc)
 			{
-				bool hThrowRemote = false;
 				object hThis = this;
-				hThrowRemote = CLN__STD.GestErrorCallThrow();
-				if (hThrowRemote == true)
+				if (CLN__STD.GestErrorCallThrow())
 					throw new NTSException(CLN__STD.GestError(exc, ref hThis, "", oApp.InfoError, "", false));
 				NTSEventArgs evArgs = new NTSEventArgs("", CLN__STD.GestError(exc, ref hThis, "", oApp.InfoError, "", false));
 				ThrowRemoteEvent(ref evArgs);
@@ -499,8 +495,8 @@ namespace SytaVan
 				dtrRiga["gd_attivagdpr"] = "N";
 				// Any non-zero PwdComplessa setting becomes "3"; zero or non-numeric becomes "N",
 				// because Val returns 0 for text.
-				dtrRiga["gd_pwdcomplessa"] = RuntimeHelpers.GetObjectValue(Interaction.IIf(!(Conversion.Val(oCldComm.GetSettingBus("OPZIONI", ".", ".", "PwdComplessa", "0", ".", "0")) == 0d), "3", "N"));
-				dtrRiga["gd_gestscadpwd"] = RuntimeHelpers.GetObjectValue(Interaction.IIf(!(Conversion.Val(oCldComm.GetSettingBus("OPZIONI", ".", ".", "GestScadPwd", "0", ".", "0")) == 0d), "S", "N"));
+				dtrRiga["gd_pwdcomplessa"] = Interaction.IIf(!(Conversion.Val(oCldComm.GetSettingBus("OPZIONI", ".", ".", "PwdComplessa", "0", ".", "0")) == 0d), "3", "N");
+				dtrRiga["gd_gestscadpwd"] = Interaction.IIf(!(Conversion.Val(oCldComm.GetSettingBus("OPZIONI", ".", ".", "GestScadPwd", "0", ".", "0")) == 0d), "S", "N");
 				// Missing settings fall back to 180 days for expiry and 8 characters for minimum
 				// length.
 				dtrRiga["gd_ggscadpwd"] = CLN__STD.NTSCInt(oCldComm.GetSettingBus("OPZIONI", ".", ".", "GGScadPwd", "180", ".", "180"));
@@ -523,10 +519,8 @@ namespace SytaVan
 			}
 			catch (Exception exc)
 			{
-				bool hThrowRemote = false;
 				object hThis = this;
-				hThrowRemote = CLN__STD.GestErrorCallThrow();
-				if (hThrowRemote == true)
+				if (CLN__STD.GestErrorCallThrow())
 					throw new NTSException(CLN__STD.GestError(exc, ref hThis, "", oApp.InfoError, "", false));
 				NTSEventArgs evArgs = new NTSEventArgs("", CLN__STD.GestError(exc, ref hThis, "", oApp.InfoError, "", false));
 				ThrowRemoteEvent(ref evArgs);
