@@ -419,11 +419,8 @@ namespace SytaVan
 			bool result=false;
 			// indice per la lettura iniziale e finale della parte del codice a barre
 			// contenente il tipo di marcatore
-			int nTmpA=0, nTmpB=0, nTmpC=0, nTmpD=0;
-			nTmpB=0;
-			nTmpC=0;
-			nTmpA=0;
-			string[] tmpArray=null;
+			int nCharX=0, nPosEnd=0, nPosEndDato=0, nPosStart=0;
+			string[] strEAN128Parts=null;
 			try
 			{
 				// The output table always has two string columns, "tipo" and "valore". An empty
@@ -444,12 +441,12 @@ namespace SytaVan
 			if (!string.IsNullOrEmpty(strMarcatoreEan128Char))
 			{
 				strMarcatoreEan128 = strMarcatoreEan128Char;
-				// tmpArray takes the barcode one character per entry, marker characters included.
+				// strEAN128Parts takes the barcode one character per entry, marker characters included.
 				// The marker is then removed from the barcode itself.
-				tmpArray = new string[strBarcodeEAN128.ToCharArray().Length - 1 + 1];
+				strEAN128Parts = new string[strBarcodeEAN128.ToCharArray().Length - 1 + 1];
 				for (int tmpi = 0; tmpi <= strBarcodeEAN128.ToCharArray().Length - 1; tmpi++)
 				{
-					tmpArray[tmpi] = strBarcodeEAN128.ToCharArray()[tmpi].ToString();
+					strEAN128Parts[tmpi] = strBarcodeEAN128.ToCharArray()[tmpi].ToString();
 				}
 				strBarcodeEAN128 = strBarcodeEAN128.Replace(strMarcatoreEan128Char, "");
 			}
@@ -462,47 +459,46 @@ namespace SytaVan
 				strCodiceBarcodeEAN128 = strCodiceBarcodeEAN128.Replace("ControlKey§", "").Replace("ShiftKey§", "").Replace("AltKey§", "").Replace("Return§", "").Replace("Right§", "").Replace("Left§", "").Replace("Up§", "").Replace("Down§", "");
 				// The UI form is a list of key names separated by '§'. Entries for non-printing
 				// keys are removed first, and empty entries are dropped.
-				tmpArray = strCodiceBarcodeEAN128.Split(new char[]{'§'}, System.StringSplitOptions.RemoveEmptyEntries);
+				strEAN128Parts = strCodiceBarcodeEAN128.Split(new char[]{'§'}, System.StringSplitOptions.RemoveEmptyEntries);
 			}
 			
-				result = TrascodificaBarcodeEan128_IdentificaBarcode(strDitta, strChiamante, strBarcodeEAN128, dttOut, tmpArray);
+				result = TrascodificaBarcodeEan128_IdentificaBarcode(strDitta, strChiamante, strBarcodeEAN128, dttOut, strEAN128Parts);
 				if (! result) 
 				{
 					return result;
 				}
 			
 			// Quando faccio il parse del codice a barre
-				nTmpD = 0;
+				nPosStart = 0;
 				// The first two characters are kept as the first marker. A barcode shorter than
 				// two characters throws here and goes to the error handler.
 				strPrimoMarcatoreEan128 = strBarcodeEAN128.Substring(0, 2);
-				// nTmpD is the start of a field, nTmpB the end of its marker and nTmpC the end of
-				// its value. Stopping at Length - 1 means one trailing character is never parsed.
-				while (nTmpD < strBarcodeEAN128.Length - 1)
+				// Stopping at Length - 1 means one trailing character is never parsed.
+				while (nPosStart < strBarcodeEAN128.Length - 1)
 				{
 					// trova il substring dentro il codice che individua il tipo di lettura delle
-					TrascodificaBarcodeEan128_IdentificaTipoMarcatore(strBarcodeEAN128, tmpArray, nTmpD, ref nTmpB, ref nTmpC, ref nTmpA);
+					TrascodificaBarcodeEan128_IdentificaTipoMarcatore(strBarcodeEAN128, strEAN128Parts, nPosStart, ref nPosEnd, ref nPosEndDato, ref nCharX);
 					// capisco quale parte del codice a barre mi serve in base al marcatore....
-					if (nTmpC > strBarcodeEAN128.Length)
+					if (nPosEndDato > strBarcodeEAN128.Length)
 					{
 						break;
 					}
 					// A negative marker or value length stops parsing instead of passing a bad
 					// range to Substring.
-					if (nTmpC - nTmpB < 0 | nTmpB - nTmpD < 0)
+					if (nPosEndDato - nPosEnd < 0 | nPosEnd - nPosStart < 0)
 					{
 						break;
 					}
 					checked
 					{
-						TrascodificaBarcodeEan128_AssociaDato(strBarcodeEAN128.Substring(nTmpD, nTmpB - nTmpD).Trim(), strBarcodeEAN128.Substring(nTmpB, nTmpC - nTmpB).Trim(), dttOut);
+						TrascodificaBarcodeEan128_AssociaDato(strBarcodeEAN128.Substring(nPosStart, nPosEnd - nPosStart).Trim(), strBarcodeEAN128.Substring(nPosEnd, nPosEndDato - nPosEnd).Trim(), dttOut);
 					}
-					nTmpD = nTmpC;
+					nPosStart = nPosEndDato;
 					// Non-digit characters after a value are skipped, so the next field starts at
 					// a digit.
-					while (nTmpD < strBarcodeEAN128.Length && ! (Versioned.IsNumeric(strBarcodeEAN128[nTmpD])))
+					while (nPosStart < strBarcodeEAN128.Length && ! (Versioned.IsNumeric(strBarcodeEAN128[nPosStart])))
 					{
-						nTmpD = nTmpD + 1;
+						nPosStart = nPosStart + 1;
 					}
 				}
 				// The final check can still reject fields that parsed without error.
