@@ -19,7 +19,7 @@ Public Class CldlbmenuTests
         Next
     End Sub
 
-    ''' <summary>CercaPrezzo (the overload CLELBMENU calls): price, which list gave it ("S" account, "G" list), pre-list price.</summary>
+    ''' <summary>CercaPrezzo (the overload without bNoPrelist, which passes it False): price, which list gave it ("S" account, "G" list), pre-list price.</summary>
     Private Function Prezzo(ByVal lConto As Integer, ByVal strTipoval As String, ByVal dtDoc As Date, Optional ByRef dPrelist As Decimal = 0) As String
         Dim dPrezzo As Decimal, nCodpromo As Integer, strPrzNet As String = "", strTipoOut As String = ""
         Dim nPerqta As Integer, dDa As Decimal, dA As Decimal, dPerqta As Decimal, strUnmis As String = "", strTipovalout As String = ""

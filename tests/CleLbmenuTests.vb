@@ -91,7 +91,7 @@ Public Class CleLbmenuTests
         Assert.False(o.TrascodificaBarcodeEan128_ControlliFinaliDati(dtt, ""))
     End Sub
 
-    ' CLE__MENU.CalcolaCodFiscEx: what is refused before the town is looked up.
+    ' CLELBMENU.CalcolaCodFiscEx, which CLE__MENU.CalcolaCodFiscEx forwards to: what is refused before the town is looked up.
     <Fact>
     Public Sub CodiceFiscaleConDatiMancanti()
         Dim o As Object = NuovoCleLbmenu()

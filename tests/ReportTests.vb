@@ -40,8 +40,8 @@ Public Class ReportTests
             For Each pg As PdfSharp.Pdf.PdfPage In doc.Pages
                 For Each o As CObject In PdfSharp.Pdf.Content.ContentReader.ReadContent(pg)
                     If TypeOf o Is COperator Then
-                        For Each a As CObject In CType(o, COperator).Operands.OfType(Of CString)()
-                            sb.Append(CType(a, CString).Value).Append(vbLf)
+                        For Each a As CString In CType(o, COperator).Operands.OfType(Of CString)()
+                            sb.Append(a.Value).Append(vbLf)
                         Next
                     End If
                 Next

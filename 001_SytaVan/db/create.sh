@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Creates in <outdir>, the folder of SBS.exe, the profile <profile>.cfg (default DEMO) and its two
-# SQLite databases, arcproc.db (procedures) and azienda.db (company AZIENDA, company DITTA1), for
+# SQLite databases, arcproc.db (procedures) and azienda.db (company database AZIENDA, with company DITTA1), for
 # this machine. Needs the sqlite3 command (Debian package sqlite3). Usage: create.sh <outdir> [profile]
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)

@@ -78,7 +78,7 @@ Public Class CLE__CRPE
         Return True
     End Function
 
-    ''' <summary>The database changed (CLE__MENU.GetVarGlobali): the jobs opened on the previous one are closed.</summary>
+    ''' <summary>The database changed (CLE__MENU.SetAziendaDitta): the jobs opened on the previous one are closed.</summary>
     Public Sub LoadCrpe()
         dicLavori.Clear()
         dttRepPrint.Clear()
