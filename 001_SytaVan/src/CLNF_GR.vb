@@ -212,7 +212,6 @@ Partial Public Class NTSGridView
     ''' IS_strCaptionOld.
     ''' </summary>
     Public Function IS_GetColumns(ByVal strGriNamePrefix As String) As String
-        Dim strRit As String = ""
         Me.IS_strColumnsSend = ""
         Dim objCol As NTSGridColumn = Nothing
         Dim strStatus As New System.Text.StringBuilder
@@ -265,8 +264,7 @@ Partial Public Class NTSGridView
             strStatus.Append(vbCrLf)
             strStatus.Append("|" & vbCrLf)
         Next
-        strRit = strStatus.ToString
-        Return strRit
+        Return strStatus.ToString
     End Function
     ''' <summary>
     ''' Returns False for a blank name, and True if the column exists or was added. A new column

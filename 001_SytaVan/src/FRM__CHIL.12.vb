@@ -39,7 +39,7 @@ Partial Public Class FRM__CHIL
   Public Function GctlControllaOutNotEqual(ByVal strCtrlName As String) As Boolean
         Dim dtrCtrl() As DataRow = Nothing, dtrRow() As DataRow
         Dim strValoreCtrlNew As String = "", intIndex As Integer = 0
-        Dim uN As NTSGridView = Nothing, intFor As Integer = 0, strValoreAttuale As String = ""
+        Dim grvCtrl As NTSGridView = Nothing, intFor As Integer = 0, strValoreAttuale As String = ""
     Try
 
             'se configurazione gestita da foxpro esco
@@ -75,26 +75,26 @@ Partial Public Class FRM__CHIL
                     ' The rule applies only when the stored grid's Name equals ui_ctrlname;
                     ' otherwise the row is skipped.
                     If CType(dtrCtrl(intIndex)("ui_ctrl"), NTSGridView).Name = dtrCtrl(intIndex)("ui_ctrlname").ToString() Then
-                        uN = CType(dtrCtrl(intIndex)("ui_ctrl"), NTSGridView)
-                        If CType(CType(uN.DataSource, BindingSource).DataSource, DataTable) Is Nothing Then Return True
+                        grvCtrl = CType(dtrCtrl(intIndex)("ui_ctrl"), NTSGridView)
+                        If CType(CType(grvCtrl.DataSource, BindingSource).DataSource, DataTable) Is Nothing Then Return True
 
                         ' Only rows added or modified since the last AcceptChanges are checked, so
                         ' unchanged rows that already hold the forbidden value do not block
                         ' saving.
-                        dtrRow = CType(CType(uN.DataSource, BindingSource).DataSource, DataTable).Select(Nothing, Nothing, DataViewRowState.Added Or DataViewRowState.ModifiedCurrent)
+                        dtrRow = CType(CType(grvCtrl.DataSource, BindingSource).DataSource, DataTable).Select(Nothing, Nothing, DataViewRowState.Added Or DataViewRowState.ModifiedCurrent)
 
                         For intFor = 0 To dtrRow.Length - 1
                             ' The column is looked up by the lower-cased ui_gridcol.
-                            strValoreCtrlNew = dtrRow(intFor)(uN.Columns(dtrCtrl(intIndex)("ui_gridcol").ToString.ToLower).Name).ToString
+                            strValoreCtrlNew = dtrRow(intFor)(grvCtrl.Columns(dtrCtrl(intIndex)("ui_gridcol").ToString.ToLower).Name).ToString
                             ' An empty cell in a non-numeric column becomes "null" so it matches a
                             ' rule configured as null; an empty numeric cell stays "".
-                            If CType(uN.Columns(dtrCtrl(intIndex)("ui_gridcol").ToString.ToLower), NTSGridColumn).strTipo <> "N" And strValoreCtrlNew = "" Then
+                            If CType(grvCtrl.Columns(dtrCtrl(intIndex)("ui_gridcol").ToString.ToLower), NTSGridColumn).strTipo <> "N" And strValoreCtrlNew = "" Then
                                 strValoreCtrlNew = "null"
                             End If
                             If strValoreAttuale.ToLower = strValoreCtrlNew Then
                                 ' A forbidden value of "null" is shown as an empty string in the
                                 ' message.
-                                oApp.MsgBoxErr(CType(Me.FindForm, FRM__CHIL).oApp.Tr(Me, 127791222128281250, "Nella colonna '|" & uN.Columns(dtrCtrl(intIndex)("ui_gridcol").ToString.ToLower).Caption & "|' il valore deve essere diverso da '|" & IIf(strValoreAttuale = "null", "", strValoreAttuale).ToString & "|'"))
+                                oApp.MsgBoxErr(CType(Me.FindForm, FRM__CHIL).oApp.Tr(Me, 127791222128281250, "Nella colonna '|" & grvCtrl.Columns(dtrCtrl(intIndex)("ui_gridcol").ToString.ToLower).Caption & "|' il valore deve essere diverso da '|" & IIf(strValoreAttuale = "null", "", strValoreAttuale).ToString & "|'"))
                                 Return False
                             End If
                         Next

@@ -381,7 +381,7 @@ Partial Public Class FRM__CHIL
         Set(ByVal Value As String)
 
             Dim bRefreshRoules As Boolean = True
-            Dim refvald As Object
+            Dim objScript As Object
 
             ' Setting the same company again skips the rules refresh, but the script is still
             ' loaded if it is missing.
@@ -389,16 +389,16 @@ Partial Public Class FRM__CHIL
             strDittaCorrente = Value
 
             Try
-                refvald = Nothing
+                objScript = Nothing
 
                 If strNomeFile = "" Then GetServerClasseName()
 
                 If Not oMenu Is Nothing And Not oApp Is Nothing And strNomeFile <> "" Then
                     If NTSScript Is Nothing Then
                         Try
-                            If oApp.MakeScript(oApp.ServerDir & "\Script\" & strNomeFile & ".NTS", strNomeFile & "VBS", refvald, "") Then
-                                If Not refvald Is Nothing Then
-                                    NTSScript = refvald
+                            If oApp.MakeScript(oApp.ServerDir & "\Script\" & strNomeFile & ".NTS", strNomeFile & "VBS", objScript, "") Then
+                                If Not objScript Is Nothing Then
+                                    NTSScript = objScript
                                 End If
                             End If
                         Catch ex As Exception

@@ -14,7 +14,7 @@ Partial Public Class FRM__CHIL
         'ROUTINES CHE MODIFICA I FONT DEI CONTROLLI CHILD DELLA MASCHERA PER CARATTERI GRANDI.
         Dim nCont As Integer
         Dim oldFont As System.Drawing.Font
-        Dim dXXXFactor As Decimal
+        Dim dFontFactor As Decimal
         Dim nTest As Integer
         Dim nMargine As Integer
         Dim nYDelta As Integer
@@ -25,7 +25,7 @@ Partial Public Class FRM__CHIL
         Dim nAltezzaItem As Integer
         Dim nHeiOfRow As Integer
 
-        dXXXFactor = dBigCharResizeFactor
+        dFontFactor = dBigCharResizeFactor
         Dim nLarghezzaTestoBig As Integer
 
         Dim strNomeCtrlStart As String = ""
@@ -50,7 +50,7 @@ Partial Public Class FRM__CHIL
             ' Above 96 DPI only fonts use the extra 1.2, while positions and sizes keep
             ' dBigCharResizeFactor. Factor 1.5 gives fonts 1.8.
             If CLN__STD.nDpi > 96 Then
-                dXXXFactor = CDec(dBigCharResizeFactor * 1.2)
+                dFontFactor = CDec(dBigCharResizeFactor * 1.2)
             End If
 
             strNomeCtrlStart = ctrlStart.Name
@@ -99,7 +99,7 @@ Partial Public Class FRM__CHIL
                     If ctrlStart.Controls.Item(nCont).Name <> "IS_LBCAPTION" Then
                         ' Labels grow a little less than other controls: 8.25 pt at factor 1.5
                         ' becomes 8.25 x 1.45, about 11.96 pt.
-                        ctrlStart.Controls.Item(nCont).Font = New System.Drawing.Font(oldFont.Name, CSng(oldFont.Size * (CDbl(dXXXFactor) - 0.05)), oldFont.Style, oldFont.Unit)
+                        ctrlStart.Controls.Item(nCont).Font = New System.Drawing.Font(oldFont.Name, CSng(oldFont.Size * (CDbl(dFontFactor) - 0.05)), oldFont.Style, oldFont.Unit)
                     End If
                     ' These sizes are read after the font change, so bottom- and right-anchored
                     ' AutoSize labels are placed by their new text size.
@@ -166,7 +166,7 @@ Partial Public Class FRM__CHIL
                 ElseIf ctrlStart.Controls.Item(nCont).GetType.ToString.ToLower.StartsWith("sytavan.ntsxxplan") Then
                     ' This branch must stay ahead of the "sytavan.ntsxx" test below, which would
                     ' otherwise catch NTSXXPLAN types and leave their font unscaled.
-                    ctrlStart.Controls.Item(nCont).Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dXXXFactor), oldFont.Style, oldFont.Unit)
+                    ctrlStart.Controls.Item(nCont).Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dFontFactor), oldFont.Style, oldFont.Unit)
                 ElseIf ctrlStart.Controls.Item(nCont).GetType.ToString = "SytaVan.NTSTabControl" Or ctrlStart.Controls.Item(nCont).GetType.ToString = "SytaVan.NTSTabPage" Or ctrlStart.Controls.Item(nCont).GetType.ToString = "SytaVan.NTSPanel" Or _
                         ctrlStart.Controls.Item(nCont).GetType.ToString.ToLower.StartsWith("sytavan.ntsxx") Then
                     'NON TOCCA NULLA SU TABCONTROLS PERCHE' LE SUE LABEL EVENTUALI SI RIDIMENSIONANO DA SOLE E I BOTTONI OCCUPANO GIà MOLTO SPAZIO.
@@ -189,31 +189,31 @@ Partial Public Class FRM__CHIL
                     For nK = 0 To ctrlStart.Controls.Item(nCont).Controls.Count - 1
                         strListaPosVert = strListaPosVert & ctrlStart.Controls.Item(nCont).Controls.Item(nK).Top.ToString & ";"
                     Next
-                    CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSGroupBox).AppearanceCaption.Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dXXXFactor), oldFont.Style, oldFont.Unit)
+                    CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSGroupBox).AppearanceCaption.Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dFontFactor), oldFont.Style, oldFont.Unit)
                     nAltezzaItem = CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSGroupBox).AppearanceCaption.FontHeight - nAltezzaItem
                     arrPosVert = strListaPosVert.Split(CType(";", Char))
                     For nK = 0 To ctrlStart.Controls.Item(nCont).Controls.Count - 1
                         ctrlStart.Controls.Item(nCont).Controls.Item(nK).Top = CLN__STD.NTSCInt(CObj(arrPosVert(nK)))
                     Next
                 Else
-                    ctrlStart.Controls.Item(nCont).Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dXXXFactor), oldFont.Style, oldFont.Unit)
+                    ctrlStart.Controls.Item(nCont).Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dFontFactor), oldFont.Style, oldFont.Unit)
                 End If
 
                 If ctrlStart.Controls.Item(nCont).GetType.ToString.IndexOf("NTSTabControl") > -1 Then
                     For nj = 0 To CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSTabControl).TabPages.Count - 1
                         oldFont = CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSTabControl).TabPages.Item(nj).Appearance.Header.Font
-                        CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSTabControl).TabPages.Item(nj).Appearance.Header.Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dXXXFactor), oldFont.Style, oldFont.Unit)
+                        CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSTabControl).TabPages.Item(nj).Appearance.Header.Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dFontFactor), oldFont.Style, oldFont.Unit)
                     Next
                 End If
                 If ctrlStart.Controls.Item(nCont).GetType.ToString.IndexOf("NTSComboBox") > -1 Then
                     ' Factor 1.5 gives CInt(25.5) = 26, which the floor raises to 28. The font
                     ' argument is CInt(12.375) = 12.
-                    nAltezzaItem = CInt(17 * dXXXFactor)
+                    nAltezzaItem = CInt(17 * dFontFactor)
                     If nAltezzaItem < 28 Then nAltezzaItem = 28
-                    CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSComboBox).NTSSetItemHeight(nAltezzaItem, CInt(8.25 * CDbl(dXXXFactor)))
+                    CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSComboBox).NTSSetItemHeight(nAltezzaItem, CInt(8.25 * CDbl(dFontFactor)))
                 End If
                 If ctrlStart.Controls.Item(nCont).GetType.ToString.IndexOf("NTSListBox") > -1 Then
-                    nAltezzaItem = CInt(CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSListBox).ItemHeight * dXXXFactor)
+                    nAltezzaItem = CInt(CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSListBox).ItemHeight * dFontFactor)
                     If nAltezzaItem < 22 Then nAltezzaItem = 22
                     CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSListBox).ItemHeight = nAltezzaItem
                 End If
@@ -229,7 +229,7 @@ Partial Public Class FRM__CHIL
                     If CType(CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSGrid).DefaultView, NTSGridView).RowHeight < nHeiOfRow Then
                         CType(CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSGrid).DefaultView, NTSGridView).RowHeight = nHeiOfRow
                     End If
-                    CType(CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSGrid).DefaultView, NTSGridView).Appearance.Row.Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dXXXFactor), oldFont.Style, oldFont.Unit)
+                    CType(CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSGrid).DefaultView, NTSGridView).Appearance.Row.Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dFontFactor), oldFont.Style, oldFont.Unit)
                     If oApp.InputMode <> "BIGCHAR" Then
                         CType(CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSGrid).DefaultView, NTSGridView).OptionsCustomization.AllowRowSizing = False
                     Else
@@ -240,7 +240,7 @@ Partial Public Class FRM__CHIL
                     End With
                     'RIDIMENSIONO I FONT DELLE COLONNE
                     For Each indGriCol In CType(CType(ctrlStart.Controls.Item(nCont), SytaVan.NTSGrid).DefaultView, NTSGridView).Columns
-                        indGriCol.AppearanceHeader.Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dXXXFactor), oldFont.Style, oldFont.Unit)
+                        indGriCol.AppearanceHeader.Font = New System.Drawing.Font(oldFont.Name, oldFont.Size * CSng(dFontFactor), oldFont.Style, oldFont.Unit)
                         If indGriCol.GetType.ToString = "SytaVan.NTSGridColumn" Then
                             If CType(indGriCol, SytaVan.NTSGridColumn).NTSTipoColonna = "B" Then
                                 nAltezzaItem = CInt(17 * oApp.BigCharResizeFactor)

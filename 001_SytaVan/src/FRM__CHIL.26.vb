@@ -29,7 +29,7 @@ Partial Public Class FRM__CHIL
 		' 40, 80.
 		Dim nPosOffSet As Integer : nPosOffSet = -30
 		Dim mnManager As NTSBarManager : mnManager = Nothing
-		Dim ctr123 As Windows.Forms.Control
+		Dim ctrlAncestor As Windows.Forms.Control
 		Dim sTmp As String = ""
 		Dim sThisCtrlPrefix As String = ""
 		Dim sThisCtrlPrefixOri As String = ""
@@ -195,11 +195,11 @@ Partial Public Class FRM__CHIL
 						sb.Append("TEXT:" & oCtrl.Text.Replace("@&§°", "") & "|" & vbCrLf)
 						' The text table is keyed by the bare control name, without prefix, unlike
 						' the other *Send tables.
-						Dim ro123() As DataRow = IS_dttTextSend.Select("name = " & CLN__STD.CStrSQL(oCtrl.Name))
-						For c123 = 0 To ro123.Length - 1
+						Dim roText() As DataRow = IS_dttTextSend.Select("name = " & CLN__STD.CStrSQL(oCtrl.Name))
+						For c123 = 0 To roText.Length - 1
 							' Deleting the matching rows before adding, then calling
 							' AcceptChanges, keeps at most one row per name.
-							ro123(c123).Delete()
+							roText(c123).Delete()
 						Next
 						IS_dttTextSend.Rows.Add(New Object() {oCtrl.Name, oCtrl.Text})
 						IS_dttTextSend.AcceptChanges()
@@ -463,18 +463,18 @@ Partial Public Class FRM__CHIL
 
 					ElseIf oCtrl.GetType().ToString().StartsWith("SytaVan.NTSRichTextBox") Then
 						sb.Append("TEXT:" & oCtrl.Text.Replace("@&§°", "") & "|" & vbCrLf)
-						Dim ro123() As DataRow = IS_dttTextSend.Select("name = " & CLN__STD.CStrSQL(oCtrl.Name))
-						For c123 = 0 To ro123.Length - 1
-							ro123(c123).Delete()
+						Dim roText() As DataRow = IS_dttTextSend.Select("name = " & CLN__STD.CStrSQL(oCtrl.Name))
+						For c123 = 0 To roText.Length - 1
+							roText(c123).Delete()
 						Next
 						IS_dttTextSend.Rows.Add(New Object() {oCtrl.Name, oCtrl.Text})
 						IS_dttTextSend.AcceptChanges()
 
 					Else
 						sb.Append("TEXT:" & oCtrl.Text.Replace("@&§°", "") & "|" & vbCrLf)
-						Dim ro123() As DataRow = IS_dttTextSend.Select("name = " & CLN__STD.CStrSQL(oCtrl.Name))
-						For c123 = 0 To ro123.Length - 1
-							ro123(c123).Delete()
+						Dim roText() As DataRow = IS_dttTextSend.Select("name = " & CLN__STD.CStrSQL(oCtrl.Name))
+						For c123 = 0 To roText.Length - 1
+							roText(c123).Delete()
 						Next
 						IS_dttTextSend.Rows.Add(New Object() {oCtrl.Name, oCtrl.Text})
 						IS_dttTextSend.AcceptChanges()
@@ -554,9 +554,9 @@ Partial Public Class FRM__CHIL
 					If Not bVis Then
 						sb.Append("VISIBLE:" & IIf(bVis, "-1", "0").ToString & "|" & vbCrLf)
 					End If
-					Dim ro111234() As DataRow = IS_dttVisibleSend.Select("name = " & CLN__STD.CStrSQL(sThisCtrlPrefix & oCtrl.Name))
-					For c123 = 0 To ro111234.Length - 1
-						ro111234(c123).Delete()
+					Dim roVisible() As DataRow = IS_dttVisibleSend.Select("name = " & CLN__STD.CStrSQL(sThisCtrlPrefix & oCtrl.Name))
+					For c123 = 0 To roVisible.Length - 1
+						roVisible(c123).Delete()
 					Next
 					IS_dttVisibleSend.Rows.Add(New Object() {sThisCtrlPrefix & oCtrl.Name, IIf(bVis, "-1", "0").ToString})
 					IS_dttVisibleSend.AcceptChanges()
@@ -609,23 +609,23 @@ Partial Public Class FRM__CHIL
 						For Each c As NTSGridColumn In CType(CType(oCtrl, NTSGrid).DefaultView, NTSGridView).Columns
 							' Column rows are keyed "prefix+grid.column". The column size is
 							' stored as "0;width".
-							Dim ro123() As DataRow = IS_dttVisibleSend.Select("name = " & CLN__STD.CStrSQL(sThisCtrlPrefix & oCtrl.Name & "." & c.Name))
-							For c123 = 0 To ro123.Length - 1
-								ro123(c123).Delete()
+							Dim roColVisible() As DataRow = IS_dttVisibleSend.Select("name = " & CLN__STD.CStrSQL(sThisCtrlPrefix & oCtrl.Name & "." & c.Name))
+							For c123 = 0 To roColVisible.Length - 1
+								roColVisible(c123).Delete()
 							Next
 							IS_dttVisibleSend.Rows.Add(New Object() {sThisCtrlPrefix & oCtrl.Name & "." & c.Name, IIf(c.Visible, "-1", "0").ToString})
 							IS_dttVisibleSend.AcceptChanges()
 
-							Dim ro1234() As DataRow = IS_dttEnableSend.Select("name = " & CLN__STD.CStrSQL(sThisCtrlPrefix & oCtrl.Name & "." & c.Name))
-							For c1234 = 0 To ro1234.Length - 1
-								ro1234(c1234).Delete()
+							Dim roColEnable() As DataRow = IS_dttEnableSend.Select("name = " & CLN__STD.CStrSQL(sThisCtrlPrefix & oCtrl.Name & "." & c.Name))
+							For c1234 = 0 To roColEnable.Length - 1
+								roColEnable(c1234).Delete()
 							Next
 							IS_dttEnableSend.Rows.Add(New Object() {sThisCtrlPrefix & oCtrl.Name & "." & c.Name, IIf(c.Enabled, "-1", "0").ToString})
 							IS_dttEnableSend.AcceptChanges()
 
-							Dim ro12345() As DataRow = IS_dttSizeSend.Select("name = " & CLN__STD.CStrSQL(sThisCtrlPrefix & oCtrl.Name & "." & c.Name))
-							For c12345 = 0 To ro12345.Length - 1
-								ro12345(c12345).Delete()
+							Dim roColSize() As DataRow = IS_dttSizeSend.Select("name = " & CLN__STD.CStrSQL(sThisCtrlPrefix & oCtrl.Name & "." & c.Name))
+							For c12345 = 0 To roColSize.Length - 1
+								roColSize(c12345).Delete()
 							Next
 							IS_dttSizeSend.Rows.Add(New Object() {sThisCtrlPrefix & oCtrl.Name & "." & c.Name, "0;" & c.Width.ToString})
 							IS_dttSizeSend.AcceptChanges()
@@ -674,16 +674,16 @@ Partial Public Class FRM__CHIL
 					If Not met Is Nothing Then
 						sb.Append("EVNT:CLICK|" & vbCrLf)
 					Else
-						ctr123 = oCtrl.Parent
-						Do While Not ctr123.Equals(Me)
-							If ctr123.GetType().ToString.ToLower.StartsWith("sytavan.ntsxx") Then
-								met = ctr123.GetType().GetMethod(oCtrl.Name & "_Click")
+						ctrlAncestor = oCtrl.Parent
+						Do While Not ctrlAncestor.Equals(Me)
+							If ctrlAncestor.GetType().ToString.ToLower.StartsWith("sytavan.ntsxx") Then
+								met = ctrlAncestor.GetType().GetMethod(oCtrl.Name & "_Click")
 								If Not met Is Nothing Then
 									sb.Append("EVNT:CLICK|" & vbCrLf)
 									Exit Do
 								End If
 							End If
-							ctr123 = ctr123.Parent
+							ctrlAncestor = ctrlAncestor.Parent
 						Loop
 					End If
 				End If

@@ -247,7 +247,7 @@ Partial Public Class FRM__CHIL
   <System.Diagnostics.DebuggerNonUserCodeAttribute()> _
   Protected Overloads Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
     Dim strParam() As String
-    Dim par7 As CLE__CLDP
+    Dim oParamChild As CLE__CLDP
 
     ' A control queued in oGridToDestroy is disposed at the start of the next message, outside the
     ' code that queued it.
@@ -301,13 +301,13 @@ Partial Public Class FRM__CHIL
 
         Case IDM_GREG
           If UserIsAdmin(oApp.User.Gruppo) Then
-            par7 = New CLE__CLDP
-            par7.Ditta = DittaCorrente
+            oParamChild = New CLE__CLDP
+            oParamChild.Ditta = DittaCorrente
             ' For example, strNomeFile "ABCD_EF" gives "BSCD-EF". A name shorter than two
             ' characters throws.
-            par7.strPar1 = "BS" & strNomeFile.Substring(2).Replace("_", "-")
+            oParamChild.strPar1 = "BS" & strNomeFile.Substring(2).Replace("_", "-")
             oMenu.RunChild("SytaVan", "FRM__GREG", "", DittaCorrente, "", _
-                           "BN__GREG", par7, "", True, True)
+                           "BN__GREG", oParamChild, "", True, True)
           Else
             oApp.MsgBoxErr(CType(Me.FindForm, FRM__CHIL).oApp.Tr(Me, 127791222127812500, "L'accesso al 'Registro di Business' è consentito solo agli amministratori"))
           End If
@@ -316,11 +316,11 @@ Partial Public Class FRM__CHIL
 
         Case IDM_UICF
           If UserIsAdmin(oApp.User.Gruppo) Then
-            par7 = New CLE__CLDP
-            par7.Ditta = DittaCorrente
-            par7.strPar1 = strNomeFile
+            oParamChild = New CLE__CLDP
+            oParamChild.Ditta = DittaCorrente
+            oParamChild.strPar1 = strNomeFile
             oMenu.RunChild("SytaVan", "FRM__UICF", "", DittaCorrente, "", _
-                           "BN__UICF", par7, "", True, True)
+                           "BN__UICF", oParamChild, "", True, True)
           Else
             oApp.MsgBoxErr(CType(Me.FindForm, FRM__CHIL).oApp.Tr(Me, 128401168759200000, "L'accesso al 'Configuratore user interface' è consentito solo agli amministratori"))
           End If

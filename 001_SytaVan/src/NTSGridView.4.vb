@@ -240,14 +240,12 @@ Partial Public Class NTSGridView
 
     Public Sub EnableColumnSortFilter(ByVal bVistotali As Boolean)
         Dim intPos As Integer = 0
-        Dim strNomeColonna As String
         ' IsBis grids always fall back to the disabled state.
         If IsBis() Then
             DisableColumnSortFilter()
             Exit Sub
         End If
         For intPos = 0 To Columns.Count - 1
-            strNomeColonna = Columns(intPos).Name
             Columns(intPos).OptionsFilter.AllowFilter = True
             Columns(intPos).OptionsColumn.AllowSort = DefaultBoolean.True
             ' Numeric columns get a Sum summary in the column's own format. For example, a format

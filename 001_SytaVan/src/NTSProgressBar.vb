@@ -41,7 +41,6 @@ Public Class NTSProgressBar
     End Sub
 
     Public Sub NTSProgressBar_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        Dim f0 As Object = Me
         If Not (ModifierKeys And Keys.Control) = Keys.Control And Not (ModifierKeys And Keys.Alt) = Keys.Alt Then
             If e.Button = MouseButtons.Left Then
                 If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then  'angolo in basso a dx
@@ -54,7 +53,7 @@ Public Class NTSProgressBar
         ' Needs Ctrl without Shift or Alt, while the block above needs neither Ctrl nor Alt, so at
         ' most one of them runs.
         If (ModifierKeys And Keys.Control) = Keys.Control And Not (ModifierKeys And Keys.Shift) = Keys.Shift And Not (ModifierKeys And Keys.Alt) = Keys.Alt Then
-            DirectCast(Me.FindForm, FRM__CHIL).GestControlProp(f0, EXT, Nothing, Nothing)
+            DirectCast(Me.FindForm, FRM__CHIL).GestControlProp(Me, EXT, Nothing, Nothing)
         End If
     End Sub
 

@@ -117,9 +117,8 @@ Public Class NTSRepositoryItemButtonEdit
                 ' SelectionStart - 1 is -1.
                 Try
                     Dim NewValue As String = CStr(CType(sender, DevExpress.XtraEditors.ButtonEdit).EditValue)
-                    Dim xt As Integer = 0
-                    Dim yt As Integer = 0
-                    Dim c As Control = ColParent.View.GridControl
+                    Dim lTop As Integer = 0
+                    Dim lLeft As Integer = 0
 
                     If Not e.Control Then
                         Select Case e.KeyCode
@@ -165,12 +164,12 @@ Public Class NTSRepositoryItemButtonEdit
                         ((Not IsNumeric(NewValue)) OrElse
                         ColParent.strPrgZoom = "ZOOMARTICO" OrElse ColParent.strPrgZoom = "ZOOMRETAILARTICO" OrElse
                         ColParent.strPrgZoom = "ZOOMTABCFAM") Then
-                        Dim x As Integer = 0
-                        Dim y As Integer = 0
+                        Dim lCtrlLeft As Integer = 0
+                        Dim lCtrlWidth As Integer = 0
 
-                        AutocompleteCalcTopLeft(xt, yt, x, y)
+                        AutocompleteCalcTopLeft(lTop, lLeft, lCtrlLeft, lCtrlWidth)
 
-                        CType(ColParent.View.GridControl.FindForm(), FRM__CHIL).AutocompleteShow(ColParent.View.GridControl, ColParent.strPrgZoom, NewValue, xt, yt, x, y)
+                        CType(ColParent.View.GridControl.FindForm(), FRM__CHIL).AutocompleteShow(ColParent.View.GridControl, ColParent.strPrgZoom, NewValue, lTop, lLeft, lCtrlLeft, lCtrlWidth)
                         ' Focus goes back to the grid and then to the editor, so typing continues
                         ' in the cell after the popup is shown.
                         ColParent.View.GridControl.Focus()
@@ -193,7 +192,7 @@ Public Class NTSRepositoryItemButtonEdit
     ''' left minus the column width and the fourth is the width plus 13: left 400 and width 120 give
     ''' 280 and 133.
     ''' </summary>
-    Private Sub AutocompleteCalcTopLeft(ByRef lTop As Integer, ByRef lLeft As Integer, ByRef lCtrlLeft As Integer, ByRef lCtrlWidtht As Integer)
+    Private Sub AutocompleteCalcTopLeft(ByRef lTop As Integer, ByRef lLeft As Integer, ByRef lCtrlLeft As Integer, ByRef lCtrlWidth As Integer)
         Dim ctlG As Control = ColParent.View.GridControl
         DirectCast(ColParent.View, NTSGridView).CalcolaTopLeft(lTop, lLeft)
 
@@ -206,7 +205,7 @@ Public Class NTSRepositoryItemButtonEdit
         lTop += ColParent.View.GridControl.FindForm().Top
         lLeft += (CType(ColParent.View.GridControl.FindForm, FRM__CHIL)).Left
         lCtrlLeft = lLeft - ColParent.Width
-        lCtrlWidtht = ColParent.Width + 13
+        lCtrlWidth = ColParent.Width + 13
     End Sub
 
     ''' <summary>
@@ -327,12 +326,12 @@ Public Class NTSRepositoryItemButtonEdit
             End If
 
             If strAutCmp.Length > 2 Then
-                Dim x As Integer = 0
-                Dim y As Integer = 0
+                Dim lCtrlLeft As Integer = 0
+                Dim lCtrlWidth As Integer = 0
 
-                AutocompleteCalcTopLeft(lTop, lLeft, x, y)
+                AutocompleteCalcTopLeft(lTop, lLeft, lCtrlLeft, lCtrlWidth)
 
-                CType(ColParent.View.GridControl.FindForm(), FRM__CHIL).AutocompleteShow(ColParent.View.GridControl, ColParent.strPrgZoom, strAutCmp, lTop, lLeft, x, y)
+                CType(ColParent.View.GridControl.FindForm(), FRM__CHIL).AutocompleteShow(ColParent.View.GridControl, ColParent.strPrgZoom, strAutCmp, lTop, lLeft, lCtrlLeft, lCtrlWidth)
                 ColParent.View.GridControl.Focus()
                 If Not sender Is Nothing Then
                     CType(sender, DevExpress.XtraEditors.ButtonEdit).Focus()

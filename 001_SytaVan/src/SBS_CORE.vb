@@ -258,7 +258,6 @@ Public Module SBS_CORE
                 arrLogin = strRequest.Split(CChar("|"))
             End If
 
-            ' #inizio restructuring#
             'Estraggo le informazioni inserite sopra e tolgo il pezzo della stringa da mandare.
             strRequest = arrLogin(0) & "|" & arrLogin(1) & "|" & arrLogin(2).Substring(7)
             ' The last field is the session id. It must parse as an Integer and is not forwarded.
@@ -293,9 +292,7 @@ Public Module SBS_CORE
                 strRespond = "9|Versione di SBC (" & strVersion & ") non compatibile con quella del server SBS (" & strServerVersion & "): Contattare l'amministratore per farsi aggiornare SBC."
                 Return False
             End If
-            ' #fine restructuring#
 
-            ' #inizio ex_public#
             oBusnet = New SBS_MENU
 
             AddHandler oBusnet.SentToSockClient, AddressOf oBusnet_SentToSockClient
@@ -429,8 +426,8 @@ Public Module SBS_CORE
                     If Not IO.File.Exists(strDir & "_ver.txt") Then
                         ' *** 15/07/2016 - leggo in temp la versione dell'apk senza doverlo decomprimere ogni volta
                         aggFile = IO.Path.GetTempPath & "SBC\" & DateTime.Now.ToFileTimeUtc & "\"
-                        Dim zz As New CLE__ZIP
-                        zz.UnZip(strDir, aggFile)
+                        Dim oZip As New CLE__ZIP
+                        oZip.UnZip(strDir, aggFile)
                         ' *** estraggo la versione
                         sr = New IO.StreamReader(aggFile & "AndroidManifest.xml")
                         Dim buff(CInt(My.Computer.FileSystem.GetFileInfo(aggFile & "AndroidManifest.xml").Length)) As Char
@@ -534,7 +531,6 @@ Public Module SBS_CORE
     End Function
 
     Function FileToString(ByVal strFileName As String) As String
-        Dim strRet As String = ""
         ' *** Apro il file da inviare
         Dim fsIn As System.IO.FileStream = System.IO.File.Open(strFileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
         ' The upper bound is Length - 1, so the array holds exactly Length bytes. An empty file
@@ -560,8 +556,7 @@ Public Module SBS_CORE
         ' Chr(0), "|" and "§" carry meaning in the protocol, so they are replaced with tokens. The
         ' receiver must reverse these replacements.
         strOutput = strOutput.Replace(Chr(0), "*NTS0*").Replace("|", "*NTS1*").Replace("§", "*NTS2*")
-        strRet = strOutput
-        Return strRet
+        Return strOutput
     End Function
 
     Private Sub CurrentDomain_UnhandledException(ByVal sender As Object, ByVal e As System.UnhandledExceptionEventArgs)

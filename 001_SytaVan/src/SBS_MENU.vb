@@ -560,7 +560,7 @@ Public Class SBS_MENU
     Public Function ProcessMessage(ByVal strReq As String, ByRef strRespond As String) As Boolean
         Dim strCmd As String = strReq
         Dim nPos As Integer
-        Dim Ris As Boolean = False
+        Dim bFormChanged As Boolean = False
         Dim strWork As String
         Dim strFormName As String = ""
         Dim strId As String = ""
@@ -708,12 +708,12 @@ Public Class SBS_MENU
                         strRespond = ""
                         Return True
                     End If
-                    Ris = True
+                    bFormChanged = True
                 Else
                     If dtrForm.Item("name").ToString <> strFormName Or CInt(dtrForm.Item("id")) <> CInt(strId) Then
                         If dttForm.Select("name = " & CStrSQL(strFormName) & " AND id = " & CInt(strId)).Length > 0 Then
                             dtrForm = dttForm.Select("name = " & CStrSQL(strFormName) & " AND id = " & CInt(strId))(0)
-                            Ris = True
+                            bFormChanged = True
                         Else
                             dtrForm = Nothing
                             strRespond = ""
@@ -729,7 +729,7 @@ Public Class SBS_MENU
                 ' message.
                 oFrmSource.IS_ChildRespondSBReset()
                 oFrmSource.IS_ChildRespondSBAppend(Nothing, strRespond)
-                If Ris Then
+                If bFormChanged Then
                     Call AggZorderOnTatatable(CLN__STD.NTSCInt(dtrForm.Item("zorder")))
                 End If
 

@@ -139,19 +139,19 @@ Partial Public Class NTSGridView
 
 	' *** Funzione per esportare su Excel
 	Public Overridable Sub NTSExportXLS(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
-		Dim expiClientes As GridViewExportLink = Nothing
+		Dim oExportLink As GridViewExportLink = Nothing
 		Try
 			Dim strRitorno As String
 			Me.GridControl.FindForm.Cursor = Cursors.WaitCursor
 
 			'Create an instance of link
-			expiClientes = CreateExportLink(New DevExpress.XtraExport.ExportXlsProvider(strFileExport))
+			oExportLink = CreateExportLink(New DevExpress.XtraExport.ExportXlsProvider(strFileExport))
 
 			'Setting Up Options, for example
-			expiClientes.ExportCellsAsDisplayText = False
-			expiClientes.ExportAll = True
+			oExportLink.ExportCellsAsDisplayText = False
+			oExportLink.ExportAll = True
 
-			expiClientes.ExportTo(True)
+			oExportLink.ExportTo(True)
 
 			' The cursor is reset before the modal message so the wait cursor doesn't show
 			' during it. The Finally covers the error paths.
@@ -183,19 +183,19 @@ Partial Public Class NTSGridView
 
 	' *** Funzione per esportare su HTML
 	Public Overridable Sub NTSExportHTML(ByVal strFileExport As String, ByVal bvisMsgEnd As Boolean)
-		Dim efcClientes As GridViewExportLink = Nothing
+		Dim oExportLink As GridViewExportLink = Nothing
 		Try
 			Dim strRitorno As String
 			Me.GridControl.FindForm.Cursor = Cursors.WaitCursor
 
 			'Create an instance of link
-			efcClientes = CreateExportLink(New DevExpress.XtraExport.ExportHtmlProvider(strFileExport))
+			oExportLink = CreateExportLink(New DevExpress.XtraExport.ExportHtmlProvider(strFileExport))
 
 			'Setting Up Options, for example
-			efcClientes.ExportCellsAsDisplayText = True
-			efcClientes.ExportAll = True
+			oExportLink.ExportCellsAsDisplayText = True
+			oExportLink.ExportAll = True
 
-			efcClientes.ExportTo(True)
+			oExportLink.ExportTo(True)
 
 			Me.GridControl.FindForm.Cursor = Cursors.Default
 

@@ -154,38 +154,38 @@ Partial Public Class NTSGridView
                 Exit Sub
             End If
 
-            Dim oly As FRMGRMENU
-            oly = New FRMGRMENU
+            Dim frmMenu As FRMGRMENU
+            frmMenu = New FRMGRMENU
 
-            oly.bColumnfilter = bColumnfilter
+            frmMenu.bColumnfilter = bColumnfilter
 
-            oly.oApp = oApp
+            frmMenu.oApp = oApp
 
             drLoading = CType(Me.GridControl.FindForm, FRM__CHIL).dttGctl.Select("ui_nomprop like 'GROUPBOX*'", "ui_nomprop")
 
             ' dttGroup is rebuilt on every call. Row "0" is the placeholder, followed by one row
             ' per saved GROUPBOX layout, ordered by property name.
-            oly.dttGroup.Clear()
-            oly.dttGroup.Columns.Clear()
-            oly.dttGroup.Columns.Add("cod", GetType(String))
-            oly.dttGroup.Columns.Add("val", GetType(String))
-            oly.dttGroup.Rows.Add("0", "Seleziona 'Group By Box' layout ...")
+            frmMenu.dttGroup.Clear()
+            frmMenu.dttGroup.Columns.Clear()
+            frmMenu.dttGroup.Columns.Add("cod", GetType(String))
+            frmMenu.dttGroup.Columns.Add("val", GetType(String))
+            frmMenu.dttGroup.Rows.Add("0", "Seleziona 'Group By Box' layout ...")
             For nCount = 0 To drLoading.Length - 1
                 ' The code is the property name from its tenth character on, and the label is the
                 ' text before the first "|" of the stored value.
-                oly.dttGroup.Rows.Add(drLoading(nCount).Item("ui_nomprop").ToString().Substring(9), drLoading(nCount).Item("ui_valprop").ToString().Split("|"c)(0))
+                frmMenu.dttGroup.Rows.Add(drLoading(nCount).Item("ui_nomprop").ToString().Substring(9), drLoading(nCount).Item("ui_valprop").ToString().Split("|"c)(0))
             Next
 
-            oly.dttGroup.AcceptChanges()
+            frmMenu.dttGroup.AcceptChanges()
 
-            oly.strFocusedColumnName = ""
+            frmMenu.strFocusedColumnName = ""
             If Not Me.FocusedColumn Is Nothing Then
-                oly.strFocusedColumnName = Me.FocusedColumn.Caption
+                frmMenu.strFocusedColumnName = Me.FocusedColumn.Caption
             End If
-            oly.ShowDialog()
+            frmMenu.ShowDialog()
             ' Codes 3, 4, 9, 10 and 12 are passed unchanged to NTSExport, which uses them to
             ' pick the output.
-            Select Case oly.nResult
+            Select Case frmMenu.nResult
                 Case 1
                     If ConfiguraGriglia(ctlParent) = False Then
                         Exit Sub
@@ -194,9 +194,9 @@ Partial Public Class NTSGridView
                 Case 2
                     VisualizzaFind(True)
                 Case 3
-                    NTSExport(oly.nResult)
+                    NTSExport(frmMenu.nResult)
                 Case 4
-                    NTSExport(oly.nResult)
+                    NTSExport(frmMenu.nResult)
                 Case 5
                     ' Codes 5 and 15 run the same toggle; the flag only adds "WithTotal" to the
                     ' event arguments.
@@ -208,9 +208,9 @@ Partial Public Class NTSGridView
                 Case 8
                     GroupBoxCancella()
                 Case 9
-                    NTSExport(oly.nResult)
+                    NTSExport(frmMenu.nResult)
                 Case 10
-                    NTSExport(oly.nResult)
+                    NTSExport(frmMenu.nResult)
                 Case 11
                     If Not oMenu Is Nothing Then
                         ' Printing is refused when the GridDisableExport user option is set. The
@@ -222,7 +222,7 @@ Partial Public Class NTSGridView
                     End If
                     NTSPrintPreview()
                 Case 12
-                    NTSExport(oly.nResult)
+                    NTSExport(frmMenu.nResult)
                 Case 13
                     If Not oMenu Is Nothing Then
                         If CBool(oMenu.GetSettingBus("OPZIONIUT", ".", ".", "GridDisableExport", "0", " ", "0")) = True Then
@@ -244,9 +244,9 @@ Partial Public Class NTSGridView
                     ' Results 101 to 199 select a saved layout whose code equals the result minus
                     ' 100, so 103 applies layout 3. A non-numeric layout suffix makes CInt throw,
                     ' which the handler below logs.
-                    If oly.nResult > 100 And oly.nResult < 200 Then
+                    If frmMenu.nResult > 100 And frmMenu.nResult < 200 Then
                         For nCount = 0 To drLoading.Length - 1
-                            If CInt(drLoading(nCount).Item("ui_nomprop").ToString().Substring(9)) = oly.nResult - 100 Then
+                            If CInt(drLoading(nCount).Item("ui_nomprop").ToString().Substring(9)) = frmMenu.nResult - 100 Then
                                 GrupBoxApplica(drLoading(nCount))
                                 Exit For
                             End If

@@ -214,7 +214,7 @@ AggiornaNodi:
     End Sub
 
 #Region "Variabili"
-    'Variabile che mi identifica l'ultimo nodo che ha avuto il fuoco (per i controlli CSTREE e CSSTREE) #4006
+    'Variabile che mi identifica l'ultimo nodo che ha avuto il fuoco (per i controlli CSTREE e CSSTREE)
     Public IS_strLastNodeFocus As String = ""
     ''' <summary>
     ''' When this is True, WndProc only refreshes the snapshot from the total node count and raises

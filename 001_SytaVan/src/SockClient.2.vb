@@ -368,16 +368,16 @@ Partial Public Class SockClient
                                     End If
                                 End If
                                 If strComando.StartsWith("8") Then
-                                    Dim nToClose As String
-                                    nToClose = strComando.Substring(1).Trim
-                                    If nToClose.Trim = "" Then
+                                    Dim strConnToShow As String
+                                    strConnToShow = strComando.Substring(1).Trim
+                                    If strConnToShow.Trim = "" Then
                                         SendMsg = "9|" & vbCrLf &
                                             "ADM=Non è sato indicato il numero della connessione da visualizzare " &
                                             "subito dopo il carattere '8'" & vbCrLf
-                                    ElseIf sckListen.arConn.Rows.Count < CInt(nToClose) Or CInt(nToClose) <= 0 Then
+                                    ElseIf sckListen.arConn.Rows.Count < CInt(strConnToShow) Or CInt(strConnToShow) <= 0 Then
                                         SendMsg = "9|" & vbCrLf &
-                                            "ADM=Numero di connessione non valido (" & nToClose & ")" & vbCrLf
-                                    ElseIf CType(sckListen.arConn.Rows(CInt(nToClose) - 1)("SckCli"), SockClient).sbLog.Length = 0 Then
+                                            "ADM=Numero di connessione non valido (" & strConnToShow & ")" & vbCrLf
+                                    ElseIf CType(sckListen.arConn.Rows(CInt(strConnToShow) - 1)("SckCli"), SockClient).sbLog.Length = 0 Then
                                         SendMsg = "9|" & vbCrLf &
                                             "ADM=Log vuoto" & vbCrLf
                                     Else
@@ -385,7 +385,7 @@ Partial Public Class SockClient
                                         strTmpFile += "\SBS.LOG"
                                         Dim str As System.IO.StreamWriter
                                         str = New System.IO.StreamWriter(strTmpFile, False)
-                                        str.Write(CType(sckListen.arConn.Rows(CInt(nToClose) - 1)("SckCli"), SockClient).sbLog.ToString.Replace("§", "§" & vbCrLf))
+                                        str.Write(CType(sckListen.arConn.Rows(CInt(strConnToShow) - 1)("SckCli"), SockClient).sbLog.ToString.Replace("§", "§" & vbCrLf))
                                         str.Flush()
                                         str.Close()
                                         SendMsg = "§FRM__MENU_X." & nSessionID & "|FRM__MENU_X|SHOWFILE|" &
@@ -462,19 +462,18 @@ Partial Public Class SockClient
                             strVisStudioOut = "--"
                         Else
                             Dim d() As Byte
-                            ReDim d(0 To sRet.Length)
                             d = System.Text.Encoding.UTF8.GetBytes(sRet.Length & "." & sRet)
                             pBusnet.StandardInput.BaseStream.Write(d, 0, d.Length)
                             pBusnet.StandardInput.Write("", 0)
 
                             Dim buffer(1024) As Char
-                            Dim modalBusy As New System.Text.StringBuilder
+                            Dim sbReply As New System.Text.StringBuilder
                             Dim sr As String
                             Dim lLen As Integer = 0
 
                             lLen = pBusnet.StandardOutput.Read(buffer, 0, buffer.Length)
-                            modalBusy.Append(buffer, 0, lLen)
-                            sr = modalBusy.ToString
+                            sbReply.Append(buffer, 0, lLen)
+                            sr = sbReply.ToString
                             n = sr.IndexOf(".")
                             If n = -1 Or n > 15 Then
                                 SendMsg = ""
@@ -484,31 +483,31 @@ Partial Public Class SockClient
                                 If sr <> "" AndAlso sr.Substring(0, 1) = "," Then
                                     bVisualizza = True
                                     If Not IsNumeric(sr.Substring(0, n)) Then
-                                        Throw New Exception("Ricevuto messaggio modale con header non numerio:" & modalBusy.ToString)
+                                        Throw New Exception("Ricevuto messaggio modale con header non numerio:" & sbReply.ToString)
                                     Else
                                         len = CInt(sr.Substring(1, n))
                                     End If
                                 Else
                                     If Not IsNumeric(sr.Substring(0, n)) Then
-                                        Throw New Exception("Ricevuto messaggio con header non numerio:" & modalBusy.ToString)
+                                        Throw New Exception("Ricevuto messaggio con header non numerio:" & sbReply.ToString)
                                     Else
                                         len = CInt(sr.Substring(0, n))
                                     End If
                                 End If
-                                modalBusy = Nothing
-                                modalBusy = New System.Text.StringBuilder
-                                modalBusy.Append(sr.Substring(n + 1))
-                                Do Until modalBusy.Length >= len
-                                    If buffer.Length > len - modalBusy.Length Then
-                                        lLen = pBusnet.StandardOutput.Read(buffer, 0, len - modalBusy.Length)
+                                sbReply = Nothing
+                                sbReply = New System.Text.StringBuilder
+                                sbReply.Append(sr.Substring(n + 1))
+                                Do Until sbReply.Length >= len
+                                    If buffer.Length > len - sbReply.Length Then
+                                        lLen = pBusnet.StandardOutput.Read(buffer, 0, len - sbReply.Length)
                                     Else
                                         lLen = pBusnet.StandardOutput.Read(buffer, 0, buffer.Length)
                                     End If
-                                    modalBusy.Append(buffer, 0, lLen)
+                                    sbReply.Append(buffer, 0, lLen)
                                 Loop
-                                SendMsg = modalBusy.ToString
+                                SendMsg = sbReply.ToString
                             End If
-                            modalBusy = Nothing
+                            sbReply = Nothing
                         End If
                         If bVisualizza Then
                             sRet = ""

@@ -57,8 +57,8 @@ Partial Public Class SockClient
                             If bStopThread Then Exit Sub
                         Loop
                         ReDim arBuffer(nPartLen)
-                        Dim avarial As IAsyncResult = netStream.BeginRead(arBuffer, 0, arBuffer.Length, Nothing, Nothing)
-                        Dim waithandle As System.Threading.WaitHandle = avarial.AsyncWaitHandle
+                        Dim arRead As IAsyncResult = netStream.BeginRead(arBuffer, 0, arBuffer.Length, Nothing, Nothing)
+                        Dim waithandle As System.Threading.WaitHandle = arRead.AsyncWaitHandle
 
                         While Not waithandle.WaitOne(nTimeoutRead, False)
                             'E' caduta la connessione lato client
@@ -487,7 +487,6 @@ Partial Public Class SockClient
         End Try
     End Function
     Private Function GetNewSessionID() As Integer
-        Dim nSessID As Integer = 1
         Dim nSessID_Next As Integer = 1
 Roll_back:
         Me.sckListen.arConn.AcceptChanges()
@@ -501,14 +500,13 @@ Roll_back:
                 End If
             End If
         Next
-        nSessID = nSessID_Next
-        Return nSessID
+        Return nSessID_Next
 
     End Function
     Private Function ElencaSessioni(ByRef strRequest As String, ByRef strRespond As String) As Boolean
         strRespond = ""
         Try
-            'Su richiesta, aggiunto R41 per vedere che il server possa ricevere una richiesta diversa.
+            'Su richiesta, aggiunto per vedere che il server possa ricevere una richiesta diversa.
             'Normalmente aspetta il "DISCONNETTI", oppure una nuova connessione che 'rimane aperta' con 'Atterra' quando ad essere chiusa è stata la precedente
             'Scopo di questo comando è, invece, determinare la lista delle sessioni attualmente richieste e rimaste attive in caso di richiesta
             '   di cambio sessione.

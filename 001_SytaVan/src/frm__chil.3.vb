@@ -118,9 +118,8 @@ Partial Public Class FRM__CHIL
                             nIta += 1
                             SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION, SytaVan.FRM__CHIL.IDM_ARROTOLA, "Comprimi/Espandi WIN_SX + CTRL")
                             nIta += 1
-                            ' &HC00 includes MF_BYPOSITION plus the Win32 separator flag, so this
-                            ' inserts a separator with no id and no text.
-                            SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION Or &HC00, Nothing, String.Empty)
+                            ' MF_SEPARATOR inserts a separator with no id and no text.
+                            SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION Or SytaVan.FRM__CHIL.MF_SEPARATOR, Nothing, String.Empty)
                         End If
 
                         If Not FRIENDLY Then ' split maschere
@@ -131,7 +130,7 @@ Partial Public Class FRM__CHIL
                             nIta += 1
                             SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION, SytaVan.FRM__CHIL.IDM_EDITING, "Abilita/Disabilita editing")
                             nIta += 1
-                            SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION Or &HC00, Nothing, String.Empty)
+                            SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION Or SytaVan.FRM__CHIL.MF_SEPARATOR, Nothing, String.Empty)
                         End If
 
                         nIta += 1
@@ -141,14 +140,14 @@ Partial Public Class FRM__CHIL
 
                         If Not FRIENDLY Then ' split maschere MENU-DIN
                             nIta += 1
-                            SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION Or &HC00, Nothing, String.Empty)
+                            SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION Or SytaVan.FRM__CHIL.MF_SEPARATOR, Nothing, String.Empty)
                             nIta += 1
                             SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION, SytaVan.FRM__CHIL.IDM_HELP, "Help Comandi particolari")
                             nIta += 1
                             SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION, SytaVan.FRM__CHIL.IDM_VERFILE, "Versione programma")
                         End If
                         nIta += 1
-                        SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION Or &HC00, Nothing, String.Empty)
+                        SytaVan.FRM__CHIL.InsertMenu(ptrMenu, n + nIta, SytaVan.FRM__CHIL.MF_BYPOSITION Or SytaVan.FRM__CHIL.MF_SEPARATOR, Nothing, String.Empty)
 
                     End If
                 End If
