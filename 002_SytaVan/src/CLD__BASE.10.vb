@@ -18,11 +18,10 @@ Partial Public Class CLD__BASE
     End Function
 
     Public Overridable Function CaricaUmMis(ByVal strDitta As String, ByRef dttOut As DataTable) As Boolean
-        Dim strSQL As String = ""
         Try
             Return oLbBase.CaricaUmMis(strDitta, dttOut)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
@@ -30,11 +29,10 @@ Partial Public Class CLD__BASE
     ''' nEscomp and dttEscomp are filled by the logic component through ByRef.
     ''' </summary>
     Public Overridable Function EscompFromDate(ByVal strDitta As String, ByVal dtDate As Date, ByRef nEscomp As Integer, ByRef dttEscomp As DataTable) As Boolean
-        Dim Sql As String = ""
         Try
             Return oLbBase.EscompFromDate(strDitta, dtDate, nEscomp, dttEscomp)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, Sql, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
@@ -146,11 +144,10 @@ Partial Public Class CLD__BASE
     End Function
 
     Public Overridable Function GetBusRelease(ByRef dttOut As DataTable) As Boolean
-        Dim Sql As String = ""
         Try
             Return oLbBase.GetBusRelease(dttOut)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, Sql, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
@@ -159,29 +156,26 @@ Partial Public Class CLD__BASE
     ''' DocumentLockRemove takes only company and date.
     ''' </summary>
     Public Overridable Function DocumentLockAdd(ByVal strDitta As String, ByVal dtControllaConcorrenzaOggettiDataLock As Date, ByVal strTipork As String, ByVal nAnno As Integer, ByVal strSerie As String, ByVal lNumdoc As Integer, ByVal lVers As Integer) As Boolean
-        Dim Sql As String = ""
         Try
             Return oLbBase.DocumentLockAdd(strDitta, dtControllaConcorrenzaOggettiDataLock, strTipork, nAnno, strSerie, lNumdoc, lVers)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, Sql, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
     Public Overridable Function DocumentLockRemove(ByVal strDitta As String, ByVal dtControllaConcorrenzaOggettiDataLock As Date) As Boolean
-        Dim Sql As String = ""
         Try
             Return oLbBase.DocumentLockRemove(strDitta, dtControllaConcorrenzaOggettiDataLock)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, Sql, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
     Public Overridable Function DocumentLockCheck(ByVal strDitta As String, ByVal dtControllaConcorrenzaOggettiDataLock As Date, ByVal strTipork As String, ByVal nAnno As Integer, ByVal strSerie As String, ByVal lNumdoc As Integer, ByVal lVers As Integer, ByRef strMsgOut As String) As Boolean
-        Dim Sql As String = ""
         Try
             Return oLbBase.DocumentLockCheck(strDitta, dtControllaConcorrenzaOggettiDataLock, strTipork, nAnno, strSerie, lNumdoc, lVers, strMsgOut)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, Sql, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 

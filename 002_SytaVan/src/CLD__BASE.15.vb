@@ -48,9 +48,9 @@ Partial Public Class CLD__BASE
             ' bArcproc selects whose SQLUnicode setting applies: oApp.DbAp when True, oApp.Db
             ' otherwise.
             If bArcproc Then
-                b = CType(oApp.DbAp, CLA__DBAS).SQLUnicode
+                b = oApp.DbAp.SQLUnicode
             Else
-                b = CType(oApp.Db, CLA__DBAS).SQLUnicode
+                b = oApp.Db.SQLUnicode
             End If
             If Not b Then Exit Function
 

@@ -182,7 +182,6 @@ Partial Public Class CLD__BASE
     ''' False.
     ''' </summary>
     Public Overridable Function CheckInitGlobali() As Boolean
-        Dim strErr As String = ""
         Dim dttCLDDati As New DataTable
         Dim lCorr As Integer, lConto As Integer, lSede As Integer, lResan As Integer
 
@@ -207,7 +206,7 @@ Partial Public Class CLD__BASE
             ' Any open transaction is rolled back before the error is raised, so the caller never
             ' continues inside a half-done transaction.
             If Me.IsInTrans Then AnnullaTrans()
-            Throw New NTSException(CLN__STD.GestError(ex, Me, strErr, Me.oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", Me.oApp.InfoError, "", False))
 
         Finally
 

@@ -108,9 +108,9 @@ Partial Public Class CLD__BASE
         Dim strTipo As String = ""
 
         If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
-            strTipo = DirectCast(oApp_P.Db, CLA__DBAS).Tipo
+            strTipo = oApp_P.Db.Tipo
         Else                                 'Db applicativo
-            strTipo = DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo
+            strTipo = oApp_P.DbAp.Tipo
         End If
 
         If strTipo = "SQLServer" Then
@@ -122,13 +122,13 @@ Partial Public Class CLD__BASE
             Else
                 sqlComando = DirectCast(Activator.CreateInstance(System.Reflection.Assembly.LoadFrom("System.Data.SQLite.dll").GetType("System.Data.SQLite.SQLiteCommand", True, True)), DbCommand)
             End If
-            sqlComando.CommandText = ParseSql(strQuery, 1)
+            sqlComando.CommandText = ParseSql(strQuery, CLA__DBAS.TipoDB.SQLite)
         End If
 
         If tipoDb = CLE__APP.DBTIPO.DBAZI Then
-            sqlComando.CommandTimeout = DirectCast(oApp.Db, CLA__DBAS).QueryTimeOut
+            sqlComando.CommandTimeout = oApp.Db.QueryTimeOut
         Else
-            sqlComando.CommandTimeout = DirectCast(oApp.DbAp, CLA__DBAS).QueryTimeOut
+            sqlComando.CommandTimeout = oApp.DbAp.QueryTimeOut
         End If
 
         If Not aParametri Is Nothing Then

@@ -17,7 +17,7 @@ Partial Public Class CLD__BASE
         Try
             If Not oApp.bWriteQueryInLogFile Then
                 Dim stbScrittura As StringBuilder
-                If dbTipo = 1 Then 'DBPRC
+                If dbTipo = CLE__APP.DBTIPO.DBPRC Then
                     stbScrittura = oApp.strQueryLogFilePrc
                 Else
                     stbScrittura = oApp.strQueryLogFile
@@ -60,7 +60,7 @@ Partial Public Class CLD__BASE
             Else
 
                 Dim QueryPath As String
-                If dbTipo = 1 Then 'DBPRC
+                If dbTipo = CLE__APP.DBTIPO.DBPRC Then
                     QueryPath = oApp_P.Dir & "\" & "QueryPrc" & "_" & oApp.User.Nome & ".log"
                 Else
                     QueryPath = oApp_P.Dir & "\" & "QueryAz" & "_" & oApp.User.Nome & ".log"
@@ -68,13 +68,13 @@ Partial Public Class CLD__BASE
 
                 'Cancella primo caso file troppo grande
                 Try
-                    ' This local FileInfo hides the fQuery field. An existing file over 1,000,000
-                    ' bytes is deleted so the log starts again, and any error here is ignored.
-                    Dim fQuery As New IO.FileInfo(QueryPath)
-                    If fQuery.Exists Then
+                    ' An existing file over 1,000,000 bytes is deleted so the log starts again, and any
+                    ' error here is ignored.
+                    Dim fiQuery As New IO.FileInfo(QueryPath)
+                    If fiQuery.Exists Then
                         'Cancella file molto grande
-                        If fQuery.Length > 1000000 Then
-                            fQuery.Delete()
+                        If fiQuery.Length > 1000000 Then
+                            fiQuery.Delete()
                         End If
                     End If
                 Catch ex As Exception
@@ -133,11 +133,11 @@ Partial Public Class CLD__BASE
         Dim strRitorno As String
 
         'Check on requisiti di versione DB
-        If CType(oApp.Db, CLA__DBAS).ServerDB.Trim() <> "" Then
+        If oApp.Db.ServerDB.Trim() <> "" Then
             Dim lngVersionMajor As Integer = 0
             Dim lngVersionMinor As Integer = 0
-            lngVersionMajor = CLN__STD.NTSCInt(CType(oApp.Db, CLA__DBAS).Release.Split("."c)(0))
-            lngVersionMinor = CLN__STD.NTSCInt(CType(oApp.Db, CLA__DBAS).Release.Split("."c)(1))
+            lngVersionMajor = CLN__STD.NTSCInt(oApp.Db.Release.Split("."c)(0))
+            lngVersionMinor = CLN__STD.NTSCInt(oApp.Db.Release.Split("."c)(1))
             ' Passes when the DB major is higher, or the same with a minor at least as high. For
             ' example, if 12.05 is needed, DB 12.04 throws and 13.00 passes. While both needed
             ' fields are left at 0, any release passes.

@@ -117,30 +117,30 @@ Partial Public Class CLD__BASE
                 'cosi' da costringere ad aprire una nuova connessione...
                 Select Case tipoDb
                     Case CLE__APP.DBTIPO.DBAZI
-                        If Not DirectCast(oApp_P.Db, CLA__DBAS).dbConn Is Nothing Then
-                            If Not DirectCast(oApp_P.Db, CLA__DBAS).dbConn.State = ConnectionState.Closed Then
-                                dbConn = DirectCast(oApp_P.Db, CLA__DBAS).dbConn
+                        If Not oApp_P.Db.dbConn Is Nothing Then
+                            If Not oApp_P.Db.dbConn.State = ConnectionState.Closed Then
+                                dbConn = oApp_P.Db.dbConn
                                 Return dbConn
                             Else
-                                DirectCast(oApp_P.Db, CLA__DBAS).dbConn = Nothing
+                                oApp_P.Db.dbConn = Nothing
                             End If
                         End If
                     Case CLE__APP.DBTIPO.DBPRC
-                        If Not DirectCast(oApp_P.DbAp, CLA__DBAS).dbConn Is Nothing Then
-                            If Not DirectCast(oApp_P.DbAp, CLA__DBAS).dbConn.State = ConnectionState.Closed Then
-                                dbConn = DirectCast(oApp_P.DbAp, CLA__DBAS).dbConn
+                        If Not oApp_P.DbAp.dbConn Is Nothing Then
+                            If Not oApp_P.DbAp.dbConn.State = ConnectionState.Closed Then
+                                dbConn = oApp_P.DbAp.dbConn
                                 Return dbConn
                             Else
-                                DirectCast(oApp_P.DbAp, CLA__DBAS).dbConn = Nothing
+                                oApp_P.DbAp.dbConn = Nothing
                             End If
                         End If
                 End Select
             End If
 
             If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
-                strTipo = DirectCast(oApp_P.Db, CLA__DBAS).Tipo
+                strTipo = oApp_P.Db.Tipo
             Else                                 'Db applicativo
-                strTipo = DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo
+                strTipo = oApp_P.DbAp.Tipo
             End If
 
             If strTipo = "SQLServer" Then
@@ -154,9 +154,9 @@ Partial Public Class CLD__BASE
             End If
 
             If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Apro connessione db principale
-                dbConn.ConnectionString = DirectCast(oApp_P.Db, CLA__DBAS).Connect
+                dbConn.ConnectionString = oApp_P.Db.Connect
             Else                                 'Apro connessione db applicativo
-                dbConn.ConnectionString = DirectCast(oApp_P.DbAp, CLA__DBAS).Connect
+                dbConn.ConnectionString = oApp_P.DbAp.Connect
             End If
 
             dbConn.Open()
@@ -170,9 +170,9 @@ Partial Public Class CLD__BASE
             If oApp.DBKeepAlive Then
                 Select Case tipoDb
                     Case CLE__APP.DBTIPO.DBAZI
-                        DirectCast(oApp_P.Db, CLA__DBAS).dbConn = dbConn
+                        oApp_P.Db.dbConn = dbConn
                     Case CLE__APP.DBTIPO.DBPRC
-                        DirectCast(oApp_P.DbAp, CLA__DBAS).dbConn = dbConn
+                        oApp_P.DbAp.dbConn = dbConn
                 End Select
             End If
 
@@ -184,15 +184,15 @@ Partial Public Class CLD__BASE
 
     Public Overridable Sub ChiudiDB()
         'Chiudo la connessione del db principale, se presente
-        If DirectCast(oApp.Db, CLA__DBAS).dbConn Is Nothing Then Exit Sub
+        If oApp.Db.dbConn Is Nothing Then Exit Sub
 
         Try
-            DirectCast(oApp.Db, CLA__DBAS).dbConn.Close()
+            oApp.Db.dbConn.Close()
         Catch ex As Exception
 
         End Try
 
-        DirectCast(oApp.Db, CLA__DBAS).dbConn = Nothing
+        oApp.Db.dbConn = Nothing
     End Sub
 
     Public Overridable Function OpenRecordset(ByVal strQuery As String, Optional ByVal tipoDb As CLE__APP.DBTIPO = CLE__APP.DBTIPO.DBAZI, Optional ByVal dbConn As DbConnection = Nothing) As DataTable
@@ -257,9 +257,9 @@ Partial Public Class CLD__BASE
             If strQuery = "" Then Exit Function
 
             If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
-                strTipo = DirectCast(oApp_P.Db, CLA__DBAS).Tipo
+                strTipo = oApp_P.Db.Tipo
             Else                                 'Db applicativo
-                strTipo = DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo
+                strTipo = oApp_P.DbAp.Tipo
             End If
 
             If strTipo = "SQLServer" Then
@@ -280,21 +280,21 @@ Partial Public Class CLD__BASE
             If IsInTrans AndAlso traDb.Connection Is dbConn Then sqlComando.Transaction = traDb
 
             If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
-                sqlComando.CommandTimeout = DirectCast(oApp.Db, CLA__DBAS).QueryTimeOut
+                sqlComando.CommandTimeout = oApp.Db.QueryTimeOut
             Else                                 'Db applicativo
-                sqlComando.CommandTimeout = DirectCast(oApp.DbAp, CLA__DBAS).QueryTimeOut
+                sqlComando.CommandTimeout = oApp.DbAp.QueryTimeOut
             End If
 
             If strTipo = "SQLServer" Then
                 If SET_TRANSACTION_ISOLATION_LEVEL_READ_UNCOMMITTED Then
                     sqlComando.CommandText = "SET TRANSACTION ISOLATION LEVEL read uncommitted"
-                    Dim iRows As Int32 = sqlComando.ExecuteNonQuery()
+                    sqlComando.ExecuteNonQuery()
                 End If
 
                 sqlComando.CommandText = strQuery
                 sqlAdattatore = New SqlDataAdapter()
             Else
-                strQuery = ParseSql(strQuery, 1)
+                strQuery = ParseSql(strQuery, CLA__DBAS.TipoDB.SQLite)
                 sqlComando.CommandText = strQuery
                 If IOS Or ANDROID Then
                     sqlAdattatore = DirectCast(Activator.CreateInstance(System.Reflection.Assembly.LoadFrom("Mono.Data.Sqlite.dll").GetType("Mono.Data.Sqlite.SqliteDataAdapter", True, True)), DbDataAdapter)
@@ -433,9 +433,9 @@ Partial Public Class CLD__BASE
             End If
 
             If tipoDb = CLE__APP.DBTIPO.DBAZI Then  'Db principale
-                strTipo = DirectCast(oApp_P.Db, CLA__DBAS).Tipo
+                strTipo = oApp_P.Db.Tipo
             Else                                 'Db applicativo
-                strTipo = DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo
+                strTipo = oApp_P.DbAp.Tipo
             End If
 
             If strTipo = "SQLServer" Then
@@ -459,9 +459,9 @@ Partial Public Class CLD__BASE
 
             Select Case tipoDb
                 Case CLE__APP.DBTIPO.DBAZI         'Db principale
-                    sqlComando.CommandTimeout = DirectCast(oApp.Db, CLA__DBAS).QueryTimeOut
+                    sqlComando.CommandTimeout = oApp.Db.QueryTimeOut
                 Case CLE__APP.DBTIPO.DBPRC       'Db applicativo
-                    sqlComando.CommandTimeout = DirectCast(oApp.DbAp, CLA__DBAS).QueryTimeOut
+                    sqlComando.CommandTimeout = oApp.DbAp.QueryTimeOut
             End Select
 
             If strTipo = "SQLServer" Then
@@ -471,7 +471,7 @@ Partial Public Class CLD__BASE
                 End If
                 sqlComando.CommandText = strQuery
             Else
-                strQuery = ParseSql(strQuery, 1)
+                strQuery = ParseSql(strQuery, CLA__DBAS.TipoDB.SQLite)
                 sqlComando.CommandText = strQuery
             End If
 

@@ -49,7 +49,7 @@ Partial Public Class CLD__BASE
 
     Private Function ExecuteSP_P(ByRef sqlCmd As DbCommand, ByVal tipoDb As DBTIPO, Optional ByVal dbConn As DbConnection = Nothing) As Integer
 
-        Dim bAutoCommit As Boolean = True
+        Dim bChiudiConnessione As Boolean = True
         ' The text starts empty so that a failure before CommandText is read still passes a string
         ' to GestError.
         Dim sqlDaRun As String = ""
@@ -61,7 +61,7 @@ Partial Public Class CLD__BASE
 
             ' A connection passed in by the caller belongs to the caller, together with any
             ' transaction on it. This method then never closes it.
-            If dbConn IsNot Nothing Then bAutoCommit = False
+            If dbConn IsNot Nothing Then bChiudiConnessione = False
 
             sqlDaRun = sqlCmd.CommandText
 
@@ -70,7 +70,7 @@ Partial Public Class CLD__BASE
                 ' This builds the log text: the command text, then one indented "name = 'value'"
                 ' line per parameter, for example "sp_x" followed by "@id = '5'". The same text
                 ' goes to GestError on failure.
-                sqlDaRun &= vbCrLf & "                    " + CType(sqlCmd.Parameters(i), DbParameter).ParameterName & " = '" & CType(sqlCmd.Parameters(i), DbParameter).Value & "'"
+                sqlDaRun &= vbCrLf & "                    " + sqlCmd.Parameters(i).ParameterName & " = '" & sqlCmd.Parameters(i).Value & "'"
             Next
 
             If LogUltimeQueryAbilitato() Then ScriviFile(sqlDaRun, tipoDb, "ExecuteSP")
@@ -98,15 +98,15 @@ Partial Public Class CLD__BASE
             ' Only the company and own-archive databases get their configured timeout. Any other
             ' DBTIPO keeps the timeout the command already has.
             Select Case tipoDb
-                Case DBTIPO.DBAZI : sqlCmd.CommandTimeout = CType(oApp.Db, CLA__DBAS).QueryTimeOut
-                Case DBTIPO.DBPRC : sqlCmd.CommandTimeout = CType(oApp.DbAp, CLA__DBAS).QueryTimeOut
+                Case DBTIPO.DBAZI : sqlCmd.CommandTimeout = oApp.Db.QueryTimeOut
+                Case DBTIPO.DBPRC : sqlCmd.CommandTimeout = oApp.DbAp.QueryTimeOut
             End Select
 
             nRetRows = sqlCmd.ExecuteNonQuery()
 
             ' Only a connection opened here is closed, and only when keep-alive is off. A
             ' connection passed in stays open for the caller.
-            If bAutoCommit And Not oApp.DBKeepAlive Then dbConn.Close()
+            If bChiudiConnessione And Not oApp.DBKeepAlive Then dbConn.Close()
 
             If LogUltimeQueryAbilitato() Then
                 Dim dtmFine As DateTime = DateTime.Now
@@ -122,7 +122,7 @@ Partial Public Class CLD__BASE
             Throw New NTSException(GestError(ex,   Me, sqlDaRun, oApp_P.InfoError))
         Finally
 
-            If bAutoCommit Then bAutoCommit = False
+            If bChiudiConnessione Then bChiudiConnessione = False
 
             'dispose della factory anche in caso di uscita per errore
             factory = Nothing
@@ -250,10 +250,10 @@ Partial Public Class CLD__BASE
                 dbConn = ApriDB(DBAZI, factory)
                 ' The provider type is read from the same database the connection was opened on,
                 ' so the command class matches the connection.
-                ParseType = CType(oApp_P.Db, CLA__DBAS).Tipo
+                ParseType = oApp_P.Db.Tipo
             Else
                 dbConn = ApriDB(DBPRC, factory)
-                ParseType = CType(oApp_P.DbAp, CLA__DBAS).Tipo
+                ParseType = oApp_P.DbAp.Tipo
             End If
 
             'imposto la connection, il command ed eseguo il reader, in cui passo che voglio le informazioni riguardanti lo schema
@@ -275,9 +275,9 @@ Partial Public Class CLD__BASE
 
             'imposto il timeout
             If bArcproc = False Then
-                dbCmd.CommandTimeout = CType(oApp.Db, CLA__DBAS).QueryTimeOut
+                dbCmd.CommandTimeout = oApp.Db.QueryTimeOut
             Else
-                dbCmd.CommandTimeout = CType(oApp.DbAp, CLA__DBAS).QueryTimeOut
+                dbCmd.CommandTimeout = oApp.DbAp.QueryTimeOut
             End If
 
             ' KeyInfo makes the schema include key information such as IsKey. The result has one

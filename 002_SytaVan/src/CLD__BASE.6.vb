@@ -42,21 +42,21 @@ Partial Public Class CLD__BASE
 			'###############################################################################
 			'Obbligatorio
 			'###############################################################################
-			Dim Err As Object
+			Dim oCustomRet As Object
 			Dim Params As System.Collections.ArrayList
-			Err = Nothing
+			oCustomRet = Nothing
 			' The order of this list must match the parameter order, because the results are read
 			' back by index below.
 			Params = New ArrayList(New Object() {dttTabella, dtrRiga, strPrefissoCampo, strColonnaCounter, strAliasPrefissoCampo})
 			' GetCurrentMethod identifies this exact overload, so a customisation applies to one
 			' signature only. When this returns True, oLbBase is not called at all.
-			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, Err) Then
+			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, oCustomRet) Then
 				' Only the ByRef arguments are copied back, since the customised version may have
 				' replaced the table or the row.
 				dttTabella = Params(0)
 				dtrRiga = Params(1)
-				' The customised result comes back through Err, not through a return value.
-				GetQueryInsertValue = CLN__STD.NTSCStr(Err)
+				' The customised result comes back through oCustomRet, not through a return value.
+				GetQueryInsertValue = CLN__STD.NTSCStr(oCustomRet)
 				Exit Function
 			End If
 			' oLbBase is typed Object, so this call is late bound. A missing or mismatched method
@@ -73,16 +73,16 @@ Partial Public Class CLD__BASE
 			'###############################################################################
 			'Obbligatorio
 			'###############################################################################
-			Dim Err As Object
+			Dim oCustomRet As Object
 			Dim Params As System.Collections.ArrayList
-			Err = Nothing
+			oCustomRet = Nothing
 			Params = New ArrayList(New Object() {dttTabella, dtrRiga, strPrefissoCampo, strColonnaCounter, strAliasPrefissoCampo, dttFieldAlias})
-			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, Err) Then
+			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, oCustomRet) Then
 				dttTabella = Params(0)
 				dtrRiga = Params(1)
 				' Index 5 is dttFieldAlias, the sixth entry in Params.
 				dttFieldAlias = Params(5)
-				GetQueryInsertValue = CLN__STD.NTSCStr(Err)
+				GetQueryInsertValue = CLN__STD.NTSCStr(oCustomRet)
 				Exit Function
 			End If
 			GetQueryInsertValue = oLbBase.GetQueryInsertValue(dttTabella, dtrRiga, strPrefissoCampo, strColonnaCounter, strAliasPrefissoCampo, dttFieldAlias)
@@ -116,14 +116,14 @@ Partial Public Class CLD__BASE
 			'###############################################################################
 			'Obbligatorio
 			'###############################################################################
-			Dim Err As Object
+			Dim oCustomRet As Object
 			Dim Params As System.Collections.ArrayList
-			Err = Nothing
+			oCustomRet = Nothing
 			Params = New ArrayList(New Object() {dttTabella, dtrRiga, strPrefissoCampo, strColonnaCounter, strAliasPrefissoCampo})
-			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, Err) Then
+			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, oCustomRet) Then
 				dttTabella = Params(0)
 				dtrRiga = Params(1)
-				GetQueryUpdate = CLN__STD.NTSCStr(Err)
+				GetQueryUpdate = CLN__STD.NTSCStr(oCustomRet)
 				Exit Function
 			End If
 			GetQueryUpdate = oLbBase.GetQueryUpdate(dttTabella, dtrRiga, strPrefissoCampo, strColonnaCounter, strAliasPrefissoCampo, Nothing)
@@ -138,15 +138,15 @@ Partial Public Class CLD__BASE
 			'###############################################################################
 			'Obbligatorio
 			'###############################################################################
-			Dim Err As Object
+			Dim oCustomRet As Object
 			Dim Params As System.Collections.ArrayList
-			Err = Nothing
+			oCustomRet = Nothing
 			Params = New ArrayList(New Object() {dttTabella, dtrRiga, strPrefissoCampo, strColonnaCounter, strAliasPrefissoCampo, dttFieldAlias})
-			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, Err) Then
+			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, oCustomRet) Then
 				dttTabella = Params(0)
 				dtrRiga = Params(1)
 				dttFieldAlias = Params(5)
-				GetQueryUpdate = CLN__STD.NTSCStr(Err)
+				GetQueryUpdate = CLN__STD.NTSCStr(oCustomRet)
 				Exit Function
 			End If
 			GetQueryUpdate = oLbBase.GetQueryUpdate(dttTabella, dtrRiga, strPrefissoCampo, strColonnaCounter, strAliasPrefissoCampo, dttFieldAlias)
@@ -179,16 +179,16 @@ Partial Public Class CLD__BASE
 			'###############################################################################
 			'Obbligatorio
 			'###############################################################################
-			Dim Err As Object
+			Dim oCustomRet As Object
 			Dim Params As System.Collections.ArrayList
-			Err = Nothing
+			oCustomRet = Nothing
 			Params = New ArrayList(New Object() {strDitta, strNomeTabella, dsOut, bSoloCampiChiaveEDescr, strWhere})
-			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, Err) Then
+			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, oCustomRet) Then
 				' Index 2 is dsOut, the only ByRef argument here.
 				dsOut = Params(2)
 				' CBool turns Nothing into False. A value that cannot convert raises
 				' InvalidCastException, which is wrapped below.
-				LeggiTabellaSemplice = CBool(Err)
+				LeggiTabellaSemplice = CBool(oCustomRet)
 				Exit Function
 			End If
 			' Each overload adds one default and calls the next one, so a customisation at any
@@ -205,13 +205,13 @@ Partial Public Class CLD__BASE
 			'###############################################################################
 			'Obbligatorio
 			'###############################################################################
-			Dim Err As Object
+			Dim oCustomRet As Object
 			Dim Params As System.Collections.ArrayList
-			Err = Nothing
+			oCustomRet = Nothing
 			Params = New ArrayList(New Object() {strDitta, strNomeTabella, dsOut, bSoloCampiChiaveEDescr, strWhere, strOrderBy})
-			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, Err) Then
+			If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, oCustomRet) Then
 				dsOut = Params(2)
-				LeggiTabellaSemplice = CBool(Err)
+				LeggiTabellaSemplice = CBool(oCustomRet)
 				Exit Function
 			End If
 			' Passing Nothing as the connection leaves the choice of connection to oLbBase.
@@ -224,13 +224,13 @@ Partial Public Class CLD__BASE
 	Public Overridable Function LeggiTabellaSemplice(ByVal strDitta As String, ByVal strNomeTabella As String, ByRef dsOut As DataSet, ByVal bSoloCampiChiaveEDescr As Boolean, ByVal strWhere As String, _
 						ByVal strOrderBy As String, ByVal dbConn As DbConnection) As Boolean
 		Try
-            Dim Err As Object
+            Dim oCustomRet As Object
             Dim Params As System.Collections.ArrayList
-            Err = Nothing
+            oCustomRet = Nothing
             Params = New ArrayList(New Object() {strDitta, strNomeTabella, dsOut, bSoloCampiChiaveEDescr, strWhere, strOrderBy, dbConn})
-            If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, Err) Then
+            If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), Params, oCustomRet) Then
                 dsOut = Params(2)
-                LeggiTabellaSemplice = CBool(Err)
+                LeggiTabellaSemplice = CBool(oCustomRet)
                 Exit Function
             End If
             ' CBool is needed because the late-bound result is Object.

@@ -12,10 +12,9 @@ Partial Public Class CLD__BASE
         Try
             TrovaContoDaCodcontr = oLbBase.TrovaContoDaCodcontr(strCodditt, nCodcovg)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
             ' Every exception is passed to GestError and rethrown as NTSException, so callers
             ' never get a false or zero result in place of a failure.
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp_P.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp_P.InfoError))
         End Try
     End Function
 
@@ -24,8 +23,7 @@ Partial Public Class CLD__BASE
         Try
             TrovaContoDaContrEConto = oLbBase.TrovaContoDaContrEConto(strCodditt, nCodcovg, lConto)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp_P.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp_P.InfoError))
         End Try
     End Function
 
@@ -50,8 +48,7 @@ Partial Public Class CLD__BASE
             End If
             Return oLbBase.LegAggRegcDitt(strCodditt, strData, dbConn)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp_P.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp_P.InfoError))
         End Try
     End Function
 
@@ -63,8 +60,7 @@ Partial Public Class CLD__BASE
         Try
             LegAngeDataRkAll = oLbBase.LegAngeDataRkAll(nValuein, dtDataval, dttOut)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp_P.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp_P.InfoError))
         End Try
     End Function
 
@@ -74,8 +70,7 @@ Partial Public Class CLD__BASE
             ' the custom hook in the three-argument overload is not used.
             GetTblInstId = oLbBase.GetTblInstId(strNomtab, bArcproc, Nothing)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -90,8 +85,7 @@ Partial Public Class CLD__BASE
             End If
             Return oLbBase.GetTblInstId(strNomtab, bArcproc, dbConn)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -102,8 +96,7 @@ Partial Public Class CLD__BASE
         Try
             ResetTblInstId = oLbBase.ResetTblInstId(strNomtab, bArcproc, instid)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -114,8 +107,7 @@ Partial Public Class CLD__BASE
         Try
             InvalidaLiqIVA = oLbBase.InvalidaLiqIVA(strDitta, strDatreg, dbConn)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -126,8 +118,7 @@ Partial Public Class CLD__BASE
         Try
             EsisteBudget = oLbBase.EsisteBudget(strCodditt, strTipork, lConto, nCodcena, strCodcfam, lCommeca, strSubcommeca, nEscomp, bTestBudget)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -135,8 +126,7 @@ Partial Public Class CLD__BASE
         Try
             RitornaTipoConto = oLbBase.RitornaTipoConto(lConto, strDitta)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -149,8 +139,7 @@ Partial Public Class CLD__BASE
         Try
             DataInEsercizio = oLbBase.DataInEsercizio(strDitta, dtData, nAnno)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -166,8 +155,7 @@ Partial Public Class CLD__BASE
         Try
             AggiornaAnagen = oLbBase.AggiornaAnagen(strDitta, strOrigine, lCodanag, lConto, dbConn)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -179,8 +167,7 @@ Partial Public Class CLD__BASE
         Try
             AggiornaAnagraDaAnagen = oLbBase.AggiornaAnagraDaAnagen(strOrigine, lCodanag, strDitta, lConto, dbConn)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -191,8 +178,7 @@ Partial Public Class CLD__BASE
         Try
             AggiornaTabanazDaAnagen = oLbBase.AggiornaTabanazDaAnagen(strOrigine, lCodanag, strDitta, dbConn)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 
@@ -201,8 +187,7 @@ Partial Public Class CLD__BASE
         Try
             AggiornaLeadsDaAnagen = oLbBase.AggiornaLeadsDaAnagen(lCodanag, dbConn)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
     ''' <summary>
@@ -220,8 +205,7 @@ Partial Public Class CLD__BASE
         Try
             RiempiTtanconf = oLbBase.RiempiTtanconf(INSTID, strFiltrodittegruppo)
         Catch ex As Exception
-            Dim TmpERR As Object = Me
-            Throw New NTSException(GestError(ex, TmpERR, "", oApp.InfoError))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
     End Function
 

@@ -95,11 +95,11 @@ Partial Public Class CLD__BASE
     Public Overridable Function GetFactory(ByVal tipoDb As CLE__APP.DBTIPO) As System.Data.Common.DbProviderFactory
         Select Case tipoDb
             Case CLE__APP.DBTIPO.DBAZI
-                If DirectCast(oApp_P.Db, CLA__DBAS).Tipo = "SQLServer" Then Return System.Data.Common.DbProviderFactories.GetFactory("System.Data.SqlClient")
-                Return System.Data.Common.DbProviderFactories.GetFactory(DirectCast(oApp_P.Db, CLA__DBAS).Tipo)
+                If oApp_P.Db.Tipo = "SQLServer" Then Return System.Data.Common.DbProviderFactories.GetFactory("System.Data.SqlClient")
+                Return System.Data.Common.DbProviderFactories.GetFactory(oApp_P.Db.Tipo)
             Case CLE__APP.DBTIPO.DBPRC
-                If DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo = "SQLServer" Then Return System.Data.Common.DbProviderFactories.GetFactory("System.Data.SqlClient")
-                Return System.Data.Common.DbProviderFactories.GetFactory(DirectCast(oApp_P.DbAp, CLA__DBAS).Tipo)
+                If oApp_P.DbAp.Tipo = "SQLServer" Then Return System.Data.Common.DbProviderFactories.GetFactory("System.Data.SqlClient")
+                Return System.Data.Common.DbProviderFactories.GetFactory(oApp_P.DbAp.Tipo)
             Case Else
                 Return Nothing
         End Select

@@ -148,7 +148,7 @@ Partial Public Class CLD__MENU
                                 "AND cract.codditt = cractopp.codditt "
 
       ' Both branches test the same three columns, so keep them in step when changing the filter.
-      If DirectCast(oApp.Db, CLA__DBAS).SQLUnicode Then
+      If oApp.Db.SQLUnicode Then
         strQuery &= "                WHERE cast(" & CLN__STD.CStrSQL(oApp.User.Nome) & " as nvarchar(20)) IN (ca_opnome, ca_opnomeinc, cap_opcrmincpr)"
       Else
         strQuery &= "                WHERE " & CLN__STD.CStrSQL(oApp.User.Nome) & _
@@ -245,7 +245,7 @@ Partial Public Class CLD__MENU
 
     Try
 
-      If DirectCast(oApp.Db, CLA__DBAS).SQLUnicode Then
+      If oApp.Db.SQLUnicode Then
         ' Deactivates every relation of the user, whichever side of the pair it is on.
         strQuery = "UPDATE surelaz SET sur_attiva = 'N' WHERE cast(" & CLN__STD.CStrSQL(strUser) & " as nvarchar(20)) IN (sur_opnome, sur_opnome2)"
       Else

@@ -262,11 +262,10 @@ Partial Public Class CLD__MENU
 
     Public Overridable Function GetSbsLogForStat(ByVal strDtStart As String, ByRef ds As System.Data.DataSet) As Boolean
 
-        Dim strSQL As String = ""
         Try
             Return GetSbsLogForStat(strDtStart, ds, False)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
 
     End Function
@@ -276,10 +275,7 @@ Partial Public Class CLD__MENU
         Try
             Dim myRet1 As Object = Nothing
             Dim oParams As New ArrayList(New Object() {strDtStart, ds, bTop1})
-            Dim custReturn As Boolean = False
-            custReturn = CheckInvokeCustomFunction(CustomClass, Me,
-                                                    MethodBase.GetCurrentMethod, oParams, myRet1)
-            If custReturn Then Return CBool(myRet1)
+            If CheckInvokeCustomFunction(CustomClass, Me, MethodBase.GetCurrentMethod, oParams, myRet1) Then Return CBool(myRet1)
 
             If Not bTop1 Then
                 strSQL = "SELECT CASE WHEN sb_porta = 0 THEN 'BUS' ELSE 'SBC' END as xx_tipo, * " &

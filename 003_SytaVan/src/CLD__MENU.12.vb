@@ -147,7 +147,6 @@ Partial Public Class CLD__MENU
         '******************************************
         'UTILIZZATO DA BUSINESS UP
         '******************************************
-        Dim strSQL As String = ""
         Dim blnQryOK As Boolean
 
         Try
@@ -168,7 +167,7 @@ Partial Public Class CLD__MENU
             End If
 
         Catch Excp As Exception
-            Throw New NTSException(CLN__STD.GestError(Excp, Me, strSQL, oApp.InfoError))
+            Throw New NTSException(CLN__STD.GestError(Excp, Me, "", oApp.InfoError))
         End Try
     End Function
 

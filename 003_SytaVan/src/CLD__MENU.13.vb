@@ -31,9 +31,9 @@ Partial Public Class CLD__MENU
 
         Try
             If bArcproc Then
-                strTipo = CType(oApp.DbAp, CLA__DBAS).Tipo
+                strTipo = oApp.DbAp.Tipo
             Else
-                strTipo = CType(oApp.Db, CLA__DBAS).Tipo
+                strTipo = oApp.Db.Tipo
             End If
 
             If strTipo = "SQLServer" Then

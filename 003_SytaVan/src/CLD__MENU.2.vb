@@ -348,7 +348,7 @@ Partial Public Class CLD__MENU
          " ui_valprop, ui_usascript, ui_script, ui_parent, ui_tipodoc, ui_opnome, ui_ruolo, ui_progr" & _
          " FROM uiconf WHERE ui_nomprop <> 'EXT' and ui_child = '" & Replace(strChild, "'", "''") & "' AND ui_form = '" & Replace(strForm, "'", "''") & "'" & _
          " AND ui_codling = " & nLingua & " And (ui_ditta = '" & Replace(strDitta, "'", "''") & "' OR ui_ditta = ' ')" & _
-         " AND  (ui_db = '" & Replace(CType(oApp.Db, CLA__DBAS).Nome, "'", "''") & "' OR ui_db = ' ')" & _
+         " AND  (ui_db = '" & Replace(oApp.Db.Nome, "'", "''") & "' OR ui_db = ' ')" & _
          " AND (ui_opnome = '" & Replace(oApp.User.Nome, "'", "''") & "' OR ui_opnome = ' ')" & _
          " AND (ui_ruolo = '" & Replace(oApp.User.Gruppo, "'", "''") & "' OR ui_ruolo = ' ')" & _
          " AND (ui_tipodoc = '" & Replace(IIf(strTipoDoc = "", " ", strTipoDoc).ToString, "'", "''") & "' OR ui_tipodoc = ' ') ORDER BY ui_ctrltype ASC," & _

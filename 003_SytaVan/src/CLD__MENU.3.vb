@@ -95,7 +95,6 @@ Partial Public Class CLD__MENU
 		End Try
 	End Function
   Public Function Remoting(ByVal strNomeDll As String, ByVal strPcName As String, ByRef strRemoteServer As String, ByRef strRemotePort As String) As Boolean
-    Dim strSQL As String = ""
     Try
       ' Callers always get False, with an empty server and port "0".
       strRemoteServer = ""
@@ -103,7 +102,7 @@ Partial Public Class CLD__MENU
       Return False
 
     Catch ex As Exception
-      Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError, "", False))
+      Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
     End Try
   End Function
 
@@ -114,13 +113,13 @@ Partial Public Class CLD__MENU
 		Dim dtLastBackup As Date = CLN__STD.NTSCDate(IntSetDate("01/01/1900"))
 		Dim bIsCompat80 As Boolean = False
 
-		Dim bIsCompat90OrMinor As Boolean = False
+		Dim bIsCompat90OrHigher As Boolean = False
 		Try
 			' Legge Data/Ora corrente: GETDATE()
 			strSQL = "SELECT GETDATE() as ServerDate "
 			' Every query goes through the DBPRC connection when strNomeDb matches the application
 			' database name, ignoring case. Otherwise it uses DBAZI.
-			If strNomeDb.ToUpper = DirectCast(oApp.DbAp, CLA__DBAS).Nome.ToUpper Then
+			If strNomeDb.ToUpper = oApp.DbAp.Nome.ToUpper Then
 				dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "TMP", Nothing, Nothing)
 			Else
 				dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TMP", Nothing, Nothing)
@@ -135,7 +134,7 @@ Partial Public Class CLD__MENU
 			If Not bLog Then ' normale?
 				' viene controllato il compatibility level del database msdb
 				strSQL = "SELECT cmptlevel FROM master.dbo.sysdatabases WHERE name = 'msdb'"
-				If UCase(strNomeDb) = UCase(DirectCast(oApp.DbAp, CLA__DBAS).Nome) Then
+				If UCase(strNomeDb) = UCase(oApp.DbAp.Nome) Then
 					dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "TMP", Nothing, Nothing)
 				Else
 					dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TMP", Nothing, Nothing)
@@ -148,7 +147,7 @@ Partial Public Class CLD__MENU
             ' The is_snapshot filter is added only when msdb is at level 90 or above. The flags =
             ' 0 filter is added only at exactly 80.
             If CLN__STD.NTSCInt(dsInfo.Tables("TMP").Rows(0).Item("cmptlevel")) >= 90 Then
-              bIsCompat90OrMinor = True
+              bIsCompat90OrHigher = True
             End If
 					End If
 				End If
@@ -161,12 +160,12 @@ Partial Public Class CLD__MENU
           strSQL = strSQL & "AND flags = 0 "
 				End If
         ' esclude i backup snapshot
-        If bIsCompat90OrMinor Then
+        If bIsCompat90OrHigher Then
           strSQL = strSQL & "AND is_snapshot = 0 "
         End If
 				strSQL = strSQL & "ORDER BY backup_finish_date DESC"
 
-				If strNomeDb.ToUpper = DirectCast(oApp.DbAp, CLA__DBAS).Nome.ToUpper Then
+				If strNomeDb.ToUpper = oApp.DbAp.Nome.ToUpper Then
 					dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "TMP", Nothing, Nothing)
 				Else
 					dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TMP", Nothing, Nothing)
@@ -180,7 +179,7 @@ Partial Public Class CLD__MENU
 			' the property row is missing the method also returns the current local time.
 			If bLog Then ' log?
 				strSQL = "SELECT DATABASEPROPERTY(" & CStrSQL(strNomeDb) & ", 'IsTruncLog') AS TruncLog"
-				If strNomeDb.ToUpper = DirectCast(oApp.DbAp, CLA__DBAS).Nome.ToUpper Then
+				If strNomeDb.ToUpper = oApp.DbAp.Nome.ToUpper Then
 					dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "TMP", Nothing, Nothing)
 				Else
 					dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TMP", Nothing, Nothing)
@@ -192,7 +191,7 @@ Partial Public Class CLD__MENU
 
 				' viene controllato il compatibility level del database msdb
 				strSQL = "SELECT cmptlevel FROM master.dbo.sysdatabases WHERE name = 'msdb'"
-				If strNomeDb.ToUpper = DirectCast(oApp.DbAp, CLA__DBAS).Nome.ToUpper Then
+				If strNomeDb.ToUpper = oApp.DbAp.Nome.ToUpper Then
 					dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "TMP", Nothing, Nothing)
 				Else
 					dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TMP", Nothing, Nothing)
@@ -203,7 +202,7 @@ Partial Public Class CLD__MENU
 							bIsCompat80 = True
 						End If
             If CLN__STD.NTSCInt(dsInfo.Tables("TMP").Rows(0).Item("cmptlevel")) >= 90 Then
-              bIsCompat90OrMinor = True
+              bIsCompat90OrHigher = True
             End If
 					End If
 				End If
@@ -218,12 +217,12 @@ Partial Public Class CLD__MENU
             strSQL = strSQL & "AND flags = 0 "
 					End If
           ' esclude i backup snapshot
-          If bIsCompat90OrMinor Then
+          If bIsCompat90OrHigher Then
             strSQL = strSQL & "AND is_snapshot = 0 "
           End If
 					strSQL = strSQL & "ORDER BY backup_finish_date DESC"
 
-					If strNomeDb.ToUpper = DirectCast(oApp.DbAp, CLA__DBAS).Nome.ToUpper Then
+					If strNomeDb.ToUpper = oApp.DbAp.Nome.ToUpper Then
 						dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "TMP", Nothing, Nothing)
 					Else
 						dsInfo = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "TMP", Nothing, Nothing)

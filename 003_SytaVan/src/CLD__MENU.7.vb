@@ -21,16 +21,16 @@ Partial Public Class CLD__MENU
         Dim strDescCampo As String = ""
         Dim strDescCampoCodAlt As String = ""
         Dim strDescCampoDesInt As String = ""
-        Dim strPaginggiuntivoLeads As String = ""
-        Dim pippo As String = ""
+        Dim strDescCampoIndir As String = ""
+        Dim strDescCampoCitta As String = ""
         Dim strDescCampoSearch As String = ""
         Dim strSubquery As String = ""
-        Dim dtbTempoTrovato As DataTable = New DataTable
-        Dim strWhereTabTPBF As String = ""
+        Dim dtbTmp As DataTable = New DataTable
+        Dim strWhereEszoom As String = ""
         Dim strCodPcon As String = ""
         Dim i As Integer = 0
         Dim dtbTabella As DataTable = New DataTable
-        Dim WhereAddAutocomplete As String = ""
+        Dim strOrderByIniziaCon As String = ""
         Dim TopTxt As String = " TOP 100 "
 
         Try
@@ -57,7 +57,7 @@ Partial Public Class CLD__MENU
                 ' expression. Rows whose description starts with the typed text sort first (0
                 ' before 1). The trailing ", " means the text must always be followed by another
                 ' ORDER BY item.
-                WhereAddAutocomplete = WhereAddAutocomplete & "CASE WHEN {*CAMPO*} LIKE " & CStrSQL(strDescr & "%") & " THEN 0 ELSE 1 END, "
+                strOrderByIniziaCon = strOrderByIniziaCon & "CASE WHEN {*CAMPO*} LIKE " & CStrSQL(strDescr & "%") & " THEN 0 ELSE 1 END, "
             End If
 
             If strTabName = "ANAGRAC" Or strTabName = "ANAGRAF" Or strTabName = "ANAGRACF" Or strTabName = "ANAGRAS" Or strTabName = "ANAGRA" Then
@@ -90,12 +90,12 @@ Partial Public Class CLD__MENU
 
             If strTabName = "TABMAST" Or strTabName = "TABCAUC" Then
                 strSQL = "SELECT tb_azcodpcon FROM tabanaz WHERE codditt = " & CStrSQL(strDitta)
-                dtbTempoTrovato = OpenRecordset(strSQL)
-                If dtbTempoTrovato.Rows.Count > 0 Then
-                    strCodPcon = NTSCStr(dtbTempoTrovato.Rows(0).Item("tb_azcodpcon"))
+                dtbTmp = OpenRecordset(strSQL)
+                If dtbTmp.Rows.Count > 0 Then
+                    strCodPcon = NTSCStr(dtbTmp.Rows(0).Item("tb_azcodpcon"))
                 End If
-                dtbTempoTrovato.Clear()
-                dtbTempoTrovato = New DataTable
+                dtbTmp.Clear()
+                dtbTmp = New DataTable
                 ' Rows are restricted to the company's chart of accounts, and TABCAUC also accepts
                 ' rows with a blank code. If no tabanaz row is found, strCodPcon stays "".
                 strWhere = "(tb_codpcon = " & CStrSQL(strCodPcon)
@@ -142,30 +142,30 @@ Partial Public Class CLD__MENU
                 strDescCampoCodAlt = "an_descr2"
                 strDescCampoDesInt = "an_siglaric"
 
-                strPaginggiuntivoLeads = "an_indir"
-                pippo = "an_citta"
+                strDescCampoIndir = "an_indir"
+                strDescCampoCitta = "an_citta"
                 ' When the typed text has no dots or spaces, it is compared against column values
                 ' with dots and spaces removed. For example, "srl" then matches "s.r.l.".
                 If Not oApp.oGvar.bDisabilitaRicercaSenzaSpaziPunti AndAlso Not strDescr.Contains(".") AndAlso Not strDescr.Contains(" ") Then
                     strDescCampo = "replace(replace(an_descr1, ' ', ''), '.', '')"
                     strDescCampoCodAlt = "replace(replace(an_descr2, ' ', ''), '.', '')"
                     strDescCampoDesInt = "replace(replace(an_siglaric, ' ', ''), '.', '')"
-                    strPaginggiuntivoLeads = "replace(replace(an_indir, ' ', ''), '.', '')"
-                    pippo = "replace(replace(an_citta, ' ', ''), '.', '')"
+                    strDescCampoIndir = "replace(replace(an_indir, ' ', ''), '.', '')"
+                    strDescCampoCitta = "replace(replace(an_citta, ' ', ''), '.', '')"
                 End If
 
             End If
             If strTabName = "LEADS" Then
                 strDescCampoCodAlt = "le_descr2"
                 strDescCampoDesInt = "le_siglaric"
-                strPaginggiuntivoLeads = "le_indir"
-                pippo = "le_citta"
+                strDescCampoIndir = "le_indir"
+                strDescCampoCitta = "le_citta"
                 If Not oApp.oGvar.bDisabilitaRicercaSenzaSpaziPunti AndAlso Not strDescr.Contains(".") And Not strDescr.Contains(" ") Then
                     strDescCampo = "replace(replace(le_descr1, ' ', ''), '.', '')"
                     strDescCampoCodAlt = "replace(replace(le_descr2, ' ', ''), '.', '')"
                     strDescCampoDesInt = "replace(replace(le_siglaric, ' ', ''), '.', '')"
-                    strPaginggiuntivoLeads = "replace(replace(le_indir, ' ', ''), '.', '')"
-                    pippo = "replace(replace(le_citta, ' ', ''), '.', '')"
+                    strDescCampoIndir = "replace(replace(le_indir, ' ', ''), '.', '')"
+                    strDescCampoCitta = "replace(replace(le_citta, ' ', ''), '.', '')"
                 End If
 
             End If
@@ -215,8 +215,8 @@ Partial Public Class CLD__MENU
                                 strWhere = "(" & strDescCampo & " like " & CStrSQL("%" & strDescr & "%") & " OR " &
                                                 strDescCampoCodAlt & " like " & CStrSQL("%" & strDescr & "%") & " OR " &
                                                 strDescCampoDesInt & " like " & CStrSQL("%" & strDescr & "%") & " OR " &
-                                                strPaginggiuntivoLeads & " like " & CStrSQL("%" & strDescr & "%") & " OR " &
-                                                pippo & " like " & CStrSQL("%" & strDescr & "%") & ") " &
+                                                strDescCampoIndir & " like " & CStrSQL("%" & strDescr & "%") & " OR " &
+                                                strDescCampoCitta & " like " & CStrSQL("%" & strDescr & "%") & ") " &
                                                 IIf(strWhere <> "", " AND ", "").ToString & strWhere
                             Case enumTipoRicercaAnagra.InDescrizione1ConcNelCodAlt
                                 strWhere = strDescCampo & " + ISNULL(" & strDescCampoCodAlt & ", '') like " & CStrSQL("%" & strDescr & "%") & IIf(strWhere <> "", " AND ", "").ToString & strWhere
@@ -265,20 +265,20 @@ Partial Public Class CLD__MENU
                     End If
                     If IsCrmUser Then
                         strSubquery = SubQueryFiltroLeadVis(strDitta)
-                        dtbTempoTrovato.Clear()
+                        dtbTmp.Clear()
                         If strSubquery <> "" Then
                             ' CRM users see accounts whose lead is in the visible list with
                             ' destination 0, plus all an_tipo 'S' rows. Suppliers are added only
                             ' when the operator has opdi_amm = 'S'. The le_ columns come from the
                             ' LEFT JOIN added to the query below.
                             strWhere = strWhere & " AND (   ((le_codlead IN " & strSubquery & ") and le_coddest = 0)"
-                            GetAccditoOperat(strDitta, dtbTempoTrovato)
-                            If dtbTempoTrovato.Rows.Count > 0 AndAlso NTSCStr(dtbTempoTrovato.Rows(0).Item("opdi_amm")) = "S" Then
+                            GetAccditoOperat(strDitta, dtbTmp)
+                            If dtbTmp.Rows.Count > 0 AndAlso NTSCStr(dtbTmp.Rows(0).Item("opdi_amm")) = "S" Then
                                 strWhere = strWhere & " OR an_tipo = 'F'"
                             End If
                             strWhere = strWhere & " OR an_tipo = 'S'"
-                            dtbTempoTrovato.Clear()
-                            dtbTempoTrovato = New DataTable
+                            dtbTmp.Clear()
+                            dtbTmp = New DataTable
                             strWhere = strWhere & ")"
                         End If
                     End If
@@ -293,7 +293,7 @@ Partial Public Class CLD__MENU
                     ' SELECT DISTINCT needs every ORDER BY expression in the select list, so the
                     ' prefix-match CASE is also selected here. It becomes the first, unnamed
                     ' column.
-                    strSQL = "SELECT DISTINCT " & TopTxt & WhereAddAutocomplete.Replace("{*CAMPO*}", "an_descr1") & " an_conto as cod, " &
+                    strSQL = "SELECT DISTINCT " & TopTxt & strOrderByIniziaCon.Replace("{*CAMPO*}", "an_descr1") & " an_conto as cod, " &
                              IIf(oApp.oGvar.nAutocompleteAnagraSuCod = enumTipoRicercaAnagra.InDescrizione1CodAltSiglRic, "an_descr2 as Descr_2, an_descr2 as xx_descr2, an_siglaric as xx_siglaric, ", "").ToString &
                              IIf(oApp.oGvar.nAutocompleteAnagraSuCod = enumTipoRicercaAnagra.InDescrizione1CodAltSiglRicInd, "an_descr2 as Descr_2, an_descr2 as xx_descr2, " &
                                  "an_siglaric as xx_siglaric, an_indir as xx_indir, an_citta as xx_citta,", "").ToString &
@@ -304,11 +304,11 @@ Partial Public Class CLD__MENU
                     strSQL = strSQL &
                              "WHERE anagra.codditt = " & CStrSQL(strDitta) & " AND " &
                              strWhere & _
-                             " ORDER BY " & WhereAddAutocomplete.Replace("{*CAMPO*}", "an_descr1") & strOrdinamentoAnagra
+                             " ORDER BY " & strOrderByIniziaCon.Replace("{*CAMPO*}", "an_descr1") & strOrdinamentoAnagra
                     dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ANAGRA")
                     ' This drops the CASE column that was selected only to satisfy DISTINCT. It is
-                    ' present only when WhereAddAutocomplete is not empty.
-                    If WhereAddAutocomplete.Length > 0 Then
+                    ' present only when strOrderByIniziaCon is not empty.
+                    If strOrderByIniziaCon.Length > 0 Then
                         dsOut.Tables(0).Columns.Remove(dsOut.Tables(0).Columns(0))
                     End If
                     dsOut.Tables(0).TableName = strTabName
@@ -368,7 +368,7 @@ Partial Public Class CLD__MENU
                              IIf(oApp.oGvar.nAutocompleteAnagraSuCod = enumTipoRicercaAnagra.InDescrizione1CodAltSiglRic, "le_descr2 as Descr_2, le_descr2 as xx_descr2, le_siglaric as xx_siglaric, ", "").ToString &
                              IIf(oApp.oGvar.nAutocompleteAnagraSuCod = enumTipoRicercaAnagra.InDescrizione1CodAltSiglRicInd, "le_descr2 as Descr_2, le_descr2 as xx_descr2, le_siglaric as xx_siglaric, le_indir as xx_indir, le_citta as xx_citta,", "").ToString &
                              IIf(oApp.oGvar.nAutocompleteAnagraSuCod = enumTipoRicercaAnagra.InDescrizione1ConcNelCodAlt, "le_descr1 + ISNULL(le_descr2, '') as des", " le_descr1 as des").ToString &
-                             IIf(strCampiLeads.Trim <> "", ", " & strCampiLeads, "").ToString & " FROM leads WHERE codditt = " & CStrSQL(strDitta) & " AND " & strWhere & " AND le_servdeleted = 'N' " & " ORDER BY " & WhereAddAutocomplete.Replace("{*CAMPO*}", "le_descr1") & strOrdinamentoLead
+                             IIf(strCampiLeads.Trim <> "", ", " & strCampiLeads, "").ToString & " FROM leads WHERE codditt = " & CStrSQL(strDitta) & " AND " & strWhere & " AND le_servdeleted = 'N' " & " ORDER BY " & strOrderByIniziaCon.Replace("{*CAMPO*}", "le_descr1") & strOrdinamentoLead
                     dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "LEADS")
 
                     dsOut.Tables(0).TableName = strTabName
@@ -438,7 +438,7 @@ Partial Public Class CLD__MENU
                              IIf(oApp.oGvar.nAutocompleteArticoSuCod = enumTipoRicercaArticolo.InDescrizione1ConcInDescrizione23, "ar_descr + ISNULL(ar_desint, '') as des ", " ar_descr as des").ToString &
                              strCampiArtico & " FROM artico " &
                              IIf(strTabName = "DISTBAS", "INNER JOIN distbas ON distbas.codditt = artico.codditt AND distbas.db_coddb = artico.ar_codart", "").ToString & " WHERE artico.codditt = " & CStrSQL(strDitta) & " AND " &
-                             strWhere & " ORDER BY " & WhereAddAutocomplete.Replace("{*CAMPO*}", strCampoWhere) & strOrdinamentoArtico
+                             strWhere & " ORDER BY " & strOrderByIniziaCon.Replace("{*CAMPO*}", strCampoWhere) & strOrdinamentoArtico
                     dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, strTabName)
                     dsOut.Tables(0).TableName = strTabName
                     dsOut.Tables(0).AcceptChanges()
@@ -452,7 +452,7 @@ Partial Public Class CLD__MENU
                           "FROM d7percip LEFT JOIN anagen ON d7percip.pe_7codanag = anagen.ag_codanag  LEFT JOIN anagra ON d7percip.codditt = " &
                           "anagra.codditt AND d7percip.pe_7conto = anagra.an_conto  WHERE d7percip.codditt = " & CStrSQL(strDitta) & " AND " &
                           "CASE WHEN pe_7codanag <> 0 THEN ag_descr1 ELSE an_descr1 END " & strWhere.Replace("pe_7codperc", "") &
-                          " ORDER BY " & WhereAddAutocomplete.Replace("{*CAMPO*}", "(CASE WHEN pe_7codanag <> 0 THEN ag_descr1 ELSE an_descr1 END)") & "pe_7codperc"
+                          " ORDER BY " & strOrderByIniziaCon.Replace("{*CAMPO*}", "(CASE WHEN pe_7codanag <> 0 THEN ag_descr1 ELSE an_descr1 END)") & "pe_7codperc"
                     dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "D7PERCIP")
                     dsOut.Tables(0).TableName = strTabName
 
@@ -463,7 +463,7 @@ Partial Public Class CLD__MENU
                     strSQL = "SELECT opNome as cod, opDescont + ' ' + opDescont2 as des FROM operat " &
                              " WHERE opNome LIKE " & CStrSQL("%" & strDescr & "%") & " " &
                              "   OR opDescont + ' ' + opDescont2 LIKE " & CStrSQL("%" & strDescr & "%") &
-                           " ORDER BY " & WhereAddAutocomplete.Replace("{*CAMPO*}", "(opDescont + ' ' + opDescont2)") & "opNome"
+                           " ORDER BY " & strOrderByIniziaCon.Replace("{*CAMPO*}", "(opDescont + ' ' + opDescont2)") & "opNome"
                     ' Operators are read from the DBPRC database, with no company filter, and
                     ' match on name or full description.
                     dsOut = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "OPERAT")
@@ -475,24 +475,24 @@ Partial Public Class CLD__MENU
                     strSQL = "SELECT tb_codcove as cod, tb_descove, CASE WHEN an_descr1 IS NULL THEN '' ELSE an_descr1 END AS des FROM tabcove LEFT JOIN anagra ON tabcove.codditt = anagra.codditt AND tabcove.tb_concove = anagra.an_conto WHERE tabcove.codditt = " & CStrSQL(strDitta)
                     ' The composed description exists only in memory, so the search text is
                     ' applied afterwards with DataTable.Select rather than in SQL.
-                    dtbTempoTrovato = OpenRecordset(strSQL)
-                    For i = 0 To dtbTempoTrovato.Rows.Count - 1
-                        strSQL = "SELECT tb_descovg FROM tabcovg WHERE tb_codcovg = " & NTSCInt(dtbTempoTrovato.Rows(i).Item("cod"))
+                    dtbTmp = OpenRecordset(strSQL)
+                    For i = 0 To dtbTmp.Rows.Count - 1
+                        strSQL = "SELECT tb_descovg FROM tabcovg WHERE tb_codcovg = " & NTSCInt(dtbTmp.Rows(i).Item("cod"))
                         dtbTabella = OpenRecordset(strSQL)
                         If dtbTabella.Rows.Count > 0 Then
                             If Not dtbTabella.Rows(0).Item("tb_descovg").Equals(System.DBNull.Value) Then
-                                If dtbTempoTrovato.Rows(i).Item("des").Equals(System.DBNull.Value) = True Then
-                                    dtbTempoTrovato.Rows(i).Item("des") = "(" & NTSCStr(dtbTabella.Rows(0).Item("tb_descovg")) & ")"
+                                If dtbTmp.Rows(i).Item("des").Equals(System.DBNull.Value) = True Then
+                                    dtbTmp.Rows(i).Item("des") = "(" & NTSCStr(dtbTabella.Rows(0).Item("tb_descovg")) & ")"
                                 Else
                                     ' For example, "Rossi" with group description "Zona Nord"
                                     ' becomes "Rossi (Zona Nord)".
-                                    dtbTempoTrovato.Rows(i).Item("des") = NTSCStr(dtbTempoTrovato.Rows(i).Item("des")) & " (" & NTSCStr(dtbTabella.Rows(0).Item("tb_descovg")) & ")"
+                                    dtbTmp.Rows(i).Item("des") = NTSCStr(dtbTmp.Rows(i).Item("des")) & " (" & NTSCStr(dtbTabella.Rows(0).Item("tb_descovg")) & ")"
                                 End If
                             End If
                         End If
                     Next i
-                    dtbTempoTrovato.AcceptChanges()
-                    dtrDalconf = dtbTempoTrovato.Select("des LIKE " & CStrSQL("%" & strDescr & "%"))
+                    dtbTmp.AcceptChanges()
+                    dtrDalconf = dtbTmp.Select("des LIKE " & CStrSQL("%" & strDescr & "%"))
                     ' The output table has only cod and des. ImportRow copies the matching columns
                     ' and leaves tb_descove behind.
                     dsOut = New DataSet
@@ -518,7 +518,7 @@ Partial Public Class CLD__MENU
                                 " AND (es_opnome = '*' OR es_opnome = " & CStrSQL(oApp.User.Nome) & ") " &
                                 " AND (es_ruolo = '*' OR es_ruolo = " & CStrSQL(oApp.User.Gruppo) & ") " &
                                 " ORDER BY es_ditta DESC, es_opnome DESC, es_ruolo DESC, es_escludi ASC"
-                    dtbTempoTrovato = OpenRecordset(strSQL)
+                    dtbTmp = OpenRecordset(strSQL)
 
                     '*********************************
                     '* Se trovato lo zoom specifico, *
@@ -526,33 +526,33 @@ Partial Public Class CLD__MENU
                     '* "ES_COD" mentre la descrizone *
                     '* il valore "ES_DESC".          *
                     '*********************************
-                    If dtbTempoTrovato.Rows.Count > 0 Then
+                    If dtbTmp.Rows.Count > 0 Then
                         ' es_cods is inserted as an IN list. es_escludi "N" includes those codes,
                         ' and any other value excludes them.
-                        If NTSCStr(dtbTempoTrovato.Rows(0).Item("es_cods")).Trim <> "" Then
+                        If NTSCStr(dtbTmp.Rows(0).Item("es_cods")).Trim <> "" Then
                             'zoom specifico
-                            strWhereTabTPBF = " AND " & strCampo &
-                                IIf(dtbTempoTrovato.Rows(0).Item("es_escludi").ToString = "N", " IN ", " NOT IN ").ToString &
-                                    "(" & NTSCStr(dtbTempoTrovato.Rows(0).Item("es_cods")) & ")"
+                            strWhereEszoom = " AND " & strCampo &
+                                IIf(dtbTmp.Rows(0).Item("es_escludi").ToString = "N", " IN ", " NOT IN ").ToString &
+                                    "(" & NTSCStr(dtbTmp.Rows(0).Item("es_cods")) & ")"
                         End If
                     End If
-                    Dim strDescCampoTPBF As String = ""
+                    Dim strOrderByDes As String = ""
                     ' The ordering text ends with the description column itself, so it forms a
                     ' complete ORDER BY list.
-                    If WhereAddAutocomplete <> "" Then
+                    If strOrderByIniziaCon <> "" Then
                         If strDescCampoSearch = "tb_desmaga" Then
-                            strDescCampoTPBF = WhereAddAutocomplete.Replace("{*CAMPO*}", "(tabmaga.tb_desmaga)") & "tabmaga.tb_desmaga"
+                            strOrderByDes = strOrderByIniziaCon.Replace("{*CAMPO*}", "(tabmaga.tb_desmaga)") & "tabmaga.tb_desmaga"
                         Else
-                            strDescCampoTPBF = WhereAddAutocomplete.Replace("{*CAMPO*}", "(" & strDescCampoSearch & ")") & strDescCampoSearch
+                            strOrderByDes = strOrderByIniziaCon.Replace("{*CAMPO*}", "(" & strDescCampoSearch & ")") & strDescCampoSearch
                         End If
                     End If
                     If strTabName = "TABTPBF" Then
-                        LeggiTabellaSemplice(strDitta, strTabName, dsOut, False, strWhere & strWhereTabTPBF, strDescCampoTPBF)
+                        LeggiTabellaSemplice(strDitta, strTabName, dsOut, False, strWhere & strWhereEszoom, strOrderByDes)
                         ' The column is renamed with the xx_hidden prefix so the pruning loop
                         ' below keeps it.
                         dsOut.Tables(strTabName).Columns("tb_tiporkok").ColumnName = "xx_hidden_tb_tiporkok"
                     Else
-                        LeggiTabellaSemplice(strDitta, strTabName, dsOut, True, strWhere & strWhereTabTPBF, strDescCampoTPBF)
+                        LeggiTabellaSemplice(strDitta, strTabName, dsOut, True, strWhere & strWhereEszoom, strOrderByDes)
                     End If
 
                     ' Removing a column while enumerating Columns invalidates the enumerator, so
@@ -591,12 +591,12 @@ Partial Public Class CLD__MENU
                 dsOut.Tables(0).AcceptChanges()
             ElseIf strTabName = "ANAGPC" Then
                 strSQL = "SELECT tb_azcodpcon FROM tabanaz WHERE codditt = " & CStrSQL(strDitta)
-                dtbTempoTrovato = OpenRecordset(strSQL)
-                If dtbTempoTrovato.Rows.Count > 0 Then
-                    strCodPcon = NTSCStr(dtbTempoTrovato.Rows(0).Item("tb_azcodpcon"))
+                dtbTmp = OpenRecordset(strSQL)
+                If dtbTmp.Rows.Count > 0 Then
+                    strCodPcon = NTSCStr(dtbTmp.Rows(0).Item("tb_azcodpcon"))
                 End If
-                dtbTempoTrovato.Clear()
-                dtbTempoTrovato.Dispose()
+                dtbTmp.Clear()
+                dtbTmp.Dispose()
 
                 ' Accounts are limited to the company's chart of accounts from tabanaz.
                 strWhere = " WHERE pc_codpcon = " & CStrSQL(strCodPcon)
@@ -640,8 +640,8 @@ Partial Public Class CLD__MENU
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
 
         Finally
-            dtbTempoTrovato.Clear()
-            dtbTempoTrovato.Dispose()
+            dtbTmp.Clear()
+            dtbTmp.Dispose()
             dtbTabella.Clear()
             dtbTabella.Dispose()
         End Try

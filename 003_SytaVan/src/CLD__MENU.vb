@@ -82,7 +82,7 @@ Partial Public Class CLD__MENU
 
             Try
 
-                If CType(oApp.Db, CLA__DBAS).Tipo = "SQLServer" Then
+                If oApp.Db.Tipo = "SQLServer" Then
                     strSQL = "SELECT syscolumns.name As Name, OBJECT_NAME(syscolumns.cdefault) As ObjectName " & _
                         "FROM syscolumns LEFT JOIN systypes ON syscolumns.xtype = systypes.xtype " & _
                         "WHERE id = OBJECT_ID('TABANAZ') AND syscolumns.name = 'codditt' "
@@ -402,13 +402,13 @@ Partial Public Class CLD__MENU
                 If bArcproc Then
                     ' Reset to False first, so it becomes True only when the rel_pers check
                     ' succeeds. Any error in the check leaves it False.
-                    CType(oApp.DbAp, CLA__DBAS).SQLUnicode = False
+                    oApp.DbAp.SQLUnicode = False
                     strSQL = "SELECT syscolumns.* FROM (sysobjects INNER JOIN syscolumns ON sysobjects.id = syscolumns.id) LEFT JOIN syscomments ON syscolumns.cdefault = syscomments.id " & _
                         "WHERE sysobjects.name = 'release' AND syscolumns.name = 'rel_pers'"
                     arsTmp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC)
                     If arsTmp.Rows.Count > 0 Then
                         If CLN__STD.NTSCInt(arsTmp.Rows(0)("length")) = 60 Then
-                            CType(oApp.DbAp, CLA__DBAS).SQLUnicode = True
+                            oApp.DbAp.SQLUnicode = True
                         End If
                     End If
                 End If
@@ -514,7 +514,7 @@ Partial Public Class CLD__MENU
 
         Dim strSQL As String = ""
         Dim strAzPrinc As String = ""
-        Dim them As New DataSet
+        Dim dsAziende As New DataSet
         Dim lCont As Integer
 
         With Me
@@ -523,26 +523,26 @@ Partial Public Class CLD__MENU
                 ' The operator is matched by name or by OpSumail. When several rows match, the
                 ' first one's OpAzienda is used as the default company.
                 strSQL = "SELECT * FROM operat WHERE OpNome = " & CLN__STD.CStrSQL(strOperatore) & " OR OpSumail = " & CLN__STD.CStrSQL(strOperatore)
-                them = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "AZIENDE")
+                dsAziende = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "AZIENDE")
 
                 ' L'operatore non lavora su nessuna azienda
-                If them.Tables(0).Rows.Count = 0 Then Return them
+                If dsAziende.Tables(0).Rows.Count = 0 Then Return dsAziende
 
 
-                strAzPrinc = them.Tables("AZIENDE").Rows(0)("OpAzienda").ToString.Trim
+                strAzPrinc = dsAziende.Tables("AZIENDE").Rows(0)("OpAzienda").ToString.Trim
 
                 strSQL = "SELECT aziende.*, '' as AzDefault FROM aziende " & _
                          "WHERE AzSubdatatype <> '(Nessuno)' AND AzCodaz NOT IN " & _
                          "(SELECT opaz_codazi FROM accazi " & _
                          "WHERE opaz_opnome = " & CLN__STD.CStrSQL(strOperatore) & " AND opaz_abilit = 'N')"
 
-                them = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "AZIENDE")
-                For lCont = 0 To them.Tables("AZIENDE").Rows.Count - 1
+                dsAziende = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "AZIENDE")
+                For lCont = 0 To dsAziende.Tables("AZIENDE").Rows.Count - 1
                     ' Every company row gets the same AzDefault, the operator's main company.
-                    them.Tables("AZIENDE").Rows(lCont).Item("AzDefault") = strAzPrinc
+                    dsAziende.Tables("AZIENDE").Rows(lCont).Item("AzDefault") = strAzPrinc
                 Next
 
-                Return them
+                Return dsAziende
 
             Catch ex As Exception
                 Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
@@ -596,7 +596,6 @@ Partial Public Class CLD__MENU
 
 
         Try
-            ' Gestione errore 1 del 20/11/2006
             If strServer = "BN__HELP" Then
                 Return oApp.Tr(Me, 129705787541159294, "Guida")
             End If
