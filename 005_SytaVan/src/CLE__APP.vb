@@ -32,7 +32,7 @@ Public Class CLE__APP
 
     Private strDir As String
     Private strServerDir As String
-    Private strNetDir As String = "c:\biz\test"    'CR 34
+    Private strNetDir As String = "c:\biz\test"
     Private strProfilo As String = "Business"
     Private strNomeProcedura As String = "Bus.Net"
     Private strServerName As String = ""
@@ -73,12 +73,10 @@ Public Class CLE__APP
     Private nDecSuTempiDb As Integer = 4
     Private bNdecDaTabvalu As Boolean = True
 
-    'CR34
     Public bMsgboxMicrosoft As Boolean = False
     Public StopRunMacro As Boolean = False
     Public bWriteQueryInLogFile As Boolean = False
 
-    'CR18542
     '--------------------------------------------------
     Public bNoWriteQueryInLog As Boolean = False
     '--------------------------------------------------
@@ -89,7 +87,7 @@ Public Class CLE__APP
     ''' first.
     ''' </summary>
     Public strQueryLogFilePrc As New StringBuilder(250000, 2500000)
-    ' CR 41 : cancella ultima registraz dietro richiesta
+    ' cancella ultima registraz dietro richiesta
     Public DisableAltF2AltF3 As Boolean = False
     'OLD BNTRMsg 485
     Public bTrMsgOld As Boolean = False
@@ -143,7 +141,6 @@ Public Class CLE__APP
 
     Public DBKeepAlive As Boolean = False
 
-    'CR 18578
     Public DSShared As New DataSet
     Public DSTableDefaultValue As New DataSet
     Public DTTNvarchar As New DataTable
@@ -381,7 +378,6 @@ Public Class CLE__APP
         Dim nStart As Integer = 0
         strDir = Dir
 
-        'cr34
         strNetDir = BusNetDir
 
         strProfilo = Profilo
@@ -595,7 +591,6 @@ Public Class CLE__APP
 
     Public ReadOnly Property NetDir() As String
         Get
-            'CR 34
             Return strNetDir
         End Get
     End Property
@@ -996,7 +991,6 @@ Public Class CLE__APP
         End Set
     End Property
 
-    'CR 48
     Public Overridable Function CheckCfpi(ByVal nTipo As Integer, ByVal strCF As String) As Boolean
         'Controllo codice fiscale
         '1=Fisica 2=Giuridica 3 =Generica
@@ -1735,7 +1729,7 @@ Public Class CLE__APP
     ''' </summary>
     Public Function MakeScript(ByVal strFileScript As String, ByVal strNomeClasse As String, ByRef oScript As INT__SCRIPT, Optional ByVal strTestoScript As String = "") As Boolean
         Dim nCnt As Integer
-        Dim bOk As Boolean
+        Dim bUsaDll As Boolean
         Dim strCodice As String = ""
         Dim strScriptCode As String = ""
         Dim strError As String = ""
@@ -1786,7 +1780,7 @@ Public Class CLE__APP
             While oReader.Read
                 'Cretto un xmlTextReader proveniente da una Stringa e non da un file
                 If oReader.Name.ToLower = "use" Then
-                    bOk = True
+                    bUsaDll = True
                     strAssembly = oReader.GetAttribute("assembly")
                 End If
                 If oReader.Name.ToLower = "reference" Then
@@ -1800,9 +1794,9 @@ Public Class CLE__APP
             If strImports.Length > 0 Then strImports = strImports.Substring(0, strImports.Length - 1)
             ' The script needs either scriptCode or a "use" element. When "use" is present, it
             ' wins and any scriptCode is ignored.
-            If strCodice = "" And bOk = False Then Throw New NTSException(Tr(Me, 127791222111875000, "BE__FRWK.MakeScript: nessun Codice trovato nel file di script '|" & strFileScript & "|'"))
-            If bOk = True And strAssembly = "" Then Throw New NTSException(Tr(Me, 127791222112031250, "BE__FRWK.MakeScript: nel file di script '|" & strFileScript & "|' è stato impostato di utilizzare una dll senza indicarne il nome"))
-            If bOk = True Then
+            If strCodice = "" And bUsaDll = False Then Throw New NTSException(Tr(Me, 127791222111875000, "BE__FRWK.MakeScript: nessun Codice trovato nel file di script '|" & strFileScript & "|'"))
+            If bUsaDll = True And strAssembly = "" Then Throw New NTSException(Tr(Me, 127791222112031250, "BE__FRWK.MakeScript: nel file di script '|" & strFileScript & "|' è stato impostato di utilizzare una dll senza indicarne il nome"))
+            If bUsaDll = True Then
 
                 ' A prebuilt DLL is always loaded from NetDir. The class is looked up as
                 ' "SytaVan." plus the name, ignoring case, and the lookup throws if the class is

@@ -224,8 +224,8 @@ Public Shared Function SetForegroundWindow(ByVal handle As IntPtr) As Boolean
         ' Pressing Ctrl, Alt and Shift together shows the application call stack that led to this
         ' dialog.
         If (e.Control And e.Alt And e.Shift) Then
-            Dim strTrace As New System.Diagnostics.StackTrace(True)
-            Dim strMsg As String = strTrace.ToString
+            Dim oTrace As New System.Diagnostics.StackTrace(True)
+            Dim strMsg As String = oTrace.ToString
             Dim strArr() As String = strMsg.Split(Chr(13))
 
             strMsg = ""

@@ -191,7 +191,6 @@ Public Class ClassMembersManager
             ' key parse the resource entries only once.
             Dim cmbKeyVal As New Dictionary(Of String, Dictionary(Of String, String))
             Dim translatedText As String = ""
-            Dim componentType As String
 
             For Each fldInfo As FieldInfo In fldInfoArray
 
@@ -201,9 +200,7 @@ Public Class ClassMembersManager
 
                     If fldInfo.FieldType.IsSubclassOf(GetType(Component)) Then
 
-                        componentType = fldInfo.FieldType.FullName
-
-                        Select Case componentType
+                        Select Case fldInfo.FieldType.FullName
 
                             Case "SytaVan.NTSLabel", "SytaVan.NTSTextBoxStr", "SytaVan.NTSTabPage", _
                                  "SytaVan.NTSGroupBox"
@@ -260,9 +257,7 @@ Public Class ClassMembersManager
 
                     If fldInfo.FieldType.IsSubclassOf(GetType(Component)) Then
 
-                        componentType = fldInfo.FieldType.FullName
-
-                        Select Case componentType
+                        Select Case fldInfo.FieldType.FullName
 
                             Case "SytaVan.NTSGridColumn"
 
@@ -336,7 +331,7 @@ Public Class ClassMembersManager
 
                     dataTbl = ntscombo.DataSource
 
-                    dctStrRes = PopulateDataTable(value, pairsDict)
+                    dctStrRes = LeggiVociLista(value, pairsDict)
 
                     SetDataTable(dataTbl, value, dctStrRes)
 
@@ -368,7 +363,7 @@ Public Class ClassMembersManager
 
                     Else
 
-                        dctStrRes = PopulateDataTable(value, pairsDict)
+                        dctStrRes = LeggiVociLista(value, pairsDict)
                         dict.Add(value, dctStrRes)
 
                     End If
@@ -393,45 +388,40 @@ Public Class ClassMembersManager
         Private Sub SetDataTable(ByVal dataTbl As DataTable, ByVal value As String, _
                                  ByVal dataTableDict As Dictionary(Of String, String))
 
-            Dim valMemb As String
             Dim keyName As String
-
-            Dim dtr As DataRowCollection = dataTbl.Rows
 
             ' Rows are matched on column 0, and only column 1 is overwritten in place. Rows
             ' without an entry keep their current text.
-            For Each dr As DataRow In dtr
+            For Each dr As DataRow In dataTbl.Rows
                 keyName = dr.Item(0)
 
                 If dataTableDict.ContainsKey(keyName) Then
 
-                    valMemb = dataTableDict.Item(keyName)
-
-                    dr.Item(1) = valMemb
+                    dr.Item(1) = dataTableDict.Item(keyName)
 
                 End If
             Next
 
         End Sub
 
-        Private Function PopulateDataTable(ByVal value As String, _
-                                           ByVal pairsDict As Dictionary(Of String, String)) As Dictionary(Of String, String)
+        Private Function LeggiVociLista(ByVal value As String, _
+                                        ByVal pairsDict As Dictionary(Of String, String)) As Dictionary(Of String, String)
 
             Dim dctStrRes As New Dictionary(Of String, String)
             Dim datatableKeyMemb As String = ""
 
-            For Each dict As String In pairsDict.Keys
+            For Each entryKey As String In pairsDict.Keys
 
                 ' The splitter is part of the prefix, so list key ST matches ST&A but not STATE&A.
                 ' From ST&A=Active the result gets A -> Active.
-                If dict.StartsWith(value & I18NConstants.DATATABLE_ROW_ID_SPLITTER) Then
+                If entryKey.StartsWith(value & I18NConstants.DATATABLE_ROW_ID_SPLITTER) Then
 
                     ' Only the part between the first and second "&" is kept. When two entries
                     ' give the same row key, the first one enumerated wins.
-                    datatableKeyMemb = dict.Split(I18NConstants.DATATABLE_ROW_ID_SPLITTER)(1)
+                    datatableKeyMemb = entryKey.Split(I18NConstants.DATATABLE_ROW_ID_SPLITTER)(1)
 
                     If Not dctStrRes.ContainsKey(datatableKeyMemb) Then _
-                                    dctStrRes.Add(datatableKeyMemb, pairsDict.Item(dict))
+                                    dctStrRes.Add(datatableKeyMemb, pairsDict.Item(entryKey))
 
                 End If
 

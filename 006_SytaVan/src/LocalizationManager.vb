@@ -56,13 +56,13 @@ Public Class LocalizationManager
     ''' </returns>
     Public Shared Function LoadMessage(ByVal resourceFilePath As String, ByVal messageID As String, ByVal message As String) As String
 
-        Dim tranlatedMessage As String = ""
+        Dim translatedMessage As String = ""
 
         Try
 
             ' The pipes mark the variable parts of a message and are dropped from the result,
             ' so "Saved |12| rows" is returned as "Saved 12 rows".
-            tranlatedMessage = ResourceManager.ReadMessageFromFile(resourceFilePath, messageID, message).Replace("|", "")
+            translatedMessage = ResourceManager.ReadMessageFromFile(resourceFilePath, messageID, message).Replace("|", "")
 
         Catch ex As Exception
 
@@ -72,7 +72,7 @@ Public Class LocalizationManager
 
         End Try
 
-        Return tranlatedMessage
+        Return translatedMessage
 
     End Function
 
@@ -97,13 +97,13 @@ Public Class LocalizationManager
     Public Shared Function LoadMessage(ByVal oType As Type, ByVal appDir As String, ByVal appLang As String, _
                                        ByVal messageID As String, ByVal message As String) As String
 
-        Dim tranlatedMessage As String = ""
+        Dim translatedMessage As String = ""
 
         Try
 
             ' Unlike the other overload, this one also searches the base classes of oType for
             ' the key.
-            tranlatedMessage = GetMessage(oType, appDir, appLang, messageID, message).Replace("|", "")
+            translatedMessage = GetMessage(oType, appDir, appLang, messageID, message).Replace("|", "")
 
         Catch ex As Exception
 
@@ -111,7 +111,7 @@ Public Class LocalizationManager
 
         End Try
 
-        Return tranlatedMessage
+        Return translatedMessage
 
     End Function
 
@@ -153,8 +153,7 @@ Public Class LocalizationManager
 
             Do While str.Equals(message)
 
-                Dim classType As String = oType.FullName
-                Select Case classType
+                Select Case oType.FullName
                     ' These types end the upward search: keys declared above them are never
                     ' looked up, and message is returned unchanged.
                     Case "SytaVan.FRM__CHIL", "SytaVan.CLE__BASE", "SytaVan.CLE__BASN", _

@@ -25,11 +25,9 @@ Public Class ResourceManager
     ' carica translationResult con (key,value)=(nome del componente,valore del Text)
     Dim translationResult As New Dictionary(Of String, String)()
     Dim componentId As String = ""
-    Dim isValid As Boolean
 
     ' se il tracciato non viene caricato, ritorna un dictionary vuoto
-    isValid = LoadFile(resourceFileName)
-    If Not isValid Then
+    If Not LoadFile(resourceFileName) Then
       Return translationResult
     End If
 
@@ -53,12 +51,10 @@ Public Class ResourceManager
 
   Public Shared Function ReadMessageFromFile(ByVal resourceFileName As String, ByVal messageID As String, ByVal message As String) As String
     Dim translation As String = message ' default
-    Dim isValid As Boolean
     Dim messageNameRow() As DataRow
     Dim messageString As String
     Try
-      isValid = LoadFile(resourceFileName) ' se il file è stato già letto non rifà la load
-      If Not isValid Then Return translation
+      If Not LoadFile(resourceFileName) Then Return translation ' se il file è stato già letto non rifà la load
 
       ' The ID may appear anywhere in the key, and only the first matching row is used.
       messageNameRow = dsTranslation.Tables(resourceFileName).Select("field LIKE '%" & messageID.Replace("'", "''") & "%'")
