@@ -265,8 +265,6 @@ Partial Public Class CLDLBMENU
                     '-----------------------
                 End If
 
-                '27/11/2014 ho aggiunto l'elseif e modificato l'if in modo che venga controllato il tipo promo
-                'solo se non è una promo alternativa (gestita sopra)
                 Select Case oCondCommerciali.Input.strTipoval
 
                     ' The requested strTipoval picks the first level tried. Any value other than B

@@ -146,7 +146,7 @@ Partial Public Class CLDLBMENU
         Dim dPrNetto As Decimal
         Dim bTrovato As Boolean
         Dim dPercSco As Decimal
-        Dim dProvPerc As Decimal
+        Dim dScoInFascia As Decimal
         Dim dPerProv As Decimal
         Dim dPripa As Decimal
         Dim lLisScpr As Integer
@@ -154,8 +154,8 @@ Partial Public Class CLDLBMENU
         Dim iRec As Integer
 
         Dim lCodageCorrente As Integer = CercaCondCommerciali_CercaProvvigioni_RitornaAgenteCorrente(oCondCommerciali, lPos)
-        Dim dPrezroven As Decimal
-        Dim strSql62 As String = ""
+        Dim dPrezzoRif As Decimal
+        Dim strCodScpr As String = ""
 
         Try
 
@@ -171,34 +171,34 @@ Partial Public Class CLDLBMENU
                     '  1) Codice Agente
                     Case "CodiceAgente"
                         strSQL = strSQL & CStr(lCodageCorrente)
-                        strSql62 = NTSCStr(lCodageCorrente)
+                        strCodScpr = NTSCStr(lCodageCorrente)
 
                     Case "ClasseArticolo"
                         strSQL = strSQL & CStr(.Input.nClprar)
-                        strSql62 = NTSCStr(.Input.nClprar)
+                        strCodScpr = NTSCStr(.Input.nClprar)
 
                     Case "AgenteClasseArticolo", "AgenteClasseArticoloAAAACC"
                         ' The table code is the agent code followed by the zero-padded class. For
                         ' example, agent 12 with class 3 becomes 1203 here, 123 with "0", and
                         ' 12003 with "000".
                         strSQL = strSQL & NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("00")
-                        strSql62 = NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("00")
+                        strCodScpr = NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("00")
 
                     Case "AgenteClasseArticoloAAAC", "AgenteClasseArticoloAAAAC"
                         strSQL = strSQL & NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("0")
-                        strSql62 = NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("0")
+                        strCodScpr = NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("0")
 
                     Case "AgenteClasseArticoloACCC", "AgenteClasseArticoloAAAACCC"
                         strSQL = strSQL & NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("000")
-                        strSql62 = NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("000")
+                        strCodScpr = NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("000")
 
                     Case "AgentePromozioneAAAAPPP"
                         strSQL = strSQL & CStr(lCodageCorrente) & .Input.nCodpromo.ToString("000")
-                        strSql62 = lCodageCorrente.ToString & .Input.nCodpromo.ToString("000")
+                        strCodScpr = lCodageCorrente.ToString & .Input.nCodpromo.ToString("000")
 
                     Case "AgenteClassePromozioneAAACCCPPP"
                         strSQL = strSQL & NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("000") & .Input.nCodpromo.ToString("000")
-                        strSql62 = NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("000") & .Input.nCodpromo.ToString("000")
+                        strCodScpr = NTSCStr(lCodageCorrente) & .Input.nClprar.ToString("000") & .Input.nCodpromo.ToString("000")
 
                     Case Else
                         ' An unrecognised option value aborts the calculation with a message and a
@@ -218,7 +218,7 @@ Partial Public Class CLDLBMENU
                     ' from the table's price list, or the last purchase cost, in that order of
                     ' precedence.
                     If oApp.oGvar.bProvvRelazScontiNoListino Then
-                        dPrezroven = .Input.dPrezzo
+                        dPrezzoRif = .Input.dPrezzo
                     Else
                         If lLisScpr > 0 Then
                             ' Legge prezzo articolo in lista
@@ -253,7 +253,7 @@ Partial Public Class CLDLBMENU
 
                             tabLis = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
                             If tabLis.Rows.Count > 0 Then
-                                dPrezroven = NTSCDec(tabLis.Rows(0).Item("lc_prezzo"))
+                                dPrezzoRif = NTSCDec(tabLis.Rows(0).Item("lc_prezzo"))
                             Else
                                 strError = oApp.Tr(Me, 130553515575513231, "Impossibile trovare il prezzo di listino per calcolare la provvigione di un agente gestito a fasce di sconti.")
                                 dPerProv = 0
@@ -274,7 +274,7 @@ Partial Public Class CLDLBMENU
                                                 "   AND codditt = " & CStrSQL(oCondCommerciali.Input.strDitta)
                                 tabLis = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
                                 If tabLis.Rows.Count > 0 Then
-                                    dPrezroven = NTSCDec(tabLis.Rows(0).Item("apx_ultcos"))
+                                    dPrezzoRif = NTSCDec(tabLis.Rows(0).Item("apx_ultcos"))
                                 Else
                                     strError = oApp.Tr(Me, 130553515625092377, "Impossibile trovare l'ultimo costo di acquisto per calcolare la provvigione di un agente gestito a fasce di sconti.")
                                     dPerProv = 0
@@ -290,7 +290,7 @@ Partial Public Class CLDLBMENU
                     ' reference price of 100 that is a discount of 14.5. A zero reference price
                     ' gives a 0% discount. A net price above the reference gives a negative
                     ' discount.
-                    If dPrezroven <> 0 Then dPercSco = ArrDbl(100 - ((100 * dPrNetto) / dPrezroven), 2) Else dPercSco = 0
+                    If dPrezzoRif <> 0 Then dPercSco = ArrDbl(100 - ((100 * dPrNetto) / dPrezzoRif), 2) Else dPercSco = 0
 
                     bTrovato = False
                     dtrRow = tabscpr.Rows(0)
@@ -307,12 +307,12 @@ Partial Public Class CLDLBMENU
                             ' band's lower and upper limits are equal. In that case the flat
                             ' tb_pprov value is kept.
                             If dPripa <> 0 And NTSCDec(dtrRow.Item("tb_asco_" & CStr(iRec))) - NTSCDec(dtrRow.Item("tb_dasco_" & CStr(iRec))) > 0 Then
-                                dProvPerc = dPercSco - NTSCDec(dtrRow.Item("tb_dasco_" & CStr(iRec)))
+                                dScoInFascia = dPercSco - NTSCDec(dtrRow.Item("tb_dasco_" & CStr(iRec)))
                                 ' The commission falls linearly across the band, from tb_pprov +
                                 ' tb_pripa at the lower limit to tb_pprov at the upper limit. For
                                 ' example, in a band of 10–20 with pprov 5 and pripa 2, a discount
                                 ' of 14.5 gives 5 + 2 - 4.5 * 2 / 10 = 6.1.
-                                dPerProv = ArrDbl(dPerProv + dPripa - ((dProvPerc * dPripa) / (NTSCDec(dtrRow.Item("tb_asco_" & CStr(iRec))) - NTSCDec(dtrRow.Item("tb_dasco_" & CStr(iRec))))), 2)
+                                dPerProv = ArrDbl(dPerProv + dPripa - ((dScoInFascia * dPripa) / (NTSCDec(dtrRow.Item("tb_asco_" & CStr(iRec))) - NTSCDec(dtrRow.Item("tb_dasco_" & CStr(iRec))))), 2)
                             End If
                             bTrovato = True
                             Exit For
@@ -326,7 +326,7 @@ Partial Public Class CLDLBMENU
                                                           dPercSco.ToString(oApp.FormatSconti) & _
                                                           "| %) non rientra in una delle fasce di sconto per il calcolo della " & _
                                                           "provvigione (codice tabella relazione sconti-provvigioni |" & _
-                                                          strSql62 & "|).")
+                                                          strCodScpr & "|).")
                         dPerProv = 0
                         Return True
                     End If
@@ -334,17 +334,17 @@ Partial Public Class CLDLBMENU
                     Select Case strOpzScPr
                         Case "CodiceAgente"
                             strError = oApp.Tr(Me, 127792178841250000, "Codice tabella relazione sconti-provvigioni |" & _
-                                                        strSql62 & _
+                                                        strCodScpr & _
                                                         "| non trovato: codice agente.")
                         Case "ClasseArticolo"
                             strError = oApp.Tr(Me, 127792178875156250, "Codice tabella relazione sconti-provvigioni |" & _
-                                                        strSql62 & _
+                                                        strCodScpr & _
                                                         "| non trovato: classe provvigione articolo.")
                         ' Every combined option, including the promotion ones, reports the
                         ' agent-class message.
                         Case Else
                             strError = oApp.Tr(Me, 127792178903593750, "Codice tabella relazione sconti-provvigioni |" & _
-                                                        strSql62 & _
+                                                        strCodScpr & _
                                                         "| non trovato: combinazione codice agente - classe provvigione articolo.")
                     End Select
                 End If

@@ -11,14 +11,12 @@ Partial Public Class CLDLBMENU
         Dim sqlstr As String = ""
         Dim tblTemp As New DataTable
         Try
-            Dim sCodart As String
             Dim dQuantAss As Decimal
             dPrezzo = 0
             dDaQuant = 0
             ' When no row matches, the band returned is 0 to 9999999999.
             dAquant = 9999999999D
             strTipovalout = strTipoval
-            sCodart = strCodart
 
             dQuantAss = Math.Abs(dQuant)
             ' Negative quantities use the same band as the positive one. Zero is read as 1 so it
@@ -33,7 +31,7 @@ Partial Public Class CLDLBMENU
                 sqlstr = " SELECT TOP 1 lc_prezzo, lc_codtpro, lc_daquant, lc_aquant, lc_perqta, lc_unmis " & _
                         " FROM listini " & _
                         " WHERE codditt = " & CStrSQL(strDitta) & _
-                        " And lc_codart = " & CStrSQL(sCodart) & _
+                        " And lc_codart = " & CStrSQL(strCodart) & _
                         " AND (lc_conto = " & lConto & " ) AND lc_codlavo = 0 AND ( lc_listino = " & nListino & ") AND " & _
                         "lc_codvalu = " & nCodvalu & " AND lc_datagg <= " & CDataSQL(dtDatdoc) & _
                         " AND lc_datscad >= " & CDataSQL(dtDatdoc) & " AND lc_daquant <= " & CDblSQL(dQuantAss) & " AND lc_aquant >= " & CDblSQL(dQuantAss) & _
@@ -63,7 +61,7 @@ Partial Public Class CLDLBMENU
                 sqlstr = " SELECT TOP 1 lc_prezzo, lc_codtpro, lc_daquant, lc_aquant, lc_perqta, lc_unmis " & _
                         " FROM listini " & _
                         " WHERE codditt = " & CStrSQL(strDitta) & _
-                        " And lc_codart = " & CStrSQL(sCodart) & _
+                        " And lc_codart = " & CStrSQL(strCodart) & _
                         " AND ( lc_conto = 0) AND lc_codlavo = 0 AND (lc_listino = " & nListino & " ) AND " & _
                         "lc_codvalu = " & nCodvalu & " AND lc_datagg <= " & CDataSQL(dtDatdoc) & _
                         " AND lc_datscad >= " & CDataSQL(dtDatdoc) & " AND lc_daquant <= " & CDblSQL(dQuantAss) & " AND lc_aquant >= " & CDblSQL(dQuantAss) & _
@@ -112,13 +110,13 @@ Partial Public Class CLDLBMENU
 
     Public Overridable Function CercaCostoMedioPond(ByVal strDitta As String, ByVal strCodart As String, ByVal nFase As Integer, ByVal nCodmaga As Integer, ByVal dPerqta As Decimal, ByVal dsTableInMem As DataSet, ByRef strErr As String) As Decimal
         Dim sqlstr As String = ""
-        Dim dtTotAttuale As Decimal ' Esistenze attuali di magazzino per valorizzazione media ponderata
+        Dim dTotAttuale As Decimal ' Esistenze attuali di magazzino per valorizzazione media ponderata
         Dim dtUltAgg As Date        ' Ultima data di aggiornamento
         Dim dTotStorico As Decimal  ' Esistenze storiche per valorizzationi storiche
         Dim dCostoUltimo As Decimal ' Ultimo costo
         Dim dsTemp As DataSet       ' Variabile tabella temporanea
         Dim rsTemp() As DataRow
-        Dim dtAcquisito As Decimal
+        Dim dAcquisito As Decimal
         Dim i As Integer = 0
         Dim strSottoTitolo As String
         Try
@@ -146,7 +144,7 @@ Partial Public Class CLDLBMENU
                 dtUltAgg = NTSCDate(IntSetDate("01/01/1900"))
             End If
 
-            dtTotAttuale = 0
+            dTotAttuale = 0
             If Not dsTableInMem Is Nothing Then
                 ' The in-memory rows are filtered only by company and article. Phase and warehouse
                 ' selection must already be applied to MAGAPRO (with a "somma" column) and to
@@ -161,7 +159,7 @@ Partial Public Class CLDLBMENU
                     strSottoTitolo = oApp.Tr(Me, 131203220334950040, "sul magazzino |" & nCodmaga & "|,")
                 End If
                 If rsTemp.Length > 0 Then
-                    If IsNumeric(rsTemp(0)("somma")) Then dtTotAttuale = ArrDbl(NTSCDec(rsTemp(0)("somma")), oApp.NDecQta)
+                    If IsNumeric(rsTemp(0)("somma")) Then dTotAttuale = ArrDbl(NTSCDec(rsTemp(0)("somma")), oApp.NDecQta)
                 End If
             Else
                 sqlstr = "SELECT Sum(artpro.ap_esist) AS somma " & _
@@ -185,7 +183,7 @@ Partial Public Class CLDLBMENU
                 End If
                 dsTemp = Me.OpenRecordset(sqlstr, DBTIPO.DBAZI, "MAGAPRO")
                 If dsTemp.Tables("MAGAPRO").Rows.Count > 0 Then
-                    If IsNumeric(dsTemp.Tables("MAGAPRO").Rows(0)("somma")) Then dtTotAttuale = ArrDbl(NTSCDec(dsTemp.Tables("MAGAPRO").Rows(0)("somma")), oApp.NDecQta)
+                    If IsNumeric(dsTemp.Tables("MAGAPRO").Rows(0)("somma")) Then dTotAttuale = ArrDbl(NTSCDec(dsTemp.Tables("MAGAPRO").Rows(0)("somma")), oApp.NDecQta)
                 End If
                 dsTemp.Tables.Clear()
             End If
@@ -193,7 +191,7 @@ Partial Public Class CLDLBMENU
             ' With no positive stock no weighted average can be built, so the last cost is
             ' returned. If that is 0 and there is an opening quantity, the result is opening value
             ' / opening quantity * dPerqta, e.g. 120 / 10 * 1 = 12. No ARTPROX row gives 0.
-            If dtTotAttuale <= 0 Then
+            If dTotAttuale <= 0 Then
                 sqlstr = "SELECT apx_ultcos, apx_giaini, apx_vgiaini " & _
                         "FROM artprox " & _
                         "WHERE codditt = " & CStrSQL(strDitta) & _
@@ -217,8 +215,8 @@ Partial Public Class CLDLBMENU
                 Exit Function
             End If
 
-            dTotStorico = dtTotAttuale
-            dtAcquisito = 0
+            dTotStorico = dTotAttuale
+            dAcquisito = 0
 
             ' Calcolo ultimo valore medio risalendo con gli esistenze storiche
             If Not dsTableInMem Is Nothing Then
@@ -264,11 +262,11 @@ Partial Public Class CLDLBMENU
                 ' at 15 each = 75, total 175, so cost = 175 / 15 = 11.67 per unit times dPerqta.
                 While Not (i = rsTemp.Length Or dTotStorico <= 0)
                     If NTSCDec(rsTemp(i)("Quant")) >= dTotStorico Then
-                        If NTSCDec(rsTemp(i)("Quant")) <> 0 Then dtAcquisito = dtAcquisito + (dTotStorico * (NTSCDec(rsTemp(i)("Valore")) / NTSCDec(rsTemp(i)("Quant"))))
+                        If NTSCDec(rsTemp(i)("Quant")) <> 0 Then dAcquisito = dAcquisito + (dTotStorico * (NTSCDec(rsTemp(i)("Valore")) / NTSCDec(rsTemp(i)("Quant"))))
                         dTotStorico = 0
                     Else
-                        dtAcquisito = dtAcquisito + NTSCDec(rsTemp(i)("Valore"))
-                        dTotStorico = ArrDbl(NTSCDec(dTotStorico) - NTSCDec(rsTemp(i)("Quant")), oApp.NDecQta)
+                        dAcquisito = dAcquisito + NTSCDec(rsTemp(i)("Valore"))
+                        dTotStorico = ArrDbl(dTotStorico - NTSCDec(rsTemp(i)("Quant")), oApp.NDecQta)
                     End If
                     i = i + 1
                 End While
@@ -301,10 +299,10 @@ Partial Public Class CLDLBMENU
                         ' Same consumption rule as the movement loop, applied once to the opening
                         ' balance.
                         If NTSCDec(.Item("Quant")) >= dTotStorico Then
-                            If NTSCDec(.Item("Quant")) <> 0 Then dtAcquisito = dtAcquisito + (dTotStorico * (NTSCDec(.Item("Valore")) / NTSCDec(.Item("Quant"))))
+                            If NTSCDec(.Item("Quant")) <> 0 Then dAcquisito = dAcquisito + (dTotStorico * (NTSCDec(.Item("Valore")) / NTSCDec(.Item("Quant"))))
                             dTotStorico = 0
                         Else
-                            dtAcquisito = dtAcquisito + NTSCDec(.Item("Valore"))
+                            dAcquisito = dAcquisito + NTSCDec(.Item("Valore"))
                             dTotStorico = ArrDbl(dTotStorico - NTSCDec(.Item("Quant")), oApp.NDecQta)
                         End If
                     End With
@@ -313,7 +311,7 @@ Partial Public Class CLDLBMENU
             End If
 
             If dTotStorico > 0 Then
-                strSottoTitolo = oApp.Tr(Me, 130697870693087526, "Calcolo del costo medio ponderato attuale(articolo |" & UCase(strCodart) & "|): impossibile rilevare i carichi valorizzanti, |" & strSottoTitolo & "| relativi a |" & Format(dtTotAttuale, oApp.FormatQta) & "| quantità (costo medio ponderato rilevato solo su |" & Format(ArrDbl(dtTotAttuale - dTotStorico, oApp.NDecQta), oApp.FormatQta) & "| quantità).")
+                strSottoTitolo = oApp.Tr(Me, 130697870693087526, "Calcolo del costo medio ponderato attuale(articolo |" & UCase(strCodart) & "|): impossibile rilevare i carichi valorizzanti, |" & strSottoTitolo & "| relativi a |" & Format(dTotAttuale, oApp.FormatQta) & "| quantità (costo medio ponderato rilevato solo su |" & Format(ArrDbl(dTotAttuale - dTotStorico, oApp.NDecQta), oApp.FormatQta) & "| quantità).")
                 ' With strErr Nothing the caller gets an exception. Otherwise the message is
                 ' handed back and 0 is returned, which only strErr distinguishes from a real zero
                 ' cost.
@@ -321,9 +319,9 @@ Partial Public Class CLDLBMENU
                 strErr = strSottoTitolo
                 Return 0
             Else
-                ' dtTotAttuale is positive here, because zero or negative stock already left
+                ' dTotAttuale is positive here, because zero or negative stock already left
                 ' through the last-cost branch.
-                Return ArrDbl(dtAcquisito / dtTotAttuale * dPerqta, Me.TrovaNdecSuPrzUn(0))
+                Return ArrDbl(dAcquisito / dTotAttuale * dPerqta, Me.TrovaNdecSuPrzUn(0))
             End If
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, sqlstr, oApp.InfoError))

@@ -18,7 +18,7 @@ Partial Public Class CLDLBMENU
         Dim rec_Regis As New DataTable, rec_Tmp As New DataTable, rec_Tmpb As New DataTable
         Dim lr As Integer = 0, LT As Integer = 0
         Dim bRiaprParRago As Boolean = False, lContoDis As Integer = 0, lCausCorr As Integer = 0
-        Dim sPartVuota As String = "", nTipMov As String = "", lContoDisRat As Integer = 0, sValPartRicerca As String = "", bRegTmagAnticipo As Boolean = False
+        Dim sPartVuota As String = "", strTipMov As String = "", lContoDisRat As Integer = 0, sValPartRicerca As String = "", bRegTmagAnticipo As Boolean = False
 
         Try
             ' *******************************************************************************
@@ -90,7 +90,7 @@ Partial Public Class CLDLBMENU
                         ' Each due-date row's causal must exist in TABCAUC. Its movement type
                         ' decides the unpaid-bill handling.
                         ValCodiceDb(rec_Tmp.Rows(LT)("sc_causale").ToString(), strDitta, "TABCAUC", "N", "", rec_Tmpb, "", "", "")
-                        nTipMov = rec_Tmpb.Rows(0)("tb_tipmov").ToString
+                        strTipMov = rec_Tmpb.Rows(0)("tb_tipmov").ToString
                         rec_Tmpb.Clear()
                         'CONTROLLO PARTITE COLLEGATE
                         If NTSCStr(rec_Tmp.Rows(LT)("sc_flsaldato")) <> "" Then
@@ -143,7 +143,7 @@ Partial Public Class CLDLBMENU
                                 ' For unpaid-bill causals, the effects-account row whose contra is
                                 ' this account is no longer marked unpaid. It is matched by effect
                                 ' year and number.
-                                If nTipMov = "I" Then
+                                If strTipMov = "I" Then
                                     mySql = "UPDATE scaden SET sc_insolu = 'N'" & sPartVuota & _
                                             " WHERE codditt = " & CStrSQL(strDitta) & _
                                             " AND sc_controp = " & rec_Regis.Rows(lr)("pn_conto").ToString & _

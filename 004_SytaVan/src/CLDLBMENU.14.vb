@@ -19,7 +19,7 @@ Partial Public Class CLDLBMENU
     ' True also when there is nothing to delete.
     Dim strSQL As String = ""
     Dim rec, recTempo As DataRow
-    Dim dttTemp, dttCesp As New DataTable
+    Dim dttTemp, dttProgrDoc As New DataTable
     Dim arrRows() As DataRow = Nothing
     Dim strProgr As String
     Dim dblProgrTempo As Decimal
@@ -83,13 +83,13 @@ Partial Public Class CLDLBMENU
                           " And pa2_mmserie = ", CStrSQL(rec("pa2_mmserie")), _
                           " And pa2_mmnumdoc = ", rec("pa2_mmnumdoc").ToString)
 
-    dttCesp = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
+    dttProgrDoc = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
 
-    For Each recTempo In dttCesp.Rows
+    For Each recTempo In dttProgrDoc.Rows
      strProgr &= CDblSQL(NTSCDec(recTempo("pa2_progr"))) & ", "
     Next
 
-    dttCesp.Clear()
+    dttProgrDoc.Clear()
    Next
   End If
 

@@ -195,7 +195,7 @@ Partial Public Class CLDLBMENU
                 strSQL = strSQL & " AND lc_unmis = " & CStrSQL(strUnmis) & " AND lc_fase = " & nFase & " AND lc_codcas = ' '"
                 rs = OpenRecordset(strSQL, , dbConn)
                 If rs.Rows.Count > 0 Then
-                    If NTSCDec(rs.Rows(0)("lc_prezzo")) = NTSCDec(dPrezzo) Then
+                    If NTSCDec(rs.Rows(0)("lc_prezzo")) = dPrezzo Then
                         ' Se trovato un prezzo valido uguale salta la scrittura
                         ScriviPrezzo = NTSCInt(rs.Rows(0)("lc_progr"))
                         rs.Clear()
@@ -258,13 +258,13 @@ Partial Public Class CLDLBMENU
             ' valid on dtDatAgg now expire the day before. For example, a 1 Jan–31 Dec entry,
             ' followed by a new one from 1 Mar, becomes 1 Jan–28 Feb in a non-leap year. lc_datagg
             ' < dtDatAgg keeps the new entry out of this update.
-            strScadListino = DateAdd("d", -1, NTSCDate(dtDatAgg)).ToShortDateString
+            strScadListino = DateAdd("d", -1, dtDatAgg).ToShortDateString
             '...e aggiorna quello precedente
             strSQL = "UPDATE listini SET lc_datscad = " & CDataSQL(strScadListino) & ", lc_ultagg = " & CDataOraSQL(Now) _
                      & " WHERE codditt = " & CStrSQL(strDitta) & " AND lc_codart = " & CStrSQL(strCodartListino) & " AND lc_codlavo = " & nCodlavo _
                      & " AND lc_conto = " & lConto & " AND lc_coddest = " & lCoddest & " AND lc_codvalu = " & nCodvalu & " AND lc_codtpro = " & nCodtpro _
-                     & " AND lc_listino = " & nListino & " AND lc_datagg < " & CDataSQL(NTSCDate(dtDatAgg)) & " AND lc_daquant = " & CDblSQL(dDaQuant) & " AND lc_unmis = " & CStrSQL(strUnmis) _
-                     & " AND lc_fase = " & nFase & " AND lc_datscad >= " & CDataSQL(NTSCDate(dtDatAgg)) & " AND lc_codcas = ' '"
+                     & " AND lc_listino = " & nListino & " AND lc_datagg < " & CDataSQL(dtDatAgg) & " AND lc_daquant = " & CDblSQL(dDaQuant) & " AND lc_unmis = " & CStrSQL(strUnmis) _
+                     & " AND lc_fase = " & nFase & " AND lc_datscad >= " & CDataSQL(dtDatAgg) & " AND lc_codcas = ' '"
             Execute(strSQL, , dbConn)
 
             ' Reads back the progr of the entry just inserted. If no row matches, 0 stays the

@@ -170,7 +170,7 @@ Partial Public Class CLDLBMENU
 			' Example: a row valid from day 1 to the default end, with a new start on day 10, ends
 			' on day 9. The new row has per_datagg equal to dtDatAgg, so the strict comparison
 			' leaves it alone. Later rows are not touched either.
-			strDatscad = DateAdd("d", -1, NTSCDate(dtDatAgg)).ToShortDateString
+			strDatscad = DateAdd("d", -1, dtDatAgg).ToShortDateString
 			' aggiorno le eventuali provvigioni precedenti già scadute
 			strQuery = "UPDATE perprov SET per_datscad = " & CDataSQL(strDatscad) _
 								& ", per_ultagg = " & CDataOraSQL(Now) _
@@ -182,8 +182,8 @@ Partial Public Class CLDLBMENU
 								& " AND per_conto = " & lConto _
 								& " AND per_coddest = " & lCoddest _
 								& " AND per_codtpro = " & nCodtpro _
-								& " AND per_datagg < " & CDataSQL(NTSCDate(dtDatAgg)) _
-								& " AND per_datscad >= " & CDataSQL(NTSCDate(dtDatAgg))
+								& " AND per_datagg < " & CDataSQL(dtDatAgg) _
+								& " AND per_datscad >= " & CDataSQL(dtDatAgg)
 			Execute(strQuery, , dbConn)
 
 			Return True

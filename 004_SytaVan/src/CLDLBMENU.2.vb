@@ -40,11 +40,11 @@ Partial Public Class CLDLBMENU
         Dim ds As DataSet
 
         Try
-            Dim bUseArticolo As Boolean
+            Dim bArrDefault As Boolean
 
             'Se viene passato nRound = -1 allora procedo con l'arrotondamento a NDecQta
-            bUseArticolo = (nRound = -1)
-            If bUseArticolo Then
+            bArrDefault = (nRound = -1)
+            If bArrDefault Then
                 nRound = oApp.NDecQta
             End If
 
@@ -142,8 +142,8 @@ Partial Public Class CLDLBMENU
                             dQtaUM2 = ArrDbl(dQtaUM * dConver, nRound)
 
                         ' Reached only for the fourth unit as destination. The source and
-                        ' destination cannot both be the base unit because of the early return at
-                        ' 60.
+                        ' destination cannot both be the base unit because of the early return for
+                        ' identical units.
                         Case Else
                             'unità di misura 4
                             If strFormula <> "" Then 'ATTENZIONE salvo eccezione alla dimezione DEVE FUNZIONARE ANCHE SENZA LE MISURE
@@ -233,8 +233,8 @@ Partial Public Class CLDLBMENU
                                     Rapp = 10 / v
                                 End If
                                 ' dQtaUM / dConver first brings the quantity back to the base
-                                ' unit. Rapp then takes it to the fourth unit the same way as at
-                                ' 167, without the package division.
+                                ' unit. Rapp then takes it to the fourth unit the same way as in the
+                                ' strConfez2 branch above, without the package division.
                                 dQtaUM2 = ArrDbl(dQtaUM / dConver * Rapp, nRound)
                             Else
                                 strError = oApp.Tr(Me, 127792187610312500, "Articolo '" & "|" & strCodart & "|" & "': formula obbligatoria se si usa l'unità di misura 4.")
@@ -243,8 +243,8 @@ Partial Public Class CLDLBMENU
 
                     End Select
 
-                ' The check at 111 means this branch is the fourth unit as source. The formula
-                ' result for dQtaUM is taken as the quantity in the base unit, and the other
+                ' The source-unit check above means this branch is the fourth unit as source. The
+                ' formula result for dQtaUM is taken as the quantity in the base unit, and the other
                 ' targets are derived from it.
                 Case Else 'se UM5 
                     If strFormula = "" Then
@@ -275,7 +275,8 @@ Partial Public Class CLDLBMENU
             Return True
 
         Catch excp As Exception
-            ' Every exception, including the one at 73, leaves wrapped together with the SQL text.
+            ' Every exception, including the one for missing optional parameters, leaves wrapped
+            ' together with the SQL text.
             Throw New NTSException(GestError(excp, Me, strSQL, oApp.InfoError))
         End Try
     End Function
@@ -299,7 +300,6 @@ Partial Public Class CLDLBMENU
         'nRound -> deve essere SEMPRE MAGGIORE O UGUALE A 2
         '------------------------------------------------------------------------------------------------------
         Dim strSQL As String = ""
-        Dim mscUnMisIntra2 As String
         Dim oDS As New DataTable
         Dim Unmis, Confez2, Unmis2, Umintra2, Um4 As String
         Dim Qtacon2 As Decimal = 0
@@ -348,11 +348,9 @@ Partial Public Class CLDLBMENU
                 Throw New NTSException(oApp.Tr(Me, 128678682904062500, "Funzione ConvQuantUMIntra2: articolo '|" & strCodart & "|', unità di misura di origine |" & strUM & "| non consentita."))
             End If
 
-            mscUnMisIntra2 = Umintra2
-
             ' ar_umintra2 selects the reporting unit. "N", and any value not listed, returns True
             ' with dQtaUM2 left at 0.
-            Select Case mscUnMisIntra2
+            Select Case Umintra2
                 Case "N"
                     Return True
                 Case "P"
@@ -437,7 +435,7 @@ Partial Public Class CLDLBMENU
                     Case oDS.Tables("ARTICO").Rows(0).Item("ar_unmis2").ToString
                         ' Price 10.00 per base unit with a conversion of 1000 becomes 0.01 per
                         ' second unit. A zero ar_conver raises a division error, which is wrapped
-                        ' at 395.
+                        ' by the Catch below.
                         dPrezzo = ArrDbl(dPrezzo / NTSCDec(oDS.Tables("ARTICO").Rows(0)("ar_conver")), TrovaNdecSuPrzUn(nCodValu))
                 End Select
             End If

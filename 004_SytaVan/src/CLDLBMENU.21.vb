@@ -18,7 +18,7 @@ Partial Public Class CLDLBMENU
         Dim nNumrectab As Integer
         Dim strMisura As String
         Dim strErr As String
-        Dim nTipoScenarioAnagra As Integer
+        Dim nOrdinePers As Integer
         Dim tbTabscen As DataTable
         Dim ex As Exception
 
@@ -262,11 +262,11 @@ Partial Public Class CLDLBMENU
             If Not (ValCodiceDb(LeggidttPar(dttPar, "nTipoScenario"), oApp.Ditta, "TABSCEN", "N", _
                                   "", tbTabscen, "", "", "")) _
                   OrElse tbTabscen Is Nothing OrElse tbTabscen.Rows.Count <= 0 OrElse CLN__STD.NTSCStr(tbTabscen.Rows(0).Item("tb_order")).Trim = "" Then
-                nTipoScenarioAnagra = 0
+                nOrdinePers = 0
             Else
-                nTipoScenarioAnagra = 1
+                nOrdinePers = 1
             End If
-            If nTipoScenarioAnagra <> 0 Then
+            If nOrdinePers <> 0 Then
                 AccodadttPar(dttPar, "strSQLH", _
                              " ORDER BY " + CLN__STD.NTSCStr(tbTabscen.Rows(0).Item("tb_order")).Trim)
             Else

@@ -21,12 +21,11 @@ Partial Public Class CLDLBMENU
         Dim iGruppoDim As Integer
         Dim bOkRowDim As Boolean
         Dim strWHERE As String = ""
-        Dim strNamePar As String = ""
-        Dim strNoC0 As String = ""
+        Dim strData As String = ""
         Dim strNULL As String = ""
         Dim strStringaCondNulla As String = ""
         Dim strCond As String = ""
-        Dim strsql As String = ""
+        Dim strCampo As String = ""
         Dim strStringaWhereHaving As String = ""
 
         Try
@@ -245,8 +244,8 @@ Partial Public Class CLDLBMENU
                                 strStringaWhereHaving = strWHERE & NTSCStr(drDime(0).Item("tb_fieldname")) & ") " & strCond & " " & CDblSQL(NTSCStr(drFilt(iLoop).Item("fi_val1")))
                             Else
                                 If NTSCStr(drDime(0).Item("tb_tipo")) = "D" Then
-                                    strNamePar = ConvertiInData(dttPar, NTSCStr(drFilt(iLoop).Item("fi_val1")), "")
-                                    strStringaWhereHaving = strWHERE & NTSCStr(drDime(0).Item("tb_fieldname")) & ") " & strCond & " " & CDataSQL(strNamePar)
+                                    strData = ConvertiInData(dttPar, NTSCStr(drFilt(iLoop).Item("fi_val1")), "")
+                                    strStringaWhereHaving = strWHERE & NTSCStr(drDime(0).Item("tb_fieldname")) & ") " & strCond & " " & CDataSQL(strData)
                                 Else
                                     strStringaWhereHaving = strWHERE & NTSCStr(drDime(0).Item("tb_fieldname")) & ") " & strCond & " " & CStrSQL(NTSCStr(drFilt(iLoop).Item("fi_val1")))
                                 End If
@@ -259,8 +258,8 @@ Partial Public Class CLDLBMENU
                                     strStringaWhereHaving = strStringaWhereHaving & " AND " & CDblSQL(NTSCStr(drFilt(iLoop).Item("fi_val2")))
                                 Else
                                     If NTSCStr(drDime(0).Item("tb_tipo")) = "D" Then
-                                        strNamePar = ConvertiInData(dttPar, NTSCStr(drFilt(iLoop).Item("fi_val2")), "")
-                                        strStringaWhereHaving = strStringaWhereHaving & " AND " & CDataSQL(strNamePar)
+                                        strData = ConvertiInData(dttPar, NTSCStr(drFilt(iLoop).Item("fi_val2")), "")
+                                        strStringaWhereHaving = strStringaWhereHaving & " AND " & CDataSQL(strData)
                                     Else
                                         strStringaWhereHaving = strStringaWhereHaving & " AND " & CStrSQL(NTSCStr(drFilt(iLoop).Item("fi_val2")))
                                     End If
@@ -299,7 +298,7 @@ Partial Public Class CLDLBMENU
 
             'Fine condizioni where gruppo per ognuna condiz. da applicare in in rapporto alla dimens e gruppo
                         If Trim(strCond) = "Like" Or Trim(strCond) = "Not Like" Then
-                            strsql = NTSCStr(drDime(0).Item("tb_fieldname"))
+                            strCampo = NTSCStr(drDime(0).Item("tb_fieldname"))
 
                             ' For string dimensions that have a description field, xx_valcombo
                             ' chooses the target. C searches the code only and D searches the
@@ -313,19 +312,19 @@ Partial Public Class CLDLBMENU
 
                                         'Nuovo stato del combo xx_valcombo(D = Descrizione)
                                         If NTSCStr(drDime(0).Item("xx_valcombo")).ToUpper = "D" Then
-                                            strsql = NTSCStr(drDime(0).Item("tb_fieldnamd"))
+                                            strCampo = NTSCStr(drDime(0).Item("tb_fieldnamd"))
                                         Else
-                                            strsql = "(" & strsql & " " & strCond & " '" _
+                                            strCampo = "(" & strCampo & " " & strCond & " '" _
                                                         & NTSCStr(IIf(LeggidttPar(dttPar, "bLikeNonOttimistico") = False, "%", "")) _
                                                         & Replace(NTSCStr(drFilt(iLoop).Item("fi_val1")), "'", "''") _
                                                         & NTSCStr(IIf(LeggidttPar(dttPar, "bLikeNonOttimistico") = False, "%", "")) & "' OR "
-                                            strsql = strsql & NTSCStr(drDime(0).Item("tb_fieldnamd"))
+                                            strCampo = strCampo & NTSCStr(drDime(0).Item("tb_fieldnamd"))
                                         End If
                                     End If
                                 End If
                             End If
 
-                            strStringaCondNulla = strWHERE & strsql & " " & strCond & " '" _
+                            strStringaCondNulla = strWHERE & strCampo & " " & strCond & " '" _
                                         & NTSCStr(IIf(LeggidttPar(dttPar, "bLikeNonOttimistico") = False, "%", "")) _
                                         & Replace(NTSCStr(drFilt(iLoop).Item("fi_val1")), "'", "''") _
                                         & NTSCStr(IIf(LeggidttPar(dttPar, "bLikeNonOttimistico") = False, "%", "")) & "'"
@@ -340,8 +339,8 @@ Partial Public Class CLDLBMENU
                                 strStringaCondNulla = strWHERE & NTSCStr(drDime(0).Item("tb_fieldname")) & " " & strCond & " " & CDblSQL(NTSCStr(drFilt(iLoop).Item("fi_val1")))
                             Else
                                 If NTSCStr(drDime(0).Item("tb_tipo")) = "D" Then
-                                    strNamePar = ConvertiInData(dttPar, NTSCStr(drFilt(iLoop).Item("fi_val1")), "")
-                                    strStringaCondNulla = strWHERE & NTSCStr(drDime(0).Item("tb_fieldname")) & " " & strCond & " " & CDataSQL(strNamePar)
+                                    strData = ConvertiInData(dttPar, NTSCStr(drFilt(iLoop).Item("fi_val1")), "")
+                                    strStringaCondNulla = strWHERE & NTSCStr(drDime(0).Item("tb_fieldname")) & " " & strCond & " " & CDataSQL(strData)
                                 Else
                                     strStringaCondNulla = strWHERE & NTSCStr(drDime(0).Item("tb_fieldname")) & " " & strCond & " " & CStrSQL(NTSCStr(drFilt(iLoop).Item("fi_val1")))
                                 End If
@@ -352,8 +351,8 @@ Partial Public Class CLDLBMENU
                                     strStringaCondNulla = strStringaCondNulla & " AND " & CDblSQL(NTSCStr(drFilt(iLoop).Item("fi_val2")))
                                 Else
                                     If NTSCStr(drDime(0).Item("tb_tipo")) = "D" Then
-                                        strNamePar = ConvertiInData(dttPar, NTSCStr(drFilt(iLoop).Item("fi_val2")), "")
-                                        strStringaCondNulla = strStringaCondNulla & " AND " & CDataSQL(strNamePar)
+                                        strData = ConvertiInData(dttPar, NTSCStr(drFilt(iLoop).Item("fi_val2")), "")
+                                        strStringaCondNulla = strStringaCondNulla & " AND " & CDataSQL(strData)
                                     Else
                                         strStringaCondNulla = strStringaCondNulla & " AND " & CStrSQL(NTSCStr(drFilt(iLoop).Item("fi_val2")))
                                     End If
@@ -417,7 +416,7 @@ Partial Public Class CLDLBMENU
         Catch ex As Exception
             ' Any failure, including an unknown operator, is reported through GestError and
             ' rethrown as NTSException.
-            Throw New NTSException(GestError(ex, Me, strNoC0, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 #End Region

@@ -130,8 +130,7 @@ Partial Public Class CLDLBMENU
                 ' The current entry must end the day before the next later entry starts, so the
                 ' two validity ranges never overlap. If the next entry starts on day D, the result
                 ' is D minus one day.
-                Dim dataValDataAddDelta As DateTime = DateAdd("d", -1, NTSCDate(dttTmp.Rows(0)("lc_datagg")))
-                Return dataValDataAddDelta.ToString
+                Return DateAdd("d", -1, NTSCDate(dttTmp.Rows(0)("lc_datagg"))).ToString
             End If
 
             ' No later entry exists, so validity stays open up to the fixed far end date.
@@ -298,8 +297,7 @@ Partial Public Class CLDLBMENU
                     dttTmp.Clear()
                 Else
                     'Gestione lotti senza scadenza
-                    Dim dtDataScad As New DateTime(2099, 12, 31)
-                    strDatScad = dtDataScad.ToShortDateString
+                    strDatScad = New DateTime(2099, 12, 31).ToShortDateString
                 End If
             End If
 

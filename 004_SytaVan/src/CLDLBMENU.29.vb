@@ -17,7 +17,7 @@ Partial Public Class CLDLBMENU
     ''' transaction, which is rolled back if any step fails.
     ''' </summary>
     Public Overridable Function AggiornaContattoDaOrganizzazione(ByVal strDitta As String, ByVal lOrganig As Integer) As Boolean
-        Dim DBORead As DbConnection = Nothing
+        Dim cnDB As DbConnection = Nothing
         Dim myTableOrg As DataTable = Nothing
         Dim strSQL As String = ""
         Dim dtsContatti As DataSet
@@ -32,9 +32,9 @@ Partial Public Class CLDLBMENU
             '----------------------------------------------
             RitornaOrganizzazioneDaProgressivo(strDitta, lOrganig, myTableOrg)
             '----------------------------------------------
-            DBORead = ApriDB(CLE__APP.DBTIPO.DBAZI)
+            cnDB = ApriDB(CLE__APP.DBTIPO.DBAZI)
             '----------------------------------------------
-            ApriTrans(DBORead)
+            ApriTrans(cnDB)
             '----------------------------------------------
             dtsContatti = Nothing
             ' The filter takes og_contatto from the first organisation row, so the organisation
@@ -44,7 +44,7 @@ Partial Public Class CLDLBMENU
                                  "CONTATTI", _
                                  dtsContatti, False, _
                                  "co_progr = " & NTSCInt(myTableOrg.Rows(0).Item("og_contatto")), "", _
-                                 DBORead)
+                                 cnDB)
             ' The contact is taken as row 0 just below. If no contact matches og_contatto, the
             ' index error lands in the catch and the transaction is rolled back.
             myTableCont = dtsContatti.Tables("CONTATTI")
@@ -186,12 +186,12 @@ Partial Public Class CLDLBMENU
                                       "BSLBMENU", _
                                       "contatti", _
                                       oApp.Tr(Me, 131701729618262573, "Contatti"), _
-                                      DBORead)
+                                      cnDB)
                 ' Runs on the same connection, after the contact write, so the copy back to the
                 ' organisations stays inside this transaction. It also removes placeholder lead
                 ' links before copying. The reverse sync runs only when the contact actually
                 ' changed.
-                AggiornaOrganizzazioniDaContatto(NTSCInt(myTableOrg.Rows(0).Item("og_contatto")), DBORead)
+                AggiornaOrganizzazioniDaContatto(NTSCInt(myTableOrg.Rows(0).Item("og_contatto")), cnDB)
             End If
             '----------------------------------------------
             myROIn = Nothing
@@ -199,15 +199,13 @@ Partial Public Class CLDLBMENU
             '----------------------------------------------
             ChiudiTrans()
             '-----------------------
-            DBORead.Close()
+            cnDB.Close()
             '-----------------------
             Return True
             '-----------------------
         Catch ex As Exception
             '-----------------------
-            dim bInTrans as Boolean = IsInTrans()
-            '-----------------------
-            If bInTrans Then
+            If IsInTrans Then
                 '-----------------------
                 AnnullaTrans()
                 '-----------------------

@@ -94,11 +94,11 @@ Partial Public Class CLDLBMENU
                            "," & CStrSQL(.Item("og_authsecure")) & _
                            "," & CStrSQL(.Item("og_useimap")) & _
                            "," & CStrSQL(.Item("og_nomeserv")) & _
-                           "," & CInt(NTSCInt(.Item("og_portaserv"))) & _
+                           "," & NTSCInt(.Item("og_portaserv")) & _
                            ", " & CStrSQL(.Item("og_securec")) & _
                            "," & CStrSQL(.Item("og_configu")) & _
                            ", " & CStrSQL(.Item("og_nomeservu")) & _
-                           ", " & CInt(NTSCInt(.Item("og_portaservu"))) & _
+                           ", " & NTSCInt(.Item("og_portaservu")) & _
                            ", " & CStrSQL(.Item("og_securecu")) & _
                            ", " & CStrSQL(.Item("og_exchuseru")) & _
                            ", " & CStrSQL(.Item("og_pwdmailu")) & _
@@ -458,7 +458,7 @@ Partial Public Class CLDLBMENU
         Dim strSQL As String = ""
 
         Try
-            strSQL = "SELECT listsar.* FROM listsar WHERE codditt = " & CStrSQL(strDitta) & " AND lsa_codlsar = " & CInt(NTSCInt(lCodlsar))
+            strSQL = "SELECT listsar.* FROM listsar WHERE codditt = " & CStrSQL(strDitta) & " AND lsa_codlsar = " & lCodlsar
             dttOut = OpenRecordset(strSQL)
 
             Return True

@@ -67,8 +67,6 @@ Partial Public Class CLDLBMENU
                                                    ByVal lConto As Integer, _
                                                    ByVal nTpbf As Integer) As Integer
 
-        Dim nCodpaga As Integer
-
         Dim strSQL As String = ""
         Dim dttCltipb As DataSet
 
@@ -82,8 +80,7 @@ Partial Public Class CLDLBMENU
             ' With no matching row control reaches End Function and the Integer result stays 0.
             ' Only the first row is used.
             If dttCltipb.Tables("CLITPBF").Rows.Count > 0 Then
-                nCodpaga = NTSCInt(dttCltipb.Tables("CLITPBF").Rows(0)("ctp_codpaga"))
-                Return nCodpaga
+                Return NTSCInt(dttCltipb.Tables("CLITPBF").Rows(0)("ctp_codpaga"))
             End If
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
@@ -108,7 +105,6 @@ Partial Public Class CLDLBMENU
     ''' </remarks>
     Public Overridable Function TrovaUbicazionePerMagazzino(ByVal strDitta As String, ByVal strCodart As String, ByVal nMagaz As Integer) As String
 
-        Dim strUbicaz As String
         Dim dttArticoArtmaga As New DataTable
         ' Phase 0 is kept when ValCodiceDb does not find the item.
         Dim nFase As Integer = 0
@@ -132,8 +128,7 @@ Partial Public Class CLDLBMENU
 
             ' No ARTMAGA row returns Nothing, not an empty string; callers must handle Nothing.
             If dttArticoArtmaga.Rows.Count > 0 Then
-                strUbicaz = NTSCStr(dttArticoArtmaga.Rows(0)("am_ubicaz"))
-                Return strUbicaz
+                Return NTSCStr(dttArticoArtmaga.Rows(0)("am_ubicaz"))
             Else
                 Return Nothing
             End If

@@ -285,7 +285,7 @@ Partial Public Class CLDLBMENU
                     sSql &= " INNER JOIN listsar ON artico.codditt = listsar.codditt AND artico.ar_codart = listsar.lsa_codart "
                 End If
 
-                sSql &= " WHERE km_aammgg > " & CDataSQL(dtData.ToString) & _
+                sSql &= " WHERE km_aammgg > " & CDataSQL(dtData) & _
                         " AND keymag.codditt = " & CStrSQL(strDitta) & strWhereArtico & "GROUP BY km_codart, km_fase"
 
                 dsTableInMem = OpenRecordset(sSql, CLE__APP.DBTIPO.DBAZI, "snaMovm")
@@ -326,7 +326,7 @@ Partial Public Class CLDLBMENU
             ' With a reference date, loads after it are left out, so the valuation matches stock
             ' at that date.
             If dtData <> "" Then
-                sSql &= " AND km_aammgg <= " & CDataSQL(dtData.ToString)
+                sSql &= " AND km_aammgg <= " & CDataSQL(dtData)
             End If
             ' Newest first, with ties broken by document and row number. Remaining stock is then
             ' matched against the most recent loads before older ones.

@@ -284,7 +284,7 @@ Partial Public Class CLDLBMENU
     Overridable Function CercaCondCommerciali_Costi(ByVal oCondCommerciali As NTSCondCommerciali, ByVal dtrArtico As DataRow, _
     ByVal strSQLUM As String, Optional ByVal dsTableInMem As DataSet = Nothing) As Boolean
 
-        Dim dblSpeseAcc As Decimal
+        Dim dValoretot As Decimal
 
         Try
 
@@ -310,7 +310,7 @@ Partial Public Class CLDLBMENU
                 If .Input.nListino = -3 Then
                     ' The date is passed as a short date string, formatted with the current
                     ' culture.
-                    .OutputPrezzo.dPrezzo = CercaPrezzoFifo(.Input.strDitta, NTSCStr(dtrArtico("ar_codart")), 0, 0, .Input.dtDatdoc.ToShortDateString, .Input.dQuant, 0, dblSpeseAcc, .OutputPrezzo.strErr)
+                    .OutputPrezzo.dPrezzo = CercaPrezzoFifo(.Input.strDitta, NTSCStr(dtrArtico("ar_codart")), 0, 0, .Input.dtDatdoc.ToShortDateString, .Input.dQuant, 0, dValoretot, .OutputPrezzo.strErr)
                     ' FIFO and weighted average results still need unit and currency conversion,
                     ' which this call applies.
                     CercaCondCommerciali_ConvertiPrezzo(oCondCommerciali, dtrArtico)
@@ -461,7 +461,6 @@ Partial Public Class CLDLBMENU
     ''' </summary>
     Overridable Sub CercaCondCommerciali_ConvertiPrezzo(ByVal oCondCommerciali As NTSCondCommerciali, ByVal dtrArtico As DataRow)
 
-        Dim strUmPres As String
         Dim dblCambio As Decimal
 
         Try
@@ -473,10 +472,9 @@ Partial Public Class CLDLBMENU
 
                 '--Combinando le promo possono esserci casi di 0,00 euro sia di ooutput che di input --'
                 If .OutputPrezzo.dPrezzo <> 0 And .Input.strUnmis.Trim <> "" Then
-                    strUmPres = .Input.strUnmis
                     ' If ar_confez2 equals ar_unmis2, the first Case wins. Any other unit,
                     ' including the base unit, leaves the price unchanged.
-                    Select Case strUmPres
+                    Select Case .Input.strUnmis
 
                         Case NTSCStr(dtrArtico("ar_confez2"))
                             ' Example: a price of 2.00 with ar_qtacon2 = 12 gives 24.00.
