@@ -10,7 +10,7 @@ Partial Public Class CLE__MENU
         Dim objForm As Object = Nothing
         Dim ofrmBusJs As Object
         Dim strFullNameType As String = ""
-        Dim strScriptInterno As Object = Nothing
+        Dim oScriptInterno As Object = Nothing
         Dim strScript As String = ""
         Dim bIsCached As Boolean = False
         Dim dtStart As Date
@@ -104,8 +104,8 @@ Partial Public Class CLE__MENU
                     '26/04/2013 se android o iOS non mando lo script
                     If IOS Or ANDROID Then
                     Else
-                        If oApp.MakeScript(oApp.ServerDir & strSep & "Script" & strSep & strNomeFile & ".NTS", strNomeFile & "VBS", strScriptInterno, "") Then
-                            If Not strScriptInterno Is Nothing Then objForm.NTSScript = strScriptInterno
+                        If oApp.MakeScript(oApp.ServerDir & strSep & "Script" & strSep & strNomeFile & ".NTS", strNomeFile & "VBS", oScriptInterno, "") Then
+                            If Not oScriptInterno Is Nothing Then objForm.NTSScript = oScriptInterno
                         End If
                     End If
                 Catch ex As Exception
@@ -296,8 +296,6 @@ Partial Public Class CLE__MENU
     End Sub
 
     Public Sub AddRecent(ByVal strServer As String, ByVal strClasse As String, ByVal strDescr As String)
-        Dim bSaveRecent As Boolean = False
-        Dim nIndexOfGirl As Integer
         Dim strSetting, strRecentSaved As String
         Dim arRec As New ArrayList
         Dim strRec As String = ""
@@ -393,7 +391,7 @@ Partial Public Class CLE__MENU
         Catch exC As Exception
             ' Errors are only logged. The function then returns False, with arRec possibly partly
             ' filled.
-            Dim strerror As String = GestError(exC, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
+            GestError(exC, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
         End Try
     End Function
 

@@ -424,7 +424,7 @@ Partial Public Class CLE__MENU
         Dim LCID As Int32 = 0
         Dim CSV As String = ""
         Dim tmpV As String = ""
-        Dim dataFormat As String = "", formatRegSet As String = "", sepFormatRegSet As String = ""
+        Dim strDayPart As String = "", strMonthPart As String = "", strYearPart As String = ""
         Dim formatNumDec As Integer = 0
         Dim sepDecTmp As String = ""
         Dim sepMigTmp As String = ""
@@ -487,20 +487,20 @@ Partial Public Class CLE__MENU
             If PosOfNull > 0 Then tmpBuffer = Left(tmpBuffer, PosOfNull - 1)
             ' Only the exact en-US pattern is accepted without the positional check.
             If tmpBuffer = "M/d/yyyy" Then
-                dataFormat = "M"
-                formatRegSet = "DD"
-                sepFormatRegSet = "YYYY"
+                strDayPart = "M"
+                strMonthPart = "DD"
+                strYearPart = "YYYY"
             Else
                 ' The check reads fixed positions: characters 1-2 are the day, 4-5 the month, and
                 ' 7 onward the year. For example, "dd/MM/yyyy" gives DD, MM, YYYY. "d/M/yyyy"
                 ' gives "D/" and is rejected. GG and AA are accepted as the Italian letters for
                 ' day and year.
-                dataFormat = UCase(Mid(tmpBuffer, 1, 2))
-                formatRegSet = UCase(Mid(tmpBuffer, 4, 2))
-                sepFormatRegSet = UCase(Mid(tmpBuffer, 7))
-                If (dataFormat <> "DD" And dataFormat <> "GG") Or _
-                    formatRegSet <> "MM" Or _
-                    sepFormatRegSet <> "AA" And sepFormatRegSet <> "YY" And sepFormatRegSet <> "AAAA" And sepFormatRegSet <> "YYYY" Then
+                strDayPart = UCase(Mid(tmpBuffer, 1, 2))
+                strMonthPart = UCase(Mid(tmpBuffer, 4, 2))
+                strYearPart = UCase(Mid(tmpBuffer, 7))
+                If (strDayPart <> "DD" And strDayPart <> "GG") Or _
+                    strMonthPart <> "MM" Or _
+                    strYearPart <> "AA" And strYearPart <> "YY" And strYearPart <> "AAAA" And strYearPart <> "YYYY" Then
                     Throw New NTSException(oApp.Tr(Me, 128671743882081470, _
                                                 "Il formato data/ora breve, indicato nelle Impostazioni internazionali del Pannello di Controllo di Windows, " & _
                                                 "non è correto per l'applicazione; deve essere 'gg/MM/aa', 'gg/MM/aaaa', o medesimi formati con altri separatori " & _

@@ -18,13 +18,13 @@ Partial Public Class CLE__MENU
     ''' </summary>
     Public Function InitSizeGet(ByRef strNomeProg As String, ByRef fmForm As Object) As Boolean
 
-        Dim i As Integer = 0
+        Dim nHeight As Integer = 0
         Dim StrSize() As String
         Dim nLastTop As Integer
         Dim nLastLeft As Integer
         Dim nWidth As Integer = 0
         Dim bFound As Boolean
-        Dim bMaximized As Integer = 0
+        Dim nWindowState As Integer = 0
         Dim oMainScreen As Screen
         oMainScreen = Screen.PrimaryScreen
 
@@ -40,9 +40,9 @@ Partial Public Class CLE__MENU
 
             'Altezza, Larghezza, ...
             If StrSize.Length > 1 Then
-                i = CLN__STD.NTSCInt(StrSize(0))
+                nHeight = CLN__STD.NTSCInt(StrSize(0))
                 nWidth = CLN__STD.NTSCInt(StrSize(1))
-                bMaximized = CLN__STD.NTSCInt(StrSize(2))
+                nWindowState = CLN__STD.NTSCInt(StrSize(2))
                 If StrSize.Length > 3 Then
                     nLastTop = CType(StrSize(3), Integer)
                     nLastLeft = CType(StrSize(4), Integer)
@@ -74,8 +74,8 @@ Partial Public Class CLE__MENU
                 oMainScreen = Screen.PrimaryScreen
             End If
 
-            If i > oMainScreen.WorkingArea.Height Then
-                i = oMainScreen.WorkingArea.Height
+            If nHeight > oMainScreen.WorkingArea.Height Then
+                nHeight = oMainScreen.WorkingArea.Height
             End If
 
             If nWidth > oMainScreen.WorkingArea.Width Then
@@ -88,9 +88,9 @@ Partial Public Class CLE__MENU
                 If fmForm.FormBorderStyle = FormBorderStyle.Sizable _
                 Or fmForm.FormBorderStyle = FormBorderStyle.SizableToolWindow Then
 
-                    ' 2 is the integer value of FormWindowState.Maximized as saved by InitSizeSet.
+                    ' InitSizeSet saves the window state as its integer value.
                     ' The form then takes the whole working area of the chosen screen.
-                    If bMaximized = 2 Then
+                    If nWindowState = FormWindowState.Maximized Then
 
                         fmForm.Height = oMainScreen.WorkingArea.Height
                         fmForm.Width = oMainScreen.WorkingArea.Width
@@ -99,8 +99,8 @@ Partial Public Class CLE__MENU
 
                         ' A size is applied only if it exceeds MinimumSize. A missing setting
                         ' gives 0, so the designer size stays.
-                        If i > fmForm.MinimumSize.Height Then
-                            fmForm.Height = i
+                        If nHeight > fmForm.MinimumSize.Height Then
+                            fmForm.Height = nHeight
                         End If
 
                         If nWidth > fmForm.MinimumSize.Width Then
@@ -119,7 +119,7 @@ Partial Public Class CLE__MENU
 
                 If bFound Then
 
-                    If bMaximized = 2 Then
+                    If nWindowState = FormWindowState.Maximized Then
                         ' Top and Left are set while the form is Normal, then it is switched back
                         ' to Maximized, so the window maximizes on the monitor that holds the
                         ' saved point.
@@ -558,7 +558,7 @@ Partial Public Class CLE__MENU
             '3) Lette le proprietà di ACCREDITO come ADMIN
             If oCldMenu.GetAccditoOperat(strCodditt, dttLocal) Then
                 If dttLocal.Rows.Count > 0 Then
-                    bAmm = IIf(CLN__STD.NTSCStr(dttLocal.Rows(0).Item("opdi_amm")) = "S", True, False)
+                    bAmm = CLN__STD.NTSCStr(dttLocal.Rows(0).Item("opdi_amm")) = "S"
                     strAccvis = CLN__STD.NTSCStr(dttLocal.Rows(0).Item("opdi_crmvis"))
                     strAccmod = CLN__STD.NTSCStr(dttLocal.Rows(0).Item("opdi_crmmod"))
                 End If

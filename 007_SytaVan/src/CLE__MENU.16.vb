@@ -416,7 +416,6 @@ Partial Public Class CLE__MENU
                     oCldP.strPar1 = lModuliPtnExt
                     oCldP.ctlPar1 = oWebParent
                     '... ultima ditta
-                    'FIX 14437
 
                     strRec = oCldMenu.GetSettingBus("BS--MENU", "RECENT", ".", "UltDitta" & oApp.Db.Nome, "", " ", "")
 
@@ -450,7 +449,7 @@ Partial Public Class CLE__MENU
                             Dim bfind As Boolean = False
                             Dim strdtSetting As String = ""
                             Dim strString() As String = Nothing
-                            Dim strDita As String = ""
+                            Dim strLastParentAndDitta As String = ""
 
                             ' Walks the call stack from the innermost frame and acts on the first
                             ' SytaVan method whose name contains ACTIVATEDFIRST in any case.
@@ -510,10 +509,10 @@ Partial Public Class CLE__MENU
 
                                             If strString(0) = strRec And strString(1) = strDitta Then
 
-                                                Dim d As Long = CLN__STD.NTSCLng(Date.Now.ToFileTimeUtc)
-                                                Dim o As Long = CLN__STD.NTSCLng(strString(2))
+                                                Dim lNow As Long = CLN__STD.NTSCLng(Date.Now.ToFileTimeUtc)
+                                                Dim lElapsed As Long = CLN__STD.NTSCLng(strString(2))
 
-                                                o = d - o
+                                                lElapsed = lNow - lElapsed
 
                                                 ' ToFileTimeUtc counts 100-nanosecond ticks, so
                                                 ' 50000000 is 5 seconds. If the same ActivatedFirst
@@ -522,7 +521,7 @@ Partial Public Class CLE__MENU
                                                 ' the company zoom opens. For example, a gap of
                                                 ' 30000000 ticks (3 s) shows the zoom, while
                                                 ' 80000000 ticks (8 s) returns strDitta without it.
-                                                If o < 50000000 Then
+                                                If lElapsed < 50000000 Then
 
                                                     bfind = False
 
@@ -534,9 +533,9 @@ Partial Public Class CLE__MENU
 
                                         If bfind = True Then
 
-                                            strDita = strRec & "." & strDitta & "." & CStr(Now.ToFileTimeUtc)
+                                            strLastParentAndDitta = strRec & "." & strDitta & "." & CStr(Now.ToFileTimeUtc)
 
-                                            SaveSettingBus("BN__HLDI", "RECENT", ".", "LastParentAndDitta", strDita, " ", "NS.", "...", "...")
+                                            SaveSettingBus("BN__HLDI", "RECENT", ".", "LastParentAndDitta", strLastParentAndDitta, " ", "NS.", "...", "...")
 
                                             Return strDitta
 

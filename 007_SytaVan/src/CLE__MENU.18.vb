@@ -52,9 +52,7 @@ Partial Public Class CLE__MENU
         Dim nRetAll As Integer
 
         Try
-            Dim bIS As Boolean = IsBis()
-
-            If bIS Then
+            If IsBis() Then
                 ' Job 0 returns 0 without touching the engine.
                 If nPjob = 0 Then 'PER SIMULARE CHIAMATA DI CONTROLLO PREVIEW
                     Return 0
@@ -271,9 +269,7 @@ Partial Public Class CLE__MENU
 
     Public Overridable Function ReportPEVaiPDF(ByVal nPjob As Integer) As Integer
         Try
-            Dim bIS As Boolean = IsBis()
-
-            If bIS Then
+            If IsBis() Then
                 If nPjob = 0 Then 'PER SIMULARE CHIAMATA DI CONTROLLO PREVIEW
                     Return 0
                 End If

@@ -347,7 +347,6 @@ Partial Public Class CLE__MENU
             ' The lookup fills dttCo from either the municipality table or the foreign-state
             ' table. The table name tells which one matched.
             oCldMenu.GetComuneFromCo_codcom4(Mid(strCodFisc, 12, 4), dttCo)
-            strMM = "SELECT co_codcomu, co_denom, co_prov FROM comuni WHERE co_codcom4 = '" & Mid(strCodFisc, 12, 4) & "'"
             If dttCo.Rows.Count > 0 Then
                 ' Only a municipality row has code, name and province. A state row only sets
                 ' strStato.

@@ -240,7 +240,7 @@ Partial Public Class CLE__MENU
 
 	Public Overridable Function GetProssimeAttivit(ByRef dttCract As DataTable) As Boolean
 		Try
-			Dim decRow100 As Decimal
+			Dim decOra60 As Decimal
 			Dim decOreOra As Decimal
 			Dim decMinutiOra As Decimal
 			Dim strOra As String
@@ -258,9 +258,9 @@ Partial Public Class CLE__MENU
 				Dim rw As DataRow = dttCract.Rows(intCnt)
 				' The integer part is hours and the two decimals are minutes. For example, 14.05
 				' gives decOreOra 14, decMinutiOra 5 and strOra "14.05".
-				decRow100 = ConvOra100Ora60(NTSCDec(rw("ca_oraprev")))
-				decOreOra = NTSCInt(Fix(decRow100))
-				decMinutiOra = NTSCInt((decRow100 - NTSCInt(Fix(decRow100))) * 100)
+				decOra60 = ConvOra100Ora60(NTSCDec(rw("ca_oraprev")))
+				decOreOra = NTSCInt(Fix(decOra60))
+				decMinutiOra = NTSCInt((decOra60 - NTSCInt(Fix(decOra60))) * 100)
 				strOra = decOreOra & "." & NTSCStr(decMinutiOra).PadLeft(2, "0")
 				'Calcolo la differenza in minuti tra ora e ora prevista.
 				intDiffMinute = (decOreOra * 60 + decMinutiOra) - (DateTime.Now.Hour * 60 + DateTime.Now.Minute)

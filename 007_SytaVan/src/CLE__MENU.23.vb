@@ -286,7 +286,7 @@ Partial Public Class CLE__MENU
             Return True
         Catch err As Exception
             ' Logged only; the function then returns False.
-            Dim strErr As String = GestError(err, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
+            GestError(err, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
         End Try
     End Function
 
@@ -323,8 +323,8 @@ Partial Public Class CLE__MENU
             If objWS Is Nothing Then Return Nothing
 
             'Nessun messaggio: Dati corrispondenti ai parametri, out= datatable con n rows in base al numero di updatates disponibili
-            Dim liveDatabase As DataTable = objWS.DatiLiveUpdate
-            If liveDatabase.Rows.Count = 0 Then
+            Dim dttLiveUpdate As DataTable = objWS.DatiLiveUpdate
+            If dttLiveUpdate.Rows.Count = 0 Then
                 ' Recording the check when nothing is available makes automatic runs wait the full
                 ' interval again.
                 SaveSettingReg("Business", oApp.Profilo & "\Busagg", "BusAggLiveLastCheck", oCldMenu.GetDataAttualeDaSQL().ToShortDateString())
@@ -334,12 +334,12 @@ Partial Public Class CLE__MENU
 
             'Aggiornamenti presenti
             Dim msg As String
-            If liveDatabase.Rows.Count = 1 Then
+            If dttLiveUpdate.Rows.Count = 1 Then
                 msg = oApp.Tr(Me, 130401487536561422, "E' disponibile un aggiornamento")
             Else
-                msg = oApp.Tr(Me, 130401487077032449, "Sono disponibili |" & liveDatabase.Rows.Count & "| aggiornamenti")
+                msg = oApp.Tr(Me, 130401487077032449, "Sono disponibili |" & dttLiveUpdate.Rows.Count & "| aggiornamenti")
             End If
-            Dim dimPacchetto As String = CalcolaDimensioneAggiornamento(liveDatabase)
+            Dim dimPacchetto As String = CalcolaDimensioneAggiornamento(dttLiveUpdate)
             If dimPacchetto <> "" Then dimPacchetto = "(" & dimPacchetto & ")"
             Dim drsp As DialogResult = oApp.MsgBoxInfoYesNo_DefYes(oApp.Tr(Me, 130401477106127391, "|" & msg & "| online da scaricare |" & dimPacchetto & "|. " & ControlChars.CrLf & _
                                                                            "Alla fine del download, per installare gli aggiornamenti, tutti gli operatori dovranno uscire da |" & oApp.NomeProcedura & "|." & ControlChars.CrLf & ControlChars.CrLf & _
@@ -448,7 +448,7 @@ Partial Public Class CLE__MENU
         Try
             Return Me.oCldMenu.GetPersDB(bArcproc)
         Catch Err As Exception
-            Dim strErr As String = GestError(Err, Me, "", Me.oApp.InfoError, Me.oApp.ErrorLogFile, True)
+            GestError(Err, Me, "", Me.oApp.InfoError, Me.oApp.ErrorLogFile, True)
         End Try
     End Function
 

@@ -18,7 +18,6 @@ Partial Public Class CLE__MENU
 
 
     Public Overridable Function GetDescrProgr(ByVal strServer As String, ByVal strClasse As String) As String
-        Dim sRis As String = ""
         Dim strDescrProg As String = ""
         Try
             strDescrProg = oCldMenu.GetDescrProgr(strServer, strClasse)
@@ -29,13 +28,12 @@ Partial Public Class CLE__MENU
                 ' characters; "A" gives just "BS" and "CLS".
                 strDescrProg = oCldMenu.GetDescrProgr("BS" & strServer.PadRight(2).Substring(2), "CLS" & strServer.PadRight(2).Substring(2))
             End If
-            sRis = strDescrProg
         Catch Err As Exception
             If GestErrorCallThrow() Then Throw New NTSException(GestError(Err, Me, "", oApp.InfoError, "", False))
             ' When the error is not rethrown, "" is returned.
             ThrowRemoteEvent(New NTSEventArgs("", GestError(Err, Me, "", oApp.InfoError, "", False)))
         End Try
-        Return sRis
+        Return strDescrProg
     End Function
 
 
@@ -70,7 +68,7 @@ Partial Public Class CLE__MENU
 
     Public Overridable Function DescrizioneProgrammaPerLog(ByVal strServer As String, ByVal strNomeFile As String, ByVal strClasse As String, ByVal lIstanza As Integer, ByVal strDesProgramma As String) As String
         Try
-            Dim strLot As String
+            Dim strLog As String
             ' A description passed in by the caller skips the lookup entirely.
             If strDesProgramma = "" Then
                 ' Names starting with "BS" (any case) are looked up by server. All other names are
@@ -88,19 +86,19 @@ Partial Public Class CLE__MENU
                     End If
                 End If
             End If
-            strLot = ""
+            strLog = ""
             ' Log text format. For example, description "X", file "F", class "C", instance 2 gives
             ' "'X' - F.C (2)". A blank description, an empty class and an instance of 1 or less
             ' are each left out.
-            If strDesProgramma.Trim <> "" Then strLot = strLot & "'" & strDesProgramma & "' - "
-            strLot = strLot & strNomeFile
+            If strDesProgramma.Trim <> "" Then strLog = strLog & "'" & strDesProgramma & "' - "
+            strLog = strLog & strNomeFile
             If strClasse <> "" Then
-                strLot = strLot & "." & strClasse
+                strLog = strLog & "." & strClasse
             End If
             If lIstanza > 1 Then
-                strLot = strLot & " (" & lIstanza & ")"
+                strLog = strLog & " (" & lIstanza & ")"
             End If
-            Return strLot
+            Return strLog
         Catch Err As Exception
             If GestErrorCallThrow() Then Throw New NTSException(GestError(Err, Me, "", oApp.InfoError, "", False))
             ThrowRemoteEvent(New NTSEventArgs("", GestError(Err, Me, "", oApp.InfoError, "", False)))

@@ -40,14 +40,14 @@ Partial Public Class CLE__MENU
                 ' Splits on every "=", so "DATELHU=a=b" keeps only "a". Keys are matched
                 ' case-insensitively, and a repeated key overwrites the earlier value. A FRAM or
                 ' DATELHU line without "=" fails on index 1 and goes to the Catch.
-                Dim strFROUF() As String = srFile.ReadLine.Split(New Char() {"="c})
-                If strFROUF.Length = 0 Then
+                Dim strKeyValue() As String = srFile.ReadLine.Split(New Char() {"="c})
+                If strKeyValue.Length = 0 Then
                 Else
-                    Select Case strFROUF(0).ToUpper
+                    Select Case strKeyValue(0).ToUpper
                         Case "FRAM"
-                            nMatricolaFile = NTSCInt(strFROUF(1).Trim)
+                            nMatricolaFile = NTSCInt(strKeyValue(1).Trim)
                         Case "DATELHU"
-                            strDateLastHU = NTSCStr(strFROUF(1).Trim)
+                            strDateLastHU = NTSCStr(strKeyValue(1).Trim)
                     End Select
                 End If
             End While

@@ -1204,13 +1204,13 @@ Partial Public Class CLE__MENU
 			Try
 				' The file sits in the Script folder under oApp.ServerDir, with the parts joined
 				' by CLN__STD.strSep.
-				Dim strNew As String = oApp.ServerDir & CLN__STD.strSep & "Script" & CLN__STD.strSep & "DALCONF.INI"
+				Dim strDalConfFile As String = oApp.ServerDir & CLN__STD.strSep & "Script" & CLN__STD.strSep & "DALCONF.INI"
 				' Without the file, only server and built-in rows are used, and no error is
 				' raised.
-				If File.Exists(strNew) Then
+				If File.Exists(strDalConfFile) Then
 					' StreamReader reads the file as UTF-8 unless it starts with a byte order mark
 					' for another encoding.
-					Dim sr As StreamReader = New StreamReader(strNew)
+					Dim sr As StreamReader = New StreamReader(strDalConfFile)
 					Dim strLeggi As String
 					Dim linea As String()
 

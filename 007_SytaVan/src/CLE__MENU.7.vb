@@ -66,9 +66,9 @@ Partial Public Class CLE__MENU
 					If System.Diagnostics.EventLog.SourceExists("SytaVan") = False Then
 						System.Diagnostics.EventLog.CreateEventSource("SytaVan", "SytaVan")
 					End If
-					Dim dlg As New Diagnostics.EventLog
-					dlg.Source = "SytaVan"
-					dlg.WriteEntry(strRet)
+					Dim evtLog As New Diagnostics.EventLog
+					evtLog.Source = "SytaVan"
+					evtLog.WriteEntry(strRet)
 				Catch ex As Exception
 					' non riesco a scrivere nel log: non faccio nulla
 				End Try
@@ -117,7 +117,7 @@ Partial Public Class CLE__MENU
 		Dim dttRit As New DataTable
 		Dim dstData As New DataSet
 		Dim dTotalSpace As Decimal = Nothing
-		Dim strVersion As String = ""
+		Dim strEditionId As String = ""
 
 		' dUsedSpace is reset first, so every early return leaves it at zero.
 		dUsedSpace = Nothing
@@ -157,9 +157,9 @@ Partial Public Class CLE__MENU
 
 			If dttRit.Rows.Count = 0 Then Return ""
 
-			strVersion = NTSCStr(dttRit.Rows(0).Item("editionid"))
+			strEditionId = NTSCStr(dttRit.Rows(0).Item("editionid"))
 			Dim bExpress As Boolean
-			Select Case strVersion
+			Select Case strEditionId
 				Case "-1592396055" 'Express (qualsiasi versione fino al 2005 win32)
 					bExpress = True
 				Case "-133711905"  'Express (qualsiasi versione fino al 2005 win64)
@@ -176,8 +176,7 @@ Partial Public Class CLE__MENU
 					Case "9"
 						dTotalSpace = 4294967296D 'Express Versione 2005 max 4 Gb
 					Case "10"
-						Dim arr2() As String = NTSCStr(dttRit.Rows(0).Item("version")).Split(".")
-						If NTSCInt(arr2(1)) = 0 Then
+						If NTSCInt(arrVer(1)) = 0 Then
 							dTotalSpace = 4294967296D 'Express Versione 2008 max 4 Gb
 						Else
 							dTotalSpace = 10737418240D 'Express Versione 2008 R2 e successive max 10 Gb

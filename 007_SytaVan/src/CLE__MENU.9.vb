@@ -4,18 +4,18 @@ Imports System.CodeDom.Compiler
 
 Partial Public Class CLE__MENU
 
-    '-19902- preapre dsCache for shared ds
+    'preapre dsCache for shared ds
     Public Sub timerDSCache_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
-        Dim strDitteLavoro As String = ""
+        Dim strDateUpd As String = ""
         Dim i As Integer = 0
         Try
             ' The cache is reloaded only when the update date stored in the settings differs from
             ' the last one seen. A missing setting defaults to the current date, so it never
             ' triggers a reload.
             If oApp.bDSShared Then
-                strDitteLavoro = CLN__STD.NTSCDate(GetSettingBus("Recent", ".", ".", "DBCacheDateUpd", oApp.dtDSSharedDate.ToString, " ", oApp.dtDSSharedDate.ToString))
-                If oApp.dtDSSharedDate <> strDitteLavoro Then
-                    oApp.dtDSSharedDate = strDitteLavoro
+                strDateUpd = CLN__STD.NTSCDate(GetSettingBus("Recent", ".", ".", "DBCacheDateUpd", oApp.dtDSSharedDate.ToString, " ", oApp.dtDSSharedDate.ToString))
+                If oApp.dtDSSharedDate <> strDateUpd Then
+                    oApp.dtDSSharedDate = strDateUpd
                     ' rileggo le tabelle cache
                     oCldMenu.GetDSChache()
                     ' Only hidden preloaded forms are marked with -9, and empty slots are skipped.
@@ -41,7 +41,7 @@ Partial Public Class CLE__MENU
             If ex.Message.IndexOf("InvalidOperationException") > -1 Then
                 Exit Sub
             End If
-            Dim strErr As String = GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
+            GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
         End Try
     End Sub
     Protected Sub ThrowRemoteEvent(ByRef e As NTSEventArgs)
@@ -304,7 +304,6 @@ Partial Public Class CLE__MENU
     End Property
 
     Public Function EsisteChildNet(ByVal strChild As String) As Boolean
-        Dim bFileExists As Boolean = False
         Dim dtt As New DataTable
         Dim i As Integer = 0
         Dim strCode As String
@@ -322,8 +321,7 @@ Partial Public Class CLE__MENU
         Try
 
 
-            bFileExists = IO.File.Exists(oApp.NetDir & strSep & strChild)
-            If bFileExists Then
+            If IO.File.Exists(oApp.NetDir & strSep & strChild) Then
                 Return True
             End If
 

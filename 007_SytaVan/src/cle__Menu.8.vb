@@ -48,8 +48,8 @@ Partial Public Class CLE__MENU
             bAccessoLiberaEseguito = True
             ' No access log on the first selection, when no database was open yet.
             If oApp.Db.Nome <> "" AndAlso Me.bScriviActlogL Then
-                Dim strErrore As String = oApp.Tr(Me, 131699000962001549, "Cambio azienda da '|" & oApp.Db.Nome & "|' a '|" & strNomeDB & "|'")
-                oCldMenu.ScriviActLogAccesso(oApp.Db.Nome, oApp.Ditta, strErrore, "LCA", Me.CpuGetPcName())
+                Dim strMsgLog As String = oApp.Tr(Me, 131699000962001549, "Cambio azienda da '|" & oApp.Db.Nome & "|' a '|" & strNomeDB & "|'")
+                oCldMenu.ScriviActLogAccesso(oApp.Db.Nome, oApp.Ditta, strMsgLog, "LCA", Me.CpuGetPcName())
             End If
         End If
 
@@ -100,8 +100,7 @@ Partial Public Class CLE__MENU
                     strPWD = "*"
                 End If
 
-                ' IIf returns Object, which is converted implicitly to Boolean.
-                bTrusted = IIf(strDbConnectString.ToUpper.IndexOf("TRUSTED_CONNECTION") > -1, True, False)
+                bTrusted = strDbConnectString.ToUpper.IndexOf("TRUSTED_CONNECTION") > -1
                 strTmpSubDType = dtsOrderTbl.Rows(0).Item("AzSubdatatype").ToString()
                 ' se 'AzSubdatatype' = "" si tratta un Business senza SQL Server
                 If strTmpSubDType.Trim = "" Then strTmpSubDType = "SQLServer7"
@@ -144,9 +143,9 @@ Partial Public Class CLE__MENU
                 ' Batch runs never start the cache. Settings stored as "0"/"-1" strings convert
                 ' implicitly to False/True. A value that is neither numeric nor True/False throws
                 ' InvalidCastException.
-                Dim daLegge As Boolean = Me.oCldMenu.GetSettingBus("OPZIONI", ".", ".", "DBCache", "0", " ", "0")
+                Dim bUsaDBCache As Boolean = Me.oCldMenu.GetSettingBus("OPZIONI", ".", ".", "DBCache", "0", " ", "0")
 
-                If daLegge Then
+                If bUsaDBCache Then
                     oApp.bDSShared = True
                     ' Default table list. The DBCacheTable setting replaces it completely.
                     strServerName = "tabanaz, anazmod, accdito, accditt, accditm, tabinsg, release, tabcate, tabzone, tabmaga, tabciva, ordertbl, regdir, regprop, tabumis, tabinst, anaditacs, anaditac, tabpece, tabcaum, tabpaga, tabcfam, tabcauc, caucset, tabtpbf, tabcove, tabstat, tabpeve, tabpeac, tabpecg, tabbanc, tabpecx"

@@ -87,7 +87,7 @@ Partial Public Class CLE__MENU
         Catch ex As Exception
             ' Errors here go to the error log file and are never shown to the user. The caller
             ' always gets "N".
-            Dim strErr As String = GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
+            GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
             Return "N"
         End Try
     End Function
