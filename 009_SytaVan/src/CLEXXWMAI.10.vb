@@ -43,8 +43,6 @@ Partial Public Class CLEXXWMAI
 
     Public Overridable Function SalvaContatto(ByRef dttContatto As DataTable) As Boolean
 
-        Dim strSql As String, dttTemp As New DataTable
-
         Try
 
             dsShared.Tables("EMAILDES").Rows.Add()
@@ -128,7 +126,6 @@ Partial Public Class CLEXXWMAI
 
 
     Public Overridable Sub BeforeColUpdateMOCO_xx_tipo(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
-        Dim obj As Object
         Dim strTipo As String
 
         Try
@@ -161,7 +158,7 @@ Partial Public Class CLEXXWMAI
 
 
     Public Overridable Function SalvaPostaInviataImap(ByVal strEmail As String) As Boolean
-        Dim strResponseImap As String = "", strErr As String = "", strDest As String = "Sent", X As Integer, iNumRetry As Integer = 0, iMaxRetry As Integer = 100, iWaitLoop As Integer = 100
+        Dim strResponseImap As String = "", strErr As String = "", strDest As String = "Sent", iNumRetry As Integer = 0, iMaxRetry As Integer = 100, iWaitLoop As Integer = 100
 
         Try
 

@@ -316,8 +316,8 @@ Partial Public Class CLEXXWMAI
             strEmail = ""
             ' The combo text is the "email - ditta" string built in CaricaMittenti, so it is split
             ' back before the lookup.
-            RitornaEmailEDittaDaCombo(strEmailDitta, strEmail, strDitta)
-            If (Not oCldWmai.LeggiFirma(strEmail, strDitta, dttFirma)) Then Return False
+            RitornaEmailEDittaDaCombo(strEmailDitta, strDitta, strEmail)
+            If (Not oCldWmai.LeggiFirma(strDitta, strEmail, dttFirma)) Then Return False
             ' Reads row 0, so the lookup must return at least one row. The extra signature follows
             ' in small Arial.
             strFirma = NTSCStr(dttFirma.Rows(0).Item("em_firmamail")) + vbNewLine + vbNewLine + "<br><br><font face=Arial size=1>" + strFirmaAggiuntiva + "</font>"

@@ -210,7 +210,7 @@ Partial Public Class CLEXXWMAI
     ''' </summary>
     Public Overridable Function SpedisciEmail(ByVal strMitt As String, ByVal strA As String, ByVal strCc As String, ByVal strCcn As String, ByVal strHtml As String, ByVal strTesto As String, ByVal arAllegati As ArrayList, ByVal strMeeting As String, Optional ByVal bNoThread As Boolean = False) As Boolean
         Dim bBozza As Boolean
-        Dim strErr As String = ""
+        Dim strEmail As String = ""
         Dim lRiga As Integer = 0
         Dim i As Integer
         Dim th As Threading.Thread
@@ -237,9 +237,9 @@ Partial Public Class CLEXXWMAI
             dsShared.Tables("EMAILALL").Clear()
 
             'ottengo la desrizione dell'utente e il mittente dalla combo
-            Dim strDescrUtente As String = ""
+            Dim strDittaMitt As String = ""
             Dim strMittUtente As String = ""
-            RitornaEmailEDittaDaCombo(strMitt, strDescrUtente, strMittUtente)
+            RitornaEmailEDittaDaCombo(strMitt, strDittaMitt, strMittUtente)
             ' From here on the combo-derived address, not strMitt, drives the sender check, the
             ' account lookup, the per-sender Base64 setting and em_mailserver.
             dsShared.Tables("EMAILS").Rows(0).Item("em_mitt") = strMittUtente
@@ -337,7 +337,7 @@ Partial Public Class CLEXXWMAI
                 ThrowRemoteEvent(New NTSEventArgs("GeneraAttivit", ""))
             End If
 
-            If Not CreaEmail(strDestA, strDestCc, strDestCcn, strHtml, strTesto, arAllegati, strMeeting, strErr) Then
+            If Not CreaEmail(strDestA, strDestCc, strDestCcn, strHtml, strTesto, arAllegati, strMeeting, strEmail) Then
                 ThrowRemoteEvent(New NTSEventArgs("", oApp.Tr(Me, 128962839159563578, "Errore durante la creazione dell'e-mail. Impossibile spedirla")))
                 Return False
             End If
@@ -382,7 +382,7 @@ Partial Public Class CLEXXWMAI
             End If
             ' ThreadInvio takes no parameters, so its inputs travel through these fields and must
             ' be set before it starts.
-            strEmailGlob = strErr
+            strEmailGlob = strEmail
             strMittGlob = NTSCStr(dsShared.Tables("EMAILS").Rows(0).Item("em_mitt"))
             ' Reset so a value left by an earlier call, such as 2, is not read as this send's
             ' outcome.

@@ -27,7 +27,7 @@ Partial Public Class CLEXXWMAI
         Dim strMultipartAlternative As String = ""
         Dim strMultipartMixed As String = ""
 
-        Dim strCorpo As String
+        Dim strIdMsgServer As String
         Dim strNomeFrom As String = ""
         'Stringa da inserire dopo l'Header per gestire mail con allegati, html e testo.
         Dim sbMessaggio As New StringBuilder
@@ -70,7 +70,7 @@ Partial Public Class CLEXXWMAI
                                      & Now.Second & strTesto.Length & "@mailhost.example>"
 
             ' Same kind of time-and-length string, used only as the value passed to PreparaDatiDb.
-            strCorpo = "BNET" & strTesto.Length & strAllegatiDir.Length & Now.DayOfYear _
+            strIdMsgServer = "BNET" & strTesto.Length & strAllegatiDir.Length & Now.DayOfYear _
                        & strTesto.Length & strAllegatiDir.Length & sbMessaggio.Length & Now.Minute & Now.Millisecond & oApp.User.Nome.Length _
                        & Now.Hour & Now.Second
 
@@ -297,7 +297,7 @@ Partial Public Class CLEXXWMAI
                             Dim strDestCcOrig() As String
                             Dim strDestCcnOrig() As String
                             Dim arAllegatiOrig As New ArrayList
-                            Dim strEmaiEmend As String = ""
+                            Dim strEmailInoltrata As String = ""
 
                             destAOrig = ""
                             destCcOrig = ""
@@ -368,10 +368,10 @@ Partial Public Class CLEXXWMAI
                             ' to em_oggetto.
                             strOtherTitle = NTSCStr(dsOriginale.Tables("EMAILS").Rows(0)("em_oggetto"))
                             CreaEmail(strDestAOrig, strDestCcOrig, strDestCcnOrig, strHtmlOrig, _
-                                                        "", arAllegatiOrig, NTSCStr(dsOriginale.Tables("EMAILS").Rows(0)("em_meeting")), strEmaiEmend)
+                                                        "", arAllegatiOrig, NTSCStr(dsOriginale.Tables("EMAILS").Rows(0)("em_meeting")), strEmailInoltrata)
 
                             strOtherTitle = ""
-                            sbMessaggio.Append(strEmaiEmend)
+                            sbMessaggio.Append(strEmailInoltrata)
                         End If
 
                         dr = Nothing
@@ -392,7 +392,7 @@ Partial Public Class CLEXXWMAI
             End If
 
             'Preparo il datatable con gli allegati da inserire nel database.
-            If Not Me.PreparaDatiDb(dt, dtCid, strCorpo, strHtml, strTesto, strMsgId, strMeeting, oApp.Tr(Me, 128974763889450995, _
+            If Not Me.PreparaDatiDb(dt, dtCid, strIdMsgServer, strHtml, strTesto, strMsgId, strMeeting, oApp.Tr(Me, 128974763889450995, _
             "Posta in uscita")) Then Return False
 
 

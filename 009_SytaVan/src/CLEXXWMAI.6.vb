@@ -85,18 +85,17 @@ Partial Public Class CLEXXWMAI
 
 				If NTSCStr(dr("em_useimap")) = "S" Then
 
-					Dim strUserPosta As String = ""
-					Dim strPassPosta As String = ""
+					Dim strPostaInviata As String = ""
 
 					oCldWmai.GetImapPostaArrivoInviata(strDittaCorrente, _
 														NTSCStr(dttDati.Rows(0)("em_email")), _
 														"", _
-														strPassPosta)
+														strPostaInviata)
 
 					' With IMAP a copy is saved only when a non-blank password comes back for the
 					' sender's account, and never for a sender containing "@gmail.com" in any
 					' letter case.
-					If strPassPosta.Trim <> "" Then
+					If strPostaInviata.Trim <> "" Then
 						bCopiaCcn = True
 
 						lCopiaCcn = 9999
@@ -218,8 +217,6 @@ Partial Public Class CLEXXWMAI
 		Dim dttLead As New DataTable
 		Dim dttConti As New DataTable
 
-		Dim co As String = ""
-
 		Try
 			' carico da stringa
 			' carico il lead e il responsabile partendo dall'email
@@ -230,7 +227,7 @@ Partial Public Class CLEXXWMAI
 			dr("emd_opdest") = " "
 			dr("emd_leaddest") = 0
 			dr("emd_ogprogr") = 0
-			dr("emd_nomedest") = co
+			dr("emd_nomedest") = ""
 			dr("emd_tipodest") = "X"
 			dr("emd_contodest") = 0
 

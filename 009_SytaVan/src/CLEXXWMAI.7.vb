@@ -29,7 +29,7 @@ Partial Public Class CLEXXWMAI
         Dim dtrAlle As DataRow
         Dim lStart As Integer
         Dim lEnd As Integer
-        Dim strString1 As String()
+        Dim arParti As String()
         Try
 
             If strHtml.Trim() <> "" Then
@@ -64,8 +64,8 @@ Partial Public Class CLEXXWMAI
                 ' The content type is split on both slash characters and the last piece is kept,
                 ' for example "application/pdf" becomes "pdf". Split always returns at least one
                 ' element, so an empty type gives "" and falls back to the extension.
-                strString1 = NTSCStr(dtr("ctype")).Split("\/".ToCharArray())
-                Dim strTipoFile As String = strString1(strString1.Length - 1).ToLower()
+                arParti = NTSCStr(dtr("ctype")).Split("\/".ToCharArray())
+                Dim strTipoFile As String = arParti(arParti.Length - 1).ToLower()
 
                 If strTipoFile = "msword" Then
                     dtrAlle("ema_tipoall") = "D"
@@ -74,9 +74,9 @@ Partial Public Class CLEXXWMAI
                 Else
                     ' A name without a dot yields the whole name as its "extension", so "readme"
                     ' ends up as type "A".
-                    strString1 = NTSCStr(dtr("nome")).Split(".".ToCharArray())
+                    arParti = NTSCStr(dtr("nome")).Split(".".ToCharArray())
 
-                    Dim strEstensione = strString1(strString1.Length - 1).ToLower
+                    Dim strEstensione = arParti(arParti.Length - 1).ToLower
                     If strEstensione = "doc" Or strEstensione = "docx" Then
                         dtrAlle("ema_tipoall") = "D"
                     ElseIf strEstensione = "pdf" Then
@@ -110,17 +110,17 @@ Partial Public Class CLEXXWMAI
                 dtrAlle("ema_cid") = "<" + NTSCStr(dtr("cid")) + ">"
                 dtrAlle("ema_folder") = NTSCStr(dsShared.Tables("EMAILS").Rows(0)("em_mitt")) + "\" + strIdMsgserver
 
-                strString1 = NTSCStr(dtr("ctype")).Split("\/".ToCharArray())
-                Dim strTipoFile As String = strString1(strString1.Length - 1).ToLower()
+                arParti = NTSCStr(dtr("ctype")).Split("\/".ToCharArray())
+                Dim strTipoFile As String = arParti(arParti.Length - 1).ToLower()
 
                 If strTipoFile = "msword" Then
                     dtrAlle("ema_tipoall") = "D"
                 ElseIf strTipoFile = "pdf" Or strTipoFile = "x-pdf" Then
                     dtrAlle("ema_tipoall") = "P"
                 Else
-                    strString1 = NTSCStr(dtr("nome")).Split(".".ToCharArray())
+                    arParti = NTSCStr(dtr("nome")).Split(".".ToCharArray())
 
-                    Dim strEstensione = strString1(strString1.Length - 1).ToLower
+                    Dim strEstensione = arParti(arParti.Length - 1).ToLower
                     If strEstensione = "doc" Or strEstensione = "docx" Then
                         dtrAlle("ema_tipoall") = "D"
                     ElseIf strEstensione = "pdf" Then
@@ -239,7 +239,7 @@ Partial Public Class CLEXXWMAI
                     End Try
                     ' From here on all reads and writes go through the SSL stream. The reader
                     ' detects a byte-order mark if the server sends one.
-                    swOut = New StreamWriter(DirectCast(sslStream, Stream))
+                    swOut = New StreamWriter(sslStream)
 
                     srIn = New StreamReader(sslStream, True)
                 Else
@@ -326,7 +326,7 @@ Partial Public Class CLEXXWMAI
 
                 sslStream.AuthenticateAsClient(strServer, Nothing, SslProtocols.Tls Or SslProtocols.Tls11 Or SslProtocols.Tls12, False)
 
-                swOut = New StreamWriter(DirectCast(sslStream, Stream))
+                swOut = New StreamWriter(sslStream)
                 srIn = New StreamReader(sslStream, True)
 
                 ' SMTP requires a fresh EHLO after STARTTLS because the session state is reset.

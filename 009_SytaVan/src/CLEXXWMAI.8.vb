@@ -24,7 +24,7 @@ Partial Public Class CLEXXWMAI
             End If
 
             If bLog = True Then
-                LogWrite(strMsg, False) 'TS20110302
+                LogWrite(strMsg, False)
             End If
 
             ' A reply shorter than three characters throws here and ends in the Catch, so the
@@ -38,7 +38,6 @@ Partial Public Class CLEXXWMAI
                     Loop
                     Return True
                 Case "220"
-                    'TS20111006
                     strRispostaSplit = strMsg.Split(" "c)
                     If strRispostaSplit.Length >= 2 Then
                         If strRispostaSplit(0) = "220" And lCod = 220 Then
@@ -62,7 +61,7 @@ Partial Public Class CLEXXWMAI
                             Return True
                         End If
 
-                        'TS20110912 correzione bugfix errore invio
+                        'correzione bugfix errore invio
                         If strMsg.IndexOf("-TURN") <> -1 Then
                             ' The reply is answered with 502, and the rest of it is discarded.
                             swOut.Write("502")
@@ -131,13 +130,12 @@ Partial Public Class CLEXXWMAI
             End If
             swOut.Write(strMsg & vbCrLf)   'SMTP vuole CRLF, qualunque sia il fine riga del sistema
             If bLog = True Then
-                LogWrite(strMsg, False) 'TS20110302
+                LogWrite(strMsg, False)
             End If
             ' Flushing pushes the command onto the socket before the caller waits for the reply.
             swOut.Flush()
             Return True
         Catch ex As Exception
-            '20100711 
             If ex.Message.IndexOf("TextWriter", StringComparison.CurrentCultureIgnoreCase) > -1 Then
                 strLastError = oApp.Tr(Me, 131612657811672299, "Errore di comunicazione con il server." & Chr(13) & Chr(10) & _
                                          "Verificare che la connessione ad internet e riprovare.") & vbNewLine & vbNewLine & ex.Message
@@ -376,9 +374,9 @@ Partial Public Class CLEXXWMAI
 
             strEmailMitt = ""
             strDittaMitt = ""
-            RitornaEmailEDittaDaCombo(strMitt, strEmailMitt, strDittaMitt)
-            dsShared.Tables("EMAILS").Rows(0).Item("em_mitt") = strDittaMitt
-            dsShared.Tables("EMAILS").Rows(0).Item("codditt") = strEmailMitt
+            RitornaEmailEDittaDaCombo(strMitt, strDittaMitt, strEmailMitt)
+            dsShared.Tables("EMAILS").Rows(0).Item("em_mitt") = strEmailMitt
+            dsShared.Tables("EMAILS").Rows(0).Item("codditt") = strDittaMitt
 
             'Svuoto TUTTO TRANNE i bcc
             dsShared.Tables("EMAILALL").Clear()

@@ -238,7 +238,7 @@ Partial Public Class CLEXXWMAI
 
         DescrizioneIndEmail = False
 
-        Dim strErr As String = ""
+        Dim strDescrRif As String = ""
         Dim dttTemp As New DataTable
 
         Try
@@ -268,30 +268,30 @@ Partial Public Class CLEXXWMAI
             ' A lead takes precedence over an account, and an account over an operator; only one
             ' of them is described.
             If lLead <> 0 Then
-                oCldWmai.ValCodiceDb(NTSCStr(lLead), strDittaCorrente, "LEADS", "N", strErr, Nothing, "", "", "")
+                oCldWmai.ValCodiceDb(NTSCStr(lLead), strDittaCorrente, "LEADS", "N", strDescrRif, Nothing, "", "", "")
             Else
                 If lConto <> 0 Then
-                    oCldWmai.ValCodiceDb(NTSCStr(lConto), strDittaCorrente, "ANAGRA", "N", strErr, Nothing, "", "", "")
+                    oCldWmai.ValCodiceDb(NTSCStr(lConto), strDittaCorrente, "ANAGRA", "N", strDescrRif, Nothing, "", "", "")
                 Else
                     If strOperat <> "" Then
                         oCldWmai.ValCodiceDb(strOperat, strDittaCorrente, "OPERAT", "S", "", dttTemp, "", "", "")
                         If dttTemp.Rows.Count <> 0 Then
-                            strErr = NTSCStr(dttTemp.Rows(0)("opdescont")) & " " & NTSCStr(dttTemp.Rows(0)("opdescont2"))
+                            strDescrRif = NTSCStr(dttTemp.Rows(0)("opdescont")) & " " & NTSCStr(dttTemp.Rows(0)("opdescont2"))
                             ' Both name parts blank leave a single space, so the trimmed check
                             ' falls back to the operator code.
-                            If strErr.Trim = "" Then strErr = strOperat
+                            If strDescrRif.Trim = "" Then strDescrRif = strOperat
                         End If
                     End If
                 End If
             End If
 
-            ' The result is the organisation name and strErr joined by " - ", or whichever one is
+            ' The result is the organisation name and strDescrRif joined by " - ", or whichever one is
             ' non-empty.
-            If strErr <> "" Then
+            If strDescrRif <> "" Then
                 If strDescr <> "" Then
-                    strDescr = strDescr & " - " & strErr
+                    strDescr = strDescr & " - " & strDescrRif
                 Else
-                    strDescr = strErr
+                    strDescr = strDescrRif
                 End If
             End If
 

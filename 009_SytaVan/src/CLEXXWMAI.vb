@@ -266,7 +266,7 @@ Partial Public Class CLEXXWMAI
                 e.Row("xx_codoppo") = ""
                 Exit Sub
             End If
-            If Not CType(oCldWmai, CLDXXWMAI).ValCodiceDb(CO.NTSCStr(e.ProposedValue), strDittaCorrente, "OPPORTUN", "N", strRes, Nothing, "", "", "") Then
+            If Not oCldWmai.ValCodiceDb(CO.NTSCStr(e.ProposedValue), strDittaCorrente, "OPPORTUN", "N", strRes, Nothing, "", "", "") Then
                 ThrowRemoteEvent(New NTSEventArgs("", oApp.Tr(Me, 130473944372319939, "Codice opportunità non valido")))
                 ' An invalid code is rejected by putting the current column value back as the
                 ' proposed value.
@@ -289,7 +289,7 @@ Partial Public Class CLEXXWMAI
                 e.Row("xx_codcamp") = ""
                 Exit Sub
             End If
-            If Not CType(oCldWmai, CLDXXWMAI).ValCodiceDb(CO.NTSCStr(e.ProposedValue), strDittaCorrente, "TABCAMP", "N", strRes, Nothing, "", "", "") Then
+            If Not oCldWmai.ValCodiceDb(CO.NTSCStr(e.ProposedValue), strDittaCorrente, "TABCAMP", "N", strRes, Nothing, "", "", "") Then
                 ThrowRemoteEvent(New NTSEventArgs("", oApp.Tr(Me, 130474062138199244, "Codice campagna non valido")))
                 e.ProposedValue = e.Row("em_codcamp")
             End If

@@ -12,17 +12,17 @@ Partial Public Class CLN__STD
 
     Public Shared Function NTSIstanziaDll(ByVal strServerDir As String, ByVal strNetDir As String, ByVal strNomeChiamante As String, ByVal strNomeDllStandard As String, ByRef oDll As Object, ByRef strErrorOut As String, Optional ByVal bRemoting As Boolean = False, Optional ByVal strRemoteServer As String = "", Optional ByVal strRemotePort As String = "") As Boolean
         Dim strRiga As String = ""
-        Dim aplicant As System.Reflection.Assembly
+        Dim asmDll As System.Reflection.Assembly
         Dim t(0) As System.Type
         Dim strDllMap As String()
         Dim strRiga1 As String()
-        Dim NomeDellaDllScriptPj As String
+        Dim strClassNameStandard As String
         Dim strClassNamePj As String
         Dim strDllNamePj As String = ""
         Dim bIstanziatoDaNetTier As Boolean
         Dim bDllDaCvs As Boolean
         strClassNamePj = ""
-        NomeDellaDllScriptPj = ""
+        strClassNameStandard = ""
         bIstanziatoDaNetTier = False
         bDllDaCvs = False
         Try
@@ -40,7 +40,7 @@ Partial Public Class CLN__STD
                 Else
                     strClassNamePj = "SytaVan.CL" & strDllNamePj.Substring(1)
                 End If
-                NomeDellaDllScriptPj = strClassNamePj
+                strClassNameStandard = strClassNamePj
                 ' FRIENDLY skips DLLMAP.INI, so only the standard names are used.
                 If Not FRIENDLY Then
                     If File.Exists(strServerDir & "\Script\" & "DLLMAP.INI") Then
@@ -89,19 +89,19 @@ Partial Public Class CLN__STD
 
                     If bDllDaCvs = True Then
                         strDllNamePj = strNomeDllStandard
-                        strClassNamePj = NomeDellaDllScriptPj
+                        strClassNamePj = strClassNameStandard
                         bDllDaCvs = False
                     End If
 
                 End If
 
                 ' Without the DLL file the class is taken from this program: the parts build into one assembly.
-                aplicant = If(File.Exists(strNetDir & strSep & strDllNamePj & ".DLL"), System.Reflection.Assembly.LoadFrom(strNetDir & strSep & strDllNamePj & ".DLL"), System.Reflection.Assembly.GetExecutingAssembly())
+                asmDll = If(File.Exists(strNetDir & strSep & strDllNamePj & ".DLL"), System.Reflection.Assembly.LoadFrom(strNetDir & strSep & strDllNamePj & ".DLL"), System.Reflection.Assembly.GetExecutingAssembly())
                 ' The lookup ignores case because both names were upper-cased above, while the
                 ' class in the assembly keeps its own casing; throwOnError makes a missing class
                 ' raise an exception, which ends in strErrorOut instead of leaving Nothing in
                 ' t(0).
-                t(0) = aplicant.GetType(strClassNamePj, True, True)
+                t(0) = asmDll.GetType(strClassNamePj, True, True)
 
 
                 ' The class needs a public parameterless constructor.
@@ -282,7 +282,6 @@ Partial Public Class CLN__STD
             ' the whole call returns False with the message.
             objAssembly = System.Reflection.Assembly.LoadFrom(strNetDir & strSep & strNomeDllDllMap & ".DLL")
             For t_int As Integer = 0 To objAssembly.GetReferencedAssemblies().Length - 1
-                Dim cc As String = objAssembly.GetReferencedAssemblies()(t_int).Name
                 If File.Exists(strNetDir & strSep & objAssembly.GetReferencedAssemblies()(t_int).Name & ".DLL") Then
                     If objICodeCompiler.ReferencedAssemblies.IndexOf(strNetDir & strSep & objAssembly.GetReferencedAssemblies()(t_int).Name & ".DLL") = -1 Then objICodeCompiler.ReferencedAssemblies.Add(strNetDir & strSep & objAssembly.GetReferencedAssemblies()(t_int).Name & ".DLL")
                 Else
@@ -389,9 +388,9 @@ Partial Public Class CLN__STD
     <DebuggerStepThrough()>
     Public Shared Sub ShowWindowsTaskBar()
         Dim hWndStartButton As Integer = FindWindow("Shell_TrayWnd", Nothing)
-        ' &H40 is SWP_SHOWWINDOW. The zero sizes and position are ignored only if the matching
+        ' The zero sizes and position are ignored only if the matching
         ' flags are set, and none are set here.
-        SetWindowPos(hWndStartButton, 0, 0, 0, 0, 0, &H40)
+        SetWindowPos(hWndStartButton, 0, 0, 0, 0, 0, SWP_SHOWWINDOW)
     End Sub
 
     Public Shared Function IsDesignMode() As Boolean

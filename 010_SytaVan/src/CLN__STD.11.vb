@@ -28,7 +28,7 @@ Partial Public Class CLN__STD
             nDuplex = 0
             nPaperSize = DMPAPER_A4
             nPaperBin = tabanazul
-            nColor = 2
+            nColor = DMCOLOR_COLOR
             nOrientation = DMORIENT_PORTRAIT
             strDriverName = "winspool"
             If System.Environment.OSVersion.Version >= New Version(6, 2) Then

@@ -101,7 +101,6 @@ Partial Public Class CLN__STD
                 If CustFunMethods.Length = 0 Then Exit Do
 
                 Dim ParCnt As Integer = 0
-                Dim tmp As String = ""
                 For I As Integer = 0 To CustFunMethods.Length - 1
                     If CustFunMethods(I).Name = FunName And CustFunMethods(I).ToString.Length < FunStr.Length Then
 

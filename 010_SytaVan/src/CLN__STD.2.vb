@@ -294,8 +294,8 @@ Partial Public Class CLN__STD
             dt = DateTime.Parse(strIn)
             ' Access receives DATEVALUE with a zero-padded dd/MM/yyyy string.
             Return "DATEVALUE(""" & _
-                    NTSCInt(dt.Day).ToString("00") & "/" & _
-                    NTSCInt(dt.Month).ToString("00") & "/" & _
+                    dt.Day.ToString("00") & "/" & _
+                    dt.Month.ToString("00") & "/" & _
                     dt.Year & """)"
         Catch
             Throw New Exception("BN__STD - CDataSQLAccess: La data passata (" & strIn & ") non può essere convertita in formato SQL per MSAccess perchè non corretta")
@@ -311,9 +311,9 @@ Partial Public Class CLN__STD
 
         Try
             Return "DATEVALUE(""" & _
-                NTSCInt(dtIn.Day).ToString("00") & _
+                dtIn.Day.ToString("00") & _
                 "/" & _
-                NTSCInt(dtIn.Month).ToString("00") & _
+                dtIn.Month.ToString("00") & _
                 "/" & _
                 dtIn.Year & """)"
         Catch
@@ -426,8 +426,6 @@ Partial Public Class CLN__STD
         Dim Mm As Decimal
         Dim Ss As Decimal
 
-        Dim strErrorCode As String = ""
-        Dim strErrorMessage As String = ""
         Hh = 0 : Mm = 0 : Ss = 0
         dVal60 = 0 : dVal100 = 0
 
@@ -463,8 +461,6 @@ Partial Public Class CLN__STD
     <DebuggerStepThrough()> _
     Public Shared Function ConvOra100Ora60(ByVal dValore As Decimal) As Decimal
         'converte il valore_ora da 100 a 60
-        Dim dValDec As Decimal = 0
-
         Dim dVal60 As Decimal = 0
         Dim dVal100 As Decimal = 0
 
@@ -472,8 +468,6 @@ Partial Public Class CLN__STD
         Dim Mm As Decimal
         Dim Ss As Decimal
 
-        Dim strErrorCode As String = ""
-        Dim strErrorMessage As String = ""
         Hh = 0 : Mm = 0 : Ss = 0
         dVal100 = 0 : dVal60 = 0
         Hh = Fix(dValore)
@@ -659,11 +653,10 @@ Partial Public Class CLN__STD
 
     Public Shared Function IsWindowsUser() As Boolean
         Dim bRet As Boolean = True
-        Dim error3 As Integer = 0
         Try
 
             Dim Manager As Int32
-            Manager = OpenSCManager(Nothing, Nothing, &HE0000000)
+            Manager = OpenSCManager(Nothing, Nothing, GENERIC_READ Or GENERIC_WRITE Or GENERIC_EXECUTE)
 
             ' A nonzero handle means the service manager opened with the requested access, so
             ' the function returns False. A zero handle or any exception returns True.

@@ -7,12 +7,9 @@ Imports System.Text
 Partial Public Class CLN__STD
 
     Public Shared Function IsWin64Bit() As Boolean
-        Dim intBit As Integer = 0
         ' This reports the process bitness, not the OS bitness. A 32-bit process on 64-bit Windows
         ' returns False.
-        intBit = IntPtr.Size
-        If intBit = 4 Then Return False
-        Return True
+        Return IntPtr.Size <> 4
     End Function
 
 
@@ -171,7 +168,7 @@ Partial Public Class CLN__STD
         Dim rd As Common.DbDataReader = Nothing
         Dim cmd As Common.DbCommand = Nothing
 
-        Dim ris As String = ""
+        Dim strDirFile As String = ""
 
         Try
 
@@ -181,7 +178,7 @@ Partial Public Class CLN__STD
             '----------------------------
             '--- LETTURA CONFIGURAZIONE
             '----------------------------
-            ris = Application_StartupPath
+            strDirFile = Application_StartupPath
 
             '--- modifico il profilo per estrarre solo il nome senza directory
             nPos = strProfilo.IndexOf("\")
@@ -191,13 +188,13 @@ Partial Public Class CLN__STD
 
 
             '-- Modifica per Web (config file fuori da web)
-            If WebDir <> "" Then ris = WebDir
+            If WebDir <> "" Then strDirFile = WebDir
 
             ' PrcConn is shared and loaded only once. Later calls reuse it even for a different
             ' profile name.
             If PrcConn = "" Then
-                If File.Exists(ris & strSep & strProfilo & ".cfg") Then
-                    Dim sr As New StreamReader(ris & strSep & strProfilo & ".cfg", System.Text.Encoding.Default)
+                If File.Exists(strDirFile & strSep & strProfilo & ".cfg") Then
+                    Dim sr As New StreamReader(strDirFile & strSep & strProfilo & ".cfg", System.Text.Encoding.Default)
                     PrcConn = sr.ReadToEnd
                     sr.Close()
                     ' Only one trailing CRLF is removed. A file shorter than two characters makes

@@ -10,11 +10,6 @@ Imports VB = Microsoft.VisualBasic
 Partial Public Class CLN__STD
 
     Public Shared Sub SaveSettingReg(ByVal strkey1 As String, ByVal strkey2 As String, ByVal strValueName As String, ByVal strValue As String)
-        Dim strSystemRegistrato As String = "-1" '0 a computer 1 a utente 2 corrente
-        Dim strKey2Prof As String = ""
-        Dim strKey2Inst As String = ""
-        Dim strValueInst As String = "*"   '* per REGEDIT
-        Dim bdebug As Boolean = False
         Dim stringDeviceName As String = System.Environment.MachineName
         Dim stringUserName As String = System.Environment.UserName
         Dim strsoftware As String = strkey1
@@ -338,8 +333,8 @@ Partial Public Class CLN__STD
     ''' of the translation in order.
     ''' </summary>
     Public Shared Function TraduciMessaggio(ByVal strProgram As String, ByVal strDir As String, ByVal strLingua As String, ByVal lMsgId As Long, ByVal strMsg As String) As String
-        Dim i As StreamReader
-        Dim o As StreamWriter
+        Dim srIn As StreamReader
+        Dim swOut As StreamWriter
         Dim pos As Integer
         Dim Posfine As Integer
         Dim i1, i2 As Integer
@@ -351,9 +346,9 @@ Partial Public Class CLN__STD
         LangMsg = ""
         Try
             If File.Exists(fileinp) Then
-                i = New StreamReader(fileinp)
-                fileTxt = i.ReadToEnd
-                i.Close()
+                srIn = New StreamReader(fileinp)
+                fileTxt = srIn.ReadToEnd
+                srIn.Close()
                 ' The first occurrence of "<id>:" anywhere in the file is taken as the entry.
                 pos = fileTxt.IndexOf(lMsgId.ToString & ":")
                 If pos > -1 Then
@@ -388,20 +383,20 @@ Partial Public Class CLN__STD
                     ' An unknown id is appended with the original text, pipes included, so the
                     ' entry can serve as a template for translation. The caller gets the text
                     ' with the pipes removed.
-                    o = New StreamWriter(fileinp, True)
-                    o.WriteLine(lMsgId.ToString & ":" & strMsg & "*-*")
-                    o.Flush()
-                    o.Close()
+                    swOut = New StreamWriter(fileinp, True)
+                    swOut.WriteLine(lMsgId.ToString & ":" & strMsg & "*-*")
+                    swOut.Flush()
+                    swOut.Close()
                     TraduciMessaggio = strMsg.Replace("|", "")
                 End If
             Else
                 ' A missing file is created, along with its directory, holding this first
                 ' entry.
                 If Not Directory.Exists(strDir) Then Directory.CreateDirectory(strDir)
-                o = New StreamWriter(fileinp)
-                o.WriteLine(lMsgId.ToString & ":" & strMsg & "*-*")
-                o.Flush()
-                o.Close()
+                swOut = New StreamWriter(fileinp)
+                swOut.WriteLine(lMsgId.ToString & ":" & strMsg & "*-*")
+                swOut.Flush()
+                swOut.Close()
                 TraduciMessaggio = strMsg.Replace("|", "")
             End If
         Catch ex As Exception

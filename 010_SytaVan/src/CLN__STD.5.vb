@@ -330,7 +330,7 @@ Partial Public Class CLN__STD
 
                     ' Desktop clients only. The other client kinds were handled above.
                     If Not IOS And Not ANDROID And Not IsBis() Then
-                        Dim SSS As Object = Nothing
+                        Dim oOwner As Object = Nothing
 
                         If Not objClasse Is Nothing Then
                             Try
@@ -338,28 +338,28 @@ Partial Public Class CLN__STD
                                 ' member. If it does, the object becomes the message owner; if
                                 ' not, the containing form is tried.
                                 Dim iIdm As Integer = objClasse.IDM_ASSNTS
-                                SSS = objClasse
+                                oOwner = objClasse
                             Catch ext As Exception
 
                             End Try
-                            If SSS Is Nothing AndAlso TypeOf objClasse Is Control Then
-                                Dim FormSSS As Object = CType(objClasse, Control).FindForm
-                                If Not FormSSS Is Nothing Then
+                            If oOwner Is Nothing AndAlso TypeOf objClasse Is Control Then
+                                Dim oForm As Object = CType(objClasse, Control).FindForm
+                                If Not oForm Is Nothing Then
                                     Try
-                                        Dim iIdmForm As Integer = FormSSS.IDM_ASSNTS
-                                        SSS = FormSSS
+                                        Dim iIdmForm As Integer = oForm.IDM_ASSNTS
+                                        oOwner = oForm
                                     Catch ext As Exception
 
                                     End Try
 
                                 End If
-                                FormSSS = Nothing
+                                oForm = Nothing
                             End If
                         End If
 
                         ' Mostra ERRORE
-                        Call GestError_ShowMessageEx(strOut, SSS)
-                        SSS = Nothing
+                        Call GestError_ShowMessageEx(strOut, oOwner)
+                        oOwner = Nothing
                     End If
                 End If
             End If

@@ -68,7 +68,7 @@ Partial Public Class CLN__STD
             Try
                 ' Late-bound call: a frmChild without Text, or a ToString without a comma, leaves
                 ' strMsg empty instead of failing.
-                strMsg = CType(frmChild, Object).Text
+                strMsg = frmChild.Text
                 If strMsg.IndexOf(" <") > -1 Then strMsg = strMsg.Substring(0, strMsg.IndexOf(" <"))
                 strMsg = "Programma: '" & _
                            strMsg & _
@@ -118,7 +118,7 @@ Partial Public Class CLN__STD
             strBDName = strBDName.PadLeft(strPathD.Length + 5).ToUpper.Substring(strPathD.Length).Replace(".DLL", "").Trim
             Try
                 ' Late-bound member: a form without oScript throws, and that is ignored here.
-                If Not CType(frmChild, Object).oScript Is Nothing Then
+                If Not frmChild.oScript Is Nothing Then
                     strMsg &= "PERSONALIZZAZIONE: SCRIPT" & vbCrLf
                     blnPersonalizzato = True
                     ' In early-return mode the first customisation found ends the call, so strMsg
@@ -191,7 +191,7 @@ Partial Public Class CLN__STD
             ' The reference list is built only in full-report mode.
             If bCustom Then Return blnPersonalizzato
             strMsg &= vbCrLf & "INFORMAZIONI AGGIUNTIVE - Referenziato a: " & vbCrLf
-            GetReference(strPathD, CType(frmChild.GetType.Assembly, System.Reflection.Assembly), arRefer)
+            GetReference(strPathD, frmChild.GetType.Assembly, arRefer)
             arRefer.Sort()
             For i = 0 To arRefer.Count - 1
                 strMsg &= arRefer(i).ToString & vbCrLf
@@ -392,20 +392,20 @@ Partial Public Class CLN__STD
     End Function
     Public Shared Function CalcolaMD5(ByVal strTesto As String) As String
         Try
-            Dim blnByte As Byte()
+            Dim arBytes As Byte()
             Dim md5Obj As System.Security.Cryptography.MD5CryptoServiceProvider
-            Dim asciObj As System.Text.UnicodeEncoding
+            Dim encUnicode As System.Text.UnicodeEncoding
             Dim strMD5 As String
 
-            asciObj = New System.Text.UnicodeEncoding
+            encUnicode = New System.Text.UnicodeEncoding
             ' Hashes the UTF-16 bytes of the text. The result is the Base64 of the 16-byte digest,
             ' 24 characters. On failure the result is "".
-            blnByte = asciObj.GetBytes(strTesto)
+            arBytes = encUnicode.GetBytes(strTesto)
 
             md5Obj = New System.Security.Cryptography.MD5CryptoServiceProvider
-            blnByte = md5Obj.ComputeHash(blnByte)
+            arBytes = md5Obj.ComputeHash(arBytes)
 
-            strMD5 = Convert.ToBase64String(blnByte)
+            strMD5 = Convert.ToBase64String(arBytes)
 
             Return strMD5
 
