@@ -177,8 +177,9 @@ namespace SytaVan
             dttFormule = new DataTable();
             try
             {
-                // ChiamatoPerSalva stays true for the whole print and is reset in finally, so it
-                // is also cleared after an exception or an early return.
+                // ChiamatoPerSalva stays true for the whole print, and ReportbPDF from the report's
+                // start; both are reset in finally, so they are also cleared after an exception or
+                // an early return.
                 oMenu.GetType().GetProperty("ChiamatoPerSalva").SetValue(oMenu, true, System.Reflection.BindingFlags.SetProperty, null, null, null);
                 // Picks the report key and description from the document type; any type not listed
                 // keeps the delivery-note key BSVEBOLL.
@@ -290,9 +291,6 @@ namespace SytaVan
                     }
                 }
 
-                // ReportbPDF is reset here and again in finally, so an exception or an early
-                // return does not leave it set to true.
-                oMenu.GetType().GetProperty("ReportbPDF").SetValue(oMenu, false, System.Reflection.BindingFlags.SetProperty, null, null, null);
                 AvviaStampaRet = true;
             }
             catch (Exception ex)
