@@ -1,4 +1,4 @@
-' CLD__MENU behind the licence check: the password rules of CheckOperatore and SaveOperatorePwd, and the menu an operator sees (LegMenu through CLE__MENU.InitVociMenu).
+' CLD__MENU behind the licence check: the password rules of CheckOperatore and SaveOperatorePwd, the menu an operator sees (LegMenu through CLE__MENU.InitVociMenu), the rights on a selection list, the conversations under SBS.
 Imports SytaVan.CLE__APP
 
 <Collection("Db")>
@@ -90,6 +90,43 @@ Public Class CldMenuTests
             Assert.Equal("BSMELIB=Free BSMEM101=Modulo 101 BSMEGRU=Gruppo BSMEOPE=Operatore", Menu("tsingl"))
         Finally
             Sql("UPDATE tabinsg SET tb_modsup_1 = 'N'", DBTIPO.DBAZI)
+        End Try
+    End Sub
+
+    ''' <summary>Rights: the selection list of an operator the user may see, not while the user's access to the company is disabled.</summary>
+    <Fact>
+    Public Sub ListaDiSelezioneDiUnAltroOperatore()
+        Sql("INSERT INTO tablsel (tb_codlsel, tb_opnomeinc) VALUES (70, 'tslsel')", DBTIPO.DBAZI)
+        Sql("INSERT INTO acccrm (opcr_opnome, opcr_alopnome, opcr_crmvis, opcr_crmmod) VALUES ('admin', 'tslsel', 'S', 'S')", DBTIPO.DBAZI)
+        Sql("INSERT INTO accdito (opdi_opnome, opdi_abilit, opdi_crmvis, opdi_crmmod) VALUES ('admin', 'S', 'S', 'S')", DBTIPO.DBAZI)
+        Try
+            Assert.True(c.CercaAccessiCrmDaTablsel("DITTA1", 70))
+            Sql("UPDATE accdito SET opdi_abilit = 'N' WHERE opdi_opnome = 'admin'", DBTIPO.DBAZI)
+            Assert.False(c.CercaAccessiCrmDaTablsel("DITTA1", 70))
+        Finally
+            Sql("DELETE FROM tablsel WHERE tb_codlsel = 70", DBTIPO.DBAZI)
+            Sql("DELETE FROM acccrm WHERE opcr_alopnome = 'tslsel'", DBTIPO.DBAZI)
+            Sql("DELETE FROM accdito WHERE opdi_opnome = 'admin'", DBTIPO.DBAZI)
+        End Try
+    End Sub
+
+    ''' <summary>Messages: under SBS (CLN__STD.IsBis) every conversation of the user comes back, with its last text.</summary>
+    <Fact>
+    Public Sub ConversazioniDellUtenteSottoSbs()
+        Dim fiBis As Reflection.FieldInfo = GetType(CLN__STD).GetField("BUSIS", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Sql("DELETE FROM emails", DBTIPO.DBAZI)
+        Sql("DELETE FROM emaildes", DBTIPO.DBAZI)
+        Sql("INSERT INTO emails (em_id, em_tipo, em_ogprogr, em_dtorsent, em_testomsg) VALUES (1, 'S', 7, '2024-05-02 10:00:00', 'Ciao')", DBTIPO.DBAZI)
+        Sql("INSERT INTO emaildes (emd_id, emd_riga, emd_tipodes, emd_opdest) VALUES (1, 1, 'B', 'admin')", DBTIPO.DBAZI)
+        fiBis.SetValue(Nothing, True)
+        Try
+            Dim dtt As DataTable = Nothing
+            Assert.True(c.SocialGetMessaggi(dtt))
+            Assert.Equal("7:Ciao", String.Join(" ", dtt.Rows.Cast(Of DataRow).Select(Function(r) r("ID").ToString & ":" & r("em_testomsg").ToString)))
+        Finally
+            fiBis.SetValue(Nothing, False)
+            Sql("DELETE FROM emails", DBTIPO.DBAZI)
+            Sql("DELETE FROM emaildes", DBTIPO.DBAZI)
         End Try
     End Sub
 End Class

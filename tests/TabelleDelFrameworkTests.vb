@@ -24,7 +24,10 @@ Public Class TabelleDelFrameworkTests
         Return String.Join(" ", dtt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", arCol.Select(Function(c) r(c).ToString))))
     End Function
 
-    ''' <summary>The companies where the operator may open a program: not those where the program (accditt) or its module (accditm) is taken away from him.</summary>
+    ''' <summary>
+    ''' The companies where the operator may open a program: not those where the program (accditt) or its module (accditm) is
+    ''' taken away from him, nor those whose access is disabled (accdito) read from the shared cache.
+    ''' </summary>
     <Fact>
     Public Sub DitteAbilitateAlProgramma()
         Dim Ditte = Function() As String
@@ -39,8 +42,15 @@ Public Class TabelleDelFrameworkTests
             Assert.Equal("", Ditte())
             Sql(DBTIPO.DBAZI, "DELETE FROM accditt", "INSERT INTO accditm (opdi_opnome, opdi_modulo, opdi_abilit) VALUES ('admin', 1, 'N')")
             Assert.Equal("", Ditte())
+            Sql(DBTIPO.DBAZI, "DELETE FROM accditm", "INSERT INTO accdito (opdi_opnome, opdi_abilit) VALUES ('admin', 'N')")
+            f.App.bDSShared = True
+            f.App.strDSShared = "accdito"
+            Assert.True(f.Cld.GetDSChache())
+            Assert.Equal("", Ditte())
         Finally
-            Sql(DBTIPO.DBAZI, "UPDATE anazmod SET am_abilit = 'N'", "DELETE FROM accditt", "DELETE FROM accditm")
+            f.App.bDSShared = False
+            f.App.DSShared.Tables.Clear()
+            Sql(DBTIPO.DBAZI, "UPDATE anazmod SET am_abilit = 'N'", "DELETE FROM accditt", "DELETE FROM accditm", "DELETE FROM accdito WHERE opdi_opnome = 'admin'")
         End Try
     End Sub
 
@@ -218,7 +228,7 @@ Public Class TabelleDelFrameworkTests
         End Try
     End Sub
 
-    ''' <summary>The values typed in a field kept per form, control and previous value, each once, offered again from the least recent.</summary>
+    ''' <summary>The values typed in a field kept per form, control and previous value, each once, offered again from the most recent.</summary>
     <Fact>
     Public Sub ValoriRecentiDiUnCampo()
         Dim strChiave As String = "AZIENDA|DITTA1|admin|BSVEBOLL|FRMVEBOLL|edConto||"
@@ -230,7 +240,7 @@ Public Class TabelleDelFrameworkTests
             Assert.True(m.ControlRecentsSave(strChiave.Replace("edConto", "edAltro"), "9"))
             Dim strRecenti As String = ""
             Assert.True(m.ControlRecentsGet(strChiave, strRecenti))
-            Assert.Equal("501,500", strRecenti)
+            Assert.Equal("500,501", strRecenti)
         Finally
             Sql(DBTIPO.DBPRC, "DELETE FROM recents")
         End Try

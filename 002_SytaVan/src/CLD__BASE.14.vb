@@ -152,7 +152,7 @@ Partial Public Class CLD__BASE
             ' This call passes one more argument than this method declares, so it resolves to
             ' another RicalcolaCommessa overload rather than recursing. Nothing fills that last
             ' argument.
-            Me.RicalcolaCommessa(lInstidTTTasks0, lComm, lInstidTTprevent, _
+            Return Me.RicalcolaCommessa(lInstidTTTasks0, lComm, lInstidTTprevent, _
                                  dCostototalecommessa, dPrezzototalecommessa, dPrezzoconcordatocommessa, _
                                  dCostoeffettivocommessa, dCostorimanentecommessa, dCostoprogrammatocommessa, dCostodifferenzecommessa, _
                                  dCostototaleeffettivocommessa, dCostototalerimanentecommessa, dCostototaleprogrammatocommessa, dCostototaledifferenzecommessa, _

@@ -17,7 +17,7 @@ Partial Public Class CLD__BASE
     End Function
     Public Overridable Function AggiornaPadri(ByVal lInstidTTTasks0 As Integer, ByVal lComm As Integer, ByVal lInstidTTprevent As Integer, ByVal strDitta As String) As Boolean
         Try
-            oLbBase.AggiornaPadri(lInstidTTTasks0, lComm, lInstidTTprevent, strDitta, Nothing)
+            Return oLbBase.AggiornaPadri(lInstidTTTasks0, lComm, lInstidTTprevent, strDitta, Nothing)
         Catch ex As Exception
             Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try

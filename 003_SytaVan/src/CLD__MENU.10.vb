@@ -415,7 +415,7 @@ Partial Public Class CLD__MENU
 
 
       ' recupero le email inviate dall'utente loggato, solo i gruppi di conversazione, raggruppati per LAST_UPDATE
-      strQuery = "SELECT " & IIf(CLN__STD.IsBis, "TOP " & nTop.ToString, "").ToString & " em_ogprogr AS ID, MAX(em_dtorsent) AS LAST_UPDATE" & _
+      strQuery = "SELECT " & IIf(CLN__STD.IsBis And nTop > 0, "TOP " & nTop.ToString, "").ToString & " em_ogprogr AS ID, MAX(em_dtorsent) AS LAST_UPDATE" & _
                  " FROM emails WITH (NOLOCK) " & _
                  " WHERE em_tipo = 'S'   " & _
                  " AND em_cartella IS NULL   " & _

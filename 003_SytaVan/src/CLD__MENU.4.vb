@@ -138,7 +138,7 @@ Partial Public Class CLD__MENU
                 ' untouched.
                 tbDitteDiffido = oApp.DSShared.Tables("ACCDITO").Copy
                 For Each rowDitteDiffido In tbDitteDiffido.Rows
-                    If Not (rowDitteDiffido.Item("opdi_opnome").ToString.ToUpper = oApp.User.Nome And rowDitteDiffido.Item("opdi_abilit").ToString.ToUpper = "N") Then
+                    If Not (rowDitteDiffido.Item("opdi_opnome").ToString.ToUpper = oApp.User.Nome.ToUpper And rowDitteDiffido.Item("opdi_abilit").ToString.ToUpper = "N") Then
                         rowDitteDiffido.Delete()
                     End If
                 Next

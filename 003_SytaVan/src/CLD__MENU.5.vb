@@ -284,10 +284,11 @@ Partial Public Class CLD__MENU
 					 "WHERE tablsel.codditt = " & CStrSQL(strCodditt) & _
 					 " AND tablsel.tb_codlsel = " & lCodlsel & _
 					 " AND acccrm.opcr_opnome = " & CStrSQL(oApp.User.Nome) & _
+					 " AND accdito.opdi_abilit = 'S' " & _
 					 " ORDER BY VisCrm DESC, ModCrm DESC, VisDitt DESC, ModDitt DESC"
 
-			' Unlike the other checks, there is no lead step and no filter on opdi_abilit or
-			' opcr_crmvis, so both view flags are tested below.
+			' Unlike the other checks, there is no lead step and no filter on opcr_crmvis, so both
+			' view flags are tested below.
 			RD = OpenRecordset(strSql)
 
 			' bAccmod is already False from the reset above.

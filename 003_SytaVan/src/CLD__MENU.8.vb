@@ -16,7 +16,7 @@ Partial Public Class CLD__MENU
       ' strPrecControlsValue must split on '|' into at least eight parts, in the order of the
       ' WHERE columns. Fewer parts raise an index error, which is rethrown as NTSException, and
       ' extra parts are ignored. The cast compares only the first 2000 characters of
-      ' rt_filterprec. At most 50 rows are returned, ordered by rt_ultagg with the oldest first.
+      ' rt_filterprec. At most 50 rows are returned, ordered by rt_ultagg with the newest first.
       strSQL = "SELECT TOP 50 rt_cods FROM recents " _
                 & " WHERE rt_db = " & CStrSQL(strvldArray(0)) _
                 & " AND rt_ditta = " & CStrSQL(strvldArray(1)) _
@@ -26,7 +26,7 @@ Partial Public Class CLD__MENU
                 & " AND rt_ctrlname = " & CStrSQL(strvldArray(5)) _
                 & " AND rt_gridcol = " & CStrSQL(strvldArray(6)) _
                 & " AND cast(rt_filterprec as varchar(2000)) = " & CStrSQL(strvldArray(7)) _
-                & " ORDER BY rt_ultagg ASC"
+                & " ORDER BY rt_ultagg DESC"
 
       dttOut = OpenRecordset(strSQL, DBTIPO.DBPRC)
       Return True
