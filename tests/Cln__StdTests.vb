@@ -27,7 +27,7 @@ Public Class Cln__StdTests
         Assert.Contains("CONVERT", Assert.Throws(Of Exception)(Function() CLN__STD.ParseSql("SELECT CONVERT(int, a) FROM b", 1)).Message)
     End Sub
 
-    ' Values read from the database: Nothing, DBNull, "" and text that is no number give the neutral value.
+    ' Values read from the database: Nothing, DBNull, "" and text that is no number give the neutral value. ArrDbl with ArrDblTipo "-1" rounds halves of the Decimal away from zero.
     <Fact>
     Public Sub ConversioniDeiValoriLetti()
         For Each o As Object In New Object() {Nothing, DBNull.Value, "", "abc"}
@@ -41,6 +41,13 @@ Public Class Cln__StdTests
         Assert.Equal(12, CLN__STD.NTSCInt("12"))
         Assert.Equal(2.5D, CLN__STD.NTSCDec(2.5D))
         Assert.Equal(New Date(2020, 2, 29), CLN__STD.NTSCDate(New Date(2020, 2, 29)))
+        Dim strArr As String = CLN__STD.ArrDblTipo
+        CLN__STD.ArrDblTipo = "-1"
+        Try
+            Assert.Equal({1.01D, 8.33D, 0.29D}, {1.005D, 8.325D, 0.285D}.Select(Function(d) CLN__STD.ArrDbl(d, 2)))
+        Finally
+            CLN__STD.ArrDblTipo = strArr
+        End Try
         ' programs write dates the Italian way; IntSetDate gives them in the culture the process runs in
         Dim ciPrima As CultureInfo = Thread.CurrentThread.CurrentCulture
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")

@@ -200,10 +200,11 @@ Public Class LbmenuJobsTests
         End Try
     End Sub
 
-    ''' <summary>Discounts written from a date close the earlier ones; the conditions of a date read the one in force.</summary>
+    ''' <summary>Discounts written from a date close the earlier ones; the conditions of a date read the one in force; level E (the article's row for every account) only while TrattaScE is not "N".</summary>
     <Fact>
     Public Sub ScontiPerData()
         Sql("DELETE FROM sconti")
+        Dim strTrattaScE As String = f.App.oGvar.strTrattaScE
         Try
             Assert.True(cld.ScriviSconto("DITTA1", "SCART", 0, 5, 0, 0, 0, 0D, 9999D, New Date(2024, 1, 1), Date.MinValue, "PZ", 10D, 0D, 0D, 0D, 0D, 0D, False, 0))
             Assert.True(cld.ScriviSconto("DITTA1", "SCART", 0, 5, 0, 0, 0, 0D, 9999D, New Date(2024, 7, 1), Date.MinValue, "PZ", 15D, 5D, 0D, 0D, 0D, 0D, False, 0))
@@ -221,12 +222,25 @@ Public Class LbmenuJobsTests
             Assert.True(cld.ScriviSconto("DITTA1", "SCART", 0, 5, 0, 0, 0, 0D, 9999D, New Date(2024, 7, 1), Date.MinValue, "PZ", 20D, 0D, 0D, 0D, 0D, 0D, True, 0))
             Assert.Equal(20D, CLN__STD.NTSCDec(Leggi("SELECT so_scont1 FROM sconti WHERE so_datagg >= '2024-07-01'").Rows(0)(0)))
             Assert.NotEqual(DBNull.Value, Leggi("SELECT an_ultagg FROM anagra WHERE an_conto = 5").Rows(0)(0))
+            ' levels A to F for account 6, which has no rows of its own: only E finds the article's row
+            Assert.True(cld.ScriviSconto("DITTA1", "SCART", 0, 0, 0, 0, 0, 0D, 9999D, New Date(2024, 1, 1), Date.MinValue, "PZ", 10D, 0D, 0D, 0D, 0D, 0D, False, 0))
+            oCond.Input.lConto = 6
+            Dim Livelli = Function(strE As String)
+                              f.App.oGvar.strTrattaScE = strE
+                              oCond.OutputSconti = Nothing
+                              oCond.OutputSconti.strTipoval = " "
+                              Assert.True(cld.CercaCondCommerciali_CercaSconti_EseguiA(oCond, cld.CercaCondCommerciali_RitornaListaSconti(oCond), False))
+                              Return oCond.OutputSconti.dSconto1.ToString("0") & oCond.OutputSconti.strTipoval
+                          End Function
+            Assert.Equal("10E", Livelli("S"))
+            Assert.Equal("0 ", Livelli("N"))
         Finally
+            f.App.oGvar.strTrattaScE = strTrattaScE
             Sql("DELETE FROM sconti", "DELETE FROM anagra WHERE an_conto = 5")
         End Try
     End Sub
 
-    ''' <summary>The promotions of a card type, read from tabrepr, give points on the articles of their selection list.</summary>
+    ''' <summary>The promotions of a card type, read from tabrepr, give points on the articles of their selection list; a customer's promotion counts the uses within its link's dates.</summary>
     <Fact>
     Public Sub PuntiDellePromozioniDellaTessera()
         Sql("INSERT INTO tabrepr (tb_codrepr, tb_desrepr, tb_tipopr, tb_fltutti, tb_codlsar, tb_valric) VALUES (21, 'Punti', 'V', 'N', 4, 10)",
@@ -252,8 +266,18 @@ Public Class LbmenuJobsTests
             ' floor((25 + 18) / 10): PRC is not in list 4
             Assert.Equal(4, p.dttEt.Rows(0)("xx_totpunti"))
             Assert.Empty(lstErr)
+            ' promotion 23 (one use a document) linked to account 8 from March 2024: the January use falls before the link
+            Sql("INSERT INTO tabrepr (tb_codrepr, tb_desrepr, tb_tipopr, tb_nprclie) VALUES (23, 'Cliente', 'T', 5)",
+                "INSERT INTO relinkpc (rel_progr, rel_codrepr, rel_conto, rel_datini, rel_datfin) VALUES (1, 23, 8, '2024-03-01', '2099-12-31')",
+                "INSERT INTO testmagc (tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_retail, tm_datpromo) VALUES ('B', 2024, ' ', 1, 'S', '2024-01-10'), ('B', 2024, ' ', 2, 'S', '2024-04-10')",
+                "INSERT INTO testmag (tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_conto) VALUES ('B', 2024, ' ', 1, 8), ('B', 2024, ' ', 2, 8)",
+                "INSERT INTO movmag (mm_tipork, mm_anno, mm_serie, mm_numdoc, mm_riga, mm_codrepr1) VALUES ('B', 2024, ' ', 1, 1, 23), ('B', 2024, ' ', 2, 1, 23)")
+            Dim dttCli As DataTable = Nothing
+            Assert.True(cld.CaricaPromoSpecificheCliente("DITTA1", 8, 0, Date.Today, 0D, dttCli))
+            Assert.True(cld.TrovaNumeroUsiPromo(dttCli.Rows(0), Nothing, 8))
+            Assert.Equal(1, CLN__STD.NTSCInt(dttCli.Rows(0)("xx_nprclie")))
         Finally
-            Sql("DELETE FROM tabrepr", "DELETE FROM relinkpt", "DELETE FROM listsar")
+            Sql("DELETE FROM tabrepr", "DELETE FROM relinkpt", "DELETE FROM listsar", "DELETE FROM relinkpc", "DELETE FROM testmagc", "DELETE FROM testmag", "DELETE FROM movmag")
         End Try
     End Sub
 

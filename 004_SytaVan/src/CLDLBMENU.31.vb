@@ -152,12 +152,10 @@ Partial Public Class CLDLBMENU
 					  " WHERE codditt = " & CStrSQL(dtrRow("codditt")) & _
 					  " AND tm_retail = 'S'" & _
 					  " AND tm_tipork IN ('A', 'B', 'C', 'Z', 'N', 'F', 'S') "
-			' Only the company-wide count (lConto = 0) is bounded by the promo's tb_datini to
-			' tb_datfin window on tm_datpromo. The customer count has no date bound here.
-			If lConto = 0 Then
-				strSQLC &= " AND tm_datpromo BETWEEN " & CDataSQL(NTSCDate(dtrRow("tb_datini"))) & _
-						   " AND " & CDataSQL(NTSCDate(dtrRow("tb_datfin")))
-			End If
+			' Both counts are bounded by the row's tb_datini to tb_datfin window on tm_datpromo:
+			' the promo's dates for the company, the link's for the customer.
+			strSQLC &= " AND tm_datpromo BETWEEN " & CDataSQL(NTSCDate(dtrRow("tb_datini"))) & _
+					   " AND " & CDataSQL(NTSCDate(dtrRow("tb_datfin")))
 
 			Select Case NTSCStr(dtrRow("tb_tipopr"))
 				Case "V"

@@ -251,7 +251,7 @@ Partial Public Class CLDLBMENU
 
             With oCondCommerciali
 
-                If oApp.oGvar.strTrattaScA <> "E" Then
+                If oApp.oGvar.strTrattaScE <> "N" Then
                     ' This level needs a row for this item with every other key left at zero.
                     Dim adrSconti() As DataRow = dttSconti.Select( _
                         "so_codart = " & CStrSQL(.Input.strCodart) & " AND so_conto = 0 " _

@@ -274,7 +274,7 @@ Partial Public Class CLN__STD
         ' go toward positive infinity. For example, 2.345 with nDec 2 gives 2.35, but -2.5 with
         ' nDec 0 gives -2 here and -3 above.
         If ArrDblTipo = "-1" Then
-            Return Math.Round(CType(dValue, Double), nDec, MidpointRounding.AwayFromZero)
+            Return Math.Round(dValue, nDec, MidpointRounding.AwayFromZero)
         Else
             Return Int(CDec((dValue * 10 ^ nDec) + 0.5)) / (10 ^ nDec)
         End If
