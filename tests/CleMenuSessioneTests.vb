@@ -67,6 +67,12 @@ Public Class CleMenuSessioneTests
         Sql("INSERT INTO accazi VALUES ('tsnoaz', 0, 'AZIENDA', 'N')")
         Assert.Equal("False ..3 x AZIENDA", Accesso("tsnoaz", "x"))
         Assert.Equal("False ..3 x ", Accesso("tsnoaz", "x", ""))
+        ' the operator's company list leaves out the databases denied to them
+        Dim dsAziende As DataSet = Nothing
+        Assert.True(m.LeggiAziendeOperatore(dsAziende, "admin", "admin"))
+        Assert.Single(dsAziende.Tables("AZIENDE").Select("AzCodaz = 'AZIENDA'"))
+        Assert.True(m.LeggiAziendeOperatore(dsAziende, "tsnoaz", "x"))
+        Assert.Empty(dsAziende.Tables("AZIENDE").Select("AzCodaz = 'AZIENDA'"))
     End Sub
 
     <Fact>
@@ -128,6 +134,9 @@ Public Class CleMenuSessioneTests
         Assert.Contains("spazi", strErr)
         Assert.False(m.CheckSaveNewPwd("tspwd", "Vecchia1", "Vecchia1", strErr))
         Assert.Contains("uguale", strErr)
+        ' expiry off: the new password never expires
+        Assert.True(m.CheckSaveNewPwd("tspwd", "Vecchia1", "Senza1", strErr))
+        Assert.Equal(New Date(2099, 12, 31), CLN__STD.NTSCDate(f.Cld.OpenRecordset("SELECT OpDatscad FROM operat WHERE OpNome = 'tspwd'", DBTIPO.DBPRC).Rows(0)(0)).Date)
         Sql("INSERT INTO gdprconf (gd_id, gd_attivagdpr, gd_pwdcomplessa, gd_gestscadpwd, gd_ggscadpwd, gd_minlungpwd) VALUES (1, 'S', '3', 'S', 90, 8)")
         Try
             Assert.False(m.CheckSaveNewPwd("tspwd", "Vecchia1", "Corta1", strErr))
@@ -169,6 +178,17 @@ Public Class CleMenuSessioneTests
             Assert.Contains("Non trovato", Assert.Throws(Of NTSException)(Function() m.SetAziendaDitta("NESSUNO", "", strErr)).Message)
             Sql("INSERT INTO accazi VALUES ('admin', 0, 'AZIENDA', 'N')")
             Assert.Throws(Of NTSException)(Function() m.SetAziendaDitta("AZIENDA", "DITTA1", strErr))
+            ' DITTA2 was never set up: no module of it is enabled
+            Assert.Equal(0, m.ModuliDittaDitt("DITTA2"))
+            ' the menu's company zoom (FRM__HLDI below) chooses DITTA2: the change goes to the access log only with ScriviActLogL on
+            IO.File.Copy(GetType(FRM__HLDI).Assembly.Location, IO.Path.Combine(f.App.NetDir, "BN__HLDI.DLL"), True)
+            For Each strLog As String In {"-1", "0"}
+                m.SaveSettingBus("OPZIONI", ".", ".", "ScriviActLogL", strLog, " ", "NNN", "NNN", "NNN")
+                m.LeggiOpzioniRegistroGlobali()
+                m.SaveSettingBus("BS--MENU", "RECENT", ".", "UltDittaAZIENDA", "DITTA1", " ", "SSS", "NNN", "NNN")
+                Assert.Equal("DITTA2", m.CambioDitta(Nothing, "DITTA1", "BN__MENU", "", 0, 0, 0, 0, 0, 0, False, False))
+            Next
+            Assert.Equal(1, f.Cld.OpenRecordset("SELECT al_tipoop FROM actlog WHERE al_tipoop = 'LCD'", DBTIPO.DBPRC).Rows.Count)
         Finally
             Sql("DELETE FROM accazi WHERE opaz_opnome = 'admin'")
             Sql("DELETE FROM tabanaz WHERE codditt = 'DITTA2'", DBTIPO.DBAZI)
@@ -406,5 +426,20 @@ Public Class CleMenuSessioneTests
             Sql("DELETE FROM cract", DBTIPO.DBAZI)
             Sql("DELETE FROM cractopp", DBTIPO.DBAZI)
         End Try
+    End Sub
+End Class
+
+''' <summary>The company zoom CLE__MENU.CambioDitta opens (BN__HLDI.DLL, a program not in the repository): it chooses DITTA2.</summary>
+Public Class FRM__HLDI
+    Public Top As Integer, dtStartMenu As Date
+
+    Public Sub Init(ByVal Menu As CLE__MENU, ByVal strNomeZoom As String, ByVal Param As CLE__CLDP, ByVal strDitta As String)
+        Param.Ditta = "DITTA2"
+    End Sub
+
+    Public Sub ShowDialog()
+    End Sub
+
+    Public Sub Dispose()
     End Sub
 End Class

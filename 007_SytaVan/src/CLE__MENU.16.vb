@@ -581,10 +581,10 @@ Partial Public Class CLE__MENU
                     If strDitta <> strRet Then
 
                         ' Runs only when the choice differs from the starting company. The access
-                        ' log entry is written only when there was a starting company, so a first
-                        ' selection is recorded by SBSLog alone. The "from" side of the log text
-                        ' is oApp.Ditta, which need not equal strDitta after the setting read
-                        ' above.
+                        ' log entry is written only when there was a starting company and the
+                        ' access log is on, so a first selection is recorded by SBSLog alone. The
+                        ' "from" side of the log text is oApp.Ditta, which need not equal strDitta
+                        ' after the setting read above.
                         SBSLog("1", oApp.Db.Nome & "." & strRet)
 
                         Dim strTesto As String = ""
@@ -601,7 +601,7 @@ Partial Public Class CLE__MENU
 
                             End If
 
-                            oCldMenu.ScriviActLogAccesso(oApp.Db.Nome, oApp.Ditta, strTesto, "LCD", CpuGetPcName)
+                            If bScriviActlogL Then oCldMenu.ScriviActLogAccesso(oApp.Db.Nome, oApp.Ditta, strTesto, "LCD", CpuGetPcName)
 
                         End If
 

@@ -288,8 +288,7 @@ Partial Public Class CLE__MENU
 
     ''' <summary>
     ''' Per-company mask for the tb_mod_/tb_mod2 flags, read as cod/val rows. If the read fails, the
-    ''' error is raised as an event and all 30 bits are returned (1073741823). The other variants
-    ''' return 0 instead.
+    ''' error is raised as an event and 0 is returned, as in the other variants.
     ''' </summary>
     Public Function ModuliDittaDitt(ByVal strCodditt As String) As Integer
 
@@ -304,7 +303,7 @@ Partial Public Class CLE__MENU
 
             If Not oCldMenu.LegInstDitt(strCodditt, dtMod, strError) Then
                 ThrowRemoteEvent(New NTSEventArgs("", strError))
-                Return 2 ^ 30 - 1
+                Return 0
             Else
                 If dtMod.Rows.Count >= 0 Then
 

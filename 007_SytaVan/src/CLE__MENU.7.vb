@@ -389,8 +389,8 @@ Partial Public Class CLE__MENU
 				Return False
 			End If
 
-			' nGGScadPwd is passed even when expiry management is off.
-			Return oCldMenu.SaveOperatorePwd(strOp, strNewPwd, nGGScadPwd)
+			' With expiry management off, 0 saves a password that never expires.
+			Return oCldMenu.SaveOperatorePwd(strOp, strNewPwd, IIf(bGestScadPwd, nGGScadPwd, 0))
 		Catch ex As Exception
 			Throw New SytaVan.NTSException(SytaVan.CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
 		End Try

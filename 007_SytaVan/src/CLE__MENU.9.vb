@@ -125,6 +125,7 @@ Partial Public Class CLE__MENU
                     iRow("xxServer") = strTmp.Substring(0, inPos)
                 End If
             Next
+            Return True
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
