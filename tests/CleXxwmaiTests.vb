@@ -82,9 +82,9 @@ Public Class CleXxwmaiTests
             Assert.Equal("P", .Item("ema_tipoall"))
             Dim strCartella As String = Path.Combine(strDir, "allegati", CStr(.Item("ema_folder")).Replace("\", "/"))
             Assert.True(File.Exists(Path.Combine(strCartella, "0")))
-            ' read back as the mail form opens it, byte for byte
+            ' read back as the mail form opens it, twice (the attachment opened again), byte for byte
             Dim strLetto As String = Path.Combine(f.App.Dir, "allegati", "listino.pdf")
-            File.Delete(strLetto)
+            Assert.True(wm.DecodificaAllegato(CStr(.Item("ema_folder")), 0, "listino.pdf"))
             Assert.True(wm.DecodificaAllegato(CStr(.Item("ema_folder")), 0, "listino.pdf"))
             Assert.Equal(bytAllegato, File.ReadAllBytes(strLetto))
 
@@ -130,6 +130,40 @@ Public Class CleXxwmaiTests
         Finally
             Ferma(srv)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A stored message (To anna and bob, Cc carla) forwarded as an attachment ("EMAIL:" entry, found by
+    ''' strIdMsgSrvOrigine_rfc822_lIdMailOrigine_index): its To rebuilt in the message/rfc822 part.
+    ''' </summary>
+    <Fact>
+    Public Sub InoltroComeAllegato()
+        Dim nPorta As Integer = 0
+        Dim strPosta As String = Path.Combine(strDir, "inoltro")
+        If Directory.Exists(strPosta) Then Directory.Delete(strPosta, True)
+        Dim srv As Process = ServerSmtp(strPosta, "", nPorta)
+        Try
+            Account(nPorta)
+            Dim wm As CLEXXWMAI = NuovaWmai()
+            Assert.True(wm.SalvaBozze("mario@example.com - DITTA1", "anna@example.com; bob@example.com", "carla@example.com", "", "", "Buongiorno", New ArrayList, ""))
+            f.Cld.Execute("UPDATE emails SET em_idmsgserver = 'ORIG_rfc822_" & wm.lBozza & "_0' WHERE em_id = " & wm.lBozza)
+            Dim wm2 As CLEXXWMAI = NuovaWmai()
+            wm2.strIdMsgSrvOrigine = "ORIG"
+            wm2.lIdMailOrigine = wm.lBozza
+            Assert.True(Invia(wm2, "dario@example.com", "", New ArrayList(New Object() {"EMAIL:Offerta"})), String.Join("|", lstEventi))
+            Dim strMsg As String = File.ReadAllText(Directory.GetFiles(Path.Combine(strPosta, "new")).Single)
+            Assert.Contains("To: anna@example.com, bob@example.com", strMsg.Substring(strMsg.IndexOf("Content-Type: message/rfc822")))
+        Finally
+            Ferma(srv)
+        End Try
+    End Sub
+
+    ''' <summary>IndirizzoPresente: whether an address is among the (trimmed) entries of a list.</summary>
+    <Fact>
+    Public Sub IndirizzoPresenteNellElenco()
+        Dim wm As CLEXXWMAI = NuovaWmai()
+        Assert.True(wm.IndirizzoPresente("anna@example.com", {"bob@example.com", " anna@example.com "}))
+        Assert.False(wm.IndirizzoPresente("carla@example.com", {"bob@example.com", " anna@example.com "}))
     End Sub
 
     ''' <summary>

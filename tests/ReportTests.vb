@@ -107,10 +107,14 @@ Public Class ReportTests
             Assert.True(oTmp.NomeReportPerPDF("DITTA1", "S", 2024, "A", 16, 0, strReport, strReportsX, strCrpe))
             Assert.Equal("BSVEFRFC.RPT Reports2", strReport & " " & strReportsX)
             Assert.DoesNotContain("{TESTMAG.tm_scorpo} = 'N'", strCrpe)
+            ' an internal document (D) filed in the subfolder of the program that prints it, BSVEFDIN, not that of the orders
+            f.Cld.SaveSettingBus("BSVEFDIN", "OPZIONI", ".", "Nomesottocartella", "INTERNI", " ", "NNN", "NNN", "NNN")
+            f.Cld.SaveSettingBus("BSORGSOR", "OPZIONI", ".", "Nomesottocartella", "ORDINI", " ", "NNN", "NNN", "NNN")
+            Assert.EndsWith("\INTERNI\", CStr(oTmp.NomeCartellaPDF("D")))
         Finally
             f.Cld.Execute("DELETE FROM testmag", DBTIPO.DBAZI)
             f.Cld.Execute("DELETE FROM allole", DBTIPO.DBAZI)
-            f.Cld.Execute("DELETE FROM regprop WHERE rp_nomprop = 'ElencoDocumentiPDF'", DBTIPO.DBPRC)
+            f.Cld.Execute("DELETE FROM regprop WHERE rp_nomprop IN ('ElencoDocumentiPDF', 'Nomesottocartella')", DBTIPO.DBPRC)
             File.Delete(strPdf)
         End Try
     End Sub

@@ -307,7 +307,7 @@ namespace SytaVan
 					case "D":
 					case "P":
 					{
-						strPrfConcat = "BSORGSOR";
+						strPrfConcat = "BSVEFDIN";
 						break;
 					}
 

@@ -305,11 +305,11 @@ Partial Public Class CLEXXWMAI
 
                             oCldWmai.LeggiDatiEmail(NTSCInt(dtAllegatiMulti.Rows(0)("em_id")), dsOriginale)
 
-                            ' A, C and D recipients rebuild To, Cc and Bcc. A list with no entries
+                            ' T, C and D recipients rebuild To, Cc and Bcc. A list with no entries
                             ' stays Nothing, so the nested call writes no header for it.
                             For j As Integer = 0 To dsOriginale.Tables("EMAILDES").Rows.Count - 1
                                 Select Case NTSCStr(dsOriginale.Tables("EMAILDES").Rows(j)("emd_tipodes"))
-                                    Case "A"
+                                    Case "T"
                                         destAOrig = destAOrig & NTSCStr(dsOriginale.Tables("EMAILDES").Rows(j)("emd_dest")) & ";"
                                     Case "C"
                                         destCcOrig = destCcOrig & NTSCStr(dsOriginale.Tables("EMAILDES").Rows(j)("emd_dest")) & ";"

@@ -252,9 +252,8 @@ Partial Public Class CLEXXWMAI
                 oDirAll.Attributes = FileAttributes.Hidden
             End If
 
-            ' The writer appends, so an existing file with the same name gets the new content
-            ' added after it.
-            fsOut = New StreamWriter(strFileDes, True, encByte)
+            ' The writer overwrites, so an existing file with the same name is written anew.
+            fsOut = New StreamWriter(strFileDes, False, encByte)
 
             Try
 

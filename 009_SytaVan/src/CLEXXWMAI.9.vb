@@ -418,15 +418,15 @@ Partial Public Class CLEXXWMAI
 
         Try
 
-            ' Returns False as soon as the address matches an entry and True when none does;
+            ' Returns True as soon as the address matches an entry and False when none does;
             ' entries are trimmed but strIndirizzo is not.
             For lRig = 0 To strTutti.Length - 1
                 If strIndirizzo = strTutti(lRig).Trim Then
-                    Return False
+                    Return True
                 End If
             Next
 
-            Return True
+            Return False
 
         Catch Err As Exception
             If GestErrorCallThrow() Then Throw New NTSException(GestError(Err, Me))
