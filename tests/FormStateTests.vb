@@ -55,6 +55,29 @@ Partial Public Class SbsMenuTests
         Richiesta("FRMSBSSTA.1.cmdAvvisa.Click.")
         Assert.StartsWith("0|CTRL:FORM;PARENT:;NAME:FRMSBSSTA|", Richiesta("CAMBIA_SESSIONE_GETLAYOUT|"))
     End Sub
+
+    <Fact>
+    Public Sub UnaVocePerControlloNellaRisposta()
+        ApriForm()
+        ' a later value replaces the label's earlier one, first in the reply and then last; each entry keeps its one "§"
+        Assert.Equal("§FRMSBSSTA.1|edDescr|TEXT|nota§FRMSBSSTA.1|lbStato|TEXT|terzo", Richiesta("FRMSBSSTA.1.cmdTesti.Click."))
+    End Sub
+
+    <Fact>
+    Public Sub RadiceAggiuntaDalProgramma()
+        Dim frm As FRMSBSALB = ApriAlbero()
+        Richiesta("FRMSBSALB.1.trAlbero.GetTreeViewNode.")
+        ' a second root the program adds goes to the client at its own position
+        AddHandler frm.edNote.Click, Sub() frm.trAlbero.Nodes.Add("A2", "Seconda")
+        Assert.Contains("§FRMSBSALB.1|trAlbero|TREEDATA|NODEADDED?^1??A2??Seconda?", Richiesta("FRMSBSALB.1.edNote.Click."))
+    End Sub
+
+    <Fact>
+    Public Sub VoceAggiuntaAllaBarra()
+        Richiesta("UI:BNSBSTST.FRMSBSBAR")
+        ' on a WIN client the new item follows the three before it on the form's bar
+        Assert.Contains("NAME:tlb4|" & vbCrLf & "LOCATION:0;120|", Richiesta("FRMSBSBAR.1.cmdAggiungi.Click."))
+    End Sub
 End Class
 
 ''' <summary>
@@ -74,6 +97,7 @@ Public Class FRMSBSSTA
     Public tpDue As New NTSTabPage With {.Name = "tpDue", .Text = "Due"}
     Public WithEvents cmdCambia As New NTSButton With {.Name = "cmdCambia", .Text = "Cambia", .Location = New Point(10, 260)}
     Public WithEvents cmdAvvisa As New NTSButton With {.Name = "cmdAvvisa", .Text = "Avvisa", .Location = New Point(100, 260)}
+    Public WithEvents cmdTesti As New NTSButton With {.Name = "cmdTesti", .Text = "Testi", .Location = New Point(190, 260)}
     Public ReadOnly lstEventi As New List(Of String)
 
     Public Overloads Function Init(ByRef Menu As CLE__MENU, ByRef Param As CLE__CLDP, Optional ByVal Ditta As String = "", Optional ByRef SharedControls As CLE__EVNT = Nothing) As Boolean
@@ -84,7 +108,7 @@ Public Class FRMSBSSTA
         dtt.Rows.Add("A", "Alfa") : dtt.Rows.Add("B", "Beta")
         cbTipo.DataSource = dtt : cbTipo.ValueMember = "cod" : cbTipo.DisplayMember = "val"
         tbDati.TabPages.AddRange(New NTSTabPage() {New NTSTabPage With {.Name = "tpUno", .Text = "Uno"}, tpDue})
-        Controls.AddRange(New Control() {edCodice, edDescr, ckAttivo, cbTipo, lbStato, pnDati, tbDati, cmdCambia, cmdAvvisa})
+        Controls.AddRange(New Control() {edCodice, edDescr, ckAttivo, cbTipo, lbStato, pnDati, tbDati, cmdCambia, cmdAvvisa, cmdTesti})
         For Each oCtrl As Control In New Control() {edCodice, edDescr, ckAttivo}
             Dim strNome As String = oCtrl.Name
             AddHandler oCtrl.Enter, Sub() lstEventi.Add(strNome & ".Enter")
@@ -109,7 +133,39 @@ Public Class FRMSBSSTA
         oApp.MsgBoxInfo("Avviso")
     End Sub
 
+    Private Sub cmdTesti_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdTesti.Click
+        lbStato.Text = "primo" : edDescr.Text = "nota" : lbStato.Text = "secondo" : lbStato.Text = "terzo"
+    End Sub
+
     Private Sub cbTipo_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cbTipo.SelectedIndexChanged
         lstEventi.Add("cbTipo.SelectedIndexChanged")
+    End Sub
+End Class
+
+''' <summary>A program with its own toolbar (items 1 to 3) and a button that adds item 4 to it.</summary>
+Public Class FRMSBSBAR
+    Inherits FRM__CHIL
+
+    Public bmBarra As New NTSBarManager
+    Public tbBarra As New NTSBar
+    Public WithEvents cmdAggiungi As New NTSButton With {.Name = "cmdAggiungi", .Text = "Aggiungi", .Location = New Point(10, 40)}
+
+    Public Overloads Function Init(ByRef Menu As CLE__MENU, ByRef Param As CLE__CLDP, Optional ByVal Ditta As String = "", Optional ByRef SharedControls As CLE__EVNT = Nothing) As Boolean
+        MyBase.Init(Menu, Param, Ditta)
+        Name = Me.GetType.Name
+        Controls.Add(cmdAggiungi)
+        bmBarra.Bars.Add(tbBarra)
+        bmBarra.Form = Me
+        For n As Integer = 1 To 3
+            tbBarra.LinksPersistInfo.Add(New DevExpress.XtraBars.LinkPersistInfo(New NTSBarButtonItem With {.Id = n, .Name = "tlb" & n, .Caption = "Voce " & n}))
+        Next
+        bmBarra.EndInit()
+        Return True
+    End Function
+
+    Private Sub cmdAggiungi_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdAggiungi.Click
+        Dim tlb4 As New NTSBarButtonItem With {.Id = 4, .Name = "tlb4", .Caption = "Voce 4"}
+        tbBarra.LinksPersistInfo.Add(New DevExpress.XtraBars.LinkPersistInfo(tlb4))
+        tbBarra.ItemLinks.Add(tlb4)
     End Sub
 End Class

@@ -121,6 +121,23 @@ Public Class SbsMenuTests
         Assert.Contains("acquistati", lstPush(0))
     End Sub
 
+    <Fact>
+    Public Sub ControlliEstesiDaUiconf()
+        ' the extended controls the UICONF table adds to the form at load, by their type's name after "SytaVan."
+        Dim strValori As String = "TIPO:|CAPT:|DESC:Extra|MINV:|MAXV:|LUNG:20|DECI:|NULL:True|CKON:|CKOF:|FELD:|ZOOM:|ITEM:"
+        For Each strTipoNome As String In {"'SytaVan.NTSGrid', 'grExt'", "'SytaVan.NTSTextBoxStr', 'edExt'"}
+            f.Cld.Execute("INSERT INTO uiconf (ui_child, ui_form, ui_ctrltype, ui_ctrlname, ui_nomprop, ui_valprop, ui_parent) VALUES ('SBS.Tests', 'FRMSBSTST', " & strTipoNome & ", 'EXT', '" & strValori & "', '')", CLE__APP.DBTIPO.DBPRC)
+        Next
+        Try
+            Richiesta("UI:BNSBSTST.FRMSBSTST")
+            Dim frm As FRMSBSTST = CType(oBus.GetCurrentForm, FRMSBSTST)
+            Assert.IsType(Of NTSGrid)(frm.NTSFindControlByName(frm, "grExt"))
+            Assert.IsType(Of NTSTextBoxStr)(frm.NTSFindControlByName(frm, "edExt"))
+        Finally
+            f.Cld.Execute("DELETE FROM uiconf", CLE__APP.DBTIPO.DBPRC)
+        End Try
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         ' the forms left open (SBS_MENU.Close would also end the fixture's menu)
         For Each oRow As DataRow In CType(Campo("dttForm").GetValue(oBus), DataTable).Rows

@@ -53,17 +53,16 @@ Partial Public Class FRM__CHIL
                 strSBApp = IS_ChildRespondSB.ToString
                 If Not strSBApp = "" Then
                     nPosIniTrova = strSBApp.IndexOf(strTrova)
-                    ' A match at 1 sits right after the buffer's first §, so the start moves back
-                    ' to 0 and that § is removed as well.
-                    If nPosIniTrova = 1 Then nPosIniTrova = 0
+                    ' The entry starts at its own §, just before the key.
+                    If nPosIniTrova > 0 Then nPosIniTrova -= 1
                     If Not nPosIniTrova = -1 Then
                         Select Case nOpeType
                             Case 1, 2, 3, 4, 5, 6
-                                ' The removal runs through the § of the following entry. The old
-                                ' entry goes, and the entries before and after it stay separated
-                                ' by one §. With no later entry, it runs to the end of the buffer.
-                                nPosFinTrova = strSBApp.IndexOf("§", nPosIniTrova + strTrova.Length) + 1
-                                If nPosFinTrova = 0 Then nPosFinTrova = strSBApp.Length
+                                ' The removal runs up to the § of the following entry. The old entry
+                                ' goes, and the entries before and after it stay separated by one §.
+                                ' With no later entry, it runs to the end of the buffer.
+                                nPosFinTrova = strSBApp.IndexOf("§", nPosIniTrova + strTrova.Length)
+                                If nPosFinTrova = -1 Then nPosFinTrova = strSBApp.Length
                         End Select
                         If Not nPosIniTrova = -1 And Not nPosFinTrova = 0 Then IS_ChildRespondSB.Remove(nPosIniTrova, nPosFinTrova - nPosIniTrova)
                     End If

@@ -83,7 +83,7 @@ Partial Public Class FRM__CHIL
 				If Not oMenuItem Is Nothing Then
 					For c = 0 To mnManager.Bars(0).LinksPersistInfo.Count - 1
 						If mnManager.Bars(0).LinksPersistInfo(c).Item.Id < oMenuItem.id And
-								mnManager.Bars(0).LinksPersistInfo(c).Item.Caption.ToLower() <> "stampa" Or oApp.SO_TYPE.StartsWith("WIN") Then
+								(mnManager.Bars(0).LinksPersistInfo(c).Item.Caption.ToLower() <> "stampa" OrElse oApp.SO_TYPE.StartsWith("WIN")) Then
 
 							' "guida" is kept only when SO_TYPE is exactly "WIN", while "stampa"
 							' is kept for any SO_TYPE starting with "WIN". These filters must

@@ -358,7 +358,7 @@ Partial Public Class FRM__CHIL : Inherits DevExpress.XtraEditors.XtraForm
                     nImgSel = CType(e.Node.TreeView, NTSTreeView).ImageList.Images.IndexOfKey(e.Node.SelectedImageKey)
                 End If
                 If e.Node.Parent Is Nothing Then
-                    Call IS_ChildRespondSBAppend(Me, strPrefix & "|" & "TREEDATA|NODEADDED?" & "^" & (e.Node.TreeView.Nodes.Count - 2).ToString & "??" & CType(e.Node.TreeView, NTSTreeView).IS_GetNodeName(e.Node) & "?" & CType(e.Node.TreeView, NTSTreeView).IS_GetNodeText(e.Node) & "?" & nImg.ToString & "?" & nImgSel.ToString)
+                    Call IS_ChildRespondSBAppend(Me, strPrefix & "|" & "TREEDATA|NODEADDED?" & "^" & e.Node.Index.ToString & "??" & CType(e.Node.TreeView, NTSTreeView).IS_GetNodeName(e.Node) & "?" & CType(e.Node.TreeView, NTSTreeView).IS_GetNodeText(e.Node) & "?" & nImg.ToString & "?" & nImgSel.ToString)
                 Else
                     Call IS_ChildRespondSBAppend(Me, strPrefix & "|" & "TREEDATA|NODEADDED?" & CType(e.Node.TreeView, NTSTreeView).IS_GetNodeName(e.Node.Parent) & "?" & CType(e.Node.TreeView, NTSTreeView).IS_GetNodeName(e.Node) & "?" & CType(e.Node.TreeView, NTSTreeView).IS_GetNodeText(e.Node) & "?" & nImg.ToString & "?" & nImgSel.ToString)
                 End If

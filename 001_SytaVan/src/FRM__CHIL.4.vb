@@ -375,14 +375,14 @@ Partial Public Class FRM__CHIL
                                     ' Only grid columns are redirected to the control named in
                                     ' ui_parent.
                                     ctrlToCreate = pnToRecord
-                                    GctlCreaControlloExt(rwP("ui_ctrltype").ToString.Substring(15), rwP("ui_ctrlname").ToString, ctrlToCreate, 0, 0, rwP("ui_parent").ToString, CStr(rwP("ui_valprop")))
+                                    GctlCreaControlloExt(rwP("ui_ctrltype").ToString.Substring(8), rwP("ui_ctrlname").ToString, ctrlToCreate, 0, 0, rwP("ui_parent").ToString, CStr(rwP("ui_valprop")))
                                 Next
                                 For Each rwP As DataRow In dt.Select("ui_ctrltype <> 'SytaVan.NTSGrid'", "ui_progr")
                                     ctrlToCreate = pnToRecord
                                     If rwP("ui_ctrltype").ToString.IndexOf("NTSGridColumn") > -1 Then
                                         ctrlToCreate = NTSFindControlByName(Me, CStr(rwP("ui_parent")))
                                     End If
-                                    GctlCreaControlloExt(rwP("ui_ctrltype").ToString.Substring(15), rwP("ui_ctrlname").ToString, ctrlToCreate, 0, 0, rwP("ui_parent").ToString, CStr(rwP("ui_valprop")))
+                                    GctlCreaControlloExt(rwP("ui_ctrltype").ToString.Substring(8), rwP("ui_ctrlname").ToString, ctrlToCreate, 0, 0, rwP("ui_parent").ToString, CStr(rwP("ui_valprop")))
                                 Next
                             End If
                         End If

@@ -70,7 +70,7 @@ Partial Public Class FRM__CHIL
                     strNewCaption = System.DateTime.Now.ToFileTimeUtc().ToString
                 Loop While strNewCaption = strOldCaption
                 strOldCaption = strNewCaption
-                If ctrl.GetType().ToString().Substring(0, 18) = "SytaVan.NTS" Then
+                If ctrl.GetType().ToString().StartsWith("SytaVan.NTS") Then
                     Select Case ctrl.GetType.ToString
                         Case "SytaVan.NTSLabel"
                             If bBind Then
