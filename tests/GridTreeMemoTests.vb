@@ -71,6 +71,26 @@ Partial Public Class SbsMenuTests
     End Sub
 
     <Fact>
+    Public Sub NuovaRigaEValoreDiUnaColonnaNonFocalizzata()
+        Dim frm As FRMSBSALB = ApriAlbero()
+        Richiesta("FRMSBSALB.1.grRighe.GetGridData.")
+        ' a check column the focus is not on: the value converts by the column the message names
+        frm.dttRighe.Columns.Add("xx_flag", GetType(String))
+        Dim xx_flag As New NTSGridColumn With {.Name = "xx_flag", .Visible = True}
+        frm.grvRighe.Columns.Add(xx_flag)
+        xx_flag.NTSSetParamCHK(frm.oMenu, "Flag", "1", "0")
+        Richiesta("FRMSBSALB.1.grRighe.CellValueChanged.1.xx_flag.S")
+        Assert.Equal("1", frm.dttRighe.Rows(1)!xx_flag)
+        ' under a sort, with R1 deleted: the new row alone is Added, and it has the focus
+        CType(frm.grRighe.DataSource, BindingSource).Sort = "xx_codice"
+        frm.dttRighe.AcceptChanges()
+        frm.dttRighe.Rows(0).Delete()
+        Richiesta("FRMSBSALB.1.grRighe.GridNewRow.")
+        Assert.Equal({DataRowState.Deleted, DataRowState.Unchanged, DataRowState.Added}, frm.dttRighe.Rows.Cast(Of DataRow).Select(Function(r) r.RowState).ToArray)
+        Assert.Equal(0, frm.grvRighe.FocusedRowHandle)
+    End Sub
+
+    <Fact>
     Public Sub ImpostazioniDellaGrigliaAOgniChiusura()
         ' each close replaces the grid's settings the last one saved; a sort the client sends before a close comes back at each later open
         For n As Integer = 1 To 2

@@ -1082,8 +1082,8 @@ Public Class SBS_MENU
 
                         ' The value is "row.column.value", and the value itself may contain
                         ' dots. Example: "3.pre£qta.1.5" gives row 3, column "qta" and value
-                        ' "1.5". The conversion follows the type and repository of the focused
-                        ' column, not of the column named in the message.
+                        ' "1.5". The conversion follows the type and repository of the column
+                        ' named in the message.
                         Case "CellValueChanged"
                             bInAggServerFromClient = True
 
@@ -1097,9 +1097,9 @@ Public Class SBS_MENU
                             If strColKey.Contains("£") Then strColKey = strColKey.Substring(strColKey.IndexOf("£") + 1)
 
                             strVal = strVal.Substring(nposCol + 1)
-                            Dim oCol As NTSGridColumn = CType(CType(CType(objV, NTSGrid).DefaultView, NTSGridView).FocusedColumn, NTSGridColumn)
+                            Dim oCol As NTSGridColumn = CType(CType(CType(objV, NTSGrid).DefaultView, NTSGridView).Columns(strColKey), NTSGridColumn)
 
-                            Select Case CType(CType(CType(objV, NTSGrid).DefaultView, NTSGridView).FocusedColumn, NTSGridColumn).NTSTipoColonna
+                            Select Case oCol.NTSTipoColonna
                                 ' "S" in any case stores the column's checked value; anything
                                 ' else stores the unchecked one.
                                 Case "C"
@@ -1160,23 +1160,24 @@ Public Class SBS_MENU
 
                         ' The grid must be bound through a BindingSource over a DataTable. The
                         ' new-row flags are True only while the row is added. Afterwards the
-                        ' last row under the grid's own filter and sort gets the focus, and a
-                        ' row left Unchanged is marked Added.
+                        ' new row gets the focus at its place under the grid's own filter and
+                        ' sort, and is marked Added if left Unchanged.
                         Case "GridNewRow"
 
                             bInGridNewRow = True
 
                             CType(CType(objV, NTSGrid).DefaultView, NTSGridView).IS_bInGridNewRow = True
                             Dim oTb As DataTable = CType(CType(CType(objV, NTSGrid).DataSource, BindingSource).DataSource, DataTable)
-                            oTb.Rows.Add(oTb.NewRow)
+                            Dim oNewRow As DataRow = oTb.NewRow
+                            oTb.Rows.Add(oNewRow)
 
                             bInGridNewRow = False
 
 
                             'Flag di funzionamento su newrow
                             Dim aRw() As DataRow = oTb.Select(CType(objV, NTSGrid).IS_BindingSourceFilter, CType(objV, NTSGrid).IS_BindingSourceSort)
-                            CType(CType(objV, NTSGrid).DefaultView, NTSGridView).FocusedRowHandle = aRw.Length - 1
-                            If oTb.Rows(aRw.Length - 1).RowState = DataRowState.Unchanged Then oTb.Rows(aRw.Length - 1).SetAdded()
+                            CType(CType(objV, NTSGrid).DefaultView, NTSGridView).FocusedRowHandle = Array.IndexOf(aRw, oNewRow)
+                            If oNewRow.RowState = DataRowState.Unchanged Then oNewRow.SetAdded()
 
                             CType(CType(objV, NTSGrid).DefaultView, NTSGridView).IS_bInGridNewRow = False
                             Me.SetCtrlFocus(CType(objV, Control))

@@ -328,7 +328,7 @@ Partial Public Class SockClient
                                                 ".REMOTE_IP: " & sckListen.arConn.Rows(nn)("RemoteIp").ToString &
                                                 ".Params: " & CType(sckListen.arConn.Rows(nn)("SckCli"), SockClient).strParams &
                                                 ".PERSO: " & CType(sckListen.arConn.Rows(nn)("SckCli"), SockClient).bConnLost &
-                                                ".Ultima conn: " & dtReq.ToString &
+                                                ".Ultima conn: " & CType(sckListen.arConn.Rows(nn)("SckCli"), SockClient).dtReq.ToString &
                                                 vbCrLf
                                         Next
                                         If strTemp.Trim = "" Then
