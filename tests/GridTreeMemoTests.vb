@@ -88,6 +88,57 @@ Partial Public Class SbsMenuTests
             f.Cld.Execute("DELETE FROM uiconf", CLE__APP.DBTIPO.DBPRC)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub OrdinamentoFiltroEListaDellaGriglia()
+        Dim frm As FRMSBSALB = ApriAlbero()
+        Dim grv As NTSGridView = frm.grvRighe
+        ' outside the server (there the grid never enables its own sort and filter), answers and messages without a client
+        ImpostaBis(False)
+        f.App.Batch = True
+        f.Cld.Execute("INSERT INTO artico (ar_codart, ar_descr) VALUES ('R1', 'Prima'), ('R2', 'Seconda')", CLE__APP.DBTIPO.DBAZI)
+        Try
+            ' sort/filter without totals: no footer with the totals
+            grv.AbilidaDisabilitaSortFilter(False)
+            Assert.True(grv.NTSGetColumnFilterStatus)
+            Assert.False(grv.OptionsView.ShowFooter)
+            ' the sort as query text
+            frm.xx_codice.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending
+            Assert.Equal("xx_codice ASC", grv.NTSGetSortQuery.Trim)
+            ' the selection list holds the items the filtered grid shows
+            CType(frm.grRighe.DataSource, BindingSource).Filter = "xx_codice = 'R2'"
+            grv.FocusedRowHandle = 0
+            grv.FocusedColumn = frm.xx_codice
+            Assert.True(grv.GeneraListaSelez())
+            Assert.Equal("R2", String.Join(" ", f.Cld.OpenRecordset("SELECT lsa_codart FROM listsar", CLE__APP.DBTIPO.DBAZI).Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+        Finally
+            f.App.Batch = False
+            ImpostaBis(True)
+            f.Cld.Execute("DELETE FROM artico WHERE ar_codart IN ('R1', 'R2')", CLE__APP.DBTIPO.DBAZI)
+            f.Cld.Execute("DELETE FROM tablsar", CLE__APP.DBTIPO.DBAZI)
+            f.Cld.Execute("DELETE FROM listsar", CLE__APP.DBTIPO.DBAZI)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FattoreDelComboEBottoneDellaData()
+        Dim frm As FRMSBSALB = ApriAlbero()
+        ' entering a combo box with no items leaves the interface factor as it was
+        CLN__STD.dMoltiplicatoreInterfaccia = 1.25D
+        Try
+            Dim cb As New NTSComboBox
+            cb.NTSComboBox_Enter(cb, EventArgs.Empty)
+            Assert.Equal(1.25D, CLN__STD.dMoltiplicatoreInterfaccia)
+        Finally
+            CLN__STD.dMoltiplicatoreInterfaccia = 1
+        End Try
+        ' a date field's calendar button follows the form's strVisButtonZoom from its first NTSSetParam
+        Dim edData As New NTSTextBoxData
+        frm.Controls.Add(edData)
+        frm.strVisButtonZoom = "0"
+        edData.NTSSetParam(f.Menu, "Data", False)
+        Assert.False(edData.Properties.Buttons(0).Visible)
+    End Sub
 End Class
 
 ''' <summary>The child program of these tests: a grid on a DataTable, a tree, a memo box, a rich text box, a button that opens the memo form, buttons that add, remove and select a node, one that closes the form; its Init applies the user's settings (GctlSetRoules) as a child program does.</summary>

@@ -136,8 +136,8 @@ Public Class NTSButton
     Public Sub NTSButton_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If frmBase Is Nothing Then Exit Sub
 
-        ' Outside form editing, any drag still in progress is stopped.
-        If Not frmBase.bInEditingForm Then frmBase.StopDragDrop(Nothing, 0, 0)
+        ' In form editing, any drag still in progress is stopped.
+        If frmBase.bInEditingForm Then frmBase.StopDragDrop(Nothing, 0, 0)
 
         ' The script hook "<Name>_Click" runs on every mouse up, whatever the button, so a real
         ' click and IS_NTSClick both reach it.

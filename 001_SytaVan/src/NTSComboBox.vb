@@ -523,6 +523,7 @@ Public Class NTSComboBox
 			Me.Focus()
 			
 		Catch ex As Exception
+		Finally
 			dMoltiplicatoreInterfaccia = dSaveMoltiplicatoreInterfaccia
 		End Try
 	End Sub

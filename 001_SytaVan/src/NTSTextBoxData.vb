@@ -69,9 +69,7 @@ Public Class NTSTextBoxData
 
         Me.ColoreSfondoStd = Me.BackColor
 
-        ' strTipo still holds the type from any earlier call at this point. It is assigned further
-        ' down.
-        If MyBase.Properties.Buttons.Count > 0 AndAlso Me.strTipo = "D" Then
+        If MyBase.Properties.Buttons.Count > 0 AndAlso Tipo = "D" Then
             If frmBase.strVisButtonZoom = "-1" OrElse frmBase.strVisButtonZoom = "1" Then
                 MyBase.Properties.Buttons(0).Visible = True
             Else

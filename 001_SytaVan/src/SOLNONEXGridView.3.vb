@@ -422,7 +422,7 @@ Partial Public Class NTSGridView
 			strSort = strSort.Substring(0, strSort.Length - 5)
 		End If
 
-		Return ""
+		Return strSort
 
 
 	End Function

@@ -198,8 +198,8 @@ Partial Public Class NTSGridView
                 Case 4
                     NTSExport(frmMenu.nResult)
                 Case 5
-                    ' Codes 5 and 15 run the same toggle; the flag only adds "WithTotal" to the
-                    ' event arguments.
+                    ' Codes 5 and 15 run the same toggle; only 15 turns on the Sum totals and adds
+                    ' "WithTotal" to the event arguments.
                     AbilidaDisabilitaSortFilter(False)
                 Case 6
                     NTSEsplodiCella()
@@ -267,7 +267,7 @@ Partial Public Class NTSGridView
         Try
             RaiseEvent NTSBeforeGridConfig(Me, New NTSEventArgs("ColumnSortFilter", IIf(bVisTot, "WithTotal", "").ToString))
             If bColumnfilter = False Then
-                EnableColumnSortFilter(True)
+                EnableColumnSortFilter(bVisTot)
             Else
                 DisableColumnSortFilter()
             End If
@@ -477,11 +477,11 @@ Partial Public Class NTSGridView
             DtbArtiList.AcceptChanges()
             'genero lista con codici articolo/cliente-fornitore
             If strCriterio = "C" Then
-                If oMenu.GeneraListaSel(CType(Me.GridControl.FindForm, FRM__CHIL).DittaCorrente, strCriterio, strNomeTabella, nNewIndice, strKeyZoomCliFor, "", DtbRigGrid) = False Then
+                If oMenu.GeneraListaSel(CType(Me.GridControl.FindForm, FRM__CHIL).DittaCorrente, strCriterio, strNomeTabella, nNewIndice, strKeyZoomCliFor, "", DtbArtiList) = False Then
                     Return False
                 End If
             Else
-                If oMenu.GeneraListaSel(CType(Me.GridControl.FindForm, FRM__CHIL).DittaCorrente, strCriterio, strNomeTabella, nNewIndice, strKeyZoomArti, strKeyZoomFase, DtbRigGrid) = False Then
+                If oMenu.GeneraListaSel(CType(Me.GridControl.FindForm, FRM__CHIL).DittaCorrente, strCriterio, strNomeTabella, nNewIndice, strKeyZoomArti, strKeyZoomFase, DtbArtiList) = False Then
                     Return False
                 End If
             End If

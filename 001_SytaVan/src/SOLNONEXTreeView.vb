@@ -26,8 +26,8 @@ Public Class NTSTreeView
 
 #Region "Funzioni per Ridimensionamento.."
     Public Sub NTSTreeView_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
-        ' This handler does nothing while the form is in editing mode.
-        If Not Me.frmBase Is Nothing AndAlso Me.frmBase.bInEditingForm Then Exit Sub
+        ' This handler acts only while the form is in editing mode.
+        If Me.frmBase Is Nothing OrElse Not Me.frmBase.bInEditingForm Then Exit Sub
         frmBase.ResizeControlDragDrop()
 
         If (Control.ModifierKeys And System.Windows.Forms.Keys.Control) <> System.Windows.Forms.Keys.Control And (Control.ModifierKeys And System.Windows.Forms.Keys.Alt) <> System.Windows.Forms.Keys.Alt Then
@@ -47,7 +47,7 @@ Public Class NTSTreeView
 
     Public Sub NTSTreeView_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
 
-        If Not Me.frmBase Is Nothing AndAlso Me.frmBase.bInEditingForm Then Exit Sub
+        If Me.frmBase Is Nothing OrElse Not Me.frmBase.bInEditingForm Then Exit Sub
 
         If (Control.ModifierKeys And System.Windows.Forms.Keys.Control) = System.Windows.Forms.Keys.Control OrElse (Control.ModifierKeys And System.Windows.Forms.Keys.Alt) = System.Windows.Forms.Keys.Alt Then
         ElseIf e.Button = Windows.Forms.MouseButtons.Left Then
