@@ -113,18 +113,17 @@ Public Class CldMenuTests
     ''' <summary>Messages: under SBS (CLN__STD.IsBis) every conversation of the user comes back, with its last text.</summary>
     <Fact>
     Public Sub ConversazioniDellUtenteSottoSbs()
-        Dim fiBis As Reflection.FieldInfo = GetType(CLN__STD).GetField("BUSIS", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
         Sql("DELETE FROM emails", DBTIPO.DBAZI)
         Sql("DELETE FROM emaildes", DBTIPO.DBAZI)
         Sql("INSERT INTO emails (em_id, em_tipo, em_ogprogr, em_dtorsent, em_testomsg) VALUES (1, 'S', 7, '2024-05-02 10:00:00', 'Ciao')", DBTIPO.DBAZI)
         Sql("INSERT INTO emaildes (emd_id, emd_riga, emd_tipodes, emd_opdest) VALUES (1, 1, 'B', 'admin')", DBTIPO.DBAZI)
-        fiBis.SetValue(Nothing, True)
+        SbsMenuTests.ImpostaBis(True)
         Try
             Dim dtt As DataTable = Nothing
             Assert.True(c.SocialGetMessaggi(dtt))
             Assert.Equal("7:Ciao", String.Join(" ", dtt.Rows.Cast(Of DataRow).Select(Function(r) r("ID").ToString & ":" & r("em_testomsg").ToString)))
         Finally
-            fiBis.SetValue(Nothing, False)
+            SbsMenuTests.ImpostaBis(False)
             Sql("DELETE FROM emails", DBTIPO.DBAZI)
             Sql("DELETE FROM emaildes", DBTIPO.DBAZI)
         End Try

@@ -50,7 +50,7 @@ Public Class SbsMenuTests
         Return GetType(SBS_MENU).GetField(strNome, BindingFlags.Instance Or BindingFlags.NonPublic)
     End Function
 
-    Private Shared Sub ImpostaBis(ByVal bVal As Boolean)
+    Friend Shared Sub ImpostaBis(ByVal bVal As Boolean)
         GetType(CLN__STD).GetField("BUSIS", BindingFlags.Static Or BindingFlags.NonPublic).SetValue(Nothing, bVal)
     End Sub
 
