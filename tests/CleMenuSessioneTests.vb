@@ -322,6 +322,10 @@ Public Class CleMenuSessioneTests
         Assert.Equal("Server=srv1;Database=AZNUOVA;UID=sa;PWD=pw;", f.Cld.OpenRecordset("SELECT az_adoconnect FROM aziende WHERE AzCodaz = 'AZNUOVA'", DBTIPO.DBPRC).Rows(0)(0))
         ' the operator may log on to it
         Assert.Equal("True admin admin AZNUOVA", Accesso("admin", "admin", "AZNUOVA"))
+        ' and it is in the list of the companies the operator may open
+        Dim dsAziende As DataSet = Nothing
+        Assert.True(m.LeggiAziendeOperatore(dsAziende, "admin", "admin"))
+        Assert.Single(dsAziende.Tables("AZIENDE").Select("AzCodaz = 'AZNUOVA'"))
     End Sub
 
     <Fact>

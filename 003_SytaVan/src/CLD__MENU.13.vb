@@ -292,8 +292,8 @@ Partial Public Class CLD__MENU
         Dim strSQL As String = ""
 
         Try
-            strSQL = "INSERT INTO aziende (azcodaz, azdescr, az_adoconnect) VALUES (@p0, @p1, @p2)"
-            ExecutePar(strSQL, CLE__APP.DBTIPO.DBPRC, strA, strD, "Server=" & strS & ";Database=" & strA & ";UID=" & strU & ";PWD=" & strP & ";")
+            strSQL = "INSERT INTO aziende (azcodaz, azdescr, az_adoconnect, AzSubdatatype) VALUES (@p0, @p1, @p2, @p3)"
+            ExecutePar(strSQL, CLE__APP.DBTIPO.DBPRC, strA, strD, "Server=" & strS & ";Database=" & strA & ";UID=" & strU & ";PWD=" & strP & ";", "")
 
             Return True
         Catch ex As Exception
