@@ -253,8 +253,8 @@ Partial Public Class NTSGridView
             strStatus.Append(";" & "MAXL:" & objCol.nMaxLen)
             ' IS_ColumnSort must not be Nothing. Each entry reads "name-value:" and must end with
             ' a colon: "cod-ASC:" gives "SORT:ASC".
-            If CType(objCol.View, NTSGridView).IS_ColumnSort.Contains(objCol.Name & "-") Then
-                Dim nPosInj As Integer = CType(objCol.View, NTSGridView).IS_ColumnSort.IndexOf(objCol.Name & "-")
+            If (":" & CType(objCol.View, NTSGridView).IS_ColumnSort).Contains(":" & objCol.Name & "-") Then
+                Dim nPosInj As Integer = (":" & CType(objCol.View, NTSGridView).IS_ColumnSort).IndexOf(":" & objCol.Name & "-")
                 nPosInj = nPosInj + objCol.Name.Length + 1
                 Dim nPosIn As Integer = CType(objCol.View, NTSGridView).IS_ColumnSort.IndexOf(":", nPosInj)
                 strStatus.Append(";" & "SORT:" & CType(objCol.View, NTSGridView).IS_ColumnSort.Substring(nPosInj, nPosIn - nPosInj))
