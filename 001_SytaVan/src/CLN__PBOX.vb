@@ -124,7 +124,7 @@ Public Class NTSPanel
         ' In editing mode, with neither Ctrl nor Alt held, within 7 of the bottom-right corner
         ' shows the resize cursor and within 7 of the top-left corner shows the move cursor.
         If (Not ((Control.ModifierKeys And Keys.Control) = Keys.Control) AndAlso Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt)) Then
-            If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+            If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                 Me.Cursor = System.Windows.Forms.Cursors.SizeNWSE
             Else
                 If e.Y < 7 And e.X < 7 Then
@@ -146,7 +146,7 @@ Public Class NTSPanel
         ' left button starts one.
         If Not ((Control.ModifierKeys And Keys.Control) = Keys.Control) AndAlso Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) Then
             If e.Button = System.Windows.Forms.MouseButtons.Left Then
-                If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+                If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                     frmBase.StartDragDrop(Me, True)
                 Else
                     If e.Y < 7 And e.X < 7 Then
@@ -425,8 +425,8 @@ Public Class NTSPictureBox
             If Not Value Is Nothing Then
                 mnuPopup = New NTSPopupMenu
                 mnuPopup.Manager = Value.Manager
-                mnuContext = Value
             End If
+            mnuContext = Value
         End Set
     End Property
 
@@ -462,7 +462,7 @@ Public Class NTSPictureBox
         CType(frmLoc, FRM__CHIL).ResizeControlDragDrop()
 
         If Not ((Control.ModifierKeys And Keys.Control) = Keys.Control) And Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) Then
-            If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+            If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                 Me.Cursor = System.Windows.Forms.Cursors.SizeNWSE
             Else
                 If e.Y < 7 And e.X < 7 Then
@@ -483,7 +483,7 @@ Public Class NTSPictureBox
 
         If Not ((Control.ModifierKeys And Keys.Control) = Keys.Control) And Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) Then
             If e.Button = System.Windows.Forms.MouseButtons.Left Then
-                If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+                If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                     CType(FindForm(), FRM__CHIL).StartDragDrop(Me, True)
                     Return
                 Else
