@@ -20,7 +20,7 @@ Public Class FRMCTLEXT
         StartDrag(lbTextBoxData, "NTSTextBoxData")
     End Sub
     Private Sub lbMemoBox_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lbMemoBox.MouseDown
-        StartDrag(lbTextBoxData, "NTSMemoBox")
+        StartDrag(lbMemoBox, "NTSMemoBox")
     End Sub
     Private Sub lbLabel_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lbLabel.MouseDown
         StartDrag(lbLabel, "NTSLabel")
