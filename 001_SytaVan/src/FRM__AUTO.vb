@@ -293,7 +293,7 @@ Public Class FRM__AUTO
                 If nIpadY > nNewY Then
                     If nIpadY - nNewY > 5 Then
                         If oScrollBar.Value < oScrollBar.Maximum Then
-                            If oScrollBar.Maximum < oScrollBar.Value + (nIpadY - nNewY) Then
+                            If oScrollBar.Maximum < oScrollBar.Value + ((nIpadY - nNewY) / 4) Then
                                 oScrollBar.Value = oScrollBar.Maximum
                             Else
                                 oScrollBar.Value = oScrollBar.Value + ((nIpadY - nNewY) / 4)
@@ -304,7 +304,7 @@ Public Class FRM__AUTO
                 Else
                     If nNewY - nIpadY > 5 Then
                         If oScrollBar.Value > 0 Then
-                            If oScrollBar.Value - (nNewY - nIpadY) < 0 Then
+                            If oScrollBar.Value - ((nNewY - nIpadY) / 4) < 0 Then
                                 oScrollBar.Value = 0
                             Else
                                 oScrollBar.Value = oScrollBar.Value - ((nNewY - nIpadY) / 4)
