@@ -134,9 +134,9 @@ Partial Public Class FRM__CHIL
                 End If
             ElseIf oCtrl.GetType.ToString.IndexOf("NTSButton") > -1 Then
                 If bPerRestore = True Then
-                    ' When Text is blank, ImageText is saved, which matches the property written
-                    ' below.
-                    dttGctlRestore.Rows.Add(oCtrl.GetType.ToString, oCtrl, ".", ".", "TEXT", IIf(oCtrl.Text.trim = "", oCtrl.ImageText, oCtrl.Text), dtrT("ui_ctrlname").ToString)
+                    ' When ImageText is not blank, ImageText is saved, which matches the property
+                    ' written below.
+                    dttGctlRestore.Rows.Add(oCtrl.GetType.ToString, oCtrl, ".", ".", "TEXT", IIf(oCtrl.ImageText.Trim <> "", oCtrl.ImageText, oCtrl.Text), dtrT("ui_ctrlname").ToString)
                 End If
                 If oCtrl.ImageText.Trim <> "" Then
                     oCtrl.ImageText = strValue
