@@ -91,6 +91,19 @@ Partial Public Class SbsMenuTests
     End Sub
 
     <Fact>
+    Public Sub OrdineDelleColonneDellUtente()
+        ' the user's column order, with no other column rule, is applied at the open
+        For Each strCol As String In {"'xx_descr', '0'", "'xx_codice', '1'"}
+            f.Cld.Execute("INSERT INTO uiconf (ui_child, ui_form, ui_opnome, ui_ctrltype, ui_ctrlname, ui_nomprop, ui_gridcol, ui_valprop) VALUES ('SBS.Tests', 'FRMSBSALB', " & CLN__STD.CStrSQL(f.App.User.Nome) & ", 'SytaVan.NTSGridView', 'grvRighe', 'F2ZORDER', " & strCol & ")", CLE__APP.DBTIPO.DBPRC)
+        Next
+        Try
+            Assert.Equal(0, ApriAlbero().xx_descr.VisibleIndex)
+        Finally
+            f.Cld.Execute("DELETE FROM uiconf", CLE__APP.DBTIPO.DBPRC)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ImpostazioniDellaGrigliaAOgniChiusura()
         ' each close replaces the grid's settings the last one saved; a sort the client sends before a close comes back at each later open
         For n As Integer = 1 To 2
