@@ -110,14 +110,14 @@ Partial Public Class FRM__CHIL
             '--colonna di griglia
             If strTipoControllo.IndexOf("NTSGridColumn") > -1 Then
                 ' A column needs a parent whose type name contains NTSGridView. Duplicate names
-                ' are rejected by an exact, case-sensitive match against the existing column
+                ' are rejected by a case-insensitive match against the existing column
                 ' names.
                 If strTipo.IndexOf("NTSGridView") = -1 Then
                     oApp.MsgBoxErr(CType(Me.FindForm, FRM__CHIL).oApp.Tr(Me, 127791222132031250, "Colonne di griglia possono essere inserite solo in una griglia. Creazione controllo annullata"))
                     Return False
                 Else
                     For lIndex = 0 To CType(oParent, NTSGridView).Columns.Count - 1
-                        If CType(oParent, NTSGridView).Columns(lIndex).Name = strControlName Then
+                        If CType(oParent, NTSGridView).Columns(lIndex).Name.ToLower = strControlName.ToLower Then
                             oApp.MsgBoxErr(CType(Me.FindForm, FRM__CHIL).oApp.Tr(Me, 127791222132187500, "Esiste già una colonna con nome '|" & strControlName & "|'. Creazione controllo annullata"))
                             Return False
                         End If
