@@ -530,6 +530,7 @@ Partial Public Class FRM__CHIL
             dlgObj.Init(oMenu, Nothing, "", Nothing)
             dlgObj.arReports = arReports
             dlgObj.ShowDialog(Me)
+            bRet = (dlgObj.DialogResult = DialogResult.OK)
 
             dlgObj.Dispose()
             dlgObj = Nothing
@@ -555,6 +556,7 @@ Partial Public Class FRM__CHIL
             dlgObj.dttParam = dttParam
             dlgObj.Text = oApp.Tr(Me, 130302042279809048, "Parametri stampa ") + strRprtName
             dlgObj.ShowDialog(Me)
+            bRet = (dlgObj.DialogResult = DialogResult.OK)
             ' Clears the dialog's reference before disposal, so it no longer holds the caller's
             ' table.
             dlgObj.dttParam = Nothing
