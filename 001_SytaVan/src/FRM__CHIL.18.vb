@@ -217,7 +217,7 @@ Partial Public Class FRM__CHIL
             Case Else
                 'Numerica
                 If e.KeyValue >= Keys.NumPad0 And e.KeyValue <= Keys.NumPad9 Then
-                    If objControlSel.GetType.ToString = "SytaVan.NTSGrid" Then
+                    If Not objControlSel Is Nothing AndAlso objControlSel.GetType.ToString = "SytaVan.NTSGrid" Then
                         ' On a grid row with a negative handle the character is dropped but an
                         ' empty entry is kept.
                         If CType(CType(CType(objControlSel, NTSGrid).DefaultView, DevExpress.XtraGrid.Views.Base.ColumnView), NTSGridView).FocusedRowHandle < 0 Then
@@ -230,17 +230,17 @@ Partial Public Class FRM__CHIL
                     End If
                 End If
 
-                ' 48 to 90 covers digits and letters. Chr always gives the uppercase letter, and
+                ' 48 to 90 covers digits and letters. Letters are stored in lowercase, and
                 ' Shift is carried only by the "+" modifier.
                 If e.KeyValue >= 48 And e.KeyValue <= 90 Then
-                    If objControlSel.GetType.ToString = "SytaVan.NTSGrid" Then
+                    If Not objControlSel Is Nothing AndAlso objControlSel.GetType.ToString = "SytaVan.NTSGrid" Then
                         If CType(CType(CType(objControlSel, NTSGrid).DefaultView, DevExpress.XtraGrid.Views.Base.ColumnView), NTSGridView).FocusedRowHandle < 0 Then
                             strCurrentFocusedControl = strCurrentFocusedControl + "|"
                         Else
-                            strCurrentFocusedControl = strCurrentFocusedControl + Chr(e.KeyValue) + "|"
+                            strCurrentFocusedControl = strCurrentFocusedControl + LCase(Chr(e.KeyValue)) + "|"
                         End If
                     Else
-                        strCurrentFocusedControl = strCurrentFocusedControl + Chr(e.KeyValue) + "|"
+                        strCurrentFocusedControl = strCurrentFocusedControl + LCase(Chr(e.KeyValue)) + "|"
                     End If
                 End If
 
@@ -318,10 +318,10 @@ Partial Public Class FRM__CHIL
 
                 strKey = apstrControlli(i)
                 If strKey.Length > 0 Then
-                    ' When an entry differs from the previous one only in its last character, only
-                    ' that last character is sent, e.g. "txtCode§4" after "txtCode§3" sends "4".
+                    ' When a focus-prefixed entry ending in one character differs from the previous
+                    ' one only in that character, only it is sent, e.g. "txtCode§4" after "txtCode§3" sends "4".
                     ' The "....." seed keeps the first entry from matching.
-                    If strUltimoControlloInMacro.Substring(0, strUltimoControlloInMacro.Length - 1) = strKey.Substring(0, strKey.Length - 1) Then
+                    If strUltimoControlloInMacro.Length > 0 AndAlso strKey.IndexOf("§") = strKey.Length - 2 AndAlso strUltimoControlloInMacro.Substring(0, strUltimoControlloInMacro.Length - 1) = strKey.Substring(0, strKey.Length - 1) Then
                         strKey = strKey.Substring(strKey.Length - 1)
                     End If
                 End If
@@ -429,7 +429,8 @@ Partial Public Class FRM__CHIL
         Dim nCont As Integer
         Dim bFromMaximized As Boolean
 
-        If Me.WindowState = FormWindowState.Maximized Then Me.WindowState = FormWindowState.Normal
+        bFromMaximized = (Me.WindowState = FormWindowState.Maximized)
+        If bFromMaximized Then Me.WindowState = FormWindowState.Normal
 
         ' The original MinimumSize is captured only once, so later roll-ups do not save the
         ' zero-height limit set below.
@@ -438,7 +439,6 @@ Partial Public Class FRM__CHIL
         ' A zero minimum height lets the loop shrink the window.
         MinimumSize = New System.Drawing.Size(MinimumSize.Width, 0)
 
-        bFromMaximized = False
         If Me.WindowState = FormWindowState.Maximized Then
             Me.WindowState = FormWindowState.Normal
             bFromMaximized = True
