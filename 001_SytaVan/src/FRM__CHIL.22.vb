@@ -37,7 +37,7 @@ Partial Public Class FRM__CHIL
             Ch = "'"
         ElseIf e.KeyValue = 189 And e.Shift = True Then
             Ch = "_"
-        ElseIf e.KeyValue > 144 AndAlso e.KeyCode.ToString.ToLower.IndexOf("oem") > -1 Then
+        ElseIf e.KeyValue > 144 AndAlso e.KeyValue <> 220 AndAlso e.KeyCode.ToString.ToLower.IndexOf("oem") > -1 Then
             ' OEM keys map by subtracting 144 from the key value. For example, key value 190 gives
             ' Chr(46), ".".
             Ch = Chr(e.KeyValue - 144)
@@ -64,7 +64,7 @@ Partial Public Class FRM__CHIL
                     If e.Shift Then
                         Ch = "|"
                     Else
-                        Ch = Chr(e.KeyValue)
+                        Ch = "\"
                     End If
                 ' On the digit row, Shift gives the symbol coded here for that key. Without Shift,
                 ' the digit itself is returned.
@@ -178,7 +178,7 @@ Partial Public Class FRM__CHIL
                     ' "SYTAVAN.", becomes the form name. A matching line with fewer than four
                     ' fields throws, and the call returns Nothing.
                     If System.IO.File.Exists(oApp.ServerDir & "\Script\DLLMAP.INI") Then
-                        Dim oFile As System.IO.StreamReader = New System.IO.StreamReader(oApp.ServerDir & "\Script\DLLMAP.INI")
+                        Using oFile As System.IO.StreamReader = New System.IO.StreamReader(oApp.ServerDir & "\Script\DLLMAP.INI")
                         Dim sLine As String = ""
                         Do While Not oFile.EndOfStream
                             sLine = oFile.ReadLine.ToUpper
@@ -199,6 +199,7 @@ Partial Public Class FRM__CHIL
                             End If
                         Loop
                         oFile.Close()
+                        End Using
                     End If
                 End If
                 ' The setting key uses the name as mapped so far. Its value is split on ";" and
