@@ -490,7 +490,7 @@ Partial Public Class FRM__CHIL
                 Me.IS_ChildRespondSBAppend(Me, Me.Name & "|TXTFILE|" & IS_PdfToString(strParms))
             End If
         Else
-            Dim p As New System.Diagnostics.Process()
+            Using p As New System.Diagnostics.Process()
             p.StartInfo.FileName = strFileName
             p.StartInfo.Arguments = strParms
             ' On .NET Framework, StartInfo defaults to shell execution, so strFileName may also be
@@ -502,7 +502,7 @@ Partial Public Class FRM__CHIL
             Else
                 nExit = -1
             End If
-
+            End Using
         End If
         Return nExit
     End Function
