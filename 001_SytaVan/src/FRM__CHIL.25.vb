@@ -39,7 +39,7 @@ Partial Public Class FRM__CHIL
                 Dim iNumObj As Integer
                 Me.AutoSize() = False
                 Me.AutoScroll() = False
-                iNumObj = Me.Controls.Count - 1
+                iNumObj = Me.Controls.Count
                 i = 0
                 Me.IS_PNFORM.Size = Size
                 ' Moving a control into the panel removes it from Me.Controls, so the next control
