@@ -300,8 +300,8 @@ Partial Public Class FRM__CHIL
         If aRows.Length = 0 OrElse aRows(0).Item("size").ToString <> CType(sender, Control).Height.ToString & ";" & CType(sender, Control).Width.ToString Then
 
             If aRows.Length > 0 Then
-                bAnchoredRight = (CType(sender, Control).Anchor And AnchorStyles.Right And AnchorStyles.Left) <> 0
-                bAnchoredBottom = (CType(sender, Control).Anchor And AnchorStyles.Top And AnchorStyles.Bottom) <> 0
+                bAnchoredRight = (CType(sender, Control).Anchor And AnchorStyles.Right) <> 0
+                bAnchoredBottom = (CType(sender, Control).Anchor And AnchorStyles.Bottom) <> 0
                 ' Fill-docked controls on a WIN system are never sent a SIZE. Their stored size is
                 ' still updated.
                 If CType(sender, Control).Dock = DockStyle.Fill And oApp.SO_TYPE = "WIN" Then
