@@ -154,10 +154,10 @@ Partial Public Class FRM__CHIL
         ElseIf e.ListChangedType = ListChangedType.ItemAdded Then
             IS_NTSUIcontrol_NTSGrid_DataSourceListChanged_GetDataRows(sender, dtt, dtrArr, True, False)
 
-            ' An index equal to the committed row count points past the table's rows, so nothing
+            ' An index at or past the filtered row count points past the selected rows, so nothing
             ' is sent. For example, 5 rows with NewIndex 5. The row cache has already been rebuilt
             ' at this point.
-            If e.NewIndex = dtt.Rows.Count Then Exit Sub
+            If e.NewIndex >= dtrArr.Length Then Exit Sub
             IS_ChildRespondSBAppend(Me, IS_GetCtrlNamePrefix(GridCTRL) & GridCTRL.Name & "|DATA|ROWADDED:" & e.NewIndex.ToString)
             Dim nCol As Integer
             For nCol = 0 To CType(GridCTRL.DefaultView, NTSGridView).Columns.Count - 1
