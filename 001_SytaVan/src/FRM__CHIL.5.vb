@@ -25,9 +25,9 @@ Partial Public Class FRM__CHIL
   Public Sub NTSFormClearDataBinding(ByVal ctrlIn As Control)
     Try
       For Each ctrl As Control In ctrlIn.Controls
-        If ctrlIn.GetType.ToString = "SytaVan.NTSGrid" Then
-          If CType(ctrlIn, SytaVan.NTSGrid).Ext_DataSoruce <> "" Then
-            CType(ctrlIn, SytaVan.NTSGrid).DataSource = Nothing
+        If ctrl.GetType.ToString = "SytaVan.NTSGrid" Then
+          If CType(ctrl, SytaVan.NTSGrid).Ext_DataSoruce <> "" Then
+            CType(ctrl, SytaVan.NTSGrid).DataSource = Nothing
           End If
         End If
         ' Every child's bindings are cleared, and recursion reaches all nested containers.
