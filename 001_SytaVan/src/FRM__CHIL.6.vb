@@ -35,14 +35,14 @@ Partial Public Class FRM__CHIL
         Else
           BindingS = CType(CType(ctrl, NTSGrid).DataSource, System.Windows.Forms.BindingSource)
         End If
-        ' A qualifying control with no BindingSource ends this level at once. The remaining
-        ' siblings are skipped and no file is written for it.
-        If BindingS Is Nothing Then Exit Sub
+        ' A qualifying control with no BindingSource is skipped, and the loop goes on with its
+        ' siblings.
+        If BindingS Is Nothing Then Continue For
 
         myTab = CType(BindingS.DataSource, System.Data.DataTable)
         ' strOldTab is ByRef and "§"-separated, so a table met again in a nested container gets no
         ' second set of handlers.
-        If strOldTab.IndexOf(myTab.TableName) = -1 Then
+        If ("§" & strOldTab).IndexOf("§" & myTab.TableName & "§") = -1 Then
           strFunctionBeforeColumn = "Public Overridable Sub BeforeColUpdate_" & myTab.TableName & "(ByVal sender As Object, ByVal e As DataColumnChangeEventArgs)" & ControlChars.CrLf
           strFunctionBeforeColumn &= ControlChars.CrLf
           strFunctionBeforeColumn &= " Try" & ControlChars.CrLf
@@ -55,7 +55,7 @@ Partial Public Class FRM__CHIL
 
           For i = 0 To myTab.Columns.Count - 1
             ' Columns starting with XX and the TS column get neither a Case nor a stub.
-            If myTab.Columns(i).ColumnName.ToUpper.Substring(0, 2) <> "XX" And
+            If Not myTab.Columns(i).ColumnName.ToUpper.StartsWith("XX") And
               myTab.Columns(i).ColumnName.ToUpper <> "TS" Then
               strFunctionBeforeColumn &= "     Case """ & myTab.Columns(i).ColumnName.ToUpper & """: " & "BeforeColUpdate_" & myTab.TableName & "_" & myTab.Columns(i).ColumnName & "(sender, e)" & ControlChars.CrLf
 
@@ -106,7 +106,7 @@ Partial Public Class FRM__CHIL
                                                                   "     Return" & ControlChars.CrLf &
                                                                   "   End If" & ControlChars.CrLf,
                                                                   "   If strPrevCelValue.IndexOf(e.Column.ColumnName.ToUpper & "";"") > -1 Then" & ControlChars.CrLf &
-                                                                  "       strPrevCelValue = strPrevCelValue.Remove(strPrevCelValue.IndexOf(e.Column.ColumnName.ToUpper & "";""), e.Column.ColumnName.ToUpper.Length - 1)" & ControlChars.CrLf &
+                                                                  "       strPrevCelValue = strPrevCelValue.Remove(strPrevCelValue.IndexOf(e.Column.ColumnName.ToUpper & "";""), e.Column.ColumnName.ToUpper.Length + 1)" & ControlChars.CrLf &
                                                                   "       Return" & ControlChars.CrLf &
                                                                   "   End If" & ControlChars.CrLf & ControlChars.CrLf &
                                                                   "   bPrinIvaHasChanges = True" & ControlChars.CrLf &
@@ -241,7 +241,7 @@ Partial Public Class FRM__CHIL
             ' in single quotes.
             tabItem = CType(CType(myRows(i)("Ctrl"), System.Windows.Forms.Control), NTSComboBox).DataSource
             For ii = 0 To tabItem.Rows.Count - 1
-              strTesto &= "<item cod=""" & tabItem.Rows(ii)("cod").ToString & """ text=""'" & tabItem.Rows(ii)("val").ToString & "'"">" & ControlChars.CrLf
+              strTesto &= "<item cod=""" & System.Security.SecurityElement.Escape(tabItem.Rows(ii)("cod").ToString) & """ text=""'" & System.Security.SecurityElement.Escape(tabItem.Rows(ii)("val").ToString) & "'"">" & ControlChars.CrLf
               strTesto &= "<value> </value>" & ControlChars.CrLf
               strTesto &= "</item>" & ControlChars.CrLf
             Next
@@ -253,7 +253,7 @@ Partial Public Class FRM__CHIL
             strTesto &= "<value> </value>" & ControlChars.CrLf
             tabItem = CType(CType(CType(myRows(i)("Ctrl"), System.Windows.Forms.Control), NTSListBox).DataSource, DataTable)
             For ii = 0 To tabItem.Rows.Count - 1
-              strTesto &= "<item cod=""" & tabItem.Rows(ii)("cod").ToString & """ text=""'" & tabItem.Rows(ii)("val").ToString & "'"">" & ControlChars.CrLf
+              strTesto &= "<item cod=""" & System.Security.SecurityElement.Escape(tabItem.Rows(ii)("cod").ToString) & """ text=""'" & System.Security.SecurityElement.Escape(tabItem.Rows(ii)("val").ToString) & "'"">" & ControlChars.CrLf
               strTesto &= "<value> </value>" & ControlChars.CrLf
               strTesto &= "</item>" & ControlChars.CrLf
             Next
@@ -262,7 +262,7 @@ Partial Public Class FRM__CHIL
             strTesto &= "<control name=""" & CType(myRows(i)("Ctrl"), System.Windows.Forms.Control).Name & """ type=""" & CType(myRows(i)("Ctrl"), System.Windows.Forms.Control).GetType.ToString & """ text=""Cartelle di navigazione"">" & ControlChars.CrLf
             strTesto &= "<value> </value>" & ControlChars.CrLf
             For ii = 0 To CType(myRows(i)("Ctrl"), System.Windows.Forms.TabControl).TabCount - 1
-              strTesto &= "<item cod=""" & CType(myRows(i)("Ctrl"), NTSTabControl).Item(ii).Text & """ text=""'" & CType(myRows(i)("Ctrl"), System.Windows.Forms.TabControl).TabPages(ii).Text() & "'"">" & ControlChars.CrLf
+              strTesto &= "<item cod=""" & CType(myRows(i)("Ctrl"), System.Windows.Forms.TabControl).TabPages(ii).Text & """ text=""'" & CType(myRows(i)("Ctrl"), System.Windows.Forms.TabControl).TabPages(ii).Text() & "'"">" & ControlChars.CrLf
               strTesto &= "<value> </value>" & ControlChars.CrLf
               strTesto &= "</item>" & ControlChars.CrLf
             Next
@@ -287,7 +287,7 @@ Partial Public Class FRM__CHIL
             strTesto &= "<value> </value>" & ControlChars.CrLf
             For ii = 0 To objGridView.Columns.Count - 1
               ' Columns with a blank caption or a name starting with XX are left out.
-              If objGridView.Columns(ii).Caption.Trim <> "" And objGridView.Columns(ii).Name.Substring(0, 2).ToUpper <> "XX" Then
+              If objGridView.Columns(ii).Caption.Trim <> "" And Not objGridView.Columns(ii).Name.ToUpper.StartsWith("XX") Then
                 ' Items are built in strControlText first. If the editor is not a combo with a
                 ' DataTable, nothing partial is appended and the Catch writes the column without
                 ' items.
@@ -298,7 +298,7 @@ Partial Public Class FRM__CHIL
                     strControlText &= "<value> </value>" & ControlChars.CrLf
                     tabItem = CType(CType(CType(objGridView.Columns(ii), NTSGridColumn).ColumnEdit, NTSRepositoryItemComboBox).DataSource, DataTable)
                     For z = 0 To tabItem.Rows.Count - 1
-                      strControlText &= "<item cod=""" & objGridView.Columns(ii).Name & "_" & tabItem.Rows(z)("cod").ToString & """ text=""'" & tabItem.Rows(z)("val").ToString & "'"">" & ControlChars.CrLf
+                      strControlText &= "<item cod=""" & objGridView.Columns(ii).Name & "_" & System.Security.SecurityElement.Escape(tabItem.Rows(z)("cod").ToString) & """ text=""'" & System.Security.SecurityElement.Escape(tabItem.Rows(z)("val").ToString) & "'"">" & ControlChars.CrLf
                       strControlText &= "<value> </value>" & ControlChars.CrLf
                       strControlText &= "</item>" & ControlChars.CrLf
                     Next
@@ -333,7 +333,7 @@ Partial Public Class FRM__CHIL
       Next
 
       If ctrlStart.Equals(Me) Then
-        If strTesto <> "" Then
+        If Not strTesto.EndsWith("<controls>" & ControlChars.CrLf) OrElse strNoteManuali <> "" Then
           strTesto &= strNoteManuali & ControlChars.CrLf
 
           strTesto &= "<control name=""note_manuali"" text=""ATTENZIONE"">" & ControlChars.CrLf
