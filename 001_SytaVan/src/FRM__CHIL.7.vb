@@ -19,8 +19,8 @@ Partial Public Class FRM__CHIL
             ' as a submenu.
             If DirectCast(oSubItem, BarCustomContainerItem).ItemLinks(i).Item.GetType.ToString.IndexOf("BarSubItem") > -1 Then
                 ' "&" is removed because it only marks the keyboard mnemonic in the caption.
-                strPrefix = strPrefix & " SubM. " & DirectCast(oSubItem, BarCustomContainerItem).ItemLinks(i).Caption.Replace("&", "")
-                NTSMakeHelp_MenuLoop(DirectCast(DirectCast(oSubItem, BarCustomContainerItem).ItemLinks(i).Item, BarSubItem), strPrefix, strTesto)
+                Dim strSubPrefix As String = strPrefix & " SubM. " & DirectCast(oSubItem, BarCustomContainerItem).ItemLinks(i).Caption.Replace("&", "")
+                NTSMakeHelp_MenuLoop(DirectCast(DirectCast(oSubItem, BarCustomContainerItem).ItemLinks(i).Item, BarSubItem), strSubPrefix, strTesto)
             Else
                 strTesto += "<control name=""" & DirectCast(oSubItem, BarCustomContainerItem).ItemLinks(i).Item.Name & _
                             """ text=""" & strPrefix & DirectCast(oSubItem, BarCustomContainerItem).ItemLinks(i).Caption.Replace("&", "") & """>" & vbCrLf & _
@@ -264,14 +264,13 @@ Partial Public Class FRM__CHIL
                     bsTest = CType(ctrl, NTSGrid).DataSource
                 End If
                 If bsTest Is Nothing Then
-                    ' A control without a binding source ends the scan of this container's
-                    ' remaining controls, not only of this control.
-                    Exit Sub
+                    ' A control without a binding source is skipped; the scan goes on with the
+                    ' next control.
+                    Continue For
                 End If
                 dt = CType(bsTest.DataSource, DataTable)
-                ' Tables already written are found by substring search in the "§"-joined list, so
-                ' a table whose name is contained in an earlier name is treated as done.
-                If strOldTab.IndexOf(dt.TableName) = -1 Then
+                ' Tables already written are found by whole-name search in the "§"-joined list.
+                If ("§" & strOldTab).IndexOf("§" & dt.TableName & "§") = -1 Then
                     strScrive = "Tabella " & dt.TableName & vbCrLf
                     strScrive += "-------------------------------------------------------------------" & vbCrLf
                     Dim i As Integer
