@@ -229,12 +229,15 @@ Partial Public Class FRM__CHIL
                         Dim sizeCurrent As System.Drawing.Size = Me.Size
                         Dim sizeState As FormWindowState = Me.WindowState
                         Me.Visible = False
-                        Me.WindowState = FormWindowState.Normal
-                        Me.Size = Me.MinimumSize
-                        If GctlApplicaRegole(dttGctl) = False Then Exit Sub
-                        Me.Size = sizeCurrent
-                        Me.WindowState = sizeState
-                        Me.Visible = True
+                        Try
+                            Me.WindowState = FormWindowState.Normal
+                            Me.Size = Me.MinimumSize
+                            If GctlApplicaRegole(dttGctl) = False Then Exit Sub
+                        Finally
+                            Me.Size = sizeCurrent
+                            Me.WindowState = sizeState
+                            Me.Visible = True
+                        End Try
                     Else
                         If GctlApplicaRegole(dttGctl) = False Then Exit Sub
                     End If
@@ -265,11 +268,11 @@ Partial Public Class FRM__CHIL
 
             If oApp.User.Lingua <> 0 AndAlso Not bActiveFirst Then
                 If Me.FindForm IsNot Nothing Then
-                    Cur = Me.Cursor
+                    Dim CurTrad As Cursor = Me.Cursor
                     InitControlsBeginEndInit(Me, False)
                     oApp.TraduciControlli(Me.FindForm)
                     InitControlsBeginEndInit(Me, True)
-                    Me.Cursor = Cur
+                    Me.Cursor = CurTrad
                 End If
 
             End If
