@@ -63,7 +63,7 @@ Partial Public Class FRM__CRPE
                         ' The frame ends 20 below the last visible box. For example, if the first
                         ' empty slot is ino=3, ckRep3.Top=60 gives a frame height of 80 and a form
                         ' height of 12+80+35=127.
-                        fmReports.Height = CType(NTSFindControlByName(fmReports, "ckRep" & ino.ToString), NTSCheckBox).Top + 20
+                        fmReports.Height = CType(NTSFindControlByName(fmReports, "ckRep" & Math.Max(ino, 1).ToString), NTSCheckBox).Top + 20
                         Me.Height = fmReports.Top + fmReports.Height + 35
                         bFirst = False
                     End If
@@ -104,7 +104,7 @@ Partial Public Class FRM__CRPE
                 End If
                 ino += 1
             Loop
-            Me.Close()
+            Me.DialogResult = DialogResult.OK
         Catch Err As Exception
             Dim Msg As String = CLN__STD.GestError(Err, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
         End Try
