@@ -154,7 +154,7 @@ Public Class FRM__CRPE2
 
             Next
 
-            Me.Close()
+            Me.DialogResult = DialogResult.OK
         Catch ex As Exception
             Dim strerr As String = GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
         End Try
@@ -294,10 +294,16 @@ Public Class FRM__CRPE2
 
                     Case "BooleanField"
 
-                        ' The combo list is not rebuilt here; it shows whatever dttvalc currently
-                        ' holds.
+                        ' The combo list is rebuilt here with a blank entry and the two boolean
+                        ' values.
                         cbVal.NTSSetParam(grvParam.NTSGetCurrentDataRow.Item("prompt").ToString())
                         cbVal.Visible = True
+
+                        dttvalc.Clear()
+                        dttvalc.Rows.Add("", "")
+                        dttvalc.Rows.Add(Boolean.TrueString, Boolean.TrueString)
+                        dttvalc.Rows.Add(Boolean.FalseString, Boolean.FalseString)
+                        dttvalc.AcceptChanges()
 
                         cbVal.SelectedValue = NTSCStr(grvParam.NTSGetCurrentDataRow.Item("valueout"))
 
