@@ -237,7 +237,7 @@ Partial Public Class FRM__PRND
                 iEn = strSettings.IndexOf(":", iSt)
                 cbFronteretro.SelectedValue = strSettings.Substring(iSt, iEn - iSt)
                 ckOrizzontale.Checked = IIf(strSettings.Contains(":L2:"), True, False)
-                ckColori.Checked = IIf(strSettings.Contains(":C2:"), True, False)
+                ckColori.Checked = IIf(strSettings.IndexOf(":C2:", strSettings.IndexOf(":", strSettings.IndexOf(":C") + 2)) >= 0, True, False)
 
             Else
 
