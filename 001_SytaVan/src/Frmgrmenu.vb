@@ -64,7 +64,7 @@ Public Class FRMGRMENU
             End If
         End If
         'Visualizzazione icona nel titolo del menu
-        Me.Icon = New Drawing.Icon(oApp.ChildImageDir & "\" & "child.ico")
+        If Not oApp Is Nothing Then Me.Icon = New Drawing.Icon(oApp.ChildImageDir & "\" & "child.ico")
         ' With FRIENDLY set, code 1 can't be reached from this menu.
         If CLN__STD.FRIENDLY Then lbConfigura.Visible = False
     End Sub
