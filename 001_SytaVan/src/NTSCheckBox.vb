@@ -95,7 +95,7 @@ Public Class NTSCheckBox
                 Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt)) Then
             ' In layout editing, a 7-pixel corner zone is active. For a 100x20 control, point
             ' (95,15) is in the bottom-right resize zone and (3,3) is in the top-left move zone.
-            If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+            If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                 Me.Cursor = Windows.Forms.Cursors.SizeNWSE
             ElseIf e.Y < 7 And e.X < 7 Then
                 Me.Cursor = Windows.Forms.Cursors.Hand
@@ -114,7 +114,7 @@ Public Class NTSCheckBox
         If CBool(Not ((Control.ModifierKeys And Keys.Control) = Keys.Control) And _
                 Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt)) Then
             If e.Button = Windows.Forms.MouseButtons.Left Then
-                If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+                If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                     frmBase.StartDragDrop(Me, True)
                 ElseIf e.Y < 7 And e.X < 7 Then
                     frmBase.StartDragDrop(Me, False)
