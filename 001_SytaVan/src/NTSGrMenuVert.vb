@@ -109,7 +109,7 @@ Partial Public Class NTSGrMenuVert
                     ' Tag holds the ui_nomprop value stored by CaricaListaLayout. Only the
                     ' first matching row is applied. Any failure, such as a host form that is
                     ' not FRM__CHIL, is ignored without notice.
-                    oArr = CType(CType(grvParent.GridControl, Control).FindForm, FRM__CHIL).dttGctl.Select("ui_nomprop = '" & CType(sender, NTSLabel).Tag & "'")
+                    oArr = CType(CType(grvParent.GridControl, Control).FindForm, FRM__CHIL).dttGctl.Select("ui_ctrlname = '" & grvParent.Name & "' AND ui_nomprop = '" & CType(sender, NTSLabel).Tag & "'")
                     If oArr.Length > 0 Then grvParent.GrupBoxApplica(oArr(0))
                 Catch ex As Exception
 
