@@ -35,6 +35,7 @@ Public Class NTSGrid
     Private nIpadX As Integer = -1
     Private nIpadY As Integer = -1
     Private strTipoMovim As String = ""
+    Private oBsPosizione As BindingSource = Nothing
 
     Public IS_BindingSourceFilter As String = ""
     Public IS_BindingSourceSort As String = ""
@@ -80,9 +81,9 @@ Public Class NTSGrid
                     BeginInit()
                     DefaultView.BeginInit()
                     If arrAllowFilter.Count > 0 Then
-                        ' Restoring by index requires the same column count and order after the
-                        ' rebind as before it.
-                        For nCnt = 0 To grV.Columns.Count - 1
+                        ' Restoring by index assumes the same column order after the rebind as
+                        ' before it; only the indexes saved before the rebind are restored.
+                        For nCnt = 0 To Math.Min(grV.Columns.Count, arrAllowFilter.Count) - 1
                             grV.Columns(nCnt).OptionsFilter.AllowFilter = arrAllowFilter(nCnt)
                             grV.Columns(nCnt).OptionsColumn.AllowSort = arrAllowSort(nCnt)
                         Next
@@ -261,9 +262,9 @@ Public Class NTSGrid
                     CType(Views(0), NTSGridView).Appearance.FocusedCell.BackColor = CType(Views(0), NTSGridView).rgbCampoCorrente
                     If CType(DefaultView, NTSGridView).Columns.Count > 0 Then
                         ' An editable column of type "B" has its focused-column handler run again
-                        ' on entry. A Nothing FocusedColumn throws here, and the Catch then skips
-                        ' the touch keyboard step below.
-                        If CType(CType(DefaultView, NTSGridView).FocusedColumn, NTSGridColumn).NTSTipoColonna = "B" And CType(CType(DefaultView, NTSGridView).FocusedColumn, NTSGridColumn).ReadOnly = False Then
+                        ' on entry. With no focused NTSGridColumn this step is skipped.
+                        Dim colFocus As NTSGridColumn = TryCast(CType(DefaultView, NTSGridView).FocusedColumn, NTSGridColumn)
+                        If Not colFocus Is Nothing AndAlso colFocus.NTSTipoColonna = "B" And colFocus.ReadOnly = False Then
                             CType(DefaultView, NTSGridView).Me_FocusedColumnChanged(CType(DefaultView, NTSGridView), Nothing)
                         End If
                     End If
@@ -303,6 +304,11 @@ Public Class NTSGrid
     'Gestione datasourcechange
     Private Sub NTSGrid_DataSourceChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
+        If Not oBsPosizione Is Nothing Then
+            RemoveHandler oBsPosizione.PositionChanged, AddressOf NTSDataBindingPositionChanged
+            oBsPosizione = Nothing
+        End If
+
         If DataSource Is Nothing Then
             IS_BindingSourceFilter = ""
             IS_BindingSourceSort = ""
@@ -312,6 +318,7 @@ Public Class NTSGrid
             If Me.FindForm Is Nothing Then Exit Sub
 
             AddHandler CType(DataSource, BindingSource).PositionChanged, AddressOf NTSDataBindingPositionChanged
+            oBsPosizione = CType(DataSource, BindingSource)
 
             If Not DataSource Is Nothing Then
                 ' This requires a BindingSource whose DataSource is a DataTable.
@@ -349,6 +356,10 @@ Public Class NTSGrid
             RemoveHandler Me.Enter, AddressOf NTSGrid_Enter
             RemoveHandler Me.Leave, AddressOf NTSGrid_Leave
             RemoveHandler Me.DataSourceChanged, AddressOf NTSGrid_DataSourceChanged
+            If Not oBsPosizione Is Nothing Then
+                RemoveHandler oBsPosizione.PositionChanged, AddressOf NTSDataBindingPositionChanged
+                oBsPosizione = Nothing
+            End If
             If Not (xxMenu Is Nothing) Then
                 xxMenu.Dispose()
                 xxMenu = Nothing
@@ -502,7 +513,7 @@ Public Class NTSGrid
             If (Control.ModifierKeys And Keys.Control) <> Keys.Control And (Control.ModifierKeys And Keys.Alt) <> Keys.Alt Then
                 ' In the form editor, the bottom-right 7-pixel corner shows the resize cursor and
                 ' the top-left corner shows a hand. Holding Ctrl or Alt keeps the default cursor.
-                If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+                If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                     Me.Cursor = Cursors.SizeNWSE
                 ElseIf e.Y < 7 And e.X < 7 Then
                     Me.Cursor = Cursors.Hand
@@ -657,7 +668,7 @@ Public Class NTSGrid
     Public Sub IS_NTSDoubleClick()
         ' This raises the double-click event without a real mouse action, with the left button and
         ' a click count of 1.
-        OnMouseDoubleClick(New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, Me.Top + 1, Me.Left + 1, 0))
+        OnMouseDoubleClick(New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 1, 1, 0))
     End Sub
 
     Public Overloads Property Height() As Integer ', INTERFACCIA
