@@ -200,13 +200,13 @@ Public Class NTSGridColumn
             ' SetFocusedValue.
             If Me.View.FocusedRowHandle < 0 Then
                 Me.View.Focus()
-                If ColumnEdit.GetType().ToString.IndexOf("NTSRepositoryItemButtonEdit") <> 0 Then
+                If ColumnEdit.GetType().ToString.IndexOf("NTSRepositoryItemButtonEdit") > -1 Then
                     CType(ColumnEdit, NTSRepositoryItemButtonEdit).Me_EditValueChanging(ColumnEdit, New Controls.ChangingEventArgs(" ", " "))
-                ElseIf ColumnEdit.GetType().ToString.IndexOf("NTSRepositoryItemMemoEdit") <> 0 Then
+                ElseIf ColumnEdit.GetType().ToString.IndexOf("NTSRepositoryItemMemoEdit") > -1 Then
                     CType(ColumnEdit, NTSRepositoryItemMemoEdit).Me_EditValueChanging(ColumnEdit, New Controls.ChangingEventArgs(" ", " "))
-                ElseIf ColumnEdit.GetType().ToString.IndexOf("NTSRepositoryItemCheckEdit") <> 0 Then
+                ElseIf ColumnEdit.GetType().ToString.IndexOf("NTSRepositoryItemCheckEdit") > -1 Then
                     CType(ColumnEdit, NTSRepositoryItemCheckEdit).Me_EditValueChanging(ColumnEdit, New Controls.ChangingEventArgs(" ", " "))
-                ElseIf ColumnEdit.GetType().ToString.IndexOf("NTSRepositoryItemComboBox") <> 0 Then
+                ElseIf ColumnEdit.GetType().ToString.IndexOf("NTSRepositoryItemComboBox") > -1 Then
                     CType(ColumnEdit, NTSRepositoryItemComboBox).Me_EditValueChanging(ColumnEdit, New Controls.ChangingEventArgs("0", "0"))
                 Else
                     NTSSendKeys.SendWait(CInt(CType(Me.View.GridControl, System.Windows.Forms.Control).Handle), "0")
@@ -758,7 +758,8 @@ Public Class NTSGridColumn
 
         Try
             ' Images from the view are preferred; otherwise they are loaded from ckon.gif and
-            ' ckoff.gif in the child image folder, and a load failure there is ignored.
+            ' ckoff.gif in the child image folder, and a load failure there falls back to the
+            ' standard check style.
             If Not CType(View, NTSGridView).imgCkon Is Nothing Then
                 NTSRepositoryItemCheck.PictureChecked = CType(View, NTSGridView).imgCkon
                 NTSRepositoryItemCheck.PictureUnchecked = CType(View, NTSGridView).imgCkoff
@@ -767,6 +768,7 @@ Public Class NTSGridColumn
                     NTSRepositoryItemCheck.PictureChecked = System.Drawing.Bitmap.FromFile(oMenu.oApp.ChildImageDir & "\ckon.gif")
                     NTSRepositoryItemCheck.PictureUnchecked = System.Drawing.Bitmap.FromFile(oMenu.oApp.ChildImageDir & "\ckoff.gif")
                 Catch ex As Exception
+                    Throw
                 End Try
             End If
             NTSRepositoryItemCheck.CheckStyle = CheckStyles.UserDefined
@@ -1075,11 +1077,11 @@ Public Class NTSGridColumn
             If strTipoColonna = "C" Then
                 If Not NTSRepositoryItemCheck Is Nothing Then
                     If Not NTSRepositoryItemCheck.PictureChecked Is Nothing Then
-                        NTSRepositoryItemCheck.PictureChecked.Dispose()
+                        If View Is Nothing OrElse Not NTSRepositoryItemCheck.PictureChecked Is CType(View, NTSGridView).imgCkon Then NTSRepositoryItemCheck.PictureChecked.Dispose()
                         NTSRepositoryItemCheck.PictureChecked = Nothing
                     End If
                     If Not NTSRepositoryItemCheck.PictureUnchecked Is Nothing Then
-                        NTSRepositoryItemCheck.PictureUnchecked.Dispose()
+                        If View Is Nothing OrElse Not NTSRepositoryItemCheck.PictureUnchecked Is CType(View, NTSGridView).imgCkoff Then NTSRepositoryItemCheck.PictureUnchecked.Dispose()
                         NTSRepositoryItemCheck.PictureUnchecked = Nothing
                     End If
                     NTSRepositoryItemCheck.Dispose()
@@ -1144,7 +1146,11 @@ Public Class NTSGridColumn
         If Not Me.Enabled Then Exit Sub
 
         If Not CType(ColumnEdit, NTSRepositoryItemComboBox).DataSource Is Nothing Then
-            dtt = CType(CType(ColumnEdit, NTSRepositoryItemComboBox).DataSource, DataTable)
+            If TypeOf CType(ColumnEdit, NTSRepositoryItemComboBox).DataSource Is BindingSource Then
+                dtt = CType(CType(CType(ColumnEdit, NTSRepositoryItemComboBox).DataSource, BindingSource).DataSource, DataTable)
+            Else
+                dtt = CType(CType(ColumnEdit, NTSRepositoryItemComboBox).DataSource, DataTable)
+            End If
             strItems = ""
             For Each dtr In dtt.Select("", "", DataViewRowState.CurrentRows)
                 If NTSComboValueOk.Trim <> "" Then
