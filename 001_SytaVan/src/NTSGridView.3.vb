@@ -370,7 +370,7 @@ Partial Public Class NTSGridView
                                 ' 200 wide, the sums run 200, 400, 600, so column 3 is the target;
                                 ' column 5, whose sum 1200 first passes 1000, gets focus on the
                                 ' way.
-                                If nBase > nInizioPagina And oColonnaProxFocus Is Nothing Then oColonnaProxFocus = CType(Me.VisibleColumns(i + 1), NTSGridColumn)
+                                If nBase > nInizioPagina And oColonnaProxFocus Is Nothing Then oColonnaProxFocus = CType(Me.VisibleColumns(Math.Min(i + 1, Me.VisibleColumns.Count - 1)), NTSGridColumn)
                                 If nBase > nFinePagina Then
                                     Me.FocusedColumn = Me.VisibleColumns(i)
                                     Exit For
@@ -417,17 +417,17 @@ Partial Public Class NTSGridView
                                     If i = 0 Then
                                         oColonnaProxFocus = CType(Me.VisibleColumns(i), NTSGridColumn)
                                     Else
-                                        oColonnaProxFocus = CType(Me.VisibleColumns(i + 1), NTSGridColumn)
+                                        oColonnaProxFocus = CType(Me.VisibleColumns(Math.Min(i + 1, Me.VisibleColumns.Count - 1)), NTSGridColumn)
                                     End If
                                 End If
                                 ' Passing the previous page start makes the next column the
                                 ' target, unless that column already has focus, in which case the
                                 ' target found from nFinePagina is kept.
                                 If nBase > nInizioPagina Then
-                                    If Me.FocusedColumn.Name = Me.VisibleColumns(i + 1).Name Then
+                                    If Me.FocusedColumn.Name = Me.VisibleColumns(Math.Min(i + 1, Me.VisibleColumns.Count - 1)).Name Then
                                         'se ho la colonna 
                                     Else
-                                        oColonnaProxFocus = CType(Me.VisibleColumns(i + 1), NTSGridColumn)
+                                        oColonnaProxFocus = CType(Me.VisibleColumns(Math.Min(i + 1, Me.VisibleColumns.Count - 1)), NTSGridColumn)
                                     End If
                                     Exit For
                                 End If
