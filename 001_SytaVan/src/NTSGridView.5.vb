@@ -179,9 +179,10 @@ Partial Public Class NTSGridView
       OptionsView.ShowGroupPanel = False
       ' Tag holds the baseline Top of xxMenu. With no groups the menu returns to it, and it is
       ' assigned only when it differs.
-      If CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Top <> NTSCInt(CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Tag) Then CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Top = NTSCInt(CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Tag)
+      If CType(Me.GridControl, NTSGrid).xxMenu IsNot Nothing AndAlso CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Top <> NTSCInt(CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Tag) Then CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Top = NTSCInt(CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Tag)
     Else
       OptionsView.ShowGroupPanel = True
+      If CType(Me.GridControl, NTSGrid).xxMenu Is Nothing Then Exit Sub
       If GroupCount = 1 Then
         ' With one group the menu is moved 21 below the baseline.
         CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Top = NTSCInt(CType(CType(Me.GridControl, NTSGrid).xxMenu, Control).Tag) + 21
