@@ -345,7 +345,7 @@ Partial Public Class NTSGridView
         If Me.FocusedColumn Is Nothing Then Exit Sub
         ' CONTROLLO PER EVITARE CHE IL POPUP APPAIA AL MOMENTO DELLO SALVATAGGIO DELLA CELLA
         If bInSalvaCella Then Exit Sub
-        If Me.FocusedColumn Is Nothing OrElse CType(Me.FocusedColumn, SytaVan.NTSGridColumn).NTSSmartArt Then
+        If Me.FocusedColumn Is Nothing OrElse (TypeOf Me.FocusedColumn Is SytaVan.NTSGridColumn AndAlso CType(Me.FocusedColumn, SytaVan.NTSGridColumn).NTSSmartArt) Then
             ' The zoom button is shown only when the window's strVisButtonZoom is "-1" or "2" and
             ' the column has a zoom program.
             If CType(Me.GridControl.FindForm, FRM__CHIL).strVisButtonZoom = "-1" OrElse CType(Me.GridControl.FindForm, FRM__CHIL).strVisButtonZoom = "2" Then
@@ -397,7 +397,7 @@ Partial Public Class NTSGridView
             ' evento aggiunto
             RaiseEvent NTSFocusedRowChanged(sender, e)
             ' Listeners and the script get the previous position. It is updated only afterwards.
-            RaiseEvent NTSRowColChange(sender, New NTSRowColChangeEventArgs(strLastCol, Me.FocusedColumn.Name, nLastrow, Me.FocusedRowHandle))
+            RaiseEvent NTSRowColChange(sender, New NTSRowColChangeEventArgs(strLastCol, If(Me.FocusedColumn Is Nothing, "", Me.FocusedColumn.Name), nLastrow, Me.FocusedRowHandle))
 
             VisualizzaZoomApriNuovo()
 
