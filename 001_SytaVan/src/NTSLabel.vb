@@ -14,6 +14,7 @@ Public Class NTSLabel
     Private bFirstPaint As Boolean = True
     Private strToolTip As String = ""
     Private toolTip1 As System.Windows.Forms.ToolTip = Nothing
+    Private colBackPrima As System.Drawing.Color = System.Drawing.Color.Transparent
 
     Private nISx As Integer = 0
     Private nISy As Integer = 0
@@ -65,6 +66,7 @@ Public Class NTSLabel
         'Evento implementato nell'ambiente di sviluppo BIS
         If frmBase Is Nothing Then Exit Sub
         If frmBase.bInEditingForm Then
+            colBackPrima = Me.BackColor
             Me.BackColor = System.Drawing.Color.Violet
         End If
     End Sub
@@ -73,7 +75,7 @@ Public Class NTSLabel
         'Evento implementato nell'ambiente di sviluppo BIS
         If frmBase Is Nothing Then Exit Sub
         If frmBase.bInEditingForm Then
-            Me.BackColor = System.Drawing.SystemColors.Control
+            Me.BackColor = colBackPrima
         End If
     End Sub
 
@@ -86,7 +88,7 @@ Public Class NTSLabel
         ' pixels of a corner: on a 100x20 label, (95,15) gets the resize cursor and (3,3) the
         ' move cursor.
         If (Control.ModifierKeys And Keys.Control) <> Keys.Control And (Control.ModifierKeys And Keys.Alt) <> Keys.Alt Then
-            If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+            If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                 Me.Cursor = Cursors.SizeNWSE
             ElseIf e.Y < 7 And e.X < 7 Then
                 Me.Cursor = Cursors.Hand
@@ -120,7 +122,7 @@ Public Class NTSLabel
         ' passes True; the top-left zone passes False.
         If (Control.ModifierKeys And Keys.Control) <> Keys.Control And (Control.ModifierKeys And Keys.Alt) <> Keys.Alt Then
             If e.Button = Windows.Forms.MouseButtons.Left Then
-                If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+                If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                     frmBase.StartDragDrop(Me, True)
                 ElseIf e.Y < 7 And e.X < 7 Then
                     frmBase.StartDragDrop(Me, False)
@@ -195,6 +197,7 @@ Public Class NTSLabel
             RemoveHandler MyBase.MouseEnter, AddressOf NTSLabel_MouseEnter
             RemoveHandler MyBase.MouseLeave, AddressOf NTSLabel_MouseLeave
             RemoveHandler MyBase.ParentChanged, AddressOf NTSLabel_ParentChanged
+            If Not toolTip1 Is Nothing Then toolTip1.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub
