@@ -179,7 +179,7 @@ Public Class NTSListBox
 
                 ' These 7-pixel corner zones must match the ones in MouseDown: bottom-right
                 ' resizes, top-left moves.
-                If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+                If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
 
                     Me.Cursor = System.Windows.Forms.Cursors.SizeNWSE
                 ElseIf e.Y < 7 And e.X < 7 Then
@@ -213,7 +213,7 @@ Public Class NTSListBox
                 'resize bottom right
                 If e.Button = MouseButtons.Left Then
 
-                    If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+                    If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
 
                         ' True starts a resize, False starts a move.
                         Call frmBase.StartDragDrop(Me, True)
