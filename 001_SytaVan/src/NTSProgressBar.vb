@@ -28,7 +28,7 @@ Public Class NTSProgressBar
         ' Holding Ctrl or Alt turns off the resize and move cursors. The 7-pixel zones here match
         ' the ones in MouseDown.
         If Not (ModifierKeys And Keys.Control) = Keys.Control And Not (ModifierKeys And Keys.Alt) = Keys.Alt Then
-            If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then 'angolo in basso a dx
+            If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then 'angolo in basso a dx
                 Me.Cursor = Cursors.SizeNWSE
             ElseIf e.Y < 7 And e.X < 7 Then
                 Me.Cursor = Cursors.Hand
@@ -43,7 +43,7 @@ Public Class NTSProgressBar
     Public Sub NTSProgressBar_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If Not (ModifierKeys And Keys.Control) = Keys.Control And Not (ModifierKeys And Keys.Alt) = Keys.Alt Then
             If e.Button = MouseButtons.Left Then
-                If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then  'angolo in basso a dx
+                If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then  'angolo in basso a dx
                     DirectCast(Me.FindForm, FRM__CHIL).StartDragDrop(Me, True)
                 ElseIf e.Y < 7 And e.X < 7 Then
                     DirectCast(Me.FindForm, FRM__CHIL).StartDragDrop(Me, False)
