@@ -34,10 +34,10 @@ Public Class NTSRepositoryItemCheckEdit
                 Me.ColParent.View.CloseEditor()
                 Me.ColParent.View.AddNewRow()
                 Me.ColParent.View.UpdateCurrentRow()
-                ' MoveLast is relied on to focus the row that was just added. From here the
-                ' focused handle is not negative, so the value set below does not re-enter
-                ' this branch.
-                Me.ColParent.View.MoveLast()
+                ' The row that was just added, last in the data source, is focused by its
+                ' handle. From here the focused handle is not negative, so the value set
+                ' below does not re-enter this branch.
+                Me.ColParent.View.FocusedRowHandle = Me.ColParent.View.GetRowHandle(Me.ColParent.View.DataController.ListSourceRowCount - 1)
                 ' Clearing ColumnEdit first makes the assignment of Me a real change, not a
                 ' repeat of the same value.
                 Me.ColParent.ColumnEdit = Nothing
@@ -130,14 +130,14 @@ Public Class NTSRepositoryItemComboBox
                 Me.ColParent.View.CloseEditor()
                 Me.ColParent.View.AddNewRow()
                 Me.ColParent.View.UpdateCurrentRow()
-                Me.ColParent.View.MoveLast()
+                Me.ColParent.View.FocusedRowHandle = Me.ColParent.View.GetRowHandle(Me.ColParent.View.DataController.ListSourceRowCount - 1)
                 Me.ColParent.ColumnEdit = Nothing
                 Me.ColParent.ColumnEdit = Me
                 Me.ColParent.View.ShowEditorByMouse()
-                ' Index 0 then 1 forces a change. The new row ends with the second list item
-                ' selected, so the list needs at least two items.
-                CType(Me.ColParent.View.ActiveEditor, DevExpress.XtraEditors.LookUpEdit).ItemIndex = 0
-                CType(Me.ColParent.View.ActiveEditor, DevExpress.XtraEditors.LookUpEdit).ItemIndex = 1
+                ' Nothing then the chosen value forces a change. The new row ends with the
+                ' value the user picked.
+                CType(Me.ColParent.View.ActiveEditor, DevExpress.XtraEditors.LookUpEdit).EditValue = Nothing
+                CType(Me.ColParent.View.ActiveEditor, DevExpress.XtraEditors.LookUpEdit).EditValue = e.NewValue
                 CType(Me.ColParent.View, SytaVan.NTSGridView).Me_NewRow()
             End If
         End If

@@ -254,6 +254,14 @@ End Namespace
 
 Namespace DevExpress.Data
 
+    Public Class BaseGridController
+        Public ReadOnly ListSourceRowCount As Integer
+
+        Public Sub New(ByVal listSourceRowCount As Integer)
+            Me.ListSourceRowCount = listSourceRowCount
+        End Sub
+    End Class
+
     Public Enum ColumnSortOrder
         None = 0
         Ascending = 1

@@ -1318,6 +1318,17 @@ Namespace DevExpress.XtraGrid.Views.Base
             End Get
         End Property
 
+        ''' <summary>The rows of the data source, whose positions are the row handles.</summary>
+        Public ReadOnly Property DataController As DevExpress.Data.BaseGridController
+            Get
+                Return New DevExpress.Data.BaseGridController(RowCount)
+            End Get
+        End Property
+
+        Public Function GetRowHandle(ByVal listSourceRowIndex As Integer) As Integer
+            Return listSourceRowIndex
+        End Function
+
         Friend Function IsValidRowHandle(ByVal rowHandle As Integer) As Boolean
             Return rowHandle >= 0 AndAlso rowHandle < RowCount
         End Function
