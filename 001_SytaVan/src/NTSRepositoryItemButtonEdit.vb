@@ -122,13 +122,12 @@ Public Class NTSRepositoryItemButtonEdit
 
                     If Not e.Control Then
                         Select Case e.KeyCode
-                            ' Selected text is removed first, then the character before the caret.
+                            ' Selected text is removed; otherwise the character before the caret.
                             ' "ABCD" with the caret at 2 becomes "ACD".
                             Case Keys.Back
                                 If Not CType(sender, DevExpress.XtraEditors.ButtonEdit).SelectedText.Length = 0 Then
-                                    NewValue = NewValue.Replace(CType(sender, DevExpress.XtraEditors.ButtonEdit).SelectedText, "")
-                                End If
-                                If Not CType(sender, DevExpress.XtraEditors.ButtonEdit).SelectionStart = CLN__STD.NTSCStr(CType(sender, DevExpress.XtraEditors.ButtonEdit).EditValue).Length Then
+                                    NewValue = NewValue.Remove(CType(sender, DevExpress.XtraEditors.ButtonEdit).SelectionStart, CType(sender, DevExpress.XtraEditors.ButtonEdit).SelectionLength)
+                                ElseIf Not CType(sender, DevExpress.XtraEditors.ButtonEdit).SelectionStart = CLN__STD.NTSCStr(CType(sender, DevExpress.XtraEditors.ButtonEdit).EditValue).Length Then
                                     NewValue = NewValue.Substring(0, CType(sender, DevExpress.XtraEditors.ButtonEdit).SelectionStart - 1) + NewValue.Substring(CType(sender, DevExpress.XtraEditors.ButtonEdit).SelectionStart)
                                 Else
                                     NewValue = NewValue.Substring(0, NewValue.Length - 1)
@@ -254,7 +253,7 @@ Public Class NTSRepositoryItemButtonEdit
             End If
         End If
         If ColParent.NTSTipoColonna = "M" And ColParent.nMaxLen <> 0 Then
-            If ColParent.View.EditingValue.ToString().Length - CType(sender, DevExpress.XtraEditors.MemoEdit).SelectionLength >= ColParent.nMaxLen Then
+            If Not ColParent.View.EditingValue Is Nothing AndAlso ColParent.View.EditingValue.ToString().Length - CType(sender, DevExpress.XtraEditors.MemoEdit).SelectionLength >= ColParent.nMaxLen Then
                 If Not Asc(e.KeyChar) = 8 Then
                     e.Handled = True
                 End If
@@ -376,6 +375,10 @@ Public Class NTSRepositoryItemButtonEdit
                 iLeft += c.Left
                 c = c.Parent
             End While
+            If Not Me.dtEdit Is Nothing Then
+                RemoveHandler Me.dtEdit.DateTimeChanged, AddressOf Me.dtEdit_DateTimeChanged
+                Me.dtEdit.Dispose()
+            End If
             Me.dtEdit = New DateEdit()
             Me.dtEdit.Height = 0
             Me.dtEdit.Width = 0
@@ -416,14 +419,14 @@ Public Class NTSRepositoryItemButtonEdit
             End If
             With ColParent
                 ' These steps must run in this order. Cancel the keystroke on the new-item row and
-                ' close the editor. Add and commit the row, then move to the last row where it
-                ' lands. Reassign ColumnEdit so a fresh editor is built, and open it. The typed
+                ' close the editor. Add and commit the row, then focus it, last in the data source.
+                ' Reassign ColumnEdit so a fresh editor is built, and open it. The typed
                 ' text is then copied in with the caret at the end.
                 Me.CancelUpdate()
                 .View.CloseEditor()
                 .View.AddNewRow()
                 .View.UpdateCurrentRow()
-                .View.MoveLast()
+                .View.FocusedRowHandle = .View.GetRowHandle(.View.DataController.ListSourceRowCount - 1)
                 .ColumnEdit = Nothing
                 .ColumnEdit = Me
                 .View.ShowEditorByMouse()
@@ -501,12 +504,12 @@ Public Class NTSRepositoryItemButtonEdit
         ' Too-long text is cut to nMaxLen, so with nMaxLen 4 "123456" becomes "1234". Numbers are
         ' cut only when Val is nonzero.
         If ColParent.nMaxLen <> 0 Then
-            If CType(sender, DevExpress.XtraEditors.ButtonEdit).Text.Length > ColParent.nMaxLen Then
+            If CType(sender, DevExpress.XtraEditors.TextEdit).Text.Length > ColParent.nMaxLen Then
                 If ColParent.NTSTipoColonna = "N" Then
                     If Val(CType(sender, DevExpress.XtraEditors.ButtonEdit).Text) <> 0 Then
                         CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = CType(sender, DevExpress.XtraEditors.ButtonEdit).Text.Substring(0, ColParent.nMaxLen)
                     End If
-                ElseIf ColParent.NTSTipoColonna = "N" Then
+                ElseIf ColParent.NTSTipoColonna = "M" Then
                     CType(sender, DevExpress.XtraEditors.MemoEdit).Text = CType(sender, DevExpress.XtraEditors.MemoEdit).Text.Substring(0, ColParent.nMaxLen)
                 Else
                     CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = CType(sender, DevExpress.XtraEditors.ButtonEdit).Text.Substring(0, ColParent.nMaxLen)
@@ -569,7 +572,7 @@ Public Class NTSRepositoryItemButtonEdit
                             ' On failure, the previous value is restored when it parses as a
                             ' decimal.
                             If Not Decimal.TryParse(CStr(CType(sender, DevExpress.XtraEditors.ButtonEdit).OldEditValue), decValue) Then
-                                strDataValore = ColParent.dValoreMin.ToString()
+                                CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = ColParent.dValoreMin.ToString()
                             Else
                                 CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = CStr(CType(sender, DevExpress.XtraEditors.ButtonEdit).OldEditValue)
                             End If
@@ -749,7 +752,9 @@ Public Class NTSRepositoryItemButtonEdit
                         strTime = strExpandedIn.Substring(i + 1)
                         strExpandedIn = strExpandedIn.Substring(0, i)
                         strExpandedIn = dtrCol.CheckDate(strExpandedIn, bRes)
-                        strTime = dtrCol.CheckTime(strTime, bRes)
+                        Dim bResTime As Boolean = False
+                        strTime = dtrCol.CheckTime(strTime, bResTime)
+                        bRes = bRes AndAlso bResTime
                         strExpandedIn = strExpandedIn & " " & strTime
                     End If
             End Select
