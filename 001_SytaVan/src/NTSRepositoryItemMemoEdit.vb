@@ -81,12 +81,12 @@ Imports NTSFlowDirection = System.Windows.Forms.FlowDirection
         If ColParent.View.FocusedRowHandle < 0 Then
             If CType(ColParent.View, NTSGridView).OptionsView.NewItemRowPosition = DevExpress.XtraGrid.Views.Grid.NewItemRowPosition.None Then Exit Sub
 
-            CancelUpdate()
+            e.Cancel = True
 
             ColParent.View.CloseEditor()
             ColParent.View.AddNewRow()
             ColParent.View.UpdateCurrentRow()
-            ColParent.View.MoveLast()
+            ColParent.View.FocusedRowHandle = ColParent.View.GetRowHandle(ColParent.View.DataController.ListSourceRowCount - 1)
 
             'associa il repositoryItem presente in gridControl (se non tolgo lo riassociandolo va a null)
             ColParent.ColumnEdit = Nothing
