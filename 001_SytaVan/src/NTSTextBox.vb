@@ -173,7 +173,7 @@ Public Class NTSTextBox
             ' In form-edit mode the control has 7-pixel hot corners: bottom-right resizes,
             ' top-left moves. Ctrl or Alt turn this off. Example with a 100x21 control: (95, 16)
             ' is the resize corner.
-            If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+            If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                 Me.Cursor = Cursors.SizeNWSE
             Else
                 If e.Y < 7 And e.X < 7 Then
@@ -192,7 +192,7 @@ Public Class NTSTextBox
         If frmBase.bInEditingForm = False Then Exit Sub
         If ((Control.ModifierKeys And Keys.Control) = Keys.Control) = False And ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) = False Then
             If e.Button = Windows.Forms.MouseButtons.Left Then
-                If Me.Height - e.Y < 7 And Me.Width - e.X < 7 Then
+                If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                     frmBase.StartDragDrop(Me, True)
                 Else
                     If e.Y < 7 And e.X < 7 Then
@@ -330,7 +330,7 @@ Public Class NTSTextBox
             ' Old value is captured once per row move. Moving the BindingSource changes Position,
             ' so the first TextChanged on a new row stores the row's field as strOldValue. Later
             ' changes on the same row keep it.
-            If bs.Position <> lDataConnectorPosition Then
+            If bs.Position <> lDataConnectorPosition AndAlso Not bs.Current Is Nothing Then
                 strOldValue = bs.Current(MyBase.DataBindings(0).BindingMemberInfo.BindingField).ToString
                 lDataConnectorPosition = bs.Position
             Else
@@ -479,20 +479,16 @@ Public Class NTSTextBox
             Select Case e.KeyCode
                 Case Keys.Back
                     If MyBase.SelectedText.Length Then
-                        sTmpText = sTmpText.Replace(MyBase.SelectedText, "")
-                    End If
-
-                    If Not Me.SelectionStart = MyBase.Text.Length Then
+                        sTmpText = sTmpText.Remove(Me.SelectionStart, Me.SelectionLength)
+                    ElseIf Not Me.SelectionStart = MyBase.Text.Length Then
                         sTmpText = sTmpText.Substring(0, Me.SelectionStart - 1) & sTmpText.Substring(Me.SelectionStart)
                     Else
                         sTmpText = sTmpText.Substring(0, sTmpText.Length - 1)
                     End If
                 Case Keys.Delete
                     If MyBase.SelectedText.Length Then
-                        sTmpText = sTmpText.Replace(MyBase.SelectedText, "")
-                    End If
-
-                    If Me.SelectionStart < MyBase.Text.Length Then
+                        sTmpText = sTmpText.Remove(Me.SelectionStart, Me.SelectionLength)
+                    ElseIf Me.SelectionStart < MyBase.Text.Length Then
                         sTmpText = sTmpText.Substring(0, Me.SelectionStart) & sTmpText.Substring(Me.SelectionStart + 1)
                     End If
                 Case Else
@@ -1026,7 +1022,7 @@ GestChildZoom:
         ' case. Example: table "artico" with strDbField "ARTICO.ar_codart" binds Text to
         ' "ar_codart". Any other prefix leaves the control unbound.
         Dim strTmp As String = (CType(CType(objSource, BindingSource).DataSource, DataTable).TableName & ".").ToUpper
-        If strDbField.Substring(0, strTmp.Length).ToUpper = strTmp Then
+        If strDbField.ToUpper.StartsWith(strTmp, StringComparison.Ordinal) Then
             Dim objBind As New Binding("Text", objSource, strDbField.Substring(strTmp.Length))
             AddHandler objBind.Format, AddressOf NTSFormattaCampo
             MyBase.DataBindings.Add(objBind)
