@@ -235,8 +235,8 @@ Public Class NTSTextBoxNum
                         End If
                         ' Decimal places come from the format: "0.00" has its dot at index 1,
                         ' ".00" is 3 long, so nDec is 2. Without a dot nDec stays 0 and the value
-                        ' is rounded to an integer. The rounding goes through Double.
-                        nRes = CDec(Math.Round(CDbl(nRes), nDec))
+                        ' is rounded to an integer, with halves rounded away from zero.
+                        nRes = Math.Round(nRes, nDec, MidpointRounding.AwayFromZero)
                         ' Out-of-range input falls back the same way. An old value that is itself
                         ' out of range is replaced by dMin.
                         If nRes < dMin OrElse nRes > dMax Then
@@ -290,6 +290,7 @@ Public Class NTSTextBoxNum
                 End If
             End If
         Catch ex As Exception
+            bIsInValidating = False
             CLN__STD.GestError(ex, Me, "", frmBase.oApp.InfoError, frmBase.oApp.ErrorLogFile, True)
             Exit Sub
         End Try
