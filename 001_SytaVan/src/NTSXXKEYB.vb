@@ -162,18 +162,18 @@ Public Class NTSXXKEYB
         bShift = False       'annullo lo shift
         bCaps = Not bCaps    'e lo swiches caps
         If bCaps Then
-          Me.pcImage.Image = Image.FromFile(oApp.ChildImageDir & "\qwerty_C.jpg")
+          CaricaImmagine("\qwerty_C.jpg")
         Else
-          Me.pcImage.Image = Image.FromFile(oApp.ChildImageDir & "\qwerty.jpg")
+          CaricaImmagine("\qwerty.jpg")
         End If
         Return
       ElseIf (X < 114 And (Y >= 168 And Y < 225)) Or (X >= 856 And X < 990 And (Y >= 168 And Y < 225)) Then
         bCaps = False         'annullo il caps
         bShift = Not bShift   'e lo toggle shift
         If bShift Then
-          Me.pcImage.Image = Image.FromFile(oApp.ChildImageDir & "\qwerty_S.jpg")
+          CaricaImmagine("\qwerty_S.jpg")
         Else
-          Me.pcImage.Image = Image.FromFile(oApp.ChildImageDir & "\qwerty.jpg")
+          CaricaImmagine("\qwerty.jpg")
         End If
         Return
       ElseIf X < 91 And Y > 225 Then
@@ -216,7 +216,11 @@ Public Class NTSXXKEYB
         bShift = False
         bAlt = False
         bCtrl = False
-        Me.pcImage.Image = Image.FromFile(oApp.ChildImageDir & "\qwerty.jpg")
+        If bCaps Then
+          CaricaImmagine("\qwerty_C.jpg")
+        Else
+          CaricaImmagine("\qwerty.jpg")
+        End If
         Me.pcAlt.Visible = False
         Me.pcCtrl.Visible = False
       End If
@@ -224,6 +228,12 @@ Public Class NTSXXKEYB
     Catch ex As Exception
       CLN__STD.GestError(ex, Me, Tasto, oApp.InfoError, oApp.ErrorLogFile, True)
     End Try
+  End Sub
+
+  Private Sub CaricaImmagine(ByVal strFile As String)
+    Dim imgOld As Image = Me.pcImage.Image
+    Me.pcImage.Image = Image.FromFile(oApp.ChildImageDir & strFile)
+    If Not imgOld Is Nothing Then imgOld.Dispose()
   End Sub
 
   Sub AbbassaTastiera()
