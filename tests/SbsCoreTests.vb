@@ -30,7 +30,13 @@ Public Class SbsCoreTests
             Threading.Thread.Sleep(300)
             s.Scrivi("LL")
             Assert.Equal("", s.Leggi())
+            ' and so is a character split over two reads ("1.è")
+            s.P.StandardInput.BaseStream.Write(New Byte() {49, 46, 195}, 0, 3) : s.P.StandardInput.BaseStream.Flush()
+            Threading.Thread.Sleep(300)
+            s.P.StandardInput.BaseStream.Write(New Byte() {168}, 0, 1) : s.P.StandardInput.BaseStream.Flush()
+            Assert.Equal("", s.Leggi())
             Assert.Equal("", s.Richiesta("UI:BNMGARTI.FRMMGARTI"))
+            Assert.Equal("", s.Richiesta("CAMBIA_SESSIONE_GETLAYOUT"))
         End Using
     End Sub
 

@@ -132,7 +132,8 @@ Public Module SBS_CORE
 
                 'Se si legge un messaggio lo converto in stringa mi prendo la lunghezza e pusho la prima stringa
                 msg = New Text.StringBuilder
-                strTmpMsg = System.Text.Encoding.UTF8.GetString(messaggioIn, 0, count)
+                Dim dec As Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
+                strTmpMsg = DecodeChunk(dec, messaggioIn, count)
                 Dim nPuntoIndex As Integer = strTmpMsg.IndexOf(".")
                 ' The first chunk read must hold the decimal length and the dot. The length is
                 ' compared with the character count of the UTF-8 text after the dot, and that text
@@ -149,7 +150,7 @@ Public Module SBS_CORE
                     Else
                         count = iStream.Read(messaggioIn, 0, messaggioIn.Length)
                     End If
-                    msg.Append(System.Text.Encoding.UTF8.GetString(messaggioIn, 0, count))
+                    msg.Append(DecodeChunk(dec, messaggioIn, count))
                 End While
                 strMsg = msg.ToString()
             End If
@@ -160,6 +161,12 @@ Public Module SBS_CORE
 
     End Function
 
+
+    Private Function DecodeChunk(ByVal dec As Text.Decoder, ByVal bytes() As Byte, ByVal count As Integer) As String
+        Dim chars(dec.GetCharCount(bytes, 0, count)) As Char
+        Dim n As Integer = dec.GetChars(bytes, 0, count, chars, 0)
+        Return New String(chars, 0, n)
+    End Function
 
     Function ElaboraRichiesta(ByVal strRequest As String, ByRef strRespond As String) As Boolean
         Dim bRet As Boolean
@@ -172,8 +179,12 @@ Public Module SBS_CORE
             End If
         ElseIf strRequest = "CAMBIA_SESSIONE_GETLAYOUT" Then
             ' *** 13/07/2015 - Gestione cambio sessione
-            oBusnet.GetSessionLayout("", strRespond)
-            strRespond = "0|" & strRespond
+            If oBusnet Is Nothing Then
+                strRespond = ""
+            Else
+                oBusnet.GetSessionLayout("", strRespond)
+                strRespond = "0|" & strRespond
+            End If
         ElseIf strRequest.StartsWith("GET_SBC_AGG") Then
             strRespond = SBCWinDownloadAgg(strRequest)
         Else
@@ -446,7 +457,7 @@ Public Module SBS_CORE
                                 buff(i) = CChar(":")
                             End If
                         Next
-                        strVer = Convert.ToString(buff)
+                        strVer = New String(buff)
                         strVer = strVer.Replace("_", "")    ' *** tolgo occorrenze non stampabili
                         ' *** cerco il nome del pacchetto per estrarre la versione dal file
                         i = strVer.IndexOf("com.sytavan." & arrId(0).Replace(".apk", ""), 0, StringComparison.CurrentCultureIgnoreCase)
