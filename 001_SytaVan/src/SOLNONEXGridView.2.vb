@@ -275,7 +275,7 @@ Partial Public Class NTSGridView
 			Next
 			sw.WriteLine(strRigaIntestazione)
 
-			For nRow = 0 To Me.RowCount - 1
+			For nRow = 0 To Me.DataRowCount - 1
 				strRigaDati = ""
 
 				For nColumn = 0 To Me.Columns.Count - 1
@@ -306,6 +306,7 @@ Partial Public Class NTSGridView
 			Dim strRitorno As String
 			strRitorno = GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
 		Finally
+			sw.Close()
 			Me.GridControl.FindForm.Cursor = Cursors.Default
 		End Try
 	End Sub
