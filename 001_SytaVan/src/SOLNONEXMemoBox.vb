@@ -100,7 +100,7 @@ Public Class NTSMemoBox
         If (Windows.Forms.Control.ModifierKeys And Keys.Control) <> Keys.Control And (Windows.Forms.Control.ModifierKeys And Keys.Alt) <> Keys.Alt Then
             ' In layout editing, without Ctrl or Alt, a 7-pixel zone at the bottom-right corner
             ' resizes and one at the top-left moves.
-            If Height - e.Y < 7 And Width - e.X < 7 Then
+            If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                 Me.Cursor = Cursors.SizeNWSE
             ElseIf e.Y < 7 And e.X < 7 Then
                 Me.Cursor = Cursors.Hand
@@ -117,7 +117,7 @@ Public Class NTSMemoBox
         If Not frmBase.bInEditingForm Then Exit Sub
         If (Windows.Forms.Control.ModifierKeys And Keys.Control) <> Keys.Control And (Windows.Forms.Control.ModifierKeys And Keys.Alt) <> Keys.Alt Then
             If e.Button = Windows.Forms.MouseButtons.Left Then
-                If Height - e.Y < 7 And Width - e.X < 7 Then
+                If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                     frmBase.StartDragDrop(Me, True)
                 ElseIf e.Y < 7 And e.X < 7 Then
                     frmBase.StartDragDrop(Me, False)
@@ -332,7 +332,7 @@ Public Class NTSMemoBox
         Else
             'Controlla se il controllo è scollegato perchè non visibile
             Dim DataConnector As System.Windows.Forms.BindingSource = Me.DataBindings(0).DataSource
-            If Me.Text <> (DataConnector.Current.Item(Me.DataBindings(0).BindingMemberInfo.BindingField).ToString) Then
+            If DataConnector.Current IsNot Nothing AndAlso Me.Text <> (DataConnector.Current.Item(Me.DataBindings(0).BindingMemberInfo.BindingField).ToString) Then
                 Dim info As New System.Diagnostics.StackTrace
                 Dim i As Integer = 5
                 While i < info.FrameCount And i < 15
