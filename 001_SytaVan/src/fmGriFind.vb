@@ -57,8 +57,6 @@ Partial Public Class fmGriFind
     Public Sub New()
         ' Chiamata richiesta da Progettazione Windows Form.
         InitializeComponent()
-        ' This must follow InitializeComponent, because it configures controls created there.
-        InitControls()
     End Sub
 
     '--------------------------------------------------------------------------------
@@ -70,6 +68,8 @@ Partial Public Class fmGriFind
                         Optional ByVal Ditta As String = "", _
                         Optional ByRef SharedControls As CLE__EVNT = Nothing) As Boolean
         oMenu = Menu : oApp = oMenu.App
+        ' This must follow InitializeComponent, because it configures controls created there.
+        InitControls()
         Init = True
     End Function
 
