@@ -145,58 +145,58 @@ Public Class frmCfgest
                 ' Each prefix check is a single-line If, so the ": Return" after the message
                 ' belongs to the If. The dialog stays open only when the prefix does not match.
                 Case "NTSTextBoxNum"
-                    If edName.Text.Trim().Substring(0, 2) <> "ed" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "ed" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 128933553302627349, "Il nome del controllo deve iniziare per 'ed'")) : Return
                 Case "NTSTextBoxStr"
-                    If edName.Text.Trim().Substring(0, 2) <> "ed" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "ed" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 128933553397318485, "Il nome del controllo deve iniziare per 'ed'")) : Return
                 Case "NTSTextBoxData"
-                    If edName.Text.Trim().Substring(0, 2) <> "ed" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "ed" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 128933553442476469, "Il nome del controllo deve iniziare per 'ed'")) : Return
                 Case "NTSMemoBox"
-                    If edName.Text.Trim().Substring(0, 2) <> "ed" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "ed" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 128933553488259477, "Il nome del controllo deve iniziare per 'ed'")) : Return
                 Case "NTSLabel"
-                    If edName.Text.Trim().Substring(0, 2) <> "lb" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "lb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135156250, "Il nome del controllo deve iniziare per 'lb'")) : Return
                 Case "NTSComboBox"
-                    If edName.Text.Trim().Substring(0, 2) <> "cb" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "cb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135312500, "Il nome del controllo deve iniziare per 'cb'")) : Return
                 Case "NTSListBox"
-                    If edName.Text.Trim().Substring(0, 2) <> "li" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "li" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135468750, "Il nome del controllo deve iniziare per 'li'")) : Return
                 Case "NTSCheckBox"
-                    If edName.Text.Trim().Substring(0, 2) <> "ck" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "ck" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135625000, "Il nome del controllo deve iniziare per 'ck'")) : Return
                 Case "NTSRadioButton"
-                    If edName.Text.Trim().Substring(0, 3) <> "opt" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 3) <> "opt" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135781250, "Il nome del controllo deve iniziare per 'opt'")) : Return
                 Case "NTSButton"
-                    If edName.Text.Trim().Substring(0, 3) <> "cmd" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 3) <> "cmd" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222135937500, "Il nome del controllo deve iniziare per 'cmd'")) : Return
                 Case "NTSPanel"
-                    If edName.Text.Trim().Substring(0, 2) <> "pn" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "pn" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136093750, "Il nome del controllo deve iniziare per 'pn'")) : Return
                 Case "NTSPictureBox"
-                    If edName.Text.Trim().Substring(0, 2) <> "pc" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "pc" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136250000, "Il nome del controllo deve iniziare per 'pc'")) : Return
                 Case "NTSGroupBox"
-                    If edName.Text.Trim().Substring(0, 2) <> "fm" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "fm" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136406250, "Il nome del controllo deve iniziare per 'fm'")) : Return
                 Case "NTSBarButtonItem"
-                    If edName.Text.Trim().Substring(0, 3) <> "tlb" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 3) <> "tlb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136562500, "Il nome del controllo deve iniziare per 'tlb'")) : Return
                 Case "NTSBarMenuItem"
-                    If edName.Text.Trim().Substring(0, 3) <> "tlb" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 3) <> "tlb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136718750, "Il nome del controllo deve iniziare per 'tlb'")) : Return
                 Case "NTSBarSubItem"
-                    If edName.Text.Trim().Substring(0, 3) <> "tlb" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 3) <> "tlb" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127874085889513544, "Il nome del controllo deve iniziare per 'tlb'")) : Return
                 Case "NTSTabPage"
-                    If edName.Text.Trim().Substring(0, 3) <> "tbp" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 3) <> "tbp" Then _
                         oApp.MsgBoxErr(oApp.Tr(Me, 127791222136875000, "Il nome del controllo deve iniziare per 'tbp'")) : Return
                 Case "NTSGrid"
-                    If edName.Text.Trim().Substring(0, 2) <> "gr" Then _
+                    If Microsoft.VisualBasic.Left(edName.Text.Trim(), 2) <> "gr" Then _
                     oApp.MsgBoxErr(oApp.Tr(Me, 130519643382675007, "Il nome del controllo deve iniziare per 'gr'")) : Return
                     ' A grid binds to a whole table, so any dot (TABELLA.CAMPO form) is refused.
                     If edDatabase.Text.Trim().Contains(".") Then _
