@@ -157,7 +157,7 @@ Public Class frmGoColumn
                     Exit For
                 End If
             Next
-            Me.liColumn.Items.EndUpdate()
+            Me.liColumn.Items.BeginUpdate()
             Me.liColumn.Items.Insert(0, Me.edFind.Text.Trim)
             Me.liColumn.Items.EndUpdate()
             Me.liColumn.SelectedIndex = 0
