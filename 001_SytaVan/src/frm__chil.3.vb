@@ -217,7 +217,7 @@ Partial Public Class FRM__CHIL
                         Me.MinimumSize = Me.Size
                         Me.MaximumSize = Me.Size
                     End If
-                    If Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog Then
+                    If Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow Then
                         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.SizableToolWindow
                         Me.MinimumSize = Me.Size
                         Me.MaximumSize = Me.Size
