@@ -60,7 +60,7 @@ Partial Public Class CLD__BASE
 
 	End Function
 
-	Public Overridable Function AggTasksDao(ByVal strDitta As String, ByVal strNomtabin As String, ByVal lIIin As Integer, ByVal strNomtabout As String, ByVal lIIout As Integer, ByVal lCommeca As Integer, ByVal lEsecid As Integer, ByVal bDallinizio As Boolean, ByVal bVissforbudg As Boolean, ByVal bAbortsforbudg As Boolean, ByRef dbConn As Common.DbConnection, ByVal nErrcode As Integer) As Boolean
+	Public Overridable Function AggTasksDao(ByVal strDitta As String, ByVal strNomtabin As String, ByVal lIIin As Integer, ByVal strNomtabout As String, ByVal lIIout As Integer, ByVal lCommeca As Integer, ByVal lEsecid As Integer, ByVal bDallinizio As Boolean, ByVal bVissforbudg As Boolean, ByVal bAbortsforbudg As Boolean, ByRef dbConn As Common.DbConnection, ByRef nErrcode As Integer) As Boolean
 
 		Try
 			Return CType(oLbBase.AggTasksDao(strDitta, strNomtabin, lIIin, strNomtabout, lIIout, lCommeca, lEsecid, bDallinizio, bVissforbudg, bAbortsforbudg, dbConn, nErrcode), Boolean)
