@@ -250,7 +250,7 @@ Partial Public Class CLD__BASE
 
             ' Each cached row names one key column, and key columns are looked up in dttTable by
             ' that name, so dttTable must use the database column names.
-            ReDim dccPrimary(dttPrimary.Rows.Count)
+            ReDim dccPrimary(dttPrimary.Rows.Count - 1)
 
             For lIdx As Integer = 0 To dttPrimary.Rows.Count - 1
                 dccPrimary(lIdx) = dttTable.Columns.Item(dttPrimary.Rows(lIdx).Item("column_name"))
