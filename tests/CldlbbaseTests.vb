@@ -144,6 +144,19 @@ Public Class CldlbbaseTests
     End Sub
 
     <Fact>
+    Public Sub StoricoDopoUnaRigaCancellata()
+        Dim ds As New DataSet
+        Dim dtt As DataTable = ds.Tables.Add("ORDINI")
+        dtt.Columns.Add("codice") : dtt.Columns.Add("descr")
+        dtt.PrimaryKey = New DataColumn() {dtt.Columns(0)}
+        dtt.Rows.Add("A", "uno") : dtt.Rows.Add("B", "due") : ds.AcceptChanges()
+        c.StoricizzaTabelleSuDataSet(ds)
+        dtt.Rows(0).Delete()
+        Assert.True(c.ApplicaModificheSuTabelleStoricizzate(ds))
+        Assert.Equal("B", ds.Tables("ORDINI_STORICO").Select().Single()("codice"))
+    End Sub
+
+    <Fact>
     Public Sub ActivityLogEDataUltimoAggiornamento()
         c.ScriviActLogAccesso("AZIENDA", "DITTA1", "Accesso HA", "LIN", "PCHA")
         c.ScriviActLog("DITTA1", "BSHALOG", "ARTICO", "artico", " WHERE ar_codart = 'X'", "A", "D", "modifica", False)

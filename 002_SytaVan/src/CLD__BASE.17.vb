@@ -22,7 +22,7 @@ Partial Public Class CLD__BASE
                     .BeginLoadData()
 
                     'Storicizzazione
-                    For Each dr As DataRow In .Rows
+                    For Each dr As DataRow In .Select()
                         'Modifica dati
                         Dim sWhere As String = ""
                         For Each dcPK As DataColumn In .PrimaryKey
@@ -55,7 +55,7 @@ Partial Public Class CLD__BASE
                     Dim drI As DataRow
 
                     '''' AGGIUNTA
-                    For Each dr As DataRow In dt.Rows
+                    For Each dr As DataRow In dt.Select()
                         'Modifica dati
                         Dim sWhere As String = ""
                         For Each dcPK As DataColumn In .PrimaryKey
