@@ -113,6 +113,10 @@ Partial Public Class CLD__BASE
                     Catch ex As Exception
                         'Eventuale fuori area
                         strErrore = ex.Message
+                        Try
+                            fQuery.Close()
+                        Catch
+                        End Try
                     End Try
                     fQuery = Nothing
                 End If
