@@ -66,9 +66,9 @@ Partial Public Class CLD__BASE
 
     Public Overridable Function GetTblInstId(ByVal strNomtab As String, ByVal bArcproc As Boolean) As Integer
         Try
-            ' This overload sends Nothing as the connection and calls the back end directly, so
-            ' the custom hook in the three-argument overload is not used.
-            GetTblInstId = oLbBase.GetTblInstId(strNomtab, bArcproc, Nothing)
+            ' This overload sends Nothing as the connection through the three-argument overload,
+            ' so an override of that overload still applies.
+            Return GetTblInstId(strNomtab, bArcproc, Nothing)
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, "", oApp.InfoError))
         End Try
