@@ -95,6 +95,7 @@ Partial Public Class CLD__MENU
             Return True
         Catch ex As Exception
             If IsInTrans Then AnnullaTrans()
+            If cnLocal IsNot Nothing Then cnLocal.Close()
             Throw New NTSException(GestError(ex, Me, sSQL, oApp.InfoError, "", False))
         End Try
 
@@ -328,8 +329,9 @@ Partial Public Class CLD__MENU
             End If
 
             strSRV = NTSCStr(dtrT("az_adoconnect")).ToUpper
-            strSRV = strSRV.Substring(strSRV.IndexOf("SERVER") + 7).Trim
+            strSRV = New System.Data.SqlClient.SqlConnectionStringBuilder(strSRV).DataSource.Trim
             Dim I As Integer = strSRV.IndexOf(";")
+            If I = -1 Then I = strSRV.Length
             Dim posI As Integer = strSRV.IndexOf("\")
             If posI > -1 And posI < I Then I = posI
             strSRV = strSRV.Substring(0, I).Replace("=", "")
