@@ -209,9 +209,7 @@ Partial Public Class CLD__MENU
       End If
 
       If IsBis() Then
-        If NTSCStr(dttOperat.Rows(0)("OpSulimiti")).ToUpper = "S" Or NTSCStr(dttOperat.Rows(0)("OpSulimiti")).ToUpper = "B" Then
-          Return -1
-        ElseIf NTSCStr(dttOperat.Rows(0)("OpSulimiti")).ToUpper = "S" Then
+        If NTSCStr(dttOperat.Rows(0)("OpSulimiti")).ToUpper = "S" Then
           Return -2
         ElseIf NTSCStr(dttOperat.Rows(0)("OpSulimiti")).ToUpper = "N" And BusinessUp Then
           Return -2
