@@ -194,7 +194,7 @@ Partial Public Class CLD__MENU
                             Case enumTipoRicercaArticolo.InizioCodice
                                 ' The search condition is placed in front of any existing filter,
                                 ' with " AND " added only when that filter is not empty.
-                                strWhere = strCampo & " like " & CStrSQL("%" & strDescr & "%") & IIf(strWhere <> "", " AND ", "").ToString & strWhere
+                                strWhere = strCampo & " like " & CStrSQL(strDescr & "%") & IIf(strWhere <> "", " AND ", "").ToString & strWhere
                             Case enumTipoRicercaArticolo.InDescrizione1
                                 strWhere = "(" & strCampo & " like " & CStrSQL("%" & strDescr & "%") & " OR " & strDescCampo & " like " & CStrSQL("%" & strDescr & "%") & ")" & IIf(strWhere <> "", " AND ", "").ToString & strWhere
                             Case enumTipoRicercaArticolo.InCodiceInDescrizione1
