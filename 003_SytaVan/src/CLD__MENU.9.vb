@@ -521,6 +521,10 @@ Partial Public Class CLD__MENU
                 Me.AnnullaTrans()
             End If
 
+            If cnAz IsNot Nothing AndAlso cnAz.State = ConnectionState.Open Then
+                cnAz.Close()
+            End If
+
             Throw New NTSException(GestError(ex, Me, sSql, oApp.InfoError))
 
         End Try
