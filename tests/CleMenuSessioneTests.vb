@@ -73,6 +73,10 @@ Public Class CleMenuSessioneTests
         Assert.Single(dsAziende.Tables("AZIENDE").Select("AzCodaz = 'AZIENDA'"))
         Assert.True(m.LeggiAziendeOperatore(dsAziende, "tsnoaz", "x"))
         Assert.Empty(dsAziende.Tables("AZIENDE").Select("AzCodaz = 'AZIENDA'"))
+        ' also when the operator signs in with his e-mail address
+        Sql("UPDATE operat SET OpSumail = 'noaz@posta.it' WHERE OpNome = 'tsnoaz'")
+        Assert.True(m.LeggiAziendeOperatore(dsAziende, "noaz@posta.it", "x"))
+        Assert.Empty(dsAziende.Tables("AZIENDE").Select("AzCodaz = 'AZIENDA'"))
     End Sub
 
     <Fact>

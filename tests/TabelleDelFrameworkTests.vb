@@ -61,7 +61,7 @@ Public Class TabelleDelFrameworkTests
     ''' </summary>
     <Fact>
     Public Sub AutocompletamentoDelleTabelle()
-        Dim nModo As Integer = f.App.oGvar.nAutocompleteAnagraSuCod
+        Dim nModo As Integer = f.App.oGvar.nAutocompleteAnagraSuCod, nModoArt As Integer = f.App.oGvar.nAutocompleteArticoSuCod
         Dim Auto = Function(strTab As String, strTesto As String, strCol As String) As String
                        Dim ds As New DataSet
                        Assert.True(f.Cld.GetDataAutocompletamento("DITTA1", strTab, strTesto, False, "", ds))
@@ -86,8 +86,11 @@ Public Class TabelleDelFrameworkTests
             f.App.oGvar.nAutocompleteAnagraSuCod = CLD__MENU.enumTipoRicercaAnagra.InDescrizione1CodAltSiglRicInd
             Assert.Equal("8500:Quarzo Spa 8502:Verdi", Auto("ANAGRA", "quarz", "tb_desc"))
             Assert.Equal("8700:Neri", Auto("LEADS", "quarz", "tb_desc"))
+            ' articles by the start of their code
+            f.App.oGvar.nAutocompleteArticoSuCod = CLD__MENU.enumTipoRicercaArticolo.InizioCodice
+            Assert.Equal("", Auto("DISTBAS", "QA", "tb_desc"))
         Finally
-            f.App.oGvar.nAutocompleteAnagraSuCod = nModo
+            f.App.oGvar.nAutocompleteAnagraSuCod = nModo : f.App.oGvar.nAutocompleteArticoSuCod = nModoArt
             Sql(DBTIPO.DBAZI, "UPDATE tabanaz SET tb_azcodpcon = NULL", "DELETE FROM anagen", "DELETE FROM anagra WHERE an_conto IN (8500, 8501, 8502)",
                 "DELETE FROM d7percip", "DELETE FROM anagpc", "DELETE FROM artico WHERE ar_codart IN ('DBQA', 'DBQB')", "DELETE FROM distbas", "DELETE FROM esconti",
                 "DELETE FROM leads WHERE le_codlead = 8700", "DELETE FROM tabtpbf", "DELETE FROM tabcauc")

@@ -87,7 +87,7 @@ Partial Public Class CLD__MENU
                         "FROM syscolumns LEFT JOIN systypes ON syscolumns.xtype = systypes.xtype " & _
                         "WHERE id = OBJECT_ID('TABANAZ') AND syscolumns.name = 'codditt' "
                     arsTmp = .OpenRecordset(strSQL)
-                    If arsTmp.Rows.Count > 0 Then
+                    If arsTmp.Rows.Count > 0 AndAlso arsTmp.Rows(0)("ObjectName").ToString <> "" Then
                         strSQL = "sp_helptext '" & arsTmp.Rows(0)("ObjectName").ToString & "'"
                         arsTmp.Clear()
                         arsTmp = .OpenRecordset(strSQL)
@@ -534,7 +534,7 @@ Partial Public Class CLD__MENU
                 strSQL = "SELECT aziende.*, '' as AzDefault FROM aziende " & _
                          "WHERE AzSubdatatype <> '(Nessuno)' AND AzCodaz NOT IN " & _
                          "(SELECT opaz_codazi FROM accazi " & _
-                         "WHERE opaz_opnome = " & CLN__STD.CStrSQL(strOperatore) & " AND opaz_abilit = 'N')"
+                         "WHERE opaz_opnome = " & CLN__STD.CStrSQL(dsAziende.Tables("AZIENDE").Rows(0)("OpNome").ToString) & " AND opaz_abilit = 'N')"
 
                 dsAziende = .OpenRecordset(strSQL, CLE__APP.DBTIPO.DBPRC, "AZIENDE")
                 For lCont = 0 To dsAziende.Tables("AZIENDE").Rows.Count - 1
