@@ -347,22 +347,22 @@ Public Class LbmenuJobsTests
 
     ''' <summary>
     ''' The data-warehouse analysis of the sales scenario: the saved analysis with its dimensions (the customer, the
-    ''' description of the article's class), its measure (packs, summed) and a filter on the measure (HAVING), run on
-    ''' the fact rows.
+    ''' description of the article's class), its measures (packs, invoiced quantity, summed) and filters on them (HAVING:
+    ''' packs, and either of two invoiced quantities), run on the fact rows.
     ''' </summary>
     <Fact>
     Public Sub AnalisiDelDataWarehouse()
         Sql("INSERT INTO tabdime (tb_coddimd, tb_desdimd, tb_scenario, tb_alias, tb_fieldname, tb_tipo, tb_gruppo) VALUES " &
             "(1, 'Cliente', 1, 'Cliente_forn', 'anagra.an_descr1', 'S', 1), (400, 'Colli', 1, 'Colli', 'dwarehe.dw_colli', 'N', 5), " &
-            "(120, 'Classe', 1, 'Classificazione_art_liv1', 'busvw_artico_cla1.ar_codcla1', 'S', 1)",
+            "(120, 'Classe', 1, 'Classificazione_art_liv1', 'busvw_artico_cla1.ar_codcla1', 'S', 1), (401, 'Fatturato', 1, 'Qta_fatt', 'dwarehe.dw_quantfatt', 'N', 5)",
             "UPDATE tabdime SET tb_flcombo = 'S', tb_fieldnamd = 'busvw_artico_cla1.acl_descla1' WHERE tb_coddimd = 120",
             "INSERT INTO artclas1 (acl_codcla1, acl_descla1) VALUES ('C1', 'Viteria')",
             "INSERT INTO dwselect (ds_coddwim, ds_coddimd, ds_valcombo) VALUES (4, 120, 'D')",
             "INSERT INTO tabdwim (tb_coddwim, tb_desdwim, tb_dwscenario) VALUES (4, 'Colli per cliente', 1)",
-            "INSERT INTO dwfilt (fi_coddwim, fi_coddimd, fi_progr, fi_tipocond, fi_val1) VALUES (4, 400, 1, '>', '3')",
+            "INSERT INTO dwfilt (fi_coddwim, fi_coddimd, fi_progr, fi_tipocond, fi_val1) VALUES (4, 400, 1, '>', '3'), (4, 401, 2, '=', '7'), (4, 401, 3, '=', '9')",
             "INSERT INTO anagra (an_conto, an_descr1) VALUES (5, 'Alfa'), (6, 'Beta')",
             "INSERT INTO artico (ar_codart, ar_descr, ar_codcla1) VALUES ('DWA', 'A', 'C1'), ('DWB', 'B', 'C1')",
-            "INSERT INTO dwarehe (dw_scenario, dw_codart, dw_conto, dw_colli) VALUES (1, 'DWA', 5, 2), (1, 'DWB', 5, 3), (1, 'DWA', 6, 1), (2, 'DWA', 6, 9)")
+            "INSERT INTO dwarehe (dw_scenario, dw_codart, dw_conto, dw_colli, dw_quantfatt) VALUES (1, 'DWA', 5, 2, 3), (1, 'DWB', 5, 3, 4), (1, 'DWA', 6, 1, 9), (2, 'DWA', 6, 9, 0)")
         Try
             Dim ds As DataSet = Nothing, dsTmp As DataSet = Nothing
             Assert.True(cld.GetTabdwim("DITTA1", 4, 1, False, dsTmp))
@@ -519,10 +519,15 @@ Public Class LbmenuJobsTests
             f.App.oGvar.bCostoMedioPondNoStorico = True
             ' (4 * 7 + 6 * 5) / 10
             Assert.Equal(5.8D, cld.CercaCostoMedioPond("DITTA1", "CMART", 0, 0, 1D))
+            ' the in-memory tables hold both the stock (MAGAPRO) and the valued movements (ARTPROX)
+            Sql("INSERT INTO artico (ar_codart, ar_descr) VALUES ('CMART', 'Costo')")
+            Dim ds As DataSet = Nothing
+            Assert.True(cld.PreparaDatatableCostoMedioPond("DITTA1", 0, "", ds))
+            Assert.Equal("10 4", CLN__STD.NTSCDec(ds.Tables("MAGAPRO").Rows(0)("somma")).ToString("0") & " " & CLN__STD.NTSCDec(ds.Tables("ARTPROX").Rows(0)("Quant")).ToString("0"))
         Finally
             f.App.oGvar.bCostoMedioPondNoStorico = bNoStorico
             Sql("UPDATE tabanaz SET tb_dtulap = NULL", "DELETE FROM tabmaga", "DELETE FROM tabcaum", "DELETE FROM artpro", "DELETE FROM keymag",
-                "DELETE FROM movmag", "DELETE FROM artdefx")
+                "DELETE FROM movmag", "DELETE FROM artdefx", "DELETE FROM artico WHERE ar_codart = 'CMART'")
         End Try
     End Sub
 
@@ -615,6 +620,11 @@ Public Class LbmenuJobsTests
             Assert.True(cld.CercaCondCommerciali_CercaProvvigioni(oCond))
             Assert.Equal("3 A", oCond.OutputProvvAgente1.dProvv.ToString("0") & " " & oCond.OutputProvvAgente1.strTipoval)
             Assert.Equal("2 ", oCond.OutputProvvAgente2.dProvv.ToString("0") & " " & oCond.OutputProvvAgente2.strError)
+            ' the agent level also takes the row written for every agent (agent 0)
+            Assert.True(cld.ScriviProvvig("DITTA1", " ", 0, 0, 0, 0, 0, New Date(2024, 1, 1), Date.MinValue, 6D, 0D, "PZ", False, 0))
+            oCond.Input.strTipoval = "G"
+            Assert.True(cld.CercaCondCommerciali_CercaProvvigioni(oCond))
+            Assert.Equal("6 G", oCond.OutputProvvAgente1.dProvv.ToString("0") & " " & oCond.OutputProvvAgente1.strTipoval)
         Finally
             Sql("DELETE FROM tabcage", "DELETE FROM tabscpr", "DELETE FROM artprox", "DELETE FROM perprov")
         End Try

@@ -114,9 +114,9 @@ Partial Public Class CLDLBMENU
                 'ricerca provvigione AGENTE
 
                 lCodageCorrente = CercaCondCommerciali_CercaProvvigioni_RitornaAgenteCorrente(oCondCommerciali, lPos)
-                ' Unlike the other levels, this one does not accept agent-0 rows, so only
-                ' commissions set for this exact agent match.
-                drwProv = dttProvvigioni.Select("per_codcage = " & CStr(lCodageCorrente) & " AND per_codart = ' ' " & _
+                ' Like the other levels, this one also accepts agent-0 rows, and the sort makes
+                ' a row for this exact agent win over the generic one.
+                drwProv = dttProvvigioni.Select("(per_codcage = " & CStr(lCodageCorrente) & " OR per_codcage = 0) AND per_codart = ' ' " & _
                                                     " AND per_clprar = 0 " & _
                                                     " AND per_clpran = 0 " & _
                                                     " AND per_conto = 0 ", _
