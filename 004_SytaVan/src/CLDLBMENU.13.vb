@@ -193,7 +193,7 @@ Partial Public Class CLDLBMENU
                                                 ' When no row is found on the account, the same
                                                 ' query is repeated on the effects account
                                                 ' lContoDis.
-                                                mySql = mySql.Replace(rec_Tmp.Rows(LT)("sc_conto").ToString, lContoDis.ToString)
+                                                mySql = mySql.Replace(" AND sc_conto = " & rec_Tmp.Rows(LT)("sc_conto").ToString & " AND", " AND sc_conto = " & lContoDis.ToString & " AND")
                                                 rec_Tmpb = OpenRecordset(mySql, , dbConn)
                                             End If
                                             If rec_Tmpb.Rows.Count > 0 Then
@@ -429,6 +429,7 @@ Partial Public Class CLDLBMENU
             rec_Regis.Clear()
             ' The last SQL text is passed to the error log, so mySql holds the failing statement.
             If IsInTrans Then AnnullaTrans()
+            If dbConn IsNot Nothing Then dbConn.Close()
             ' *** Effettuo il log dell'errore
             Throw New NTSException(GestError(myErr, Me, mySql, oApp.InfoError, "", False))
         End Try
