@@ -580,7 +580,8 @@ Partial Public Class CLDLBMENU
     Try
       strSQL = "SELECT TOP 20 mm_descr, mm_ump, mm_quant, mm_valore" & _
                   " FROM movmag" & _
-                  " WHERE mm_tipork = 'A'" & _
+                  " WHERE codditt = " & CStrSQL(strDitta) & _
+                  " AND mm_tipork = 'A'" & _
                   " AND mm_anno = " & nAnnodoc.ToString & _
                   " AND mm_serie = " & CStrSQL(strSeriedoc) & _
                   " AND mm_numdoc = " & lNumdoc.ToString & _
