@@ -139,7 +139,7 @@ Partial Public Class CLDLBMENU
 																							nCodtpro, _
 																							dPerqta, _
 																							dPrezzo, _
-																							dPrezzo, _
+																							lCoddest, _
 																							dbConn})
 			' When a custom override handles the call, its result is returned and none of the
 			' queries below run.
