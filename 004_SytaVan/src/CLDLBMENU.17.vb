@@ -621,7 +621,7 @@ Partial Public Class CLDLBMENU
                             " " + _
                             CStrSQL(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeconf"))) + ", " + _
                             CStrSQL(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_confez2"))) + ", " + _
-                            NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_qtacon2")) + ", " + _
+                            CDblSQL(NTSCDec(rsArtest.Tables("ARTEST").Rows(0)("ae_qtacon2"))) + ", " + _
                             "0," + _
                             " " + _
                             CDataSQL(Now.ToShortDateString()) + ","
@@ -692,6 +692,8 @@ Partial Public Class CLDLBMENU
             Return True
 
         Catch exc As Exception
+            If IsInTrans Then AnnullaTrans()
+            If Not m_cn Is Nothing Then m_cn.Close()
             ' strSQL holds the last statement built, so the error report names the statement that
             ' was being run or prepared.
             Throw New NTSException(GestError(exc, Me, strSQL, oApp.InfoError))
