@@ -47,7 +47,7 @@ Partial Public Class CLDLBMENU
             ' When a custom class handles this call, its result is returned and the standard logic
             ' below is skipped.
             If CheckInvokeCustomFunction(Me.CustomClass, Me, MethodInfo.GetCurrentMethod(), coll, objReturn) Then
-                Return CBool(objReturn)
+                Return NTSCInt(objReturn)
             Else
                 Return ScriviPrezzo(strDitta, strCodartListino, nFase, nCodlavo, strTipo, nListino, lConto, nCodvalu, strUnmis, nCodtpro, dDaQuant, dtDatAgg, dPrezzo, dtDatscadPromo, dPerqta, dAquant, strNote, strNetto, bUpdateexistingrk, strDataScadenzaListino, 0, dbConn)
             End If
@@ -75,9 +75,9 @@ Partial Public Class CLDLBMENU
                                                lConto, nCodvalu, strUnmis, nCodtpro, _
                                                dDaQuant, dtDatAgg, dPrezzo, dtDatscadPromo, dPerqta, _
                                                dAquant, strNote, strNetto, bUpdateexistingrk, strDataScadenzaListino, _
-                                               dbConn})
+                                               lCoddest, dbConn})
             If CheckInvokeCustomFunction(Me.CustomClass, Me, MethodInfo.GetCurrentMethod(), coll, objReturn) Then
-                Return CBool(objReturn)
+                Return NTSCInt(objReturn)
             Else
                 Return ScriviPrezzo(strDitta, strCodartListino, nFase, nCodlavo, strTipo, nListino, lConto, nCodvalu, strUnmis, nCodtpro, dDaQuant, dtDatAgg, dPrezzo, dtDatscadPromo, dPerqta, dAquant, strNote, strNetto, bUpdateexistingrk, strDataScadenzaListino, lCoddest, "", dbConn)
             End If
@@ -117,7 +117,7 @@ Partial Public Class CLDLBMENU
                                                dAquant, strNote, strNetto, bUpdateexistingrk, strDataScadenzaListino, _
                                                lCoddest, strParent, dbConn})
             If CheckInvokeCustomFunction(Me.CustomClass, Me, MethodInfo.GetCurrentMethod(), coll, objReturn) Then
-                Return CBool(objReturn)
+                Return NTSCInt(objReturn)
             End If
 
             If strParent = "BNMGELCT" Then strTipoAggListNetti = GetSettingBusDitt(strDitta, "BSMGELCT", "OPZIONI", ".", "TipoAggListNetti", "2", " ", "2") 'per compatibilit con versioni precedenti
