@@ -413,6 +413,7 @@ Partial Public Class CLDLBMENU
 		Catch ex As Exception
 			' Rolls back only if a transaction was actually opened before the error.
 			If IsInTrans Then AnnullaTrans()
+			If dbConn IsNot Nothing Then dbConn.Close()
 			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
@@ -481,6 +482,7 @@ Partial Public Class CLDLBMENU
 
 		Catch ex As Exception
 			If IsInTrans Then AnnullaTrans()
+			If dbConn IsNot Nothing Then dbConn.Close()
 			Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError, "", False))
 		End Try
 	End Function
