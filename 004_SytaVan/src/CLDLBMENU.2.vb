@@ -358,10 +358,10 @@ Partial Public Class CLDLBMENU
                         dQtaUM2 = ArrDbl(dQtaUM, nRound)
                     Else
                         ' The values already read are passed with an empty code, so ConvQuantUM
-                        ' does not read the article again. The call always rounds to 3 decimals,
-                        ' whatever nRound is.
+                        ' does not read the article again. The call rounds to nRound decimals,
+                        ' as the direct path does.
                         If Not ConvQuantUM(strDitta, "", strUM, dQtaUM, dMis1, dMis2, dMis3, Unmis, dQtaUM2, strErrore, _
-                                                3, Unmis, Confez2, Qtacon2, Unmis2, Conver, strFormula, Um4) Then Return False
+                                                nRound, Unmis, Confez2, Qtacon2, Unmis2, Conver, strFormula, Um4) Then Return False
                         ' A False result is returned to the caller, while a success that still
                         ' carries a message becomes an exception.
                         If strErrore <> "" Then Throw New NTSException(strErrore)
@@ -373,7 +373,7 @@ Partial Public Class CLDLBMENU
                         dQtaUM2 = ArrDbl(dQtaUM, nRound)
                     Else
                         If Not ConvQuantUM(strDitta, "", strUM, dQtaUM, dMis1, dMis2, dMis3, Confez2, dQtaUM2, strErrore, _
-                                                3, Unmis, Confez2, Qtacon2, Unmis2, Conver, strFormula, Um4) Then Return False
+                                                nRound, Unmis, Confez2, Qtacon2, Unmis2, Conver, strFormula, Um4) Then Return False
                         If strErrore <> "" Then Throw New NTSException(strErrore)
                     End If
                 Case "S"
@@ -382,7 +382,7 @@ Partial Public Class CLDLBMENU
                         dQtaUM2 = ArrDbl(dQtaUM, nRound)
                     Else
                         If Not ConvQuantUM(strDitta, "", strUM, dQtaUM, dMis1, dMis2, dMis3, Unmis2, dQtaUM2, strErrore, _
-                                                3, Unmis, Confez2, Qtacon2, Unmis2, Conver, strFormula, Um4) Then Return False
+                                                nRound, Unmis, Confez2, Qtacon2, Unmis2, Conver, strFormula, Um4) Then Return False
                         If strErrore <> "" Then Throw New NTSException(strErrore)
                     End If
                 Case "Q"
@@ -391,7 +391,7 @@ Partial Public Class CLDLBMENU
                         dQtaUM2 = ArrDbl(dQtaUM, nRound)
                     Else
                         If Not ConvQuantUM(strDitta, "", strUM, dQtaUM, dMis1, dMis2, dMis3, Um4, dQtaUM2, strErrore, _
-                                                3, Unmis, Confez2, Qtacon2, Unmis2, Conver, strFormula, Um4) Then Return False
+                                                nRound, Unmis, Confez2, Qtacon2, Unmis2, Conver, strFormula, Um4) Then Return False
                         If strErrore <> "" Then Throw New NTSException(strErrore)
                     End If
             End Select
