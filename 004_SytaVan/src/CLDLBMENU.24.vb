@@ -56,13 +56,13 @@ Partial Public Class CLDLBMENU
                     Select Case CLN__STD.NTSCInt(LeggidttPar(dttPar, "nTipoScenario"))
                         Case 9, 10
                             '   Se c'è una clausola ON metterla tra parentesi
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla1") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla1") Then
                                 ' The " ( " put in front here is closed by the ")" at the end of
                                 ' the join text appended next, so both steps must run together.
                                 ' Every extra join adds one more nesting level.
                                 ScrividttPar(dttPar, "strSQLANAGRA", " ( " & LeggidttPar(dttPar, "strSQLANAGRA"))
                             End If
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla1") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla1") Then
                                 AccodadttPar(dttPar, "strSQLONANAGRA", " LEFT JOIN busvw_artico_cla1 ON artico.ar_codart = busvw_artico_cla1.ar_codart AND artico.codditt = busvw_artico_cla1.codditt)")
                             End If
                         Case Else
@@ -82,10 +82,10 @@ Partial Public Class CLDLBMENU
                     Select Case CLN__STD.NTSCInt(LeggidttPar(dttPar, "nTipoScenario"))
                         Case 9, 10
                             '   Se c'è una clausola ON metterla tra parentesi
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla2") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla2") Then
                                 ScrividttPar(dttPar, "strSQLANAGRA", " ( " & LeggidttPar(dttPar, "strSQLANAGRA"))
                             End If
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla2") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla2") Then
                                 AccodadttPar(dttPar, "strSQLONANAGRA", " LEFT JOIN busvw_artico_cla2 ON artico.ar_codart = busvw_artico_cla2.ar_codart AND artico.codditt = busvw_artico_cla2.codditt)")
                             End If
                         Case Else
@@ -102,10 +102,10 @@ Partial Public Class CLDLBMENU
                     Select Case CLN__STD.NTSCInt(LeggidttPar(dttPar, "nTipoScenario"))
                         Case 9, 10
                             '   Se c'è una clausola ON metterla tra parentesi
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla3") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla3") Then
                                 ScrividttPar(dttPar, "strSQLANAGRA", " ( " & LeggidttPar(dttPar, "strSQLANAGRA"))
                             End If
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla3") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla3") Then
                                 AccodadttPar(dttPar, "strSQLONANAGRA", " LEFT JOIN busvw_artico_cla3 ON artico.ar_codart = busvw_artico_cla3.ar_codart AND artico.codditt = busvw_artico_cla3.codditt)")
                             End If
                         Case Else
@@ -122,10 +122,10 @@ Partial Public Class CLDLBMENU
                     Select Case CLN__STD.NTSCInt(LeggidttPar(dttPar, "nTipoScenario"))
                         Case 9, 10
                             '   Se c'è una clausola ON metterla tra parentesi
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla4") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla4") Then
                                 ScrividttPar(dttPar, "strSQLANAGRA", " ( " & LeggidttPar(dttPar, "strSQLANAGRA"))
                             End If
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla4") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla4") Then
                                 AccodadttPar(dttPar, "strSQLONANAGRA", " LEFT JOIN busvw_artico_cla4 ON artico.ar_codart = busvw_artico_cla4.ar_codart AND artico.codditt = busvw_artico_cla4.codditt)")
                             End If
                         Case Else
@@ -142,10 +142,10 @@ Partial Public Class CLDLBMENU
                     Select Case CLN__STD.NTSCInt(LeggidttPar(dttPar, "nTipoScenario"))
                         Case 9, 10
                             '   Se c'è una clausola ON metterla tra parentesi
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla5") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla5") Then
                                 ScrividttPar(dttPar, "strSQLANAGRA", " ( " & LeggidttPar(dttPar, "strSQLANAGRA"))
                             End If
-                            If Not LeggidttPar(dttPar, "strSQLONARTICO").Contains("busvw_artico_cla5") Then
+                            If Not LeggidttPar(dttPar, "strSQLONANAGRA").Contains("busvw_artico_cla5") Then
                                 AccodadttPar(dttPar, "strSQLONANAGRA", " LEFT JOIN busvw_artico_cla5 ON artico.ar_codart = busvw_artico_cla5.ar_codart AND artico.codditt = busvw_artico_cla5.codditt)")
                             End If
                         Case Else
@@ -171,7 +171,7 @@ Partial Public Class CLDLBMENU
                         Case " < " : strCond = " >= "
                         Case " >= " : strCond = " < "
                         Case " <= " : strCond = " > "
-                        Case " Like " : strCond = " Not like "
+                        Case " Like " : strCond = " Not Like "
                         Case " Compreso " : strCond = " Not Between"
                     End Select
                 Else
@@ -202,15 +202,17 @@ Partial Public Class CLDLBMENU
 
                     'se non sono nel gruppo Data(misure da data magazzino)
                     If iGruppoDim = 5 Then
+                        strNULL = ""
                         ' A repeated dimension is joined with OR, so any listed value matches.
                         ' "<>" uses AND instead, so every listed value is excluded. For example,
-                        ' two "= " filters with 10 and 20 give SUM (f) = 10 OR SUM (f) = 20.
+                        ' two "= " filters with 10 and 20 give ( SUM (f) = 10 OR SUM (f) = 20 ).
                         If iCurrentDimension = NTSCInt(drFilt(iLoop).Item("fi_coddimd")) Then
                             ' No connector is needed while nothing has been added after " HAVING
                             ' ".
                             If LeggidttPar(dttPar, "strStringaHaving") = " HAVING " Then
-                                strWHERE = " SUM ("
+                                strWHERE = " ( SUM ("
                             Else
+                                ScrividttPar(dttPar, "strStringaHaving", Left(LeggidttPar(dttPar, "strStringaHaving"), Len(LeggidttPar(dttPar, "strStringaHaving")) - 2))
                                 If Trim(strCond) <> "<>" Then
                                     strWHERE = " OR SUM ("
                                 Else
@@ -220,9 +222,9 @@ Partial Public Class CLDLBMENU
 
                         Else
                             If LeggidttPar(dttPar, "strStringaHaving") = " HAVING " Then
-                                strWHERE = " SUM ("
+                                strWHERE = " ( SUM ("
                             Else
-                                strWHERE = " AND SUM ("
+                                strWHERE = " AND ( SUM ("
                             End If
                         End If
 
@@ -405,7 +407,7 @@ Partial Public Class CLDLBMENU
                         ' Aggregate conditions go to HAVING and row conditions to WHERE2. Each is
                         ' appended in filter order, so the connectors chosen above must match what
                         ' is already in that string.
-                        AccodadttPar(dttPar, "strStringaHaving", strStringaWhereHaving & strNULL)
+                        AccodadttPar(dttPar, "strStringaHaving", strStringaWhereHaving & strNULL & " ) ")
                     Else
                         AccodadttPar(dttPar, "strWHERE2", strStringaCondNulla)
                     End If
