@@ -104,7 +104,7 @@ Partial Public Class CLDLBMENU
             ' When a custom function handles the call, its result is returned and the standard
             ' query below is skipped.
             If CheckInvokeCustomFunction(CustomClass, Me, System.Reflection.MethodInfo.GetCurrentMethod(), alParams, res) Then
-                Return CType(res, Boolean)
+                Return NTSCStr(res)
             End If
 
             ' The strict "greater than" together with ascending lc_datagg and TOP 1 picks the
@@ -248,7 +248,7 @@ Partial Public Class CLDLBMENU
 
         Try
 
-            Dim alParams As New ArrayList(New Object() {strDitta, strCodart, strDatdoc, strLottox, strStatoProv, lId, strErr, strDatdoc, strDatScad})
+            Dim alParams As New ArrayList(New Object() {strDitta, strCodart, strDatdoc, strLottox, strStatoProv, lId, strErr, strDatProd, strDatScad})
 
             'Cambiamo la sintassi della CheckInvokeCustomFunction, quella usata prima si usa solo quando la vogliamo rimuovere, in questo caso ce ne accorgiamo perchè ha il true dopo Me, alla fine invece deve stare dentro Me
             Dim res As Object = Nothing
