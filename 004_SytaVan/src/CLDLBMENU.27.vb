@@ -318,13 +318,14 @@ Partial Public Class CLDLBMENU
                                       "BSLBMENU", "organig", oApp.Tr(Me, 131701720081653563, "Organizzazione"), cnLocal)
             End With
 
-            ' The connection is closed only on success. On failure, the transaction is rolled back
-            ' and the exception is rethrown.
+            ' The connection is closed here on success. On failure, the transaction is rolled back,
+            ' the connection is closed and the exception is rethrown.
             ChiudiTrans()
 
             cnLocal.Close()
         Catch Err As Exception
             If IsInTrans Then AnnullaTrans()
+            If cnLocal IsNot Nothing Then cnLocal.Close()
 
             Throw New NTSException(GestError(Err, Me, sSQL, oApp.InfoError))
         End Try
