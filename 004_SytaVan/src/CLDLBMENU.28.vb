@@ -72,6 +72,7 @@ Partial Public Class CLDLBMENU
             ' The guard covers failures raised before the transaction was opened, such as opening
             ' the database, when there is nothing to roll back.
             If IsInTrans Then AnnullaTrans()
+            If cnDB IsNot Nothing Then cnDB.Close()
             ' The error is rethrown wrapped, so a failure always reaches the caller as an
             ' exception.
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError, "", False))
