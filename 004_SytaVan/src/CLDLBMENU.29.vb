@@ -211,6 +211,8 @@ Partial Public Class CLDLBMENU
                 '-----------------------
             End If
             '-----------------------
+            If Not cnDB Is Nothing Then cnDB.Close()
+            '-----------------------
             Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
             '-----------------------
         End Try
