@@ -144,7 +144,7 @@ Partial Public Class CLDLBMENU
                     If Not strErrors.Trim = "" Then
                         Throw New Exception(strErrors & vbCrLf & strCode)
                     Else
-                        If cr.Errors.Count = 0 And Not cr.CompiledAssembly Is Nothing Then
+                        If Not cr.CompiledAssembly Is Nothing Then
                             Dim obj As Object = cr.CompiledAssembly.GetType("FORMULAEVAL")
                             Try
                                 oScriptFormulaNet = Activator.CreateInstance(obj)
@@ -162,7 +162,7 @@ Partial Public Class CLDLBMENU
 ExecFunc:
             ret = CDbl(oScriptFormulaNet.exec(dMisura1, dMisura2, dMisura3, dConver, dNpezzi))
 
-            If Double.IsInfinity(ret) Then
+            If Double.IsInfinity(ret) Or Double.IsNaN(ret) Then
                 ret = 0
             Else
                 ret = CDec(ret)
