@@ -241,6 +241,7 @@ Partial Public Class CLDLBMENU
 
         Catch er As Exception
             If IsInTrans Then AnnullaTrans()
+            If Not dbc Is Nothing Then dbc.Close()
             Throw New NTSException(GestError(er, Me, strSQL, oApp.InfoError))
 
         End Try
@@ -374,6 +375,7 @@ Partial Public Class CLDLBMENU
 
         Catch er As Exception
             If IsInTrans Then AnnullaTrans()
+            If Not dbc Is Nothing Then dbc.Close()
             Throw New NTSException(GestError(er, Me, strSQL, oApp.InfoError))
 
         End Try
