@@ -337,7 +337,7 @@ Partial Public Class CLDLBMENU
 					 " WHERE codditt = " & CStrSQL(strDitta) & " AND ar_codart = " & CStrSQL(strCodart)
 
 			dttOut = OpenRecordset(strSQL)
-			Return False
+			Return True
 
 		Catch ex As Exception
 			Throw New NTSException(GestError(ex, Me, strSQL, oApp.InfoError))
