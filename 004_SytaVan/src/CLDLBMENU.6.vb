@@ -130,7 +130,7 @@ Partial Public Class CLDLBMENU
             strSQL = strSQL & " ORDER BY keymag.km_aammgg DESC "
 
             'Creo dataset con risultato della query
-            dsTableInMem = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTPROX", Nothing, Nothing)
+            dsTableInMem.Merge(OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "ARTPROX", Nothing, Nothing))
 
             Return True
 
@@ -601,9 +601,9 @@ Partial Public Class CLDLBMENU
                 ' Outputs are set only when a row is found. Otherwise dPrezzo stays 0 and the
                 ' conversion below is skipped.
                 If Not row Is Nothing Then
-                    ' Rounded with the decimals of nCodValu while the amount is still the
+                    ' Rounded with the decimals of the base currency while the amount is still the
                     ' base-currency list price.
-                    dPrezzo = ArrDbl(NTSCDec(row("lc_prezzo")), TrovaNdecSuPrzUn(nCodValu))
+                    dPrezzo = ArrDbl(NTSCDec(row("lc_prezzo")), TrovaNdecSuPrzUn(0))
                     nCodpromo = NTSCInt(row("lc_codtpro"))
                     strPrzNet = row("lc_netto").ToString
 
