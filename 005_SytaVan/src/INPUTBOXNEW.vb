@@ -84,6 +84,7 @@ Public Class InputBoxNew
         'cmdCancel
         '
         Me.cmdCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.cmdCancel.CausesValidation = False
         Me.cmdCancel.Location = New System.Drawing.Point(279, 41)
         Me.cmdCancel.Name = "cmdCancel"
         Me.cmdCancel.Size = New System.Drawing.Size(63, 25)
@@ -166,11 +167,13 @@ Public Class InputBoxNew
         If strDateFormat.Length < 10 Then
             If strVal.Length < 3 Or strVal.Length > 10 Then
                 oApp.MsgBoxErr(oApp.Tr(Me, 127791222124531250, "Il valore inserito (valore '|" & strVal & "|') non è corretto."))
+                e.Cancel = True
                 Exit Sub
             End If
         Else
             If strVal.Length <> 4 And strVal.Length <> 6 And strVal.Length <> 8 And strVal.Length <> 10 Then
                 oApp.MsgBoxErr(oApp.Tr(Me, 127791222124687500, "Il valore inserito (valore '|" & strVal & "|') non è corretto."))
+                e.Cancel = True
                 Exit Sub
             End If
         End If
@@ -179,7 +182,7 @@ Public Class InputBoxNew
                 ' Four trailing characters starting with "20" are taken as a full year, anything
                 ' else as a two-digit year. Example: "010524" splits into "0105" and "/24", then
                 ' becomes "01/05/24".
-                If strVal.Substring(strVal.Length - 4, 2) = "20" Then
+                If strVal.Length >= 4 AndAlso strVal.Substring(strVal.Length - 4, 2) = "20" Then
                     strSep = strDateSeparator & strVal.Substring(strVal.Length - 4)
                     strVal = strVal.Substring(0, strVal.Length - 4)
                 Else
@@ -203,7 +206,7 @@ Public Class InputBoxNew
                     strVal = strVal.Substring(0, 2) & strDateSeparator & strVal.Substring(2, 2) & strDateSeparator & strVal.Substring(4, 4)
                 End If
             End If
-            If strVal.Length = 6 Then
+            If strVal.Length = 6 AndAlso strVal.IndexOf(strDateSeparator) < 0 Then
                 strVal = strVal.Substring(0, 2) & strDateSeparator & strVal.Substring(2, 2) & strDateSeparator & strVal.Substring(4, 2)
             End If
         End If
@@ -213,6 +216,7 @@ Public Class InputBoxNew
             edValue.Text = DateTime.Parse(strVal).ToShortDateString
         Catch ex As Exception
             oApp.MsgBoxErr(oApp.Tr(Me, 127791222124843750, "Il valore inserito (valore '|" & strVal & "|')  non è corretto."))
+            e.Cancel = True
         End Try
     End Sub
 
