@@ -266,6 +266,7 @@ Public Shared Function SetForegroundWindow(ByVal handle As IntPtr) As Boolean
 
         ' Stored before the form exists because the click handlers and MsgBox_Activated read it.
         TipoMsg = nTipo
+        msgOut = DialogResult.None
 
         InitializeComponent()
 
@@ -353,6 +354,7 @@ Public Shared Function SetForegroundWindow(ByVal handle As IntPtr) As Boolean
             MsgBox.Width = 240
             cmdOk.Width = 60
             cmdYes.Width = 60
+            cmdNo.Width = 60
             cmdCancel.Width = 60
             leftB = 20
             leftD = 20
@@ -596,6 +598,7 @@ Public Shared Function SetForegroundWindow(ByVal handle As IntPtr) As Boolean
 
 
         lbMsg.Dispose()
+        If pcImage.BackgroundImage IsNot Nothing Then pcImage.BackgroundImage.Dispose()
         pcImage.Dispose()
         cmdOk.Dispose()
         cmdCancel.Dispose()
