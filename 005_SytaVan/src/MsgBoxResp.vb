@@ -14,13 +14,16 @@ Public Class MsgBoxResp
     Private Shared dttMessage As New DataTable
     Private Shared dttClients As New DataTable
     Private Shared bInEditDttClients As Boolean = False
+    Private Shared ReadOnly oLockClientID As New Object
 
     Public Shared ReadOnly Property GetClientID() As Integer
         Get
             ' Ids run from 1 to 9999999 and then wrap to 1, so after wrapping an id can repeat.
-            lClientID += 1
-            If lClientID > 9999999 Then lClientID = 1
-            Return lClientID
+            SyncLock oLockClientID
+                lClientID += 1
+                If lClientID > 9999999 Then lClientID = 1
+                Return lClientID
+            End SyncLock
         End Get
     End Property
 
@@ -46,6 +49,7 @@ Public Class MsgBoxResp
         MemorizzaClientConnessi(strSessione)
 
         ' Until the message table has columns, every poll gets an empty reply.
+        SyncLock dttMessage
         If dttMessage.Columns.Count = 0 Then
             context.Response.Write("")
         Else
@@ -68,6 +72,7 @@ Public Class MsgBoxResp
                 End If
             End If
         End If
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -83,6 +88,7 @@ Public Class MsgBoxResp
             Dim oex As Exception
 
             Try
+                SyncLock dttClients
                 bInEditDttClients = True
                 With dttClients
                     If .Columns.Count = 0 Then
@@ -138,16 +144,19 @@ Public Class MsgBoxResp
                             ' Se non ci sono, effettivamente, Messaggi in 
                             ' attesa per il client, può essere rimosso
                             '---------------------------------------------
+                            SyncLock dttMessage
                             If dttMessage.Select("SESSIONID=" & d("SESSIONID").ToString).Length = 0 Then
                                 ' Removed only when no message waits for it; if dttMessage has no
                                 ' columns yet, Select throws and the client is kept.
                                 d.Delete()
                             End If
+                            End SyncLock
                         Catch oex
                         End Try
                     Next
                     .AcceptChanges()
                 End With
+                End SyncLock
             Catch oex
 
             End Try
