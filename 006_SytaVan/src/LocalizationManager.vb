@@ -170,6 +170,10 @@ Public Class LocalizationManager
 
                             str = GetMessage(oType, appDir, appLang, messageID, message)
 
+                        Else
+
+                            Exit Do
+
                         End If
 
                 End Select
