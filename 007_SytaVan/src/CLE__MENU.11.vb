@@ -308,6 +308,7 @@ Partial Public Class CLE__MENU
 
 
                                     If (Not oChildNet.InitMenu("", "*SBS*", Nothing, Nothing, "")) Then
+                                        oCld.CloseChild(strNomeFile, strClasse, nInstance)
                                         Return False
                                     End If
                                 Else
@@ -389,7 +390,7 @@ Partial Public Class CLE__MENU
                             End If
                             bRes = True
                         Catch ex As Exception
-                            If oParent Is Nothing Then oCld.CloseChild(strNomeFile, strClasse, 1)
+                            If oParent Is Nothing Then oCld.CloseChild(strNomeFile, strClasse, nInstance)
                             bRes = False
                             Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
                         End Try
