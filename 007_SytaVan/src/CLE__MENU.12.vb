@@ -39,10 +39,9 @@ Partial Public Class CLE__MENU
                 strFullNameType = strFullNameType & strClasse
                 If FRIENDLY Then
                     For Each objType In assValue.GetTypes()
-                        ' This tests containment, not equality. A type such as ...Y_FOO also
-                        ' triggers the suffix, and the exact GetType below then throws if ...Y_F
-                        ' itself is absent.
-                        If objType.FullName.IndexOf(strFullNameType & "_F", StringComparison.InvariantCultureIgnoreCase) > -1 Then
+                        ' This tests equality, ignoring case. The suffix is added only when a type
+                        ' named exactly ...Y_F exists.
+                        If String.Equals(objType.FullName, strFullNameType & "_F", StringComparison.InvariantCultureIgnoreCase) Then
                             strFullNameType = strFullNameType & "_F"
                             Exit For
                         End If
@@ -172,6 +171,7 @@ Partial Public Class CLE__MENU
                 'CONTROLLO SE INTERFACCE VECCHIE O NUOVE
                 If File.Exists(oApp.ServerDir & "\Script\DLLMAP.INI") Then
                     sr = New StreamReader(oApp.ServerDir & "\Script\DLLMAP.INI")
+                    Try
                     strRiga = ""
                     Do While Not sr.EndOfStream()
                         strRiga = sr.ReadLine().ToUpper()
@@ -204,7 +204,9 @@ Partial Public Class CLE__MENU
                             End If
                         End If
                     Loop
+                    Finally
                     sr.Close()
+                    End Try
                 End If
 
                 'CONTROLLO SE INTERFACCE VECCHIE O NUOVE
@@ -314,7 +316,7 @@ Partial Public Class CLE__MENU
 
             strRecentSaved = strSetting
 
-            GetRecent(arRec, True)
+            If Not GetRecent(arRec, True) Then Exit Sub
 
             For i = 0 To arRec.Count - 1
                 If arRec(i).ToString().IndexOf(Space(100) & " |") > -1 Then
@@ -411,13 +413,14 @@ Partial Public Class CLE__MENU
             oApp.StartUpParams = Param
             ' Only the first /MODE= is honoured, found regardless of case. Its value runs to the
             ' next space, searched from one character after "=", or to the end. Example:
-            ' "/MODE=TOUCH X" gives InputMode TOUCH and removes the first 11 characters.
+            ' "/MODE=TOUCH X" gives InputMode TOUCH and removes the first 12 characters, the
+            ' following space included.
             n1 = Param.ToUpper().IndexOf("/MODE=")
             If n1 > -1 Then
                 n2 = Param.IndexOf(" ", n1 + 7)
                 If n2 = -1 Then n2 = Param.Length
                 oApp.InputMode = Param.Substring(n1 + 6, n2 - n1 - 6).ToUpper()
-                Param = Param.Remove(n1, n2 - n1)
+                Param = Param.Remove(n1, Math.Min(n2 + 1, Param.Length) - n1)
             End If
 
             ' Parameters are positional and separated by single spaces. "*§§§*§§§*" inside a token
