@@ -305,6 +305,7 @@ Partial Public Class CLE__MENU
             oCrpe.strPcName = CpuGetPcName()
 
             oCrpe.Init(oApp, oCldMenu, strPrinter)
+            Return True
 
         Catch ex As System.Exception
             ' Unlike the lookup wrappers, load failures are always thrown, whatever
