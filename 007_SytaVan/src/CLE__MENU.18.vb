@@ -203,6 +203,7 @@ Partial Public Class CLE__MENU
                 oProcess.Start()
                 ' Pauses 250 ms after starting the tool, without waiting for it to exit.
                 System.Threading.Thread.Sleep(250)
+                oProcess.Dispose()
             Else
                 If oCrpe.DestinPrinter Then
                     ' This branch only prints when the printer name starts with "SBC_", so
