@@ -38,7 +38,7 @@ Partial Public Class CLE__MENU
             For i As Integer = 0 To dttOut.Rows.Count - 1
                 strUsers = strUsers & CStrSQL(dttOut.Rows(i).Item("opNome")) & ", "
             Next
-            If strUsers.Length > 0 Then strUsers = strUsers.Remove(strUsers.Length - 2)
+            If dttOut.Rows.Count > 0 Then strUsers = strUsers.Remove(strUsers.Length - 2)
             '----------------------------
             Return True
         Catch Err As Exception
@@ -112,7 +112,12 @@ Partial Public Class CLE__MENU
                     strErrWS = ControlChars.NewLine & ex.Message & ControlChars.NewLine & "URL non disponibile " & strUrl
                     Return False
                 End Try
-                Dim sdl As ServiceDescription = ServiceDescription.Read(reader)
+                Dim sdl As ServiceDescription
+                Try
+                    sdl = ServiceDescription.Read(reader)
+                Finally
+                    reader.Close()
+                End Try
                 '--------------------------------------------
                 Dim blServizioTrovato As Boolean = False
                 For Each ser As Service In sdl.Services
