@@ -119,6 +119,7 @@ Partial Public Class CLE__MENU
             ' The temporary password is already written to the database before the e-mail is
             ' attempted, and a failed send does not remove it.
             strPwdTmp = GeneraPwdTmp(strOperat)
+            If strPwdTmp = "" Then Return False
 
             If InviaPwdTmp(strOperat, strPwdTmp, strError) = False Then
                 ' Keep the specific message set by InviaPwdTmp. Connection and login failures
@@ -166,6 +167,7 @@ Partial Public Class CLE__MENU
 
     Public Overridable Function InviaPwdTmp(ByVal strOperat As String, ByVal strPwdTmp As String, ByRef strError As String) As Boolean
         Dim dttOperat As New DataTable
+        Dim blConnesso As Boolean = False
         Try
             oCldMenu.ValCodiceDb(strOperat, "", "OPERAT", "S", "", dttOperat, "", "", "")
             If dttOperat.Rows.Count = 0 Then
@@ -196,6 +198,7 @@ Partial Public Class CLE__MENU
             , CLN__STD.NTSCStr(rowImpGdpr("gd_securitysmtp")) = "S") Then
                 Return False
             End If
+            blConnesso = True
             Dim strUser As String = ""
             ' gd_usermail is preferred for the SMTP login and falls back to gd_email. The From
             ' address is always gd_email.
@@ -205,6 +208,7 @@ Partial Public Class CLE__MENU
                 strUser = CLN__STD.NTSCStr(rowImpGdpr("gd_email"))
             End If
             If Not oCleWmai.Login(strUser, CLN__STD.NTSCStr(rowImpGdpr("gd_pwdmail"))) Then
+                blConnesso = False
                 oCleWmai.Disconnessione()
                 Return False
             End If
@@ -233,24 +237,28 @@ Partial Public Class CLE__MENU
             "</html>"
             ' The time uses "." and then replaces it with ":", so the output does not depend on
             ' the culture's time separator. The en-GB culture keeps day and month names in
-            ' English. The offset keeps only the hour part, so "+01:00" becomes "+01", padded to
-            ' "+0100".
+            ' English. The offset drops the colon, so "+05:30" becomes "+0530".
+            Dim dtNow As Date = Now
             strContenuto = "Content-class: urn:content-classes:message " & vbCrLf & _
             "MIME-Version: 1.0 " & vbCrLf & _
             "From: <" & CLN__STD.NTSCStr(rowImpGdpr("gd_email")) & "> " & vbCrLf & _
-            "Date: " & Now.AddMinutes(1).ToString("ddd, dd MMM yyyy", New System.Globalization.CultureInfo("en-GB")) & " " & Now.ToString("HH.mm.ss").Replace("."c, ":"c) & " " & Now.ToString("zzz").Split(":"c)(0).PadRight(5, "0"c) & _
+            "Date: " & dtNow.ToString("ddd, dd MMM yyyy", New System.Globalization.CultureInfo("en-GB")) & " " & dtNow.ToString("HH.mm.ss").Replace("."c, ":"c) & " " & dtNow.ToString("zzz").Replace(":", "") & _
             vbCrLf & "Message-ID: <" & Now.Minute.ToString & Now.DayOfYear.ToString & Now.Hour.ToString & Now.Millisecond.ToString & oApp.User.Nome.Length.ToString & Now.Second.ToString & "@mailer.example> " & vbCrLf & _
             "To: " & CLN__STD.NTSCStr(dttOperat.Rows(0)("OpSuMail")) & vbCrLf & _
             "Subject: Recupero password Business " & vbCrLf & _
             "Content-Type: text/html; charset=""UTF-8""" & vbCrLf & vbCrLf & strBody & vbCrLf & vbCrLf
 
             If Not oCleWmai.InviaEmail(strTo, Nothing, Nothing, CLN__STD.NTSCStr(rowImpGdpr("gd_email")), strContenuto) Then
+                blConnesso = False
+                oCleWmai.Disconnessione()
                 Return False
             End If
+            blConnesso = False
             oCleWmai.Disconnessione()
             rowImpGdpr = Nothing
             Return True
         Catch Err As Exception
+            If blConnesso Then oCleWmai.Disconnessione()
             If GestErrorCallThrow() Then Throw New NTSException(GestError(Err, Me, "", oApp.InfoError, "", False))
             ThrowRemoteEvent(New NTSEventArgs("", GestError(Err, Me, "", oApp.InfoError, "", False)))
         End Try
