@@ -35,7 +35,7 @@ Partial Public Class CLE__MENU
                 Return Nothing
             End If
 
-            Dim srFile As New System.IO.StreamReader(strPath & strFile)
+            Using srFile As New System.IO.StreamReader(strPath & strFile)
             While Not srFile.EndOfStream
                 ' Splits on every "=", so "DATELHU=a=b" keeps only "a". Keys are matched
                 ' case-insensitively, and a repeated key overwrites the earlier value. A FRAM or
@@ -51,6 +51,7 @@ Partial Public Class CLE__MENU
                     End Select
                 End If
             End While
+            End Using
 
             arrParams(0) = "YOUR_WEBSERVICE_KEY"
             arrParams(1) = GetMachineIP()
@@ -276,10 +277,10 @@ Partial Public Class CLE__MENU
                 End If
             End If
             ' Positional string "user pwd db profile . . . company", e.g. "OP1 . DB1 PROF1 . . .
-            ' D01". An empty password becomes "." so the later fields keep their positions. A
-            ' value containing spaces would shift them.
+            ' D01". An empty password, or one containing spaces, becomes "." so the later fields
+            ' keep their positions. Other values containing spaces would shift them.
             strParam = oApp.User.Nome & " "
-            If oApp.User.Pwd = "" Then
+            If oApp.User.Pwd = "" OrElse oApp.User.Pwd.Contains(" ") Then
                 strParam &= ". "
             Else
                 strParam = strParam & oApp.User.Pwd & " "

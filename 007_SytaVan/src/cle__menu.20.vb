@@ -271,7 +271,7 @@ Partial Public Class CLE__MENU
             ' keeps its position. Example: user ADMIN, empty password, db DB1, profile P and
             ' company D1 give "ADMIN . DB1 P . . . D1".
             strApri = oApp.User.Nome & " "
-            If oApp.User.Pwd = "" Then
+            If oApp.User.Pwd = "" OrElse oApp.User.Pwd.Contains(" ") Then
                 strApri = strApri & ". "
             Else
                 strApri = strApri & oApp.User.Pwd & " "
