@@ -157,6 +157,8 @@ Public Class CleMenuSessioneTests
             Assert.True(m.CheckSaveNewPwd("tspwd", "Nuova2024", "Nuova2025", strErr))
             Assert.False(m.CheckSaveNewPwd("tspwd", "Nuova2025", "Nuova2024", strErr))
             Assert.Contains("già stata usata", strErr)
+            ' a caret counts as the special character
+            Assert.True(m.CheckSaveNewPwd("tspwd", "Nuova2025", "nuova^2026", strErr))
         Finally
             Sql("DELETE FROM gdprconf")
         End Try

@@ -356,7 +356,7 @@ Partial Public Class CLE__MENU
 					If System.Text.RegularExpressions.Regex.Match(strNewPwd, "[0-9]+").Success Then nCnt += 1
 					' nCnt counts the character classes present: uppercase, lowercase, digit, and
 					' anything else. "Abc12345" scores 3, so it passes setting "3" and fails "4".
-					If System.Text.RegularExpressions.Regex.Match(strNewPwd, "[^0-9^A-Z^a-z]+").Success Then nCnt += 1
+					If System.Text.RegularExpressions.Regex.Match(strNewPwd, "[^0-9A-Za-z]+").Success Then nCnt += 1
 
 					If nCnt < NTSCInt(strPwdComplessa) Then
 						If strPwdComplessa = "3" Then
@@ -372,6 +372,7 @@ Partial Public Class CLE__MENU
 			If dst.Tables("GDPRCONF").Rows.Count > 0 AndAlso NTSCStr(dst.Tables("GDPRCONF").Rows(0).Item("gd_attivagdpr")) = "S" Then
 				' Codifico la password per vedere se non è già stata usata in passato
 				strNewPwd = CodificaPasswordOneWay(strOp, strNewPwd)
+				strOldPwd = CodificaPasswordOneWay(strOp, strOldPwd)
 
 				dttRes = oCldMenu.CheckOldPassword(strOp, strNewPwd)
 
