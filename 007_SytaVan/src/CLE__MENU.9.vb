@@ -344,7 +344,7 @@ Partial Public Class CLE__MENU
                     If Not dtt.Rows.Count = 2 Then
                         Return False
                     End If
-                    If Not dtt.Rows(0)("name").ToString.Substring(0, 6).ToUpper = "TB_COD" And Not dtt.Rows(1)("name").ToString.Substring(0, 6).ToUpper = "TB_DES" Then
+                    If Not dtt.Rows(0)("name").ToString.Substring(0, 6).ToUpper = "TB_COD" Or Not dtt.Rows(1)("name").ToString.Substring(0, 6).ToUpper = "TB_DES" Then
                         Return False
                     End If
                 End If
@@ -398,6 +398,7 @@ Partial Public Class CLE__MENU
                             & ": errore " & vbError.ErrorNumber.ToString _
                             & " - " & vbError.ErrorText & vbCrLf
                 Next
+                If results.Errors.HasErrors Then Return False
                 If results.Errors.Count = 0 And Not results.CompiledAssembly Is Nothing Then
                 End If
                 Return True
