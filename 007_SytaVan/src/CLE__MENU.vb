@@ -151,7 +151,7 @@ Partial Public Class CLE__MENU
             CLN__STD.WebDir = SetWebDirBeforeInit
             Return Init(sParam, Applic, Nothing, strError)
         Catch ex As Exception
-            Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
+            Throw New NTSException(CLN__STD.GestError(ex, Me, "", If(oApp Is Nothing, "", oApp.InfoError), "", False))
         End Try
     End Function
 
@@ -289,14 +289,11 @@ Partial Public Class CLE__MENU
                     ' Each value is cut from just after its key up to the next ";". With
                     ' "SERVER=srv1;UID=sa;PWD=x;" this gives ServerDB "srv1", strUid "sa" and
                     ' strPwd "x". The key is searched in upper case but cut from the original
-                    ' string, so the values keep their case. If a value has no closing ";",
-                    ' Substring throws and the empty Catch keeps only the values parsed before it.
-                    strUid = oApp.DbAp.Connect.Substring(oApp.DbAp.Connect.ToUpper.IndexOf(";UID=") + 5)
-                    strUid = strUid.Substring(0, strUid.IndexOf(";"))
-                    strPwd = oApp.DbAp.Connect.Substring(oApp.DbAp.Connect.ToUpper.IndexOf(";PWD=") + 5)
-                    strPwd = strPwd.Substring(0, strPwd.IndexOf(";"))
-                    oApp.DbAp.ServerDB = oApp.DbAp.Connect.Substring(oApp.DbAp.Connect.ToUpper.IndexOf("SERVER=") + 7)
-                    oApp.DbAp.ServerDB = oApp.DbAp.ServerDB.Substring(0, oApp.DbAp.ServerDB.IndexOf(";"))
+                    ' string, so the values keep their case. A value with no closing ";" runs to
+                    ' the end of the string, and a missing key gives an empty value.
+                    strUid = EstraiValoreConn(oApp.DbAp.Connect, ";UID=")
+                    strPwd = EstraiValoreConn(oApp.DbAp.Connect, ";PWD=")
+                    oApp.DbAp.ServerDB = EstraiValoreConn(oApp.DbAp.Connect, "SERVER=")
                 Catch ex As Exception
                 End Try
                 ' Integrated security overrides any parsed credentials and stores "*" for both the
@@ -419,6 +416,14 @@ Partial Public Class CLE__MENU
         Catch ex As Exception
             Throw New NTSException(CLN__STD.GestError(ex, Me, "", "", "", False))
         End Try
+    End Function
+
+    Private Function EstraiValoreConn(ByVal strConn As String, ByVal strKey As String) As String
+        Dim nPos As Integer = strConn.ToUpper.IndexOf(strKey)
+        If nPos = -1 Then Return ""
+        Dim strVal As String = strConn.Substring(nPos + strKey.Length)
+        If strVal.IndexOf(";") > -1 Then strVal = strVal.Substring(0, strVal.IndexOf(";"))
+        Return strVal
     End Function
 
 End Class
