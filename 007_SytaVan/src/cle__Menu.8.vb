@@ -83,13 +83,8 @@ Partial Public Class CLE__MENU
                 ' UID and PWD are optional. Any error while cutting them out is ignored and the
                 ' connection goes on with whatever was read.
                 Try
-                    strUID = strDbConnectString.ToUpper
-                    strUID = strDbConnectString.Substring(strUID.IndexOf(";UID=") + 5)
-                    strUID = strUID.Substring(0, strUID.IndexOf(";"))
-
-                    strPWD = strDbConnectString.ToUpper
-                    strPWD = strDbConnectString.Substring(strPWD.IndexOf(";PWD=") + 5)
-                    strPWD = strPWD.Substring(0, strPWD.IndexOf(";"))
+                    strUID = EstraiValoreConn(strDbConnectString, ";UID=")
+                    strPWD = EstraiValoreConn(strDbConnectString, ";PWD=")
                 Catch ex As System.Exception
                 End Try
 
