@@ -198,6 +198,7 @@ Partial Public Class CLEXXWMAI
                 strLastError = strErr
                 ThrowRemoteEvent(New NTSEventArgs("", strErr))
 
+                Imap_Disconnessione()
                 Return False
             End If
 
@@ -206,6 +207,7 @@ Partial Public Class CLEXXWMAI
             Return True
 
         Catch ex As Exception
+            Imap_Chiudi()
             If GestErrorCallThrow() Then Throw New NTSException(GestError(ex, Me))
             ThrowRemoteEvent(New NTSEventArgs("", GestError(ex, Me)))
         End Try
@@ -214,7 +216,7 @@ Partial Public Class CLEXXWMAI
 
     Public Overridable Function Imap_Connessione(ByVal strDitta As String, ByVal strServer As String, ByVal lPorta As Integer, ByVal strEmail As String, ByVal strUser As String, ByVal strPassCript As String, ByVal bSSL As Boolean) As Boolean
         Dim strResponseImap As String = "", iStart As Integer = 0, iEnd As Integer = 0, bUsaTls As Boolean = False
-        Dim tcpImap As TcpClient
+        Dim tcpImap As TcpClient = Nothing, bConnesso As Boolean = False
 
         Try
 
@@ -291,7 +293,7 @@ Partial Public Class CLEXXWMAI
                 sSlMail = New SslStream(tcpImap.GetStream())
 
                 Try
-                    sSlMail.AuthenticateAsClient(strServer, Nothing, System.Security.Authentication.SslProtocols.Tls, False)
+                    sSlMail.AuthenticateAsClient(strServer, Nothing, System.Security.Authentication.SslProtocols.Tls Or System.Security.Authentication.SslProtocols.Tls11 Or System.Security.Authentication.SslProtocols.Tls12, False)
                     swOutImap = New StreamWriter(sSlMail)
                     srInImap = New StreamReader(sSlMail, True)
 
@@ -306,7 +308,7 @@ Partial Public Class CLEXXWMAI
 
             'Eseguo il LOGIN
             Decodifica(strPassCript)
-            swOutImap.WriteLine(strImapPref & " LOGIN " & NTSCStr(IIf(strUser.Trim = "", strEmail, strUser)) & " " & strPassCript)
+            swOutImap.WriteLine(strImapPref & " LOGIN " & Imap_Quota(NTSCStr(IIf(strUser.Trim = "", strEmail, strUser))) & " " & Imap_Quota(strPassCript))
             swOutImap.Flush()
 
             strResponseImap = Imap_Response()
@@ -329,6 +331,7 @@ Partial Public Class CLEXXWMAI
             iEnd = strResponseImap.IndexOf("""", iStart + 1)
             strImapSep = strResponseImap.Substring(iStart + 1, iEnd - (iStart + 1))
 
+            bConnesso = True
             Return True
 
         Catch ex As Net.Sockets.SocketException
@@ -340,7 +343,24 @@ Partial Public Class CLEXXWMAI
             ThrowRemoteEvent(New NTSEventArgs("", GestError(ex, Me)))
 
             Exit Try
+        Finally
+            If Not bConnesso AndAlso tcpImap IsNot Nothing Then
+                tcpImap.Close()
+                swOutImap = Nothing
+            End If
         End Try
+    End Function
+
+    Private Sub Imap_Chiudi()
+        Try
+            If Not swOutImap Is Nothing Then swOutImap.Close()
+        Catch
+        End Try
+        swOutImap = Nothing
+    End Sub
+
+    Private Function Imap_Quota(ByVal strVal As String) As String
+        Return """" & strVal.Replace("\", "\\").Replace("""", "\""") & """"
     End Function
 
     Public Overridable Function Imap_Disconnessione() As Boolean
