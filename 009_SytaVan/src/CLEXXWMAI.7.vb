@@ -148,7 +148,9 @@ Partial Public Class CLEXXWMAI
                 dtrAlle = Nothing
             Next
 
-            dsShared.Tables("EMAILS").Rows.Add()
+            If dsShared.Tables("EMAILS").Rows.Count = 0 Then
+                dsShared.Tables("EMAILS").Rows.Add()
+            End If
             dtr = dsShared.Tables("EMAILS").Rows(0)
             dtr("codditt") = strDittaCorrente
             dtr("em_cartella") = strCartella
