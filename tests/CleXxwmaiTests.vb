@@ -60,6 +60,7 @@ Public Class CleXxwmaiTests
         Assert.True(wm.SalvaBozze("mario@example.com - DITTA1", "anna@example.com; bob@example.com", "", "", "", "Buongiorno", Allegato(), ""), String.Join("|", lstEventi))
         Dim lId As Integer = wm.lBozza
         Assert.NotEqual(0, lId)
+        Assert.Equal(1, wm.dsShared.Tables("EMAILS").Rows.Count)   ' the header filled in place, no blank row added
 
         Dim ds As New DataSet
         Assert.True(wm.LeggiDatiEmail(lId, ds))
@@ -164,6 +165,19 @@ Public Class CleXxwmaiTests
         Dim wm As CLEXXWMAI = NuovaWmai()
         Assert.True(wm.IndirizzoPresente("anna@example.com", {"bob@example.com", " anna@example.com "}))
         Assert.False(wm.IndirizzoPresente("carla@example.com", {"bob@example.com", " anna@example.com "}))
+    End Sub
+
+    ''' <summary>A version with no offer behind it (there is none): the offer key is cleared, the version too.</summary>
+    <Fact>
+    Public Sub VersioneSenzaOfferta()
+        Dim wm As CLEXXWMAI = NuovaWmai()
+        With wm.dsShared.Tables("EMAILS").Rows(0)
+            .Item("em_anno") = 2024
+            .Item("em_vers") = 3
+            Assert.Equal(0, CLN__STD.NTSCInt(.Item("em_anno")))
+            Assert.Equal(0, CLN__STD.NTSCInt(.Item("em_vers")))
+        End With
+        Assert.Contains("Offerta inesistente", lstEventi)
     End Sub
 
     ''' <summary>

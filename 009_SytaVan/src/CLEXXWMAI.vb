@@ -316,7 +316,7 @@ Partial Public Class CLEXXWMAI
                 ' A missing offer clears the whole offer key, not just the version.
                 e.Row("em_anno") = "0"
                 e.Row("em_serie") = ""
-                e.Row("em_vers") = "0"
+                e.ProposedValue = 0
                 e.Row("em_numord") = "0"
             End If
             e.Row("xx_offerta") = strOfferta
