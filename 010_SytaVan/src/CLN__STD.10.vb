@@ -44,7 +44,7 @@ Partial Public Class CLN__STD
                 ' FRIENDLY skips DLLMAP.INI, so only the standard names are used.
                 If Not FRIENDLY Then
                     If File.Exists(strServerDir & "\Script\" & "DLLMAP.INI") Then
-                        Dim objStreamReaderDLLMap As StreamReader = New StreamReader(strServerDir & "\Script\" & "DLLMAP.INI")
+                        Using objStreamReaderDLLMap As StreamReader = New StreamReader(strServerDir & "\Script\" & "DLLMAP.INI")
                         While Not objStreamReaderDLLMap.EndOfStream
                             strRiga = objStreamReaderDLLMap.ReadLine().ToUpper
                             If strRiga.Trim() <> "" Then
@@ -62,6 +62,7 @@ Partial Public Class CLN__STD
                             End If
                         End While
                         objStreamReaderDLLMap.Close()
+                        End Using
                     End If
                 End If
             Catch ex As Exception
@@ -158,7 +159,7 @@ Partial Public Class CLN__STD
             End If
 
 
-            Dim objStreamReaderDLLMap As StreamReader = New StreamReader(strServerDir & strSep & "Script" & strSep & "DLLMAPEX.INI")
+            Using objStreamReaderDLLMap As StreamReader = New StreamReader(strServerDir & strSep & "Script" & strSep & "DLLMAPEX.INI")
             While Not objStreamReaderDLLMap.EndOfStream
                 strRiga = objStreamReaderDLLMap.ReadLine().ToUpper
                 If strRiga.Trim() <> "" Then
@@ -178,6 +179,7 @@ Partial Public Class CLN__STD
                 End If
             End While
             objStreamReaderDLLMap.Close()
+            End Using
 
             ' With no matching entry the caller gets False and an empty strErrorOut, and falls
             ' back to the normal load.
@@ -354,7 +356,7 @@ Partial Public Class CLN__STD
         matrix(8, 0) = 3 : matrix(8, 1) = 5 : matrix(8, 2) = 0 : matrix(8, 3) = 9 : matrix(8, 4) = 4 : matrix(8, 5) = 6 : matrix(8, 6) = 8 : matrix(8, 7) = 2 : matrix(8, 8) = 7 : matrix(8, 9) = 1
         matrix(9, 0) = 5 : matrix(9, 1) = 0 : matrix(9, 2) = 9 : matrix(9, 3) = 4 : matrix(9, 4) = 6 : matrix(9, 5) = 8 : matrix(9, 6) = 2 : matrix(9, 7) = 7 : matrix(9, 8) = 1 : matrix(9, 9) = 3
         'verifica che siano tutti numeri
-        If Not IsNumeric(strIn) Then
+        If Not IsNumeric(strIn) OrElse strIn Like "*[!0-9]*" Then
             Return -1
         End If
         'calcolo pvrcheck
