@@ -100,7 +100,15 @@ Partial Public Class CLN__STD
                         Dim pDefaultPrinterSettings As New System.Drawing.Printing.PrinterSettings
 
                         strRPTPrinterName = pDefaultPrinterSettings.PrinterName
-                        strRPTPortName = pDefaultPrinterSettings.PrintFileName
+                        strRPTPortName = ""
+                        Try
+                            Dim mgmtObj0 As New ManagementObjectSearcher("SELECT * from Win32_Printer WHERE Name = " & CStrSQL(strRPTPrinterName.Replace("\", "\\")))
+                            For Each classObject0 As ManagementObject In mgmtObj0.Get()
+                                strRPTPortName = NTSCStr(classObject0.Properties("PortName").Value)
+                                Exit For
+                            Next
+                        Catch ex As Exception
+                        End Try
                         nRPTCopies = pDefaultPrinterSettings.Copies
                         nRPTDuplex = pDefaultPrinterSettings.Duplex
                         nRPTPaperSize = pDefaultPrinterSettings.DefaultPageSettings.PaperSize.RawKind
@@ -180,7 +188,7 @@ Partial Public Class CLN__STD
                     Try
                         strRPTPortName = TheForm.PrinterSettings.PrintFileName
                     Catch ex As Exception
-                        Dim mgmtObj1 As New ManagementObjectSearcher("SELECT * from Win32_Printer WHERE Name LIKE " & CStrSQL(strRPTPrinterName))
+                        Dim mgmtObj1 As New ManagementObjectSearcher("SELECT * from Win32_Printer WHERE Name LIKE " & CStrSQL(strRPTPrinterName.Replace("\", "\\")))
                         Dim classCollection1 As ManagementObjectCollection = mgmtObj1.Get()
                         Dim classObject1 As ManagementObject
                         For Each classObject1 In classCollection1
@@ -238,6 +246,7 @@ Partial Public Class CLN__STD
             lResult = PrintDlg(PRTDLG)
             Select Case lResult
                 Case 0
+                    If PRTDLG.hDevMode <> IntPtr.Zero Then GlobalFree(New HandleRef(PRTDLG, PRTDLG.hDevMode))
                     Return False
                 Case 1
                     'split FILE DATA ( take pdt.hDevNames, pdt.hDevMode )
@@ -259,16 +268,16 @@ Partial Public Class CLN__STD
                     lDevModeAddr = GlobalLock(lDevHandleHandleRef)
                     Dim myDevMode As DEVMODE_TYPE = CType(Marshal.PtrToStructure(lDevModeAddr, DevMode_S.GetType), DEVMODE_TYPE)
 
-                    lDevHandleHandleRef = New HandleRef(PRTDLG, lDevModeAddr_1)
+                    lDevHandleHandleRef = New HandleRef(PRTDLG, PRTDLG.hDevNames)
                     GlobalUnlock(lDevHandleHandleRef)
 
-                    lDevHandleHandleRef = New HandleRef(PRTDLG, lDevModeAddr)
+                    lDevHandleHandleRef = New HandleRef(PRTDLG, PRTDLG.hDevMode)
                     GlobalUnlock(lDevHandleHandleRef)
 
                     lDevHandleHandleRef = New HandleRef(PRTDLG, PRTDLG.hDevNames)
                     GlobalFree(lDevHandleHandleRef)
 
-                    lDevHandleHandleRef = New HandleRef(PRTDLG, lDevModeAddr)
+                    lDevHandleHandleRef = New HandleRef(PRTDLG, PRTDLG.hDevMode)
                     GlobalFree(lDevHandleHandleRef)
 
                     If Not myDevMode Is Nothing Then
@@ -423,7 +432,7 @@ Partial Public Class CLN__STD
             With DevNames_S
                 .wDriverOffset = 8
                 .wDeviceOffset = CType(.wDriverOffset + 1 + Len(strRPTDriverName), Short)
-                .wOutputOffset = CType(.wDeviceOffset + 1 + Len(strRPTPortName), Short)
+                .wOutputOffset = CType(.wDeviceOffset + 1 + Len(strRPTPrinterName), Short)
                 .wDefault = 0
                 .extra = strRPTDriverName + Chr(0) + strRPTPrinterName + Chr(0) + strRPTPortName + Chr(0)
             End With
@@ -519,6 +528,9 @@ Partial Public Class CLN__STD
             'Function result
             EncryptDecrypt = sText
 
+        Catch ex As Exception
+            Throw ex
+        Finally
             ' Destroy the hash object.
             If hHash <> 0 Then _
             lRetVal = CryptDestroyHash(hHash)
@@ -526,10 +538,6 @@ Partial Public Class CLN__STD
             ' Release the session key.
             If hKey <> 0 Then _
             lRetVal = CryptDestroyKey(hKey)
-
-        Catch ex As Exception
-            Throw ex
-        Finally
             ' Release the provider handle.
             If hCryptProv <> 0 Then _
             CryptReleaseContext(hCryptProv, 0)
