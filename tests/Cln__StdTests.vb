@@ -19,6 +19,10 @@ Public Class Cln__StdTests
         ' CLD__MENU's cleanup of stale connections: DATEDIFF in seconds and GETDATE
         Assert.Equal("delete from conness where cn_ultagg <> '2099-12-31' and(strftime('%s',  datetime('now','localtime')) - strftime('%s',  cn_ultagg))> 40;",
                      CLN__STD.ParseSql("DELETE FROM CONNESS WHERE cn_ultagg <> '2099-12-31' AND DATEDIFF(ss, cn_ultagg, GETDATE()) > 40", 1))
+        ' != stays one operator; DATEDIFF in days is given back as written, without hanging
+        Assert.Equal("select a from b where a != 1;", CLN__STD.ParseSql("SELECT a FROM b WHERE a != 1", 1))
+        Dim tGiorni As Tasks.Task(Of String) = Tasks.Task.Run(Function() CLN__STD.ParseSql("SELECT DATEDIFF(dd, a, b) FROM c", 1))
+        Assert.True(tGiorni.Wait(10000))
         ' SQL Server (0) and *NOPARSE* are left alone
         Assert.Equal("SELECT TOP 1 a FROM b", CLN__STD.ParseSql("SELECT TOP 1 a FROM b", 0))
         Assert.Equal("SELECT TOP 1 a FROM b", CLN__STD.ParseSql("*NOPARSE*SELECT TOP 1 a FROM b", 1))

@@ -245,7 +245,7 @@ Partial Public Class CLN__STD
                     Next
                     If (CInt(nApice / 2) * 2) = nApice Then
                         'Sono al di fuori dei letterali                       
-                        If strIn.Substring(nScan - 1, 1) = ">" Or strIn.Substring(nScan - 1, 1) = "<" Then
+                        If strIn.Substring(nScan - 1, 1) = ">" Or strIn.Substring(nScan - 1, 1) = "<" Or strIn.Substring(nScan - 1, 1) = "!" Then
                             'Pezzi di codice che non devo parsare
                         Else
                             strIn = strIn.Substring(0, nScan) & " = " & strIn.Substring(nScan + 1)
@@ -569,7 +569,7 @@ Partial Public Class CLN__STD
 
                     End Select
 
-                    strFunction = strParsed.IndexOf(" datediff")
+                    strFunction = strParsed.IndexOf(" datediff", CInt(strFunction) + 1)
 
                 End While
                 '---------------------------------------------------------------------------------------------
