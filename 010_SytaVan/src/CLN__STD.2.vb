@@ -358,7 +358,7 @@ Partial Public Class CLN__STD
                 strOut = strIn.Replace("""", "'").Replace("§", "_")
                 ' Each run of paired quotes collapses to one quote before the doubling below.
                 ' For example, a''''b becomes a'b and then a''b.
-                While strOut.IndexOf("''") > 0
+                While strOut.IndexOf("''") >= 0
                     strOut = strOut.Replace("''", "'")
                 End While
                 strOut = strOut.Replace("'", "''")
