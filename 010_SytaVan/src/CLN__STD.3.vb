@@ -263,6 +263,8 @@ Partial Public Class CLN__STD
             Return False
 
         Catch ex As Exception
+            If rd IsNot Nothing Then rd.Close()
+            If conn IsNot Nothing Then conn.Close()
             Return False
         End Try
 
@@ -461,6 +463,9 @@ TryReadRegistryAgain:
             Return ris
 
         Catch ex As Exception
+            If rd IsNot Nothing Then rd.Close()
+            If conn IsNot Nothing Then conn.Close()
+            strSystemBit = If(Environment.Is64BitOperatingSystem, "64", "")
             If File.Exists(Dir & "\BusNetBatch_" & Process.GetCurrentProcess.Id.ToString & ".log") Then
                 WriteMsgBoxToLog("Error reading REGEDIT table (System " & IIf(strSystemBit <> "", "64", "32").ToString & " bit)" & vbCrLf & "Error: " & ex.ToString)
             Else
