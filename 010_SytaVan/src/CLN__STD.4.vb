@@ -149,6 +149,7 @@ Partial Public Class CLN__STD
         Catch ex As Exception
             ' Errors are reported here and not rethrown, so the caller cannot tell whether the
             ' value was saved.
+            If cn IsNot Nothing AndAlso cn.State = ConnectionState.Open Then cn.Close()
             If File.Exists(Dir & "\" & "BusNetBatch_" & (Process.GetCurrentProcess.Id).ToString & ".log") Then
                 WriteMsgBoxToLog("Error writing REGEDIT table" & vbCrLf & "Error: " & ex.ToString)
             Else
@@ -349,8 +350,11 @@ Partial Public Class CLN__STD
                 srIn = New StreamReader(fileinp)
                 fileTxt = srIn.ReadToEnd
                 srIn.Close()
-                ' The first occurrence of "<id>:" anywhere in the file is taken as the entry.
+                ' The first occurrence of "<id>:" not preceded by a digit is taken as the entry.
                 pos = fileTxt.IndexOf(lMsgId.ToString & ":")
+                While pos > 0 AndAlso Char.IsDigit(fileTxt(pos - 1))
+                    pos = fileTxt.IndexOf(lMsgId.ToString & ":", pos + 1)
+                End While
                 If pos > -1 Then
                     pos = fileTxt.IndexOf(":", pos) + 1
                     Posfine = fileTxt.IndexOf("*-*", pos)
@@ -370,7 +374,9 @@ Partial Public Class CLN__STD
                         i1 = LangMsg.IndexOf("|")
                         If i1 > -1 Then
                             i2 = LangMsg.IndexOf("|", i1 + 1)
-                            If i2 = LangMsg.Length - 1 Then
+                            If i2 = -1 Then
+                                ' A lone "|" is not a placeholder and is left as written.
+                            ElseIf i2 = LangMsg.Length - 1 Then
                                 LangMsg = LangMsg.Substring(0, i1) & strMsg.Substring(pos + 1, Posfine - (pos + 1))
                             Else
                                 LangMsg = LangMsg.Substring(0, i1) & strMsg.Substring(pos + 1, Posfine - (pos + 1)) & LangMsg.Substring(i2 + 1)
