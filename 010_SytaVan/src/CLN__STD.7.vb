@@ -302,7 +302,7 @@ Partial Public Class CLN__STD
         Dim abCasuali(3) As Byte
         While GeneraPasswordTemporanea.Length < lLunghezza
             rng.GetBytes(abCasuali)
-            nNumeroCasuale = tababi + CInt(BitConverter.ToUInt32(abCasuali, 0) Mod CUInt(tabconc - tababi))
+            nNumeroCasuale = tababi + CInt(BitConverter.ToUInt32(abCasuali, 0) Mod CUInt(tabconc - tababi + 1))
             If Not (nNumeroCasuale > tabappr AndAlso nNumeroCasuale < tabcaaf) _
             AndAlso Not (nNumeroCasuale > tabccag AndAlso nNumeroCasuale < tabcena) Then
                 GeneraPasswordTemporanea &= Chr(nNumeroCasuale)
