@@ -23,7 +23,7 @@ Partial Public Class CLN__STD
   Private Const SWP_SHOWWINDOW As Integer = &H40
 
   ' -----------------------------------------------------------------------
-  Private Const WTS_CURRENT_SERVER_HANDLE As Integer = -1&
+  Private Const WTS_CURRENT_SERVER_HANDLE As Integer = 0
   ' -----------------------------------------------------------------------
   Private Shared dtCodificaPwd As Date
   ' -----------------------------------------------------------------------------
@@ -118,7 +118,7 @@ Partial Public Class CLN__STD
 
   Public Const DM_MODIFY As Integer = 8
   Public Const DM_COPY As Integer = 2
-  Public Const DM_COLLATE As Integer = &H8000S 'equals -32768
+  Public Const DM_COLLATE As Integer = &H8000 'equals 32768
 
   ''' <summary>
   ''' fMode for DocumentProperties: 0 returns the required DEVMODE size only. DM_IN_BUFFER Or
@@ -1111,7 +1111,7 @@ Partial Public Class CLN__STD
   ''' <summary>
   ''' The device name is marshalled as ANSI to match the A entry point named in the alias.
   ''' </summary>
-  Public Declare Auto Function DocumentProperties Lib "winspool.drv" Alias "DocumentPropertiesA" (ByVal hwnd As IntPtr, ByVal hPrinter As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal pDeviceNameg As String, ByVal pDevModeOutput As IntPtr, ByRef pDevModeInput As IntPtr, ByVal fMode As Integer) As Integer
+  Public Declare Auto Function DocumentProperties Lib "winspool.drv" Alias "DocumentPropertiesA" (ByVal hwnd As IntPtr, ByVal hPrinter As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal pDeviceNameg As String, ByVal pDevModeOutput As IntPtr, ByVal pDevModeInput As IntPtr, ByVal fMode As Integer) As Integer
   ''' <summary>
   ''' Use it twice: first with pPrinter zero and dwBuf 0, which returns False and puts the required
   ''' size in dwNeeded; then again with a buffer of dwNeeded bytes.
