@@ -40,6 +40,8 @@ Public Class Win32_Printer
 
             printers.Add(printer)
         Next
+        collection.Dispose()
+        searcher.Dispose()
 
         Const QUERY As String = "Select * from Win32_PrinterConfiguration"
 
@@ -56,6 +58,8 @@ Public Class Win32_Printer
             value = mgmtObj("Duplex")
             value = mgmtObj("Orientation")
         Next
+        collection2.Dispose()
+        searcher2.Dispose()
 
         Return printers
     End Function
