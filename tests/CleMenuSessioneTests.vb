@@ -73,6 +73,10 @@ Public Class CleMenuSessioneTests
         Assert.Single(dsAziende.Tables("AZIENDE").Select("AzCodaz = 'AZIENDA'"))
         Assert.True(m.LeggiAziendeOperatore(dsAziende, "tsnoaz", "x"))
         Assert.Empty(dsAziende.Tables("AZIENDE").Select("AzCodaz = 'AZIENDA'"))
+        ' also when the operator signs in with his e-mail address
+        Sql("UPDATE operat SET OpSumail = 'noaz@posta.it' WHERE OpNome = 'tsnoaz'")
+        Assert.True(m.LeggiAziendeOperatore(dsAziende, "noaz@posta.it", "x"))
+        Assert.Empty(dsAziende.Tables("AZIENDE").Select("AzCodaz = 'AZIENDA'"))
     End Sub
 
     <Fact>
@@ -153,6 +157,8 @@ Public Class CleMenuSessioneTests
             Assert.True(m.CheckSaveNewPwd("tspwd", "Nuova2024", "Nuova2025", strErr))
             Assert.False(m.CheckSaveNewPwd("tspwd", "Nuova2025", "Nuova2024", strErr))
             Assert.Contains("già stata usata", strErr)
+            ' a caret counts as the special character
+            Assert.True(m.CheckSaveNewPwd("tspwd", "Nuova2025", "nuova^2026", strErr))
         Finally
             Sql("DELETE FROM gdprconf")
         End Try
