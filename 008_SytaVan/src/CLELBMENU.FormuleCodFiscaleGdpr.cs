@@ -133,14 +133,14 @@ namespace SytaVan
 
 				if (Strings.Len(strCognome) == 0)
 				{
-					strError = Conversions.ToString(oApp.Tr(ref oThis, 128273935319306000L, "Impossibile calcolare il Codice Fiscale: Cognome non impostato"));
+					strError = oApp.Tr(ref oThis, 128273935319306000L, "Impossibile calcolare il Codice Fiscale: Cognome non impostato");
 					CalcolaCodFiscExRet = "";
 					return CalcolaCodFiscExRet;
 				}
 				
 				if (Strings.Len(strNome) == 0)
 				{
-					strError = Conversions.ToString(oApp.Tr(ref oThis, 128273935528034000L, "Impossibile calcolare il Codice Fiscale: Nome non impostato"));
+					strError = oApp.Tr(ref oThis, 128273935528034000L, "Impossibile calcolare il Codice Fiscale: Nome non impostato");
 					CalcolaCodFiscExRet = "";
 					return CalcolaCodFiscExRet;
 				}
@@ -148,14 +148,14 @@ namespace SytaVan
 				// Only "M" or "F" after trimming and upper-casing is accepted.
 				if (Strings.Len(strSesso) == 0 | (Operators.CompareString(strSesso, "F", false) != 0 & Operators.CompareString(strSesso, "M", false) != 0))
 				{
-					strError = Conversions.ToString(oApp.Tr(ref oThis, 128273935606346000L, "Impossibile calcolare il Codice Fiscale: Sesso non impostato o non corretto (valori ammessi M/F)"));
+					strError = oApp.Tr(ref oThis, 128273935606346000L, "Impossibile calcolare il Codice Fiscale: Sesso non impostato o non corretto (valori ammessi M/F)");
 					CalcolaCodFiscExRet = "";
 					return CalcolaCodFiscExRet;
 				}
 
 				if (!Information.IsDate(strDtNasc))
 				{
-					strError = Conversions.ToString(oApp.Tr(ref oThis, 128273936375426000L, "Impossibile calcolare il Codice Fiscale: Data di nascita non corretta"));
+					strError = oApp.Tr(ref oThis, 128273936375426000L, "Impossibile calcolare il Codice Fiscale: Data di nascita non corretta");
 					CalcolaCodFiscExRet = "";
 					return CalcolaCodFiscExRet;
 				}
@@ -356,7 +356,7 @@ namespace SytaVan
 				// ****
 				if (!this.oCldComm.GetComunePerCodfisc(strCodcomu, strComune, strProv, strStato, ref strDatiComune))
 				{
-					strError = Conversions.ToString(oApp.Tr(ref oThis, 128273941808574000L, "Impossibile calcolare il Codice Fiscale: nella tabella Comuni/Stati esteri\r\nnon è stato individuato nessun dato con le caratteristiche impostate."));
+					strError = oApp.Tr(ref oThis, 128273941808574000L, "Impossibile calcolare il Codice Fiscale: nella tabella Comuni/Stati esteri\r\nnon è stato individuato nessun dato con le caratteristiche impostate.");
 					CalcolaCodFiscExRet = "";
 					return CalcolaCodFiscExRet;
 				}
@@ -365,12 +365,12 @@ namespace SytaVan
 				// is accepted, because the code's positions depend on it.
 				if (Strings.Len(strDatiComune) != 4)
 				{
-					strError = Conversions.ToString(oApp.Tr(ref oThis, 128273942784510000L, "Impossibile calcolare il Codice Fiscale: nella tabella Comuni/Stati esteri\r\nnon è stato individuato il codice comune/stato estero da riportare sul Codice Fiscale."));
+					strError = oApp.Tr(ref oThis, 128273942784510000L, "Impossibile calcolare il Codice Fiscale: nella tabella Comuni/Stati esteri\r\nnon è stato individuato il codice comune/stato estero da riportare sul Codice Fiscale.");
 					CalcolaCodFiscExRet = "";
 					return CalcolaCodFiscExRet;
 				}
 
-				strCodFis += CLN__STD.NTSCStr(strDatiComune);
+				strCodFis += strDatiComune;
 
 				// ****
 				//   Determina il carattere di controllo

@@ -74,7 +74,7 @@ namespace SytaVan
 						// to strSql. The rows being scanned come from the filter as it stood
 						// before this loop, so the exclusions only take effect in the Select
 						// below.
-						foreach (DataRow dtrEc in oPromozioni.dttEc.Select(strSql.ToString())) {
+						foreach (DataRow dtrEc in oPromozioni.dttEc.Select(strSql)) {
 							int nRepr = 0;
 							for (int k = 1; k <= 6; k++) {
 								nRepr = CLN__STD.NTSCInt(dtrEc["ec_codrepr" + Convert.ToString(k)]);

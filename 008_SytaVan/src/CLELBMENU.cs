@@ -56,7 +56,7 @@ namespace SytaVan
 						DataRow[] dartTrovate  = dttOut.Select("alo_lotto = " + CLN__STD.NTSCInt(dartemp["ec_lotto"]));
 						if (dartTrovate.Length > 0) {
 							dartTrovate[0]["lp_esist"] = CLN__STD.NTSCDec(dartTrovate[0]["lp_esist"]) - CLN__STD.NTSCDec(dartemp["ec_quant"]);
-							if (CLN__STD.NTSCDec(dartTrovate[0]["lp_esist"]) <= (decimal)0) dartTrovate[0].Delete();
+							if (CLN__STD.NTSCDec(dartTrovate[0]["lp_esist"]) <= 0) dartTrovate[0].Delete();
 							// This is accepted straight away, so a later row with the same lot
 							// number finds no row already marked deleted.
 							dttOut.AcceptChanges();
