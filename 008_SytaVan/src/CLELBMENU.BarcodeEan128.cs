@@ -243,9 +243,7 @@ namespace SytaVan
 			//
 			try
 			{
-				string strTipoCodiceEan128 = strCode;
-
-				switch (strTipoCodiceEan128)
+				switch (strCode)
 				{
 					case "10":
 						// Lotto
