@@ -35,16 +35,16 @@ namespace SytaVan
 					case "#":
 					case "!":
 					{
-						string[] vettore;
+						string[] strTipiAmmessi;
 						// The option holds a semicolon-separated list of allowed codes, compared
 						// without regard to case; an empty list allows nothing.
-						string stringa = oCldComm.GetSettingBus("OPZIONI", ".", ".", "ElencoDocumentiPDF", "", " ", "");
-						vettore = stringa.Split(';');
+						string strElenco = oCldComm.GetSettingBus("OPZIONI", ".", ".", "ElencoDocumentiPDF", "", " ", "");
+						strTipiAmmessi = strElenco.Split(';');
 						int i, loopTo;
-						loopTo = vettore.Length - 1;
+						loopTo = strTipiAmmessi.Length - 1;
 						for (i = 0; i <= loopTo; i++)
 						{
-							if (vettore[i].ToUpper() == strTipork.ToUpper())
+							if (strTipiAmmessi[i].ToUpper() == strTipork.ToUpper())
 							{
 								bTrovato = true;
 								break;
@@ -208,7 +208,7 @@ namespace SytaVan
 			string strRet;
 
 			int nSlash = 0;
-			string nDir = "";
+			string strDir = "";
 			int CnSlash;
 
 			try
@@ -225,8 +225,8 @@ namespace SytaVan
 
 				// With no backslash at all the result is an empty string, not the input.
 				if (nSlash > 0)
-					nDir = Left(strFileOut, nSlash - 1) + @"\";
-				strRet = nDir;
+					strDir = Left(strFileOut, nSlash - 1) + @"\";
+				strRet = strDir;
 
 				return strRet;
 			}
@@ -253,37 +253,37 @@ namespace SytaVan
 		{
 			string strRet;
 
-			string nDir, strPath, strPatchSottocartella;
+			string strDir, strPath, strPatchSottocartella;
 
 			string strPrfConcat = "";
 			strPatchSottocartella = "";
 			strPath = "";
-			nDir = "";
+			strDir = "";
 
 			try
 			{
 
-				nDir = oApp.AscDir + @"\Pdf\";
+				strDir = oApp.AscDir + @"\Pdf\";
 
 				// A UNC root keeps its leading double backslash while any doubled separators after
 				// it collapse to one, e.g. "\\srv\\x\Pdf\" becomes "\\srv\x\Pdf\".
-				if (Left(nDir, 2) == @"\\")
+				if (Left(strDir, 2) == @"\\")
 				{
-					nDir = Mid(nDir, 3);
-					nDir = @"\\" + nDir.Replace(@"\\", @"\");
+					strDir = Mid(strDir, 3);
+					strDir = @"\\" + strDir.Replace(@"\\", @"\");
 				}
 
-				nDir = oCldComm.GetSettingBus("OPZIONI", ".", ".", "BusPdfDir", nDir, " ", nDir);
+				strDir = oCldComm.GetSettingBus("OPZIONI", ".", ".", "BusPdfDir", strDir, " ", strDir);
 
 				// This step assumes the setting is non-empty: an empty value makes Substring
 				// throw, and the catch below then returns "".
-				if (nDir.Substring(nDir.Length - 1).ToUpper() != @"\")
+				if (strDir.Substring(strDir.Length - 1).ToUpper() != @"\")
 				{
-					nDir = nDir + @"\";
+					strDir = strDir + @"\";
 				}
 				// crea la cartella; se esiste gia non fa nulla
-				if (!(nDir.Trim() == "" || Directory.Exists(nDir)))
-					Directory.CreateDirectory(nDir);
+				if (!(strDir.Trim() == "" || Directory.Exists(strDir)))
+					Directory.CreateDirectory(strDir);
 
 
 				// Types not listed leave the prefix empty, so the subfolder options are read under
@@ -336,31 +336,31 @@ namespace SytaVan
 				// OPNOME puts each user's files in a subfolder named after the current user.
 				if (strPatchSottocartella.ToUpper() == "OPNOME")
 					strPatchSottocartella = oApp.User.Nome.Trim();
-				strPath = oCldComm.GetSettingBus("BS--AOLE", "OPZIONI", ".", "Cartella_per_documenti", nDir, " ", nDir);
+				strPath = oCldComm.GetSettingBus("BS--AOLE", "OPZIONI", ".", "Cartella_per_documenti", strDir, " ", strDir);
 				if (Right(strPath, 1) != @"\")
 					strPath = strPath + @"\";
 
 				// DEFAULT means the Pdf base folder itself; since it already ends in a backslash,
 				// GetPercorsoPDFDaFile hands it back unchanged.
 				if (strPatchSottocartella == "DEFAULT")
-					nDir = GetPercorsoPDFDaFile(nDir);
+					strDir = GetPercorsoPDFDaFile(strDir);
 				else
 				{
-					nDir = strPath + strPatchSottocartella;
+					strDir = strPath + strPatchSottocartella;
 				}
 
 				// An empty folder falls back to OfficeDir before the separator is added and the
 				// folder is created.
-				if (nDir.Trim() == "")
-					nDir = oApp.OfficeDir;
+				if (strDir.Trim() == "")
+					strDir = oApp.OfficeDir;
 
-				if (Right(nDir, 1) != @"\")
-					nDir = nDir + @"\";
+				if (Right(strDir, 1) != @"\")
+					strDir = strDir + @"\";
 
-				if (!(nDir.Trim() == "" || Directory.Exists(nDir)))
-					Directory.CreateDirectory(nDir);
+				if (!(strDir.Trim() == "" || Directory.Exists(strDir)))
+					Directory.CreateDirectory(strDir);
 
-				strRet = nDir;
+				strRet = strDir;
 
 				return strRet;
 			}

@@ -496,10 +496,10 @@ namespace SytaVan
         public virtual bool CreazionePDFDocumento(string strDitta, string strTipork, int nAnno, string strSerie, int lNumero, int lVers)
         {
             bool CreazionePDFDocumentoRet = default;
-            string strNomeCartella, strCrystalReport;
-            string strReportFormule = "";
+            string strNomeCartella, strCrpe;
+            string strReportName = "";
             string strReportX = "";
-            strCrystalReport = "";
+            strCrpe = "";
             strNomeCartella = "";
             try
             {
@@ -510,14 +510,14 @@ namespace SytaVan
                     return true;
                 }
                 // La sintassi per trovare il report
-                if (!NomeReportPerPDF(strDitta, strTipork, nAnno, strSerie, lNumero, lVers, ref strReportFormule, ref strReportX, ref strCrystalReport))
+                if (!NomeReportPerPDF(strDitta, strTipork, nAnno, strSerie, lNumero, lVers, ref strReportName, ref strReportX, ref strCrpe))
                 {
                     return false;
                 }
 
                 // Il nome completo della cartella in cui allocare il report
                 strNomeCartella = NomeCartellaPDF(strTipork);
-                ElaboraDatiPDF(strDitta, strTipork, nAnno, strSerie, lNumero, lVers, strNomeCartella, strReportX, strCrystalReport, strReportFormule);
+                ElaboraDatiPDF(strDitta, strTipork, nAnno, strSerie, lNumero, lVers, strNomeCartella, strReportX, strCrpe, strReportName);
                 CreazionePDFDocumentoRet = true;
             }
             catch (Exception ex)

@@ -359,7 +359,7 @@ namespace SytaVan
 		{
 			bool result=false;
 			DataSet ds = null;
-			string strTemp1 = "";
+			string strTipoInst = "";
 			try
 			{
 				ds = null;
@@ -368,26 +368,26 @@ namespace SytaVan
 				oCldComm.LeggiTabellaSemplice(strDitta, "REOFFLINE", ref ds);
 				if (ds.Tables["REOFFLINE"].Rows.Count == 0)
 				{
-					strTemp1 = "N";
+					strTipoInst = "N";
 				}
 				else
 				{
-					strTemp1 = CLN__STD.NTSCStr(ds.Tables["REOFFLINE"].Rows[0]["ro_tipoinst"]);
+					strTipoInst = CLN__STD.NTSCStr(ds.Tables["REOFFLINE"].Rows[0]["ro_tipoinst"]);
 				}
 				// normale
-				if (strTemp1 == "N")
+				if (strTipoInst == "N")
 				{
 					result = true;
 					return result;
 				}
-				// strTemp1 is passed by ref and is replaced by the value returned for the given
+				// strTipoInst is passed by ref and is replaced by the value returned for the given
 				// store. If that store check fails, the series is refused.
-				if (! oCldComm.GPVCheckNegozioDisconnesso(strDitta, lNegozio, ref strTemp1))
+				if (! oCldComm.GPVCheckNegozioDisconnesso(strDitta, lNegozio, ref strTipoInst))
 				{
 					result = false;
 					return result;
 				}
-				switch (strTemp1)
+				switch (strTipoInst)
 				{
 					// srv abilitato alla messa in discconessione
 					case "S" : 
