@@ -137,7 +137,7 @@ Partial Public Class CLEXXWMAI
             Return True
         Catch ex As Exception
             If ex.Message.IndexOf("TextWriter", StringComparison.CurrentCultureIgnoreCase) > -1 Then
-                strLastError = oApp.Tr(Me, 131612657811672299, "Errore di comunicazione con il server." & Chr(13) & Chr(10) & _
+                strLastError = oApp.Tr(Me, 131612657811672299, "Errore di comunicazione con il server." & vbCrLf & _
                                          "Verificare che la connessione ad internet e riprovare.") & vbNewLine & vbNewLine & ex.Message
                 ThrowRemoteEvent(New NTSEventArgs("", strLastError))
                 lFineThread = 1 'evita di fare successivi tentativi di salvataggio bozza
@@ -170,7 +170,7 @@ Partial Public Class CLEXXWMAI
             If NTSCStr(dsShared.Tables("EMAILS").Rows(0).Item("em_tptesto")) = "P" Or NTSCStr(dsShared.Tables("EMAILS").Rows(0).Item("em_tptesto")) = "R" Then
                 ' For text types "P" and "R" each CRLF keeps its place and gets a "<br>" before
                 ' it, so "a\r\nb" becomes "a<br>\r\nb".
-                strHtml = strHtml.Replace(Chr(13) & Chr(10), "<br>" & Chr(13) & Chr(10))
+                strHtml = strHtml.Replace(vbCrLf, "<br>" & vbCrLf)
             End If
 
             Return True
