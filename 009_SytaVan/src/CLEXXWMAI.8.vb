@@ -353,11 +353,11 @@ Partial Public Class CLEXXWMAI
         Dim drRowDes() As DataRow
         Dim dttAllegati As New DataTable
         Try
-            Dim strRand As String
+            Dim strMsgId As String
             Dim ii As Integer
             Dim strEmailMitt As String
             Dim strDittaMitt As String
-            Dim strCodSourceTmp As String
+            Dim strIdMsgServer As String
 
             If strMitt.Trim = "" Then
                 ThrowRemoteEvent(New NTSEventArgs("", oApp.Tr(Me, 128974781833832051, "Specificare un mittente")))
@@ -399,9 +399,9 @@ Partial Public Class CLEXXWMAI
                 End If
             End If
 
-            strRand = "<" & Now.Minute & strAllegatiDir.Length & Now.DayOfYear & strTesto.Length & Now.Hour & strTesto.Length & Now.Millisecond & oApp.User.Nome.Length & Now.Second & strTesto.Length & "@mailhost.example>"
+            strMsgId = "<" & Now.Minute & strAllegatiDir.Length & Now.DayOfYear & strTesto.Length & Now.Hour & strTesto.Length & Now.Millisecond & oApp.User.Nome.Length & Now.Second & strTesto.Length & "@mailhost.example>"
 
-            strCodSourceTmp = "BNET" & strTesto.Length & strAllegatiDir.Length & Now.DayOfYear & strTesto.Length & strAllegatiDir.Length & strTesto.Length & Now.Minute & Now.Millisecond & oApp.User.Nome.Length & Now.Hour & Now.Second
+            strIdMsgServer = "BNET" & strTesto.Length & strAllegatiDir.Length & Now.DayOfYear & strTesto.Length & strAllegatiDir.Length & strTesto.Length & Now.Minute & Now.Millisecond & oApp.User.Nome.Length & Now.Hour & Now.Second
 
             ' dttDati must return at least one row, because Rows(0) is read next.
             If oCldWmai.DatiSpedizione(NTSCStr(dsShared.Tables("EMAILS").Rows(0).Item("em_mitt")), oApp.User.Nome, dttDati) = False Then
@@ -411,11 +411,11 @@ Partial Public Class CLEXXWMAI
             ' IMAP accounts save to the fixed folder "Bozze Business". The others use the
             ' translated "Bozze".
             If NTSCStr(dttDati.Rows(0).Item("em_useimap")) = "S" Then
-                If PreparaDatiDb(dttAllegati, dttCid, strCodSourceTmp, strHtml, strTesto, strRand, strMeeting, "Bozze Business") = False Then
+                If PreparaDatiDb(dttAllegati, dttCid, strIdMsgServer, strHtml, strTesto, strMsgId, strMeeting, "Bozze Business") = False Then
                     Return False
                 End If
             Else
-                If PreparaDatiDb(dttAllegati, dttCid, strCodSourceTmp, strHtml, strTesto, strRand, strMeeting, oApp.Tr(Me, 128974762944595151, "Bozze")) = False Then
+                If PreparaDatiDb(dttAllegati, dttCid, strIdMsgServer, strHtml, strTesto, strMsgId, strMeeting, oApp.Tr(Me, 128974762944595151, "Bozze")) = False Then
                     Return False
                 End If
             End If
