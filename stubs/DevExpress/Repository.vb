@@ -149,7 +149,7 @@ Namespace DevExpress.XtraEditors.Repository
         Inherits RepositoryItem
 
         Public Property MaxLength As Integer
-        Public Property PasswordChar As Char = ChrW(0)
+        Public Property PasswordChar As Char = ControlChars.NullChar
 
         Protected Overrides Function CreateEditorCore() As BaseEdit
             Return New TextEdit()

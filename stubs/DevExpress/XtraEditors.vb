@@ -157,14 +157,14 @@ Namespace DevExpress.XtraEditors
         Public Sub SendKey(ByVal e As KeyEventArgs)
             OnKeyDown(e)
             If e.Handled OrElse e.SuppressKeyPress Then Return
-            Dim ch As Char = ChrW(0)
+            Dim ch As Char = ControlChars.NullChar
             Select Case e.KeyCode
-                Case Keys.Enter : ch = ChrW(13)
+                Case Keys.Enter : ch = ControlChars.Cr
                 Case Keys.Escape : ch = ChrW(27)
-                Case Keys.Back : ch = ChrW(8)
-                Case Keys.Tab : ch = ChrW(9)
+                Case Keys.Back : ch = ControlChars.Back
+                Case Keys.Tab : ch = ControlChars.Tab
             End Select
-            If ch <> ChrW(0) Then OnKeyPress(New KeyPressEventArgs(ch))
+            If ch <> ControlChars.NullChar Then OnKeyPress(New KeyPressEventArgs(ch))
         End Sub
 
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)

@@ -84,7 +84,7 @@ Namespace DevExpress.XtraExport
             For Each ch As Char In If(s, "")
                 Select Case ch
                     Case "\"c, "{"c, "}"c : sb.Append("\"c).Append(ch)
-                    Case ChrW(13), ChrW(10) : sb.Append(" "c)
+                    Case ControlChars.Cr, ControlChars.Lf : sb.Append(" "c)
                     Case Else
                         If AscW(ch) > 127 Then sb.Append("\u").Append(AscW(ch)).Append("?"c) Else sb.Append(ch)
                 End Select
