@@ -40,8 +40,8 @@ Public Class CLE__CRPE
     Public DestinPrinter As Boolean = False
     Public gstrLastPrinterName As String = ""
     Public gnLastCopies As Integer = 1
-    Public gnLastColor As Integer = 1
-    Public gnLastCollate As Integer = 0
+    Public gnLastColor As Integer = CLN__STD.DMCOLOR_MONOCHROME
+    Public gnLastCollate As Integer = CLN__STD.DMCOLLATE_FALSE
     Public gnLastPaperBin As Integer = 15
     Public gnLastDuplex As Integer = 1
     ' Options the program sets and that are only kept here: one report per job, no dialog of its own.
@@ -316,8 +316,8 @@ Public Class CLE__CRPE
     Private Function ScegliStampante(ByVal frm As Object) As Boolean
         Dim strStampante As String = gstrLastPrinterName, strDriver As String = "", strPorta As String = ""
         Dim lCampi, nCollate, nScala, nQualita, nRisY, nLungh, nLargh As Integer
-        Dim nCopie As Short = CShort(gnLastCopies), nOrient As Short = 1, nDuplex As Short = CShort(gnLastDuplex)
-        Dim nColore As Short = CShort(gnLastColor), nCarta As Short = 9, nCassetto As Short = CShort(gnLastPaperBin)
+        Dim nCopie As Short = CShort(gnLastCopies), nOrient As Short = CLN__STD.DMORIENT_PORTRAIT, nDuplex As Short = CShort(gnLastDuplex)
+        Dim nColore As Short = CShort(gnLastColor), nCarta As Short = CLN__STD.DMPAPER_A4, nCassetto As Short = CShort(gnLastPaperBin)
         nCollate = gnLastCollate
         If Not frm.CrpeShowPrintdialog(strStampante, strDriver, strPorta, lCampi, nCopie, nOrient, nCollate, nDuplex, nScala, _
                                        nQualita, nRisY, nColore, nCarta, nLungh, nLargh, nCassetto, True) Then Return False
