@@ -323,8 +323,7 @@ Public Class NTSPanel
     ''' </summary>
     Public Overloads Property Size() As Size
         Get
-            Dim oSize As New Size(Width, Height)
-            Return oSize
+            Return New Size(Width, Height)
         End Get
         Set(ByVal Value As Size)
             Width = Value.Width
@@ -349,8 +348,7 @@ Public Class NTSPanel
     End Property
     Public Overloads Property Location() As Point
         Get
-            Dim oPoint As New Point(Left, Top)
-            Return oPoint
+            Return New Point(Left, Top)
         End Get
         Set(ByVal Value As Point)
             Left = Value.X
@@ -611,8 +609,7 @@ Public Class NTSPictureBox
     End Property
     Public Overloads Property Size() As Size
         Get
-            Dim oSize As New Size(Width, Height)
-            Return oSize
+            Return New Size(Width, Height)
         End Get
         Set(ByVal Value As Size)
             Width = Value.Width
@@ -637,8 +634,7 @@ Public Class NTSPictureBox
     End Property
     Public Overloads Property Location() As Point
         Get
-            Dim oPoint As New Point(Left, Top)
-            Return oPoint
+            Return New Point(Left, Top)
         End Get
         Set(ByVal Value As Point)
             Left = Value.X

@@ -342,8 +342,7 @@ Public Class NTSButton
 
     Public Shadows Property Size() As Size
         Get
-            Dim arg0 As New Size(Me.Width, Me.Height)
-            Return arg0
+            Return New Size(Me.Width, Me.Height)
         End Get
         Set(ByVal Value As Size)
             Me.Width = Value.Width
@@ -371,8 +370,7 @@ Public Class NTSButton
 
     Public Shadows Property Location() As Point
         Get
-            Dim arg0 As New Point(Me.Left, Me.Top)
-            Return arg0
+            Return New Point(Me.Left, Me.Top)
         End Get
         Set(ByVal Value As Point)
             Me.Left = Value.X

@@ -330,8 +330,7 @@ Public Class NTSCheckBox
     Public Shadows Property Size() As System.Drawing.Size
         Get
             ' This is built from the scaled properties, so Size is in logical units.
-            Dim TempCurrentPosition As New System.Drawing.Size(Me.Width, Me.Height)
-            Return TempCurrentPosition
+            Return New System.Drawing.Size(Me.Width, Me.Height)
         End Get
         Set(ByVal Value As System.Drawing.Size)
             Me.Width = Value.Width
@@ -358,8 +357,7 @@ Public Class NTSCheckBox
     Public Shadows Property Location() As System.Drawing.Point
         Get
             ' This is built from the scaled properties, so Location is in logical units.
-            Dim TempCurrentPosition As New System.Drawing.Point(Me.Left, Me.Top)
-            Return TempCurrentPosition
+            Return New System.Drawing.Point(Me.Left, Me.Top)
         End Get
         Set(ByVal Value As System.Drawing.Point)
             Me.Left = Value.X

@@ -839,8 +839,7 @@ End Sub
     ''' </summary>
     Public Property Size() As System.Drawing.Size
         Get
-            Dim dsize As New Size(Me.Width, Me.Height)
-            Return dsize
+            Return New Size(Me.Width, Me.Height)
         End Get
         Set(ByVal Value As Size)
             Me.Width = Value.Width
@@ -865,8 +864,7 @@ End Sub
     End Property
     Public Property Location() As System.Drawing.Point
         Get
-            Dim pos As New Point(CInt(Me.Left), CInt(Me.Top))
-            Return pos
+            Return New Point(CInt(Me.Left), CInt(Me.Top))
         End Get
         Set(ByVal Value As Point)
             Me.Left = Value.X

@@ -318,8 +318,7 @@ Public Class NTSGroupBox
         Get
             ' Built from the shadowed Width and Height, so the result is in logical units, not
             ' pixels.
-            Dim ret As Size = New Size(Width, Height)
-            Return ret
+            Return New Size(Width, Height)
         End Get
         Set(ByVal value As Size)
 
@@ -361,8 +360,7 @@ Public Class NTSGroupBox
     End Property
     Public Shadows Property Location() As Point
         Get
-            Dim ret As Point = New Point(Left, Top)
-            Return ret
+            Return New Point(Left, Top)
 
 
         End Get

@@ -302,8 +302,7 @@ Public Class NTSTabControl
 
     Public Overloads Property Size() As System.Drawing.Size
         Get
-            Dim MySize As New System.Drawing.Size(Me.Width, Me.Height)
-            Return MySize
+            Return New System.Drawing.Size(Me.Width, Me.Height)
         End Get
 
         Set(ByVal Value As System.Drawing.Size)
@@ -332,8 +331,7 @@ Public Class NTSTabControl
 
     Public Overloads Property Location() As Point
         Get
-            Dim MyLocation As New Point(Me.Left, Me.Top)
-            Return MyLocation
+            Return New Point(Me.Left, Me.Top)
         End Get
         Set(ByVal Value As Point)
             Me.Left = Value.X

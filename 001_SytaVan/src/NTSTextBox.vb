@@ -1181,9 +1181,7 @@ GestChildZoom:
 
     Public Overloads Property Size() As System.Drawing.Size
         Get
-            Dim SizeTMP As System.Drawing.Size
-            SizeTMP = New System.Drawing.Size(Me.Width, Me.Height)
-            Return SizeTMP
+            Return New System.Drawing.Size(Me.Width, Me.Height)
         End Get
         Set(ByVal Value As System.Drawing.Size)
             Me.Width = Value.Width
@@ -1211,9 +1209,7 @@ GestChildZoom:
 
     Public Overloads Property Location() As System.Drawing.Point
         Get
-            Dim LocationTMP As System.Drawing.Point
-            LocationTMP = New System.Drawing.Point(Me.Left, Me.Top)
-            Return LocationTMP
+            Return New System.Drawing.Point(Me.Left, Me.Top)
         End Get
         Set(ByVal Value As System.Drawing.Point)
             Me.Left = Value.X

@@ -541,8 +541,7 @@ Public Class NTSMemoBox
         Get
             ' Size and Location go through the scaled Width, Height, Left and Top, so they also
             ' use unscaled units.
-            Dim ret As New System.Drawing.Size(Width, Height)
-            Return ret
+            Return New System.Drawing.Size(Width, Height)
         End Get
         Set(ByVal Value As System.Drawing.Size)
             Me.Width = Value.Width
@@ -567,8 +566,7 @@ Public Class NTSMemoBox
     End Property
     Public Shadows Property Location() As System.Drawing.Point
         Get
-            Dim ret As New System.Drawing.Point(Left, Top)
-            Return ret
+            Return New System.Drawing.Point(Left, Top)
         End Get
         Set(ByVal Value As System.Drawing.Point)
             Me.Left = Value.X

@@ -185,8 +185,7 @@ Public Class NTSTabPage : Inherits DevExpress.XtraTab.XtraTabPage
 
     Public Overloads Property Size() As Size
         Get
-            Dim oSize As New Size(Width(), Height())
-            Return oSize
+            Return New Size(Width(), Height())
         End Get
         Set(ByVal Value As Size)
             ' Width and Height here are the scaled overloads, so Value is in unzoomed units.
@@ -214,8 +213,7 @@ Public Class NTSTabPage : Inherits DevExpress.XtraTab.XtraTabPage
     Public Overloads Property Location() As Point
         Get
             ' Left() and Top() return unzoomed values, matching the Location setter.
-            Dim oPoint As New Point(Left(), Top())
-            Return oPoint
+            Return New Point(Left(), Top())
         End Get
         Set(ByVal value As Point)
             Left() = value.X

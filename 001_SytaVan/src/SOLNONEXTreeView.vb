@@ -299,8 +299,7 @@ AggiornaNodi:
     Public Property Size() As System.Drawing.Size
         Get
             ' This goes through the shadowed Width and Height, so the size is in unscaled units.
-            Dim s As New System.Drawing.Size(Width, Height)
-            Return s
+            Return New System.Drawing.Size(Width, Height)
         End Get
         Set(ByVal ss As System.Drawing.Size)
             ' Width and Height are set one after the other, so there are two separate resizes.
@@ -330,8 +329,7 @@ AggiornaNodi:
 
     Public Property Location() As System.Drawing.Point
         Get
-            Dim l As New System.Drawing.Point(Left, Top)
-            Return l
+            Return New System.Drawing.Point(Left, Top)
         End Get
         Set(ByVal ss As System.Drawing.Point)
             Left = ss.X
