@@ -91,8 +91,8 @@ Public Class NTSCheckBox
         frmBase.ResizeControlDragDrop()
 
         ' The move and resize cursors show only when neither Ctrl nor Alt is held.
-        If CBool(Not ((Control.ModifierKeys And Keys.Control) = Keys.Control) And _
-                Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt)) Then
+        If Not ((Control.ModifierKeys And Keys.Control) = Keys.Control) And _
+                Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) Then
             ' In layout editing, a 7-pixel corner zone is active. For a 100x20 control, point
             ' (95,15) is in the bottom-right resize zone and (3,3) is in the top-left move zone.
             If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
@@ -111,8 +111,8 @@ Public Class NTSCheckBox
         If frmBase Is Nothing Then Exit Sub
         If Not frmBase.bInEditingForm Then Exit Sub
 
-        If CBool(Not ((Control.ModifierKeys And Keys.Control) = Keys.Control) And _
-                Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt)) Then
+        If Not ((Control.ModifierKeys And Keys.Control) = Keys.Control) And _
+                Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) Then
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 If MyBase.Height - e.Y < 7 And MyBase.Width - e.X < 7 Then
                     frmBase.StartDragDrop(Me, True)
@@ -124,9 +124,9 @@ Public Class NTSCheckBox
 
         ' Ctrl alone opens property handling. Ctrl+Shift is handled on Click instead, so the two
         ' never overlap.
-        If CBool((Control.ModifierKeys And Keys.Control) = Keys.Control And _
+        If (Control.ModifierKeys And Keys.Control) = Keys.Control And _
                 Not ((Control.ModifierKeys And Keys.Shift) = Keys.Shift) And _
-                Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt)) Then
+                Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) Then
             frmBase.GestControlProp(Me, EXT, Nothing, Nothing)
         End If
     End Sub
@@ -240,9 +240,9 @@ Public Class NTSCheckBox
     End Sub
 
     Private Sub NTSCheckBox_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        If CBool(Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) And _
+        If Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) And _
             (Control.ModifierKeys And Keys.Control) = Keys.Control And _
-            (Control.ModifierKeys And Keys.Shift) = Keys.Shift) Then
+            (Control.ModifierKeys And Keys.Shift) = Keys.Shift Then
             frmBase.GestConfig(Me)
         End If
     End Sub

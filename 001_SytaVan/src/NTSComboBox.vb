@@ -620,15 +620,15 @@ Public Class NTSComboBox
 			If Me.DataBindings.Count > 0 Then
 				With CType(Me.DataBindings.Item(0).DataSource, System.Windows.Forms.BindingSource)
 					If Not .Current Is Nothing Then
-						Select Case CType(.Current(CType(Me.DataBindings.Item(0).BindingMemberInfo, System.Windows.Forms.BindingMemberInfo).BindingField).GetType.ToString, String)
+						Select Case .Current(Me.DataBindings.Item(0).BindingMemberInfo.BindingField).GetType.ToString
 							Case "System.Int16", "System.Int32", "System.Int64"
-								.Current(CType(Me.DataBindings.Item(0).BindingMemberInfo, System.Windows.Forms.BindingMemberInfo).BindingField) = NTSCInt(Value)
+								.Current(Me.DataBindings.Item(0).BindingMemberInfo.BindingField) = NTSCInt(Value)
 							Case "System.Double", "System.Decimal"
-								.Current(CType(Me.DataBindings.Item(0).BindingMemberInfo, System.Windows.Forms.BindingMemberInfo).BindingField) = NTSCDec(Value)
+								.Current(Me.DataBindings.Item(0).BindingMemberInfo.BindingField) = NTSCDec(Value)
 							Case "System.DateTime"
-								.Current(CType(Me.DataBindings.Item(0).BindingMemberInfo, System.Windows.Forms.BindingMemberInfo).BindingField) = NTSCDate(Value)
+								.Current(Me.DataBindings.Item(0).BindingMemberInfo.BindingField) = NTSCDate(Value)
 							Case Else
-								.Current(CType(Me.DataBindings.Item(0).BindingMemberInfo, System.Windows.Forms.BindingMemberInfo).BindingField) = Value
+								.Current(Me.DataBindings.Item(0).BindingMemberInfo.BindingField) = Value
 						End Select
 					End If
 				End With
@@ -864,7 +864,7 @@ End Sub
     End Property
     Public Property Location() As System.Drawing.Point
         Get
-            Return New Point(CInt(Me.Left), CInt(Me.Top))
+            Return New Point(Me.Left, Me.Top)
         End Get
         Set(ByVal Value As Point)
             Me.Left = Value.X

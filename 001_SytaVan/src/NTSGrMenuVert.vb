@@ -208,9 +208,9 @@ Partial Public Class NTSGrMenuVert
         oArr = CType(CType(grvParent.GridControl, Control).FindForm, FRM__CHIL).dttGctl.Select("ui_ctrlname = '" & grvParent.Name & "' AND ui_nomprop like 'GROUPBOX*'", "ui_nomprop")
         For nInd = 0 To oArr.Length - 1
             Me.Controls("lbL" & (nInd + 1).ToString).Visible = True
-            Me.Controls("lbL" & (nInd + 1).ToString).Tag = CType(oArr(nInd)("ui_nomprop").ToString, String)
+            Me.Controls("lbL" & (nInd + 1).ToString).Tag = oArr(nInd)("ui_nomprop").ToString
             ' The tooltip is the text before the first '|', so "Sales|x|y" shows "Sales".
-            CType(Me.Controls("lbL" & (nInd + 1).ToString), NTSLabel).Tooltip = CType(oArr(nInd)("ui_valprop").ToString, String).Split("|"c)(0)
+            CType(Me.Controls("lbL" & (nInd + 1).ToString), NTSLabel).Tooltip = oArr(nInd)("ui_valprop").ToString.Split("|"c)(0)
             ' The toolbar has only nine preset labels, and index 8 is lbL9. Without this exit,
             ' a tenth row would look up "lbL10", get Nothing and throw.
             If nInd = 8 Then Exit For

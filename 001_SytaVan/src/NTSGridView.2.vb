@@ -272,10 +272,10 @@ Partial Public Class NTSGridView
     ''' </summary>
     Public Overloads Property Enabled As Boolean
         Get
-            Return DirectCast(OptionsBehavior, ColumnViewOptionsBehavior).Editable
+            Return OptionsBehavior.Editable
         End Get
         Set(ByVal value As Boolean)
-            DirectCast(OptionsBehavior, ColumnViewOptionsBehavior).Editable = value
+            OptionsBehavior.Editable = value
             RaiseEvent EnableChanged(GridControl, EventArgs.Empty)
         End Set
     End Property

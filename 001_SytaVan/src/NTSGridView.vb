@@ -333,7 +333,7 @@ Partial Public Class NTSGridView
             Exit Sub
         End If
 
-        oPopup = CType(Me.frmPopup, BNTXTPOP)
+        oPopup = Me.frmPopup
 
         ' The popup is initialised once, when it has no oApp yet.
         If oPopup.oApp Is Nothing Then oPopup.Init(Me.GridControl, Me.oApp)

@@ -123,8 +123,8 @@ Public Class NTSProgressBar
             Return New System.Drawing.Size(Width, Height)
         End Get
         Set(ByVal Valore As System.Drawing.Size)
-            Width = CType(Valore.Width, Integer)
-            Height = CType(Valore.Height, Integer)
+            Width = Valore.Width
+            Height = Valore.Height
         End Set
     End Property
 

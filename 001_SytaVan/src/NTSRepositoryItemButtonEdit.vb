@@ -669,7 +669,7 @@ Public Class NTSRepositoryItemButtonEdit
         Dim strFormatString As String = ""
 
         Try
-            strFormatString = CStr(dtrCol.DisplayFormat.FormatString)
+            strFormatString = dtrCol.DisplayFormat.FormatString
             Try
                 dValue = New Decimal(CDbl(strIn))
             Catch exArg As Exception
