@@ -141,7 +141,7 @@ Public Class NTSButton
 
         ' The script hook "<Name>_Click" runs on every mouse up, whatever the button, so a real
         ' click and IS_NTSClick both reach it.
-        frmBase.NTSScriptExec(CType(Me, Control).Name.ToString() + "_Click", Me, Nothing)
+        frmBase.NTSScriptExec(Me.Name.ToString() + "_Click", Me, Nothing)
     End Sub
 
     Public Sub NTSButton_Leave(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -149,7 +149,7 @@ Public Class NTSButton
             ' The last focused control is recorded before the leave script runs, so the script can
             ' read it.
             frmBase.NTSLastControlFocussed = Me
-            frmBase.NTSScriptExec(CType(Me, Control).Name.ToString() + "_Leave", Me, Nothing)
+            frmBase.NTSScriptExec(Me.Name.ToString() + "_Leave", Me, Nothing)
         End If
     End Sub
 

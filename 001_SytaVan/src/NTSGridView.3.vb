@@ -172,7 +172,7 @@ Partial Public Class NTSGridView
                 e.Handled = True
                 If Not e.Shift Then
                     'uscito con il tab arriva fino all'ultimo campo (salva e ritorna al primo controllo)
-                    NTSSendKeys.Send(CType(Me.GridControl, Control).Handle, "^{TAB}")
+                    NTSSendKeys.Send(Me.GridControl.Handle, "^{TAB}")
                 Else
                     Dim ctrl As Control
                     Dim ctrlSuccessor As Control = Me.GridControl
@@ -197,9 +197,9 @@ Partial Public Class NTSGridView
                 ' is the only row.
                 If e.KeyCode = Keys.PageUp Then
                     If (Me.FocusedRowHandle = 0) Then
-                        NTSSendKeys.Send(CType(Me.GridControl, Control).Handle, "+{TAB}")
+                        NTSSendKeys.Send(Me.GridControl.Handle, "+{TAB}")
                     ElseIf Me.FocusedRowHandle = NUOVA_RIGA And Me.RowCount = 1 Then
-                        NTSSendKeys.Send(CType(Me.GridControl, Control).Handle, "+{TAB}")
+                        NTSSendKeys.Send(Me.GridControl.Handle, "+{TAB}")
                     End If
                 End If
 
@@ -207,7 +207,7 @@ Partial Public Class NTSGridView
                 ' above the last. With 10 rows, rows 0 to 7 stay; rows 8 and 9 and negative
                 ' handles such as the new row send Tab.
                 If e.KeyCode = Keys.PageDown AndAlso Not (Me.FocusedRowHandle <= Me.RowCount - 3 AndAlso Me.FocusedRowHandle >= 0) Then
-                    NTSSendKeys.Send(CType(Me.GridControl, Control).Handle, "{TAB}")
+                    NTSSendKeys.Send(Me.GridControl.Handle, "{TAB}")
                 End If
 
                 If (Not Me.FocusedColumn Is Nothing) Then
@@ -219,7 +219,7 @@ Partial Public Class NTSGridView
                         ' runs.
                         If Not CType(Me.FocusedColumn, NTSGridColumn).strPrgZoom = "" AndAlso FocusedColumn.ReadOnly = False AndAlso Me.Focused AndAlso Enabled Then CType(Me.FocusedColumn, NTSGridColumn).Zoom()
                         e.Handled = True
-                        CType(Me.GridControl, Control).Focus()
+                        Me.GridControl.Focus()
                     End If
 
                     ' 220 is Keys.Oem5. The Alt block below requires Ctrl up, so Ctrl+Alt with
@@ -288,7 +288,7 @@ Partial Public Class NTSGridView
                             oForm.Dispose()
                             oForm = Nothing
 
-                            CType(Me.GridControl, Control).Focus()
+                            Me.GridControl.Focus()
 
                             RaiseEvent NTSAfterGridConfig(Me, New NTSEventArgs("GoToColumn", ""))
                         End If
@@ -301,7 +301,7 @@ Partial Public Class NTSGridView
                             If Not Me.ActiveEditor.GetType.ToString = "DevExpress.XtraEditors.MemoEdit" Then
                                 ' The text is selected before moving right.
                                 If Me.ActiveEditor.IsEditorActive Then Me.ActiveEditor.SelectAll()
-                                NTSSendKeys.Send(CType(Me.GridControl, Control).Handle, "{RIGHT}")
+                                NTSSendKeys.Send(Me.GridControl.Handle, "{RIGHT}")
                                 e.Handled = True
                             Else
                                 ' In a memo editor plain Enter moves to the next column; with Ctrl
@@ -310,7 +310,7 @@ Partial Public Class NTSGridView
                                 e.Handled = True
                             End If
                         Else
-                            NTSSendKeys.Send(CType(Me.GridControl, Control).Handle, "{RIGHT}")
+                            NTSSendKeys.Send(Me.GridControl.Handle, "{RIGHT}")
                             e.Handled = True
                         End If
                     End If
@@ -478,7 +478,7 @@ Partial Public Class NTSGridView
 
                     If Me.FocusedRowHandle = NUOVA_RIGA Then
                         'ho aggiunto uno spazio per non far si che un utente ritenga vuoto il campo dopo aver accodato dopo la testa 
-                        NTSSendKeys.SendWait(CType(Me.GridControl, Control).Handle, " ")
+                        NTSSendKeys.SendWait(Me.GridControl.Handle, " ")
                     End If
 
                     ' The space is sent before the value is set, so the value set here replaces

@@ -48,7 +48,7 @@ Partial Public Class NTSGridView
     Private ReadOnly Property frmPopup As BNTXTPOP
         Get
             If _frmPopup Is Nothing Then
-                _frmPopup = CType(CType(Me.GridControl, Control).FindForm, FRM__CHIL).frmPopup
+                _frmPopup = CType(Me.GridControl.FindForm, FRM__CHIL).frmPopup
             End If
             Return _frmPopup
         End Get
@@ -57,7 +57,7 @@ Partial Public Class NTSGridView
     Private ReadOnly Property frmAuto As FRM__AUTO
         Get
             If _frmAuto Is Nothing Then
-                _frmAuto = CType(CType(Me.GridControl, Control).FindForm, FRM__CHIL).frmAuto
+                _frmAuto = CType(Me.GridControl.FindForm, FRM__CHIL).frmAuto
             End If
             Return _frmAuto
         End Get
@@ -122,7 +122,7 @@ Partial Public Class NTSGridView
             ' The chosen value goes into the cell first, so the validating script sees it. The
             ' script is named <grid>_<column>_Validating.
             Me.SetFocusedValue(liListCmb.SelectedValue)
-            Dim frm As System.Windows.Forms.Form = CType(Me.GridControl, Control).FindForm
+            Dim frm As System.Windows.Forms.Form = Me.GridControl.FindForm
 
             If Not frm Is Nothing Then
                 CType(frm, FRM__CHIL).NTSScriptExec(Me.Name & "_" & Me.FocusedColumn.Name & "_Validating", Me, Me.FocusedColumn.Name)
@@ -242,7 +242,7 @@ Partial Public Class NTSGridView
                 ' updated only after both have run.
                 RaiseEvent NTSRowColChange(sender, New NTSRowColChangeEventArgs(strLastCol, Me.FocusedColumn.Name, nLastrow, Me.FocusedRowHandle))
 
-                Dim frm As System.Windows.Forms.Form = CType(Me.GridControl, Control).FindForm
+                Dim frm As System.Windows.Forms.Form = Me.GridControl.FindForm
 
                 If Not frm Is Nothing Then
                     CType(frm, FRM__CHIL).NTSScriptExec(Me.Name.ToString + "_NTSRowColChange", Me, strLastCol & ";" & nLastrow)
@@ -401,7 +401,7 @@ Partial Public Class NTSGridView
 
             VisualizzaZoomApriNuovo()
 
-            Dim frm As System.Windows.Forms.Form = CType(Me.GridControl, Control).FindForm
+            Dim frm As System.Windows.Forms.Form = Me.GridControl.FindForm
 
             If Not frm Is Nothing Then
                 CType(frm, FRM__CHIL).NTSScriptExec(Me.Name.ToString + "_NTSRowColChange", Me, strLastCol & ";" & nLastrow)

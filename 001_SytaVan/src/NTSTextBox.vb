@@ -203,7 +203,7 @@ Public Class NTSTextBox
         End If
         ' Ctrl-click without Shift or Alt opens the property editor, reachable only in edit mode.
         If (Control.ModifierKeys And Keys.Control) = Keys.Control And ((Control.ModifierKeys And Keys.Shift) = Keys.Shift) = False And ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) = False Then
-            frmBase.GestControlProp(CType(Me, Windows.Forms.Control), EXT, Nothing, Nothing)
+            frmBase.GestControlProp(Me, EXT, Nothing, Nothing)
         End If
     End Sub
 
