@@ -222,9 +222,9 @@ Partial Public Class NTSGridView
                         Me.GridControl.Focus()
                     End If
 
-                    ' 220 is Keys.Oem5. The Alt block below requires Ctrl up, so Ctrl+Alt with
+                    ' The Alt block below requires Ctrl up, so Ctrl+Alt with
                     ' this key only toggles the panel.
-                    If e.Alt And e.Control And e.KeyValue = 220 Then
+                    If e.Alt And e.Control And e.KeyValue = Keys.Oem5 Then
                         VisHidePnDX()
                     End If
 
@@ -235,7 +235,7 @@ Partial Public Class NTSGridView
                             End If
                         End If
 
-                        If e.KeyValue = 220 Then
+                        If e.KeyValue = Keys.Oem5 Then
                             AbilidaDisabilitaSortFilter(False)
                         End If
 
@@ -271,7 +271,7 @@ Partial Public Class NTSGridView
                             e.Handled = True
                         End If
 
-                        If Not e.Alt AndAlso e.KeyValue = 220 Then
+                        If Not e.Alt AndAlso e.KeyValue = Keys.Oem5 Then
 
                             ' The before and after events bracket the dialog with "GoToColumn".
                             RaiseEvent NTSBeforeGridConfig(Me, New NTSEventArgs("GoToColumn", ""))
