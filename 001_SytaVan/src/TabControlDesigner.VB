@@ -39,8 +39,8 @@ Friend Class TabControlDesigner
     Public Overrides ReadOnly Property Verbs() As System.ComponentModel.Design.DesignerVerbCollection
         Get
             If m_verbs.Count = 3 Then
-                Dim tabOrderMediaContainer As NTSTabControl = CType(Control, NTSTabControl)
-                If tabOrderMediaContainer.TabPages.Count > 0 Then
+                Dim oTabControl As NTSTabControl = CType(Control, NTSTabControl)
+                If oTabControl.TabPages.Count > 0 Then
                     m_verbs(1).Enabled = True
                     m_verbs(2).Enabled = True
                 Else
@@ -71,57 +71,57 @@ Friend Class TabControlDesigner
     End Property
 
     Public Sub OnAddPage(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim DForm As NTSTabControl = CType(Control, NTSTabControl)
-        Dim controlCollection As System.Windows.Forms.Control.ControlCollection = DForm.Controls
-        RaiseComponentChanging(TypeDescriptor.GetProperties(DForm)("TabPages"))
+        Dim oTabControl As NTSTabControl = CType(Control, NTSTabControl)
+        Dim controlCollection As System.Windows.Forms.Control.ControlCollection = oTabControl.Controls
+        RaiseComponentChanging(TypeDescriptor.GetProperties(oTabControl)("TabPages"))
         Dim page As NTSTabPage = CType(DesignerHost.CreateComponent(GetType(NTSTabPage)), NTSTabPage)
         'remove to use the .net default name : tabPagex
         page.Text = page.Name
-        DForm.TabPages.Add(page)
+        oTabControl.TabPages.Add(page)
 
-        RaiseComponentChanged(TypeDescriptor.GetProperties(DForm)("TabPages"), controlCollection, DForm.TabPages)
-        DForm.SelectedTabPage = page
+        RaiseComponentChanged(TypeDescriptor.GetProperties(oTabControl)("TabPages"), controlCollection, oTabControl.TabPages)
+        oTabControl.SelectedTabPage = page
         SetVerbs()
     End Sub
 
     Public Sub OnInsertPage(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim DForm As NTSTabControl = CType(Control, NTSTabControl)
-        Dim controlCollection As System.Windows.Forms.Control.ControlCollection = DForm.Controls
-        Dim posize As Integer = DForm.SelectedTabPageIndex
-        RaiseComponentChanging(TypeDescriptor.GetProperties(DForm)("TabPages"))
+        Dim oTabControl As NTSTabControl = CType(Control, NTSTabControl)
+        Dim controlCollection As System.Windows.Forms.Control.ControlCollection = oTabControl.Controls
+        Dim posize As Integer = oTabControl.SelectedTabPageIndex
+        RaiseComponentChanging(TypeDescriptor.GetProperties(oTabControl)("TabPages"))
         Dim page As NTSTabPage = CType(DesignerHost.CreateComponent(GetType(NTSTabPage)), NTSTabPage)
         'remove to use the .net default name : tabPagex
         page.Text = page.Name
         ' Memorize tab if remove
-        Dim Arraytab(DForm.TabPages.Count) As DevExpress.XtraTab.XtraTabPage
+        Dim Arraytab(oTabControl.TabPages.Count) As DevExpress.XtraTab.XtraTabPage
         Dim i As Integer
-        For i = posize To DForm.TabPages.Count - 1
-            Arraytab(i) = DForm.TabPages(posize)
-            DForm.TabPages.Remove(DForm.TabPages(posize))
+        For i = posize To oTabControl.TabPages.Count - 1
+            Arraytab(i) = oTabControl.TabPages(posize)
+            oTabControl.TabPages.Remove(oTabControl.TabPages(posize))
         Next
-        DForm.TabPages.Add(page)
+        oTabControl.TabPages.Add(page)
         For i = posize To UBound(Arraytab) - 1
-            DForm.TabPages.Add(Arraytab(i))
+            oTabControl.TabPages.Add(Arraytab(i))
         Next
-        RaiseComponentChanged(TypeDescriptor.GetProperties(DForm)("TabPages"), controlCollection, DForm.TabPages)
-        DForm.SelectedTabPage = page
+        RaiseComponentChanged(TypeDescriptor.GetProperties(oTabControl)("TabPages"), controlCollection, oTabControl.TabPages)
+        oTabControl.SelectedTabPage = page
         SetVerbs()
     End Sub
 
     Public Sub OnRemovePage(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim DForm As NTSTabControl = CType(Control, NTSTabControl)
-        Dim controlCollection As System.Windows.Forms.Control.ControlCollection = DForm.Controls
-        If DForm.SelectedTabPageIndex < 0 Then Exit Sub
+        Dim oTabControl As NTSTabControl = CType(Control, NTSTabControl)
+        Dim controlCollection As System.Windows.Forms.Control.ControlCollection = oTabControl.Controls
+        If oTabControl.SelectedTabPageIndex < 0 Then Exit Sub
 
-        RaiseComponentChanging(TypeDescriptor.GetProperties(DForm)("TabPages"))
-        DesignerHost.DestroyComponent(CType(DForm.TabPages(DForm.SelectedTabPageIndex), IComponent))
-        RaiseComponentChanged(TypeDescriptor.GetProperties(DForm)("TabPages"), controlCollection, DForm.TabPages)
-        SelectionService.SetSelectedComponents(New IComponent() {DForm}, System.ComponentModel.Design.SelectionTypes.Auto)
+        RaiseComponentChanging(TypeDescriptor.GetProperties(oTabControl)("TabPages"))
+        DesignerHost.DestroyComponent(CType(oTabControl.TabPages(oTabControl.SelectedTabPageIndex), IComponent))
+        RaiseComponentChanged(TypeDescriptor.GetProperties(oTabControl)("TabPages"), controlCollection, oTabControl.TabPages)
+        SelectionService.SetSelectedComponents(New IComponent() {oTabControl}, System.ComponentModel.Design.SelectionTypes.Auto)
         SetVerbs()
     End Sub
     Private Sub SetVerbs()
-        Dim tabOrderMediaContainer As NTSTabControl = CType(Control, NTSTabControl)
-        Select Case tabOrderMediaContainer.TabPages.Count
+        Dim oTabControl As NTSTabControl = CType(Control, NTSTabControl)
+        Select Case oTabControl.TabPages.Count
             Case 0
                 Verbs(1).Enabled = False
                 Verbs(2).Enabled = False
