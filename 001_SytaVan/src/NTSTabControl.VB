@@ -97,7 +97,7 @@ Public Class NTSTabControl
         End If
     End Sub
 
-    Private Sub NTSTabPage_ControlRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlRemoved
+    Private Sub NTSTabControl_ControlRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlRemoved
         If Not Me.FindForm() Is Nothing Then
             CType(Me.FindForm(), FRM__CHIL).IS_ControlRemoved(e.Control, sender)
         End If
