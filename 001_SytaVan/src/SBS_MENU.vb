@@ -774,7 +774,7 @@ Public Class SBS_MENU
                         ' grid column's or the text box's own Zoom. Errors while walking up
                         ' the parents are ignored.
                         Case "Zoom"
-                            Dim Ris4 As Boolean = False
+                            Dim bZoomInvoked As Boolean = False
                             Call Me.SetCtrlFocus(CType(objV, Control))
                             objFound = Nothing
                             nI2 = strCtrl.IndexOf("£")
@@ -794,7 +794,7 @@ Public Class SBS_MENU
                                 Dim oMethod As MethodInfo = oFrmSource.GetType.GetMethod("Zoom")
                                 Dim objEs As Control
                                 If Not oMethod Is Nothing Then
-                                    Ris4 = True
+                                    bZoomInvoked = True
                                     oMethod.Invoke(oFrmSource, New Object() {})
                                 Else
                                     Try
@@ -803,7 +803,7 @@ Public Class SBS_MENU
                                             If objEs.GetType.ToString.ToLower.StartsWith("sytavan.ntsxx") Or (objEs.GetType.ToString.ToLower.StartsWith("sytavan.fr") And Not objEs.Parent Is Nothing) Then
                                                 oMethod = objEs.GetType.GetMethod("Zoom")
                                                 If Not oMethod Is Nothing Then
-                                                    Ris4 = True
+                                                    bZoomInvoked = True
                                                     oMethod.Invoke(objEs, New Object() {})
                                                 End If
                                             End If
@@ -811,7 +811,7 @@ Public Class SBS_MENU
                                         Loop
                                     Catch ex As Exception
                                     End Try
-                                    If Not Ris4 Then
+                                    If Not bZoomInvoked Then
                                         If objV.GetType.ToString = "SytaVan.NTSGrid" Then
                                             CType(CType(CType(objV, NTSGrid).DefaultView, NTSGridView).FocusedColumn, NTSGridColumn).Zoom()
                                         Else
