@@ -248,7 +248,7 @@ Partial Public Class CLD__MENU
                 " VALUES (" & oApp.SBS_PORTA.ToString & ", " & oApp.SBS_SESSION_ID.ToString & ", getdate(), " & CStrSQL(oApp.Profilo) & ", " &
                 CStrSQL(IIf(oApp.Batch, "BATCH", IIf(oApp.SO_TYPE2 = "WEB", "WEB", oApp.SO_TYPE)).ToString) & ", " &
                 CStrSQL(IIf(IsBis(), oApp.SO_NAME, Environment.MachineName & "." & Environment.UserName).ToString) & ", " &
-                CStrSQL(CType(oApp.Db, CLA__DBAS).Nome) & ", " &
+                CStrSQL(oApp.Db.Nome) & ", " &
                 CStrSQL(oApp.Db.Ditta) & ", " &
                 CStrSQL(oApp.User.Nome) & ", " &
                 CStrSQL(strEvento) & ", " &
