@@ -79,9 +79,9 @@ Partial Public Class CLD__MENU
 
       If strOp.ToUpper = "TRUSTED" Then
         Dim strWinOpName As String
-        Dim blah() As Char = {"\"c}
+        Dim chrSeparatore() As Char = {"\"c}
         strWinOpName = WindowsIdentity.GetCurrent().Name
-        strOp = strWinOpName.Split(blah)(1)
+        strOp = strWinOpName.Split(chrSeparatore)(1)
         bTrusted = True
       End If
 
