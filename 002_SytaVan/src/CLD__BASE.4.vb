@@ -322,17 +322,17 @@ Partial Public Class CLD__BASE
             If bChiudiConnesione And Not oApp.DBKeepAlive Then dbConn.Close()
 
             If LogUltimeQueryAbilitato() Then
-                Dim DtINN As Integer
-                Dim DtAPE As Integer
+                Dim nMsEsecuzione As Integer
+                Dim nMsApertura As Integer
                 Dim dtaFin As DateTime = DateTime.Now
-                DtINN = dtaFin.Subtract(dtaQueryEse).TotalMilliseconds()
-                DtAPE = dtaQueryEse.Subtract(dtaQueryIni).TotalMilliseconds()
+                nMsEsecuzione = dtaFin.Subtract(dtaQueryEse).TotalMilliseconds()
+                nMsApertura = dtaQueryEse.Subtract(dtaQueryIni).TotalMilliseconds()
                 Dim sb As New StringBuilder(150)
-                If DtINN > 250 OrElse DtAPE > 250 Then sb.Append("*** ")
+                If nMsEsecuzione > 250 OrElse nMsApertura > 250 Then sb.Append("*** ")
                 sb.Append("          TEMPO IMPIEGATO apertura connessione/esecuzione query (in millisec): ")
-                sb.Append(DtAPE)
+                sb.Append(nMsApertura)
                 sb.Append("/")
-                sb.Append(DtINN)
+                sb.Append(nMsEsecuzione)
                 sb.Append(" - Record prelevati: ")
                 sb.Append(dsOut.Tables(dsOut.Tables.Count - 1).Rows.Count())
                 ScriviFile(sb.ToString(), tipoDb, strNomeTabella)
