@@ -76,19 +76,16 @@ Partial Public Class CLD__BASE
     End Function
 
     Public Overridable Function SubQueryFiltroLeadVis(ByVal strDitta As String) As String
-        Dim strSubLead As String = ""
         Try
             ' This overload always uses the current user and never offers the call to the custom
             ' class.
-            strSubLead = SubQueryFiltroLead_Private("V", strDitta, oApp.User.Nome)
-            Return strSubLead
+            Return SubQueryFiltroLead_Private("V", strDitta, oApp.User.Nome)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, strSubLead, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
     Public Overridable Function SubQueryFiltroLeadVis(ByVal strDitta As String, ByVal strBusUser As String) As String
-        Dim strSubLead As String = ""
         Dim oParams As ArrayList, oRet As Object = Nothing
 
         Try
@@ -104,25 +101,21 @@ Partial Public Class CLD__BASE
             If strBusUser = "" Then
                 strBusUser = oApp.User.Nome
             End If
-            strSubLead = SubQueryFiltroLead_Private("V", strDitta, strBusUser)
-            Return strSubLead
+            Return SubQueryFiltroLead_Private("V", strDitta, strBusUser)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, strSubLead, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
     Public Overridable Function SubQueryFiltroLeadMod(ByVal strDitta As String) As String
-        Dim strSubLead As String = ""
         Try
-            strSubLead = SubQueryFiltroLead_Private("M", strDitta, oApp.User.Nome)
-            Return strSubLead
+            Return SubQueryFiltroLead_Private("M", strDitta, oApp.User.Nome)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, strSubLead, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
     Public Overridable Function SubQueryFiltroLeadMod(ByVal strDitta As String, ByVal strBusUser As String) As String
-        Dim strSubLead As String = ""
         Dim oParams As ArrayList, oRet As Object = Nothing
 
         Try
@@ -136,10 +129,9 @@ Partial Public Class CLD__BASE
             If strBusUser = "" Then
                 strBusUser = oApp.User.Nome
             End If
-            strSubLead = SubQueryFiltroLead_Private("M", strDitta, strBusUser)
-            Return strSubLead
+            Return SubQueryFiltroLead_Private("M", strDitta, strBusUser)
         Catch ex As Exception
-            Throw New NTSException(GestError(ex, Me, strSubLead, oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
