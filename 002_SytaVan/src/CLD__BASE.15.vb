@@ -44,15 +44,15 @@ Partial Public Class CLD__BASE
         Dim nInizioPrimaPassata As Integer
         Try
 
-            Dim b As Boolean
+            Dim bSQLUnicode As Boolean
             ' bArcproc selects whose SQLUnicode setting applies: oApp.DbAp when True, oApp.Db
             ' otherwise.
             If bArcproc Then
-                b = oApp.DbAp.SQLUnicode
+                bSQLUnicode = oApp.DbAp.SQLUnicode
             Else
-                b = oApp.Db.SQLUnicode
+                bSQLUnicode = oApp.Db.SQLUnicode
             End If
-            If Not b Then Exit Function
+            If Not bSQLUnicode Then Exit Function
 
             nInizioPrimaPassata = 0
             nPrimoApici = 0
