@@ -119,7 +119,7 @@ Partial Public Class CLD__MENU
     Function Codifica(ByRef strPwd As String) As Boolean
 
         Dim nTmp As Integer
-        Dim nLen As Integer
+        Dim nCodChar As Integer
 
         Dim strTmp As String = ""
 
@@ -127,9 +127,9 @@ Partial Public Class CLD__MENU
         Try
 
             For nTmp = 0 To strPwd.Length - 1
-                nLen = Asc(strPwd.Chars(nTmp)) Xor strPwd.Length
-                nLen += nTmp Mod strPwd.Length
-                strTmp = strTmp & Chr(nLen)
+                nCodChar = Asc(strPwd.Chars(nTmp)) Xor strPwd.Length
+                nCodChar += nTmp Mod strPwd.Length
+                strTmp = strTmp & Chr(nCodChar)
             Next
 
 
