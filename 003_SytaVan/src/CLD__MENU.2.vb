@@ -338,7 +338,6 @@ Partial Public Class CLD__MENU
     ' così da supportare qualunque gerarchia tra menù, tree, toolbar, ecc ... 
 
     Dim strSql As String = ""
-    Dim dtTmp As New DataTable
 
     Try
 
@@ -353,9 +352,7 @@ Partial Public Class CLD__MENU
          " ui_ctrlname ASC, lower(ui_gridcol) ASC, ui_comboitem ASC, ui_nomprop DESC," & _
          " ui_tipodoc DESC , ui_opnome DESC , ui_ruolo DESC , ui_ditta DESC , ui_db DESC"
 
-      dtTmp = OpenRecordset(strSql, CLE__APP.DBTIPO.DBPRC, "UICONF", Nothing, Nothing).Tables(0)
-
-      Return dtTmp
+      Return OpenRecordset(strSql, CLE__APP.DBTIPO.DBPRC, "UICONF", Nothing, Nothing).Tables(0)
 
     Catch ex As Exception
       Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
