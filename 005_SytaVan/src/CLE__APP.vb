@@ -869,13 +869,13 @@ Public Class CLE__APP
     End Property
     Public ReadOnly Property NDecImpVal() As Integer
         Get
-            Return 2
+            Return IMPORTIDECVAL
         End Get
     End Property
 
     Public ReadOnly Property NDecImporti() As Integer
         Get
-            Return 2
+            Return IMPORTIDEC
         End Get
     End Property
 
