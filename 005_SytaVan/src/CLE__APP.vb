@@ -1913,7 +1913,7 @@ Public Class CLE__APP
                 If strCodice <> "" Then
                     ' Numbers the source lines for the log, e.g. "1         : Imports System".
                     ' Lines are split on CR LF only.
-                    Dim cCode() As String = strCodice.Replace(vbNewLine, Chr(0)).Split(New Char() {Chr(0)})
+                    Dim cCode() As String = strCodice.Replace(vbNewLine, vbNullChar).Split(New Char() {ControlChars.NullChar})
                     Dim sbCode As New StringBuilder
                     For nCnt = 0 To cCode.Length - 1
                         sbCode.AppendLine((nCnt + 1).ToString.PadRight(10) & ": " & cCode(nCnt))

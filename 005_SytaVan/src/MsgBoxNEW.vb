@@ -226,7 +226,7 @@ Public Shared Function SetForegroundWindow(ByVal handle As IntPtr) As Boolean
         If (e.Control And e.Alt And e.Shift) Then
             Dim oTrace As New System.Diagnostics.StackTrace(True)
             Dim strMsg As String = oTrace.ToString
-            Dim strArr() As String = strMsg.Split(Chr(13))
+            Dim strArr() As String = strMsg.Split(ControlChars.Cr)
 
             strMsg = ""
             ' Frames are taken from index 20 onward, keeping only those in SytaVan outside this
@@ -234,7 +234,7 @@ Public Shared Function SetForegroundWindow(ByVal handle As IntPtr) As Boolean
             For j As Integer = 20 To strArr.Length - 1
                 If strArr(j).ToUpper.IndexOf("SYTAVAN") > -1 Then
                     If strArr(j).IndexOf("SytaVan.MsgBoxNew") = -1 Then
-                        strMsg = strMsg & strArr(j) & Chr(13) & Chr(10)
+                        strMsg = strMsg & strArr(j) & vbCrLf
                     End If
                 End If
             Next

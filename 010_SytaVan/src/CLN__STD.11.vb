@@ -434,7 +434,7 @@ Partial Public Class CLN__STD
                 .wDeviceOffset = CType(.wDriverOffset + 1 + Len(strRPTDriverName), Short)
                 .wOutputOffset = CType(.wDeviceOffset + 1 + Len(strRPTPrinterName), Short)
                 .wDefault = 0
-                .extra = strRPTDriverName + Chr(0) + strRPTPrinterName + Chr(0) + strRPTPortName + Chr(0)
+                .extra = strRPTDriverName + vbNullChar + strRPTPrinterName + vbNullChar + strRPTPortName + vbNullChar
             End With
             Dim ip As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(DevNames_S))
             Marshal.StructureToPtr(DevNames_S, ip, True)
