@@ -290,15 +290,15 @@ Partial Public Class CLN__STD
     End Function
 
     <System.Diagnostics.DebuggerStepThrough()> Public Shared Function FineMese(ByVal strDatprec As String) As String
-        Dim IDAppojo As String
+        Dim strDataIniziale As String
 
-        IDAppojo = strDatprec
+        strDataIniziale = strDatprec
 
         ' Steps a day at a time, at most 31 times, until the month changes, then steps back one
         ' day. Input and output use the current culture's date format.
         While True
             strDatprec = DateAdd("d", 1, CDate(strDatprec)).ToShortDateString
-            If DatePart("m", strDatprec) <> DatePart("m", IDAppojo) Then
+            If DatePart("m", strDatprec) <> DatePart("m", strDataIniziale) Then
                 strDatprec = DateAdd("d", -1, CDate(strDatprec)).ToShortDateString
                 Exit While
             End If
@@ -307,10 +307,10 @@ Partial Public Class CLN__STD
     End Function
     <System.Diagnostics.DebuggerStepThrough()> Public Shared Function EstFineMese(ByVal strDatprec As String) As Boolean
         Dim dtmDatprec As Date = CDate(strDatprec)
-        Dim dtmAppojo As Date = DateAdd("d", 1, dtmDatprec)
+        Dim dtmGiornoDopo As Date = DateAdd("d", 1, dtmDatprec)
 
         ' The date is month-end exactly when the next day falls in another month.
-        If DatePart("m", dtmDatprec) = DatePart("m", dtmAppojo) Then
+        If DatePart("m", dtmDatprec) = DatePart("m", dtmGiornoDopo) Then
             Return False
         Else
             Return True
