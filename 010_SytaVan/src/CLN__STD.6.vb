@@ -395,7 +395,6 @@ Partial Public Class CLN__STD
             Dim arBytes As Byte()
             Dim md5Obj As System.Security.Cryptography.MD5CryptoServiceProvider
             Dim encUnicode As System.Text.UnicodeEncoding
-            Dim strMD5 As String
 
             encUnicode = New System.Text.UnicodeEncoding
             ' Hashes the UTF-16 bytes of the text. The result is the Base64 of the 16-byte digest,
@@ -405,9 +404,7 @@ Partial Public Class CLN__STD
             md5Obj = New System.Security.Cryptography.MD5CryptoServiceProvider
             arBytes = md5Obj.ComputeHash(arBytes)
 
-            strMD5 = Convert.ToBase64String(arBytes)
-
-            Return strMD5
+            Return Convert.ToBase64String(arBytes)
 
         Catch ex As Exception
             MsgBox("Error occuring in 'CLN__STD.CalcolaMD5'" & vbCrLf & "Error: " & ex.Message, MsgBoxStyle.Exclamation, "Messaggio da " & IIf(CLN__STD.FRIENDLY, "Friendly", "Bus.Net").ToString)
