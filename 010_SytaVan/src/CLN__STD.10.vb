@@ -389,10 +389,10 @@ Partial Public Class CLN__STD
 
     <DebuggerStepThrough()>
     Public Shared Sub ShowWindowsTaskBar()
-        Dim hWndStartButton As Integer = FindWindow("Shell_TrayWnd", Nothing)
+        Dim hWndTaskBar As Integer = FindWindow("Shell_TrayWnd", Nothing)
         ' The zero sizes and position are ignored only if the matching
         ' flags are set, and none are set here.
-        SetWindowPos(hWndStartButton, 0, 0, 0, 0, 0, SWP_SHOWWINDOW)
+        SetWindowPos(hWndTaskBar, 0, 0, 0, 0, 0, SWP_SHOWWINDOW)
     End Sub
 
     Public Shared Function IsDesignMode() As Boolean
