@@ -300,7 +300,7 @@ Partial Public Class CLDLBMENU
         'nRound -> deve essere SEMPRE MAGGIORE O UGUALE A 2
         '------------------------------------------------------------------------------------------------------
         Dim strSQL As String = ""
-        Dim oDS As New DataTable
+        Dim dttArtico As New DataTable
         Dim Unmis, Confez2, Unmis2, Umintra2, Um4 As String
         Dim Qtacon2 As Decimal = 0
         Dim Conver As Decimal = 0
@@ -325,11 +325,11 @@ Partial Public Class CLDLBMENU
             strSQL = "SELECT ar_unmis, ar_confez2, ar_qtacon2, ar_unmis2, ar_conver, ar_umintra2, ar_formula, ar_um4 FROM artico " & _
                  " WHERE codditt = " & CStrSQL(strDitta) & _
                  " AND ar_codart = " & CStrSQL(strCodart)
-            oDS = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
-            If oDS.Rows.Count = 0 Then
+            dttArtico = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI)
+            If dttArtico.Rows.Count = 0 Then
                 Throw New NTSException(oApp.Tr(Me, 128678681191250000, "Funzione ConvQuantUMIntra2: articolo '|" & strCodart & "|' inesistente."))
             Else
-                With oDS.Rows(0)
+                With dttArtico.Rows(0)
                     Unmis = UCase(NTSCStr(.Item("ar_unmis")))
                     Confez2 = UCase(NTSCStr(.Item("ar_confez2")))
                     Qtacon2 = NTSCDec(.Item("ar_qtacon2"))
@@ -340,7 +340,7 @@ Partial Public Class CLDLBMENU
                     Um4 = UCase(NTSCStr(.Item("ar_um4")))
                 End With
             End If
-            oDS.Clear()
+            dttArtico.Clear()
 
             strUM = UCase(strUM)
 
@@ -403,7 +403,7 @@ Partial Public Class CLDLBMENU
         Finally
 
             ' The table is cleared on every exit, including the early returns.
-            oDS.Clear()
+            dttArtico.Clear()
 
         End Try
     End Function

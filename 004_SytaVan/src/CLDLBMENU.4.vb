@@ -10,19 +10,19 @@ Partial Public Class CLDLBMENU
     Public Overridable Function TrovaArticoUnMis(ByVal strDitta As String, ByVal strCodart As String) As String
         Dim strSQL As String = ""
         Dim strTrovaArticoUnMis = ""
-        Dim dv As New DataTable
+        Dim dttUnmis As New DataTable
         Dim row As DataRow = Nothing
         Try
             ' These two codes, in either case, skip the ARTICO lookup and return every tb_codumis
             ' loaded by CaricaUmMis.
             If strCodart.ToUpper = "D" Or strCodart.ToUpper = "M" Then
-                CaricaUmMis(strDitta, dv)
-                For Each row In dv.Rows
+                CaricaUmMis(strDitta, dttUnmis)
+                For Each row In dttUnmis.Rows
                     strTrovaArticoUnMis = strTrovaArticoUnMis + row.Item("tb_codumis").ToString() & "§"
                 Next
                 ' Drops the trailing "§"; an empty table gives "".
                 If strTrovaArticoUnMis.Length > 0 Then strTrovaArticoUnMis = strTrovaArticoUnMis.Substring(0, strTrovaArticoUnMis.Length - 1)
-                dv.Clear()
+                dttUnmis.Clear()
                 Return strTrovaArticoUnMis
             End If
             strSQL = "SELECT ar_unmis, ar_unmis2, ar_confez2, ar_um4  " & _
