@@ -30,15 +30,13 @@ Partial Public Class CLDLBMENU
     ''' True as soon as emailconf holds any row, whichever user it belongs to.
     ''' </summary>
     Public Overridable Function VerificaDatiTrasferiti() As Boolean
-        Dim dtbRiga As DataTable = Nothing
         Dim strSQL As String = ""
 
         Try
             strSQL = "SELECT TOP 1 * " & _
                         "FROM emailconf "
-            dtbRiga = OpenRecordset(strSQL)
 
-            Return dtbRiga.Rows.Count > 0
+            Return OpenRecordset(strSQL).Rows.Count > 0
         Catch er As Exception
             Throw New NTSException(GestError(er, Me, strSQL, oApp.InfoError))
 
@@ -476,7 +474,6 @@ Partial Public Class CLDLBMENU
     ''' meaning the promotions do not overlap. Any matching article gives False.
     ''' </summary>
     Public Overridable Function ControllaPromoArticoli(ByVal strDitta As String, ByVal dtrPromo1 As DataRow, ByVal dtrPromo2 As DataRow) As Boolean
-        Dim dttOut As DataTable
         Dim strSQL As String = ""
 
         Try
@@ -487,8 +484,7 @@ Partial Public Class CLDLBMENU
             ' everything the other one selects.
             If Not WherePromozione(strDitta, dtrPromo1, strSQL) Then Return False
             If Not WherePromozione(strDitta, dtrPromo2, strSQL) Then Return False
-            dttOut = OpenRecordset(strSQL)
-            If dttOut.Rows.Count > 0 Then Return False
+            If OpenRecordset(strSQL).Rows.Count > 0 Then Return False
 
             Return True
 
@@ -502,7 +498,6 @@ Partial Public Class CLDLBMENU
     ''' Same overlap test as ControllaPromoArticoli, limited to the single article strCodart.
     ''' </summary>
     Public Overridable Function ControllaPromoSingoloArticolo(ByVal strDitta As String, ByVal dtrPromo1 As DataRow, ByVal dtrPromo2 As DataRow, ByVal strCodart As String) As Boolean
-        Dim dttOut As DataTable
         Dim strSQL As String = ""
 
         Try
@@ -511,8 +506,7 @@ Partial Public Class CLDLBMENU
                       " AND artico.ar_codart = " & CStrSQL(strCodart)
             If Not WherePromozione(strDitta, dtrPromo1, strSQL) Then Return False
             If Not WherePromozione(strDitta, dtrPromo2, strSQL) Then Return False
-            dttOut = OpenRecordset(strSQL)
-            If dttOut.Rows.Count > 0 Then Return False
+            If OpenRecordset(strSQL).Rows.Count > 0 Then Return False
 
             Return True
 
