@@ -35,7 +35,7 @@ Partial Public Class CLDLBMENU
                                                     Optional ByVal nFaseDaCatalogo As Integer = 0, _
                                                     Optional ByVal nLavorazioneDaCatalogo As Integer = 0, _
                                                     Optional ByVal strDesFaseDaCatalogo As String = "") As Boolean
-        Dim m_cn As DbConnection
+        Dim dbConn As DbConnection
 
         Dim rsArtest, rsArtico, rsBarcode As DataSet
         Dim strSQL As String = ""
@@ -45,7 +45,7 @@ Partial Public Class CLDLBMENU
         Dim strCodSiglaF, strCodArtNoSigla, strRiemp As String
         Dim nCount As Integer
 
-        m_cn = Nothing
+        dbConn = Nothing
         rsArtest = Nothing
         rsBarcode = Nothing
         strSostit = ""
@@ -69,16 +69,16 @@ Partial Public Class CLDLBMENU
             End If
 
             ' The transaction starts before the numerator and all writes. From here on, every
-            ' early exit has to call AnnullaTrans and close m_cn itself.
-            m_cn = ApriDB()
-            ApriTrans(m_cn)
+            ' early exit has to call AnnullaTrans and close dbConn itself.
+            dbConn = ApriDB()
+            ApriTrans(dbConn)
 
             ' An entry whose ae_codart is already set has been imported before. The transaction is
             ' already open, so it is rolled back and the connection closed.
             If NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codart")) <> "" Then
                 strError = "Codice articolo |" + NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codartf")) + "| già importato."
                 If IsInTrans Then AnnullaTrans()
-                m_cn.Close()
+                dbConn.Close()
                 Return False
             End If
 
@@ -96,8 +96,8 @@ Partial Public Class CLDLBMENU
                     strArticoCodArt = strCodArtNoSigla
                 Case 2
                     'Codice da numeratore principale
-                    nCodNum = LegNuma(strDitta, "AA", "D", 0, True, m_cn)
-                    nCodNum = AggNuma(strDitta, "AA", "D", 0, nCodNum, True, False, "", m_cn)
+                    nCodNum = LegNuma(strDitta, "AA", "D", 0, True, dbConn)
+                    nCodNum = AggNuma(strDitta, "AA", "D", 0, nCodNum, True, False, "", dbConn)
                     strRiemp = ""
                     For nCount = 0 To nLungExt - 1
                         strRiemp += "0"
@@ -121,8 +121,8 @@ Partial Public Class CLDLBMENU
                         strCodSiglaF = Left(strCodSiglaF, nLungRoot)
                     End If
 
-                    nCodNum = LegNuma(strDitta, "AA", "D", 0, True, m_cn)
-                    nCodNum = AggNuma(strDitta, "AA", "D", 0, nCodNum, True, False, "", m_cn)
+                    nCodNum = LegNuma(strDitta, "AA", "D", 0, True, dbConn)
+                    nCodNum = AggNuma(strDitta, "AA", "D", 0, nCodNum, True, False, "", dbConn)
 
                     strRiemp = ""
                     For nCount = 0 To nLungExt - 1
@@ -142,7 +142,7 @@ Partial Public Class CLDLBMENU
                 strError = "Codice: |" + strArticoCodArt + "| superiore ai |" + CodartMaxLen.ToString() + "| caratteri" + vbCrLf + _
                     "Generazione articolo non possibile!"
                 If IsInTrans Then AnnullaTrans()
-                m_cn.Close()
+                dbConn.Close()
                 Return False
             End If
 
@@ -150,7 +150,7 @@ Partial Public Class CLDLBMENU
             If ValCodiceDb(strArticoCodArt, strDitta, "ARTICO", "S") Then
                 strError = "Codice articolo |" + strArticoCodArt + "| già esistente."
                 If IsInTrans Then AnnullaTrans()
-                m_cn.Close()
+                dbConn.Close()
                 Return False
             End If
 
@@ -453,7 +453,7 @@ Partial Public Class CLDLBMENU
             strSQL += ")"
 
             ' artico is inserted first. Every later row uses strArticoCodArt as its article code.
-            Execute(strSQL, , m_cn)
+            Execute(strSQL, , dbConn)
 
             ' The artfasi row is written only when phases come from the catalogue.
             ' nLavorazioneDaCatalogo and strDesFaseDaCatalogo are used only here.
@@ -469,7 +469,7 @@ Partial Public Class CLDLBMENU
                              CStrSQL(oApp.User.Nome) + ", " + _
                              "0, 0, 0, ' ')"
 
-                Execute(strSQL, , m_cn)
+                Execute(strSQL, , dbConn)
             End If
 
             ' The supplier code link is written only when the raw ae_codartf fits CodartMaxLen. A
@@ -497,7 +497,7 @@ Partial Public Class CLDLBMENU
 
                 strSQL += " NULL, 0 )"
 
-                Execute(strSQL, , m_cn)
+                Execute(strSQL, , dbConn)
             End If
 
             ' The artval rows carry codes 1, 2 and 3, one per language pair. A row is written when
@@ -513,7 +513,7 @@ Partial Public Class CLDLBMENU
                             CDataSQL(Now.ToShortDateString()) + ", " + _
                             "NULL)"
 
-                Execute(strSQL, , m_cn)
+                Execute(strSQL, , dbConn)
             End If
 
             If (Trim(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_descrl2"))) <> "") Or (Trim(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_desintl2"))) <> "") Then
@@ -526,7 +526,7 @@ Partial Public Class CLDLBMENU
                             CDataSQL(Now.ToShortDateString()) + ", " + _
                             "NULL)"
 
-                Execute(strSQL, , m_cn)
+                Execute(strSQL, , dbConn)
             End If
 
             If (Trim(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_descrl3"))) <> "") Or (Trim(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_desintl3"))) <> "") Then
@@ -539,14 +539,14 @@ Partial Public Class CLDLBMENU
                             CDataSQL(Now.ToShortDateString()) + ", " + _
                             "NULL)"
 
-                Execute(strSQL, , m_cn)
+                Execute(strSQL, , dbConn)
             End If
 
             ' A barcode already present for the company cancels the whole import. By now artico
             ' and the other rows are already inside this transaction, so AnnullaTrans must run
             ' before returning.
             If (Trim(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeump"))) <> "") Then
-                ' The existence check goes through OpenRecordset without m_cn, like the first
+                ' The existence check goes through OpenRecordset without dbConn, like the first
                 ' lookup.
                 strSQL = "SELECT bc_code FROM barcode WHERE bc_code = " + CStrSQL(NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeump"))) + " AND codditt = " + CStrSQL(strDitta)
                 rsBarcode = OpenRecordset(strSQL, CLE__APP.DBTIPO.DBAZI, "BARCODE")
@@ -554,7 +554,7 @@ Partial Public Class CLDLBMENU
                     strError = "Codice barcode: |" + NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeump")) + "| già presente per la ditta |" + strDitta + vbCrLf + _
                         "|Generazione articolo non possibile!"
                     If IsInTrans Then AnnullaTrans()
-                    m_cn.Close()
+                    dbConn.Close()
                     Return False
                 Else
                     strSQL = "INSERT INTO barcode " & _
@@ -586,7 +586,7 @@ Partial Public Class CLDLBMENU
                     strSQL += " " + _
                             "0, 'E', NULL, 0)"
 
-                    Execute(strSQL, , m_cn)
+                    Execute(strSQL, , dbConn)
                 End If
             End If
 
@@ -597,7 +597,7 @@ Partial Public Class CLDLBMENU
                     strError = "Codice barcode: |" + NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codeconf")) + "| già presente per la ditta |" + strDitta + vbCrLf + _
                         "|Generazione articolo non possibile!"
                     If IsInTrans Then AnnullaTrans()
-                    m_cn.Close()
+                    dbConn.Close()
                     Return False
                 Else
                     strSQL = "INSERT INTO barcode " & _
@@ -629,7 +629,7 @@ Partial Public Class CLDLBMENU
                     strSQL += " " + _
                             "0, 'E', NULL, 0)"
 
-                    Execute(strSQL, , m_cn)
+                    Execute(strSQL, , dbConn)
                 End If
             End If
 
@@ -649,7 +649,7 @@ Partial Public Class CLDLBMENU
                              NTSCDate(rsArtest.Tables("ARTEST").Rows(0)("ae_dataggpu")), _
                              NTSCDec(rsArtest.Tables("ARTEST").Rows(0)("ae_prezzopu")), _
                              NTSCDate("31/12/2099"), 1, _
-                             9999999999D, "", "N", True, m_cn)
+                             9999999999D, "", "N", True, dbConn)
             End If
 
             ' A zero price writes nothing. The price in ae_prezzogr goes to list
@@ -668,7 +668,7 @@ Partial Public Class CLDLBMENU
                              NTSCDate(rsArtest.Tables("ARTEST").Rows(0)("ae_datagggr")), _
                              NTSCDec(rsArtest.Tables("ARTEST").Rows(0)("ae_prezzogr")), _
                              NTSCDate("31/12/2099"), 1, _
-                             9999999999D, "", "N", True, m_cn)
+                             9999999999D, "", "N", True, dbConn)
             End If
 
             ' The catalogue entry is linked last, so ae_codart is set only after every earlier
@@ -681,19 +681,19 @@ Partial Public Class CLDLBMENU
                      " AND ae_forn = " + NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_forn")) + _
                      " AND ae_codmarc = " + NTSCStr(rsArtest.Tables("ARTEST").Rows(0)("ae_codmarc"))
 
-            Execute(strSQL, , m_cn)
+            Execute(strSQL, , dbConn)
 
 
             ' The commit happens only after the artest update. The connection is closed here on
             ' success and at each early return.
             ChiudiTrans()
-            m_cn.Close()
+            dbConn.Close()
 
             Return True
 
         Catch exc As Exception
             If IsInTrans Then AnnullaTrans()
-            If Not m_cn Is Nothing Then m_cn.Close()
+            If Not dbConn Is Nothing Then dbConn.Close()
             ' strSQL holds the last statement built, so the error report names the statement that
             ' was being run or prepared.
             Throw New NTSException(GestError(exc, Me, strSQL, oApp.InfoError))
