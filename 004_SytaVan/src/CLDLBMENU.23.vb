@@ -16,17 +16,17 @@ Partial Public Class CLDLBMENU
     ''' a row for the company. Otherwise the entry is left as it was, but True is still returned.
     ''' </summary>
     Public Overridable Function ComponiCaseArtiext(ByRef dttPar As DataTable, ByVal strCombo As String, ByVal strAlias As String) As Boolean
-        Dim rstr As DataSet = Nothing
+        Dim dsTabaext As DataSet = Nothing
         Dim Sql As String = ""
 
         Try
             ' The company code comes from the "strDitta" entry of the same parameter table that
             ' receives the result.
             Sql = "SELECT * FROM tabaext WHERE codditt = " & CStrSQL(LeggidttPar(dttPar, "strDitta")) & " AND tb_tipork = 'A'"
-            rstr = OpenRecordset(Sql, DBTIPO.DBAZI, "TABAEXT", Nothing, Nothing)
-            If rstr.Tables("TABAEXT").Rows.Count <> 0 Then
+            dsTabaext = OpenRecordset(Sql, DBTIPO.DBAZI, "TABAEXT", Nothing, Nothing)
+            If dsTabaext.Tables("TABAEXT").Rows.Count <> 0 Then
                 ' Only the first row is used, even if the company has more than one.
-                Dim rCp As DataRow = rstr.Tables("TABAEXT").Rows(0)
+                Dim rCp As DataRow = dsTabaext.Tables("TABAEXT").Rows(0)
 
                 'prendo query case info fce
                 If strCombo = "artico.ar_xcombo1" Then
