@@ -232,7 +232,7 @@ Partial Public Class FRM__CHIL
 
                 ' 48 to 90 covers digits and letters. Letters are stored in lowercase, and
                 ' Shift is carried only by the "+" modifier.
-                If e.KeyValue >= 48 And e.KeyValue <= 90 Then
+                If e.KeyValue >= Keys.D0 And e.KeyValue <= Keys.Z Then
                     If Not objControlSel Is Nothing AndAlso objControlSel.GetType.ToString = "SytaVan.NTSGrid" Then
                         If CType(CType(CType(objControlSel, NTSGrid).DefaultView, DevExpress.XtraGrid.Views.Base.ColumnView), NTSGridView).FocusedRowHandle < 0 Then
                             strCurrentFocusedControl = strCurrentFocusedControl + "|"
@@ -246,25 +246,25 @@ Partial Public Class FRM__CHIL
 
                 ' Fixed code-to-character table that ignores the active keyboard layout. 187 and
                 ' 107 both give "+", and 189 and 109 both give "-".
-                If e.KeyValue = 186 Then strCurrentFocusedControl = strCurrentFocusedControl + "è|"
-                If e.KeyValue = 187 Then strCurrentFocusedControl = strCurrentFocusedControl + "+|"
-                If e.KeyValue = 188 Then strCurrentFocusedControl = strCurrentFocusedControl + ",|"
-                If e.KeyValue = 189 Then strCurrentFocusedControl = strCurrentFocusedControl + "-|"
-                If e.KeyValue = 190 Then strCurrentFocusedControl = strCurrentFocusedControl + "ò|"
-                If e.KeyValue = 191 Then strCurrentFocusedControl = strCurrentFocusedControl + "ù|"
+                If e.KeyValue = Keys.Oem1 Then strCurrentFocusedControl = strCurrentFocusedControl + "è|"
+                If e.KeyValue = Keys.Oemplus Then strCurrentFocusedControl = strCurrentFocusedControl + "+|"
+                If e.KeyValue = Keys.Oemcomma Then strCurrentFocusedControl = strCurrentFocusedControl + ",|"
+                If e.KeyValue = Keys.OemMinus Then strCurrentFocusedControl = strCurrentFocusedControl + "-|"
+                If e.KeyValue = Keys.OemPeriod Then strCurrentFocusedControl = strCurrentFocusedControl + "ò|"
+                If e.KeyValue = Keys.Oem2 Then strCurrentFocusedControl = strCurrentFocusedControl + "ù|"
 
-                If e.KeyValue = 192 Then strCurrentFocusedControl = strCurrentFocusedControl + "@|"
-                If e.KeyValue = 219 Then strCurrentFocusedControl = strCurrentFocusedControl + "'|"
-                If e.KeyValue = 220 Then strCurrentFocusedControl = strCurrentFocusedControl + "\|"
-                If e.KeyValue = 221 Then strCurrentFocusedControl = strCurrentFocusedControl + "ì|"
-                If e.KeyValue = 222 Then strCurrentFocusedControl = strCurrentFocusedControl + "à|"
-                If e.KeyValue = 226 Then strCurrentFocusedControl = strCurrentFocusedControl + "<|"
+                If e.KeyValue = Keys.Oem3 Then strCurrentFocusedControl = strCurrentFocusedControl + "@|"
+                If e.KeyValue = Keys.Oem4 Then strCurrentFocusedControl = strCurrentFocusedControl + "'|"
+                If e.KeyValue = Keys.Oem5 Then strCurrentFocusedControl = strCurrentFocusedControl + "\|"
+                If e.KeyValue = Keys.Oem6 Then strCurrentFocusedControl = strCurrentFocusedControl + "ì|"
+                If e.KeyValue = Keys.Oem7 Then strCurrentFocusedControl = strCurrentFocusedControl + "à|"
+                If e.KeyValue = Keys.Oem102 Then strCurrentFocusedControl = strCurrentFocusedControl + "<|"
 
-                If e.KeyValue = 106 Then strCurrentFocusedControl = strCurrentFocusedControl + "*|"
-                If e.KeyValue = 107 Then strCurrentFocusedControl = strCurrentFocusedControl + "+|"
-                If e.KeyValue = 109 Then strCurrentFocusedControl = strCurrentFocusedControl + "-|"
-                If e.KeyValue = 110 Then strCurrentFocusedControl = strCurrentFocusedControl + ".|"
-                If e.KeyValue = 111 Then strCurrentFocusedControl = strCurrentFocusedControl + "/|"
+                If e.KeyValue = Keys.Multiply Then strCurrentFocusedControl = strCurrentFocusedControl + "*|"
+                If e.KeyValue = Keys.Add Then strCurrentFocusedControl = strCurrentFocusedControl + "+|"
+                If e.KeyValue = Keys.Subtract Then strCurrentFocusedControl = strCurrentFocusedControl + "-|"
+                If e.KeyValue = Keys.Decimal Then strCurrentFocusedControl = strCurrentFocusedControl + ".|"
+                If e.KeyValue = Keys.Divide Then strCurrentFocusedControl = strCurrentFocusedControl + "/|"
 
         End Select
 

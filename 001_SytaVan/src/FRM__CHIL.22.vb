@@ -35,9 +35,9 @@ Partial Public Class FRM__CHIL
             Ch = ""
         ElseIf e.KeyCode = Keys.OemOpenBrackets Then
             Ch = "'"
-        ElseIf e.KeyValue = 189 And e.Shift = True Then
+        ElseIf e.KeyValue = Keys.OemMinus And e.Shift = True Then
             Ch = "_"
-        ElseIf e.KeyValue > 144 AndAlso e.KeyValue <> 220 AndAlso e.KeyCode.ToString.ToLower.IndexOf("oem") > -1 Then
+        ElseIf e.KeyValue > 144 AndAlso e.KeyValue <> Keys.Oem5 AndAlso e.KeyCode.ToString.ToLower.IndexOf("oem") > -1 Then
             ' OEM keys map by subtracting 144 from the key value. For example, key value 190 gives
             ' Chr(46), ".".
             Ch = Chr(e.KeyValue - 144)
@@ -48,19 +48,19 @@ Partial Public Class FRM__CHIL
             Ch = Chr(e.KeyValue - 48)
         Else
             Select Case e.KeyValue
-                Case 110
+                Case Keys.Decimal
                     Ch = "."
-                Case 107
+                Case Keys.Add
                     Ch = "+"
-                Case 109
+                Case Keys.Subtract
                     Ch = "-"
-                Case 111
+                Case Keys.Divide
                     Ch = "/"
-                Case 106
+                Case Keys.Multiply
                     Ch = "*"
-                Case 16
+                Case Keys.ShiftKey
                     Ch = ""
-                Case 220
+                Case Keys.Oem5
                     If e.Shift Then
                         Ch = "|"
                     Else
@@ -68,61 +68,61 @@ Partial Public Class FRM__CHIL
                     End If
                 ' On the digit row, Shift gives the symbol coded here for that key. Without Shift,
                 ' the digit itself is returned.
-                Case 48
+                Case Keys.D0
                     If e.Shift Then
                         Ch = "="
                     Else
                         Ch = Chr(e.KeyValue)
                     End If
-                Case 49
+                Case Keys.D1
                     If e.Shift Then
                         Ch = "!"
                     Else
                         Ch = Chr(e.KeyValue)
                     End If
-                Case 50
+                Case Keys.D2
                     If e.Shift Then
                         Ch = Chr(34)
                     Else
                         Ch = Chr(e.KeyValue)
                     End If
-                Case 51
+                Case Keys.D3
                     If e.Shift Then
                         Ch = "£"
                     Else
                         Ch = Chr(e.KeyValue)
                     End If
-                Case 52
+                Case Keys.D4
                     If e.Shift Then
                         Ch = "$"
                     Else
                         Ch = Chr(e.KeyValue)
                     End If
-                Case 53
+                Case Keys.D5
                     If e.Shift Then
                         Ch = "%"
                     Else
                         Ch = Chr(e.KeyValue)
                     End If
-                Case 54
+                Case Keys.D6
                     If e.Shift Then
                         Ch = "&"
                     Else
                         Ch = Chr(e.KeyValue)
                     End If
-                Case 55
+                Case Keys.D7
                     If e.Shift Then
                         Ch = "/"
                     Else
                         Ch = Chr(e.KeyValue)
                     End If
-                Case 56
+                Case Keys.D8
                     If e.Shift Then
                         Ch = "("
                     Else
                         Ch = Chr(e.KeyValue)
                     End If
-                Case 57
+                Case Keys.D9
                     If e.Shift Then
                         Ch = ")"
                     Else
