@@ -93,7 +93,7 @@ Partial Public Class FRM__CHIL
             Exit Sub
         ElseIf Not bLayoutSendToClient Then
             Exit Sub
-        ElseIf CType(oMenu.oBusnet_IS, Object).bInGridNewRow Then
+        ElseIf oMenu.oBusnet_IS.bInGridNewRow Then
             Exit Sub
         ElseIf Me.bInFormClosing Then
             Exit Sub
@@ -124,7 +124,7 @@ Partial Public Class FRM__CHIL
             Exit Sub
         ElseIf Not bLayoutSendToClient Then
             Exit Sub
-        ElseIf CType(oMenu.oBusnet_IS, Object).bInGridNewRow Then
+        ElseIf oMenu.oBusnet_IS.bInGridNewRow Then
             Exit Sub
         ElseIf Me.bInFormClosing Then
             Exit Sub
@@ -142,7 +142,7 @@ Partial Public Class FRM__CHIL
             Exit Sub
         ElseIf Not bLayoutSendToClient Then
             Exit Sub
-        ElseIf CType(oMenu.oBusnet_IS, Object).bInGridNewRow Then
+        ElseIf oMenu.oBusnet_IS.bInGridNewRow Then
             Exit Sub
         ElseIf Me.bInFormClosing Then
             Exit Sub

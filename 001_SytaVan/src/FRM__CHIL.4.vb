@@ -87,7 +87,7 @@ Partial Public Class FRM__CHIL
         'abilita o disabilita le form in editing 
         If e.Control AndAlso e.Alt AndAlso e.Shift AndAlso e.KeyCode = Keys.F10 Then
             If FRIENDLY Then Exit Sub
-            If NTSFindControlByName(CType(Me, Control), "pnTouch") IsNot Nothing Then
+            If NTSFindControlByName(Me, "pnTouch") IsNot Nothing Then
                 oApp.MsgBoxErr(oApp.Tr(Me, 129324631625869140, "Funzionalità non abilitata in modalità Touch Sceen"))
                 Exit Sub
             End If
@@ -121,7 +121,7 @@ Partial Public Class FRM__CHIL
                     frmControls.Close()
                     frmControls.Dispose()
                     frmControls = Nothing
-                    Me.ControlliBloccati(CType(Me, Control), False)
+                    Me.ControlliBloccati(Me, False)
                 End If
             Else
                 oApp.MsgBoxErr(DirectCast(Me.FindForm, FRM__CHIL).oApp.Tr(Me, 127791222127656250, "L'accesso alla gestione editing controlli è consentito solo agli amministratori"))

@@ -259,7 +259,7 @@ Partial Public Class FRM__CHIL
             End If
             If (ctrl.DataBindings.Count > 0 And ctrl.GetType.ToString.IndexOf("Text") > -1) Or (ctrl.GetType.ToString.IndexOf("NTSGrid") > -1) Then
                 If ctrl.DataBindings.Count > 0 Then
-                    bsTest = CType(CType(ctrl, Control).DataBindings.Item(0), Binding).DataSource
+                    bsTest = ctrl.DataBindings.Item(0).DataSource
                 Else
                     bsTest = CType(ctrl, NTSGrid).DataSource
                 End If

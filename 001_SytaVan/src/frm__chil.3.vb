@@ -48,7 +48,7 @@ Partial Public Class FRM__CHIL
                     ' does not translate the same controls again.
                     bTraduciControlli = False   ' Serve per evitare che, nella gestione del tab control, venga tradotto più volte un control
                     InitControlsBeginEndInit(Me, False)
-                    oApp.TraduciControlli(CType(Me, Component))
+                    oApp.TraduciControlli(Me)
                     InitControlsBeginEndInit(Me, True)
                 End If
                 If Not oMenu Is Nothing Then
