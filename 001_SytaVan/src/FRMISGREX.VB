@@ -1,7 +1,6 @@
 Imports System.Windows.Forms
 Imports System
 Imports Microsoft.VisualBasic
-Imports Microsoft.VB
 Imports System.Data.SqlClient
 
 Public Class FRMISGREX

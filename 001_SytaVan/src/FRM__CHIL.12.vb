@@ -25,7 +25,6 @@ Imports DevExpress.XtraEditors.Repository
 Imports BusinessLogic
 Imports SytaVan.CLN__STD
 Imports SytaVan.CLªDataBase
-Imports SytaVan.System.Data
 
 #End Region
 
