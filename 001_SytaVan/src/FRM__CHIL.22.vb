@@ -82,7 +82,7 @@ Partial Public Class FRM__CHIL
                     End If
                 Case Keys.D2
                     If e.Shift Then
-                        Ch = Chr(34)
+                        Ch = ControlChars.Quote
                     Else
                         Ch = Chr(e.KeyValue)
                     End If

@@ -274,14 +274,14 @@ Partial Public Class FRM__CHIL
             strXmlDataSchema = System.Text.UTF8Encoding.UTF8.GetString(oMemStream.GetBuffer, 0, oMemStream.Length)
             ' "|" separates fields in the ACOMP message below, so it must not appear raw in the
             ' XML. NUL and "§" are replaced with tokens in the same way.
-            strXmlDataSchema = strXmlDataSchema.Replace(ChrW(0), "*NTS0*").Replace("|", "*NTS1*").Replace("§", "*NTS2*")
+            strXmlDataSchema = strXmlDataSchema.Replace(vbNullChar, "*NTS0*").Replace("|", "*NTS1*").Replace("§", "*NTS2*")
             '-----------------------------------------------------------
             Dim strAlternative As New System.Text.StringBuilder
             For nPos = 0 To strXmlDataSchema.Length - 1
                 strAlternative.Append(System.Convert.ToChar(strXmlDataSchema.Chars(nPos)))
             Next
             strXmlDataSchema = strAlternative.ToString
-            strXmlDataSchema = strXmlDataSchema.Replace(ChrW(0), "*NTS0*").Replace("|", "*NTS1*").Replace("§", "*NTS2*")
+            strXmlDataSchema = strXmlDataSchema.Replace(vbNullChar, "*NTS0*").Replace("|", "*NTS1*").Replace("§", "*NTS2*")
 
             '-----------------------------------------------------------
             oMemStream.Close()
