@@ -1,5 +1,4 @@
 Imports Microsoft.VisualBasic
-Imports Microsoft.VB
 Imports System.ComponentModel
 Imports System.Drawing
 Imports System.Windows.Forms
