@@ -123,7 +123,6 @@ Partial Public Class CLE__MENU
         ' return the input string unchanged.
         Decrypt = strIn
         Dim oObj As Object = Nothing
-        Dim strOut As String = strIn
         Try
             ' A string that already contains "SERVER=" is taken as a plain connection string and
             ' returned unchanged, so the external DLL is never loaded for it.
@@ -148,8 +147,7 @@ Partial Public Class CLE__MENU
             oObj = Activator.CreateInstance(oTypeBdcrypt)
             ' This is a late-bound call, which compiles only because Option Strict is Off. A
             ' missing Decrypt method fails at run time and also returns the input.
-            strOut = oObj.Decrypt(strIn)
-            Return strOut
+            Return oObj.Decrypt(strIn)
 
         Catch ex As Exception
 
