@@ -764,12 +764,8 @@ Public Class NTSGridColumn
                 NTSRepositoryItemCheck.PictureChecked = CType(View, NTSGridView).imgCkon
                 NTSRepositoryItemCheck.PictureUnchecked = CType(View, NTSGridView).imgCkoff
             Else
-                Try
-                    NTSRepositoryItemCheck.PictureChecked = System.Drawing.Bitmap.FromFile(oMenu.oApp.ChildImageDir & "\ckon.gif")
-                    NTSRepositoryItemCheck.PictureUnchecked = System.Drawing.Bitmap.FromFile(oMenu.oApp.ChildImageDir & "\ckoff.gif")
-                Catch ex As Exception
-                    Throw
-                End Try
+                NTSRepositoryItemCheck.PictureChecked = System.Drawing.Bitmap.FromFile(oMenu.oApp.ChildImageDir & "\ckon.gif")
+                NTSRepositoryItemCheck.PictureUnchecked = System.Drawing.Bitmap.FromFile(oMenu.oApp.ChildImageDir & "\ckoff.gif")
             End If
             NTSRepositoryItemCheck.CheckStyle = CheckStyles.UserDefined
         Catch ex As Exception
