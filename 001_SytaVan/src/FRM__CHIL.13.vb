@@ -46,7 +46,7 @@ Partial Public Class FRM__CHIL
 
             ' This pass reads only the user's rows, with no role fallback. Sorting by ui_ctrlname
             ' groups the rows of one grid, so the lookup at 65 runs once per grid.
-            arrGCtl = dttGctl.Select("(ui_nomprop like 'F2WIDTH' OR ui_nomprop like 'F2HEIGHT' OR ui_nomprop like 'F2VISMEN' OR ui_nomprop like 'F2SORT') AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = '" & oApp.User.Nome.Replace("'", "''") & "'", "ui_ctrlname, ui_gridcol, ui_comboitem, ui_valprop")
+            arrGCtl = dttGctl.Select("(ui_nomprop like 'F2WIDTH' OR ui_nomprop like 'F2HEIGHT' OR ui_nomprop like 'F2VISMEN' OR ui_nomprop like 'F2SORT') AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = " & CLN__STD.CStrSQL(oApp.User.Nome), "ui_ctrlname, ui_gridcol, ui_comboitem, ui_valprop")
 
             For nRiga = 0 To arrGCtl.Length - 1
                 If IsNothing(oCtrl) Then
@@ -119,14 +119,14 @@ Partial Public Class FRM__CHIL
                     ' The user's own rows are used. Only when the user has none are the role's
                     ' rows (ui_gruppo) taken, so user settings replace role settings rather than
                     ' merge with them.
-                    arrGCtl = dttGctl.Select("ui_nomprop like 'F2%' AND ui_nomprop <> 'F2WIDTH' AND ui_nomprop <> 'F2ZORDER' AND ui_nomprop <> 'F2HEIGHT'  AND ui_nomprop <> 'F2VISMEN' AND ui_nomprop <> 'F2SORT' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = '" & oApp.User.Nome.Replace("'", "''") & "'", "ui_ctrlname, ui_gridcol, ui_comboitem, ui_nomprop, ui_valprop")
+                    arrGCtl = dttGctl.Select("ui_nomprop like 'F2%' AND ui_nomprop <> 'F2WIDTH' AND ui_nomprop <> 'F2ZORDER' AND ui_nomprop <> 'F2HEIGHT'  AND ui_nomprop <> 'F2VISMEN' AND ui_nomprop <> 'F2SORT' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = " & CLN__STD.CStrSQL(oApp.User.Nome), "ui_ctrlname, ui_gridcol, ui_comboitem, ui_nomprop, ui_valprop")
                     If arrGCtl.Length = 0 Then arrGCtl = dttGctl.Select("ui_nomprop like 'F2%' AND ui_nomprop <> 'F2WIDTH' AND ui_nomprop <> 'F2ZORDER' AND ui_nomprop <> 'F2HEIGHT'  AND ui_nomprop <> 'F2VISMEN' AND ui_nomprop <> 'F2SORT' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_ruolo = '" & oApp.User.Gruppo & "'", "ui_ctrlname, ui_gridcol, ui_comboitem, ui_nomprop, ui_valprop")
                 Else
                     '-------------------------------------------------------------------------
                     'ZOrder delle colonne
                     '-------------------------------------------------------------------------
                     CtrlNamePrec = ""
-                    arrGCtl = dttGctl.Select("ui_nomprop like 'F2ZORDER' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = '" & oApp.User.Nome.Replace("'", "''") & "'", "ui_ctrlname, ui_gridcol, ui_comboitem, ui_valprop")
+                    arrGCtl = dttGctl.Select("ui_nomprop like 'F2ZORDER' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = " & CLN__STD.CStrSQL(oApp.User.Nome), "ui_ctrlname, ui_gridcol, ui_comboitem, ui_valprop")
                     If arrGCtl.Length = 0 Then arrGCtl = dttGctl.Select("ui_nomprop like 'F2ZORDER' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_ruolo = '" & oApp.User.Gruppo & "'", "ui_ctrlname, ui_gridcol, ui_comboitem, ui_valprop")
                     If arrGCtl.Length > 0 Then
                         'Memorizzo nel datatable TEMP le grid aventi almeno 1 colonna le cui proprieta si devono incapsulare
@@ -300,7 +300,7 @@ Partial Public Class FRM__CHIL
             ' False and bLayoutSendToClient is set. Only the user's rows are sent, never the
             ' role's.
             If IsBis() And Not bFirstGCTLSetRoules And bLayoutSendToClient Then
-                arrGCtl = dttGctl.Select("ui_nomprop like 'F2WIDTH' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = '" & oApp.User.Nome.Replace("'", "''") & "'", "ui_ctrlname, ui_gridcol")
+                arrGCtl = dttGctl.Select("ui_nomprop like 'F2WIDTH' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = " & CLN__STD.CStrSQL(oApp.User.Nome), "ui_ctrlname, ui_gridcol")
                 For nRiga = 0 To arrGCtl.Length - 1
                     ' The grid control name comes from the view name by replacing its first three
                     ' characters with "gr". For example, "grvRighe" becomes "grRighe".
@@ -324,7 +324,7 @@ Partial Public Class FRM__CHIL
                     End If
                 Next nRiga
 
-                arrGCtl = dttGctl.Select("ui_nomprop like 'F2HEIGHT' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = '" & oApp.User.Nome.Replace("'", "''") & "'", "ui_ctrlname")
+                arrGCtl = dttGctl.Select("ui_nomprop like 'F2HEIGHT' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = " & CLN__STD.CStrSQL(oApp.User.Nome), "ui_ctrlname")
                 Dim GrdPreced As String = ""
                 For nRiga = 0 To arrGCtl.Length - 1
                     Dim ogrd As NTSGrid = NTSFindControlByName(Me, "gr" & arrGCtl(nRiga)("ui_ctrlname").ToString.Substring(3))
@@ -336,7 +336,7 @@ Partial Public Class FRM__CHIL
                     End If
                 Next nRiga
 
-                arrGCtl = dttGctl.Select("ui_nomprop like 'F2ZORDER' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = '" & oApp.User.Nome.Replace("'", "''") & "'", "ui_ctrlname, ui_valprop ASC")
+                arrGCtl = dttGctl.Select("ui_nomprop like 'F2ZORDER' AND ui_tipodoc = '" & GctlTipoDoc & "' AND ui_opnome = " & CLN__STD.CStrSQL(oApp.User.Nome), "ui_ctrlname, ui_valprop ASC")
                 Dim dttGrdByOrder As New DataTable
                 dttGrdByOrder.Columns.Add("ui_ctrlname", GetType(System.String))
                 dttGrdByOrder.Columns.Add("ui_gridcol", GetType(System.String))
