@@ -73,6 +73,10 @@ Public Class Cln__StdTests
         Assert.Equal("9|0|0|999999999|ZOOMANAGRA", nLen & "|" & strFormato & "|" & dMin & "|" & dMax & "|" & strZoom)
         CLN__STD.NTSSetParam(CLN__STD.tabartico, nLen, strFormato, dMin, dMax, strZoom)
         Assert.Equal(CLN__STD.CodartMaxLen & "|ZOOMARTICO", nLen & "|" & strZoom)
+        CLN__STD.NTSSetParam(CLN__STD.tabtpco, nLen, strFormato, dMin, dMax, strZoom)
+        Assert.Equal("ZOOMTABTPCO", strZoom)
+        CLN__STD.NTSSetParam(CLN__STD.tabtpce, nLen, strFormato, dMin, dMax, strZoom)
+        Assert.Equal("ZOOMTABTPCE", strZoom)
         Assert.Contains("'-5'", Assert.Throws(Of Exception)(Sub() CLN__STD.NTSSetParam(-5, nLen, strFormato, dMin, dMax, strZoom)).Message)
     End Sub
 

@@ -1437,7 +1437,7 @@ Partial Public Class CLN__STD
                     nMaxLen = 4
                     dMinNum = 0
                     dMaxNum = 9999
-                    strPrgZoom = "ZOOMTABTPCE"
+                    strPrgZoom = "ZOOMTABTPCO"
 
                 ' Three digits, 0 to 999.
                 Case CLN__STD.TipoTabella.TABTPCE                                                               'Codice tabella tipo certificazione
@@ -1445,7 +1445,7 @@ Partial Public Class CLN__STD
                     nMaxLen = 3
                     dMinNum = 0
                     dMaxNum = 999
-                    strPrgZoom = "ZOOMTABTPCO"
+                    strPrgZoom = "ZOOMTABTPCE"
 
                 Case CLN__STD.TipoTabella.TABTPDO                                                               'Codice tabella dei tipi di documento
                     Throw New Exception("CLN__STD.NTSSetParam: i valori non sono stati impostati per la costante '" & nTabe.ToString & "'")
