@@ -40,6 +40,16 @@ Public Class CldlbmenuTests
         ' "G" only the list, "S" only the account's prices (none for account 6).
         Assert.Equal("10G", Prezzo(5, "G", dtGiugno))
         Assert.Equal("0", Prezzo(6, "S", dtGiugno))
+        ' The same rows loaded in memory for list 1 and account 5 (of the articles in artico): the three in force in June,
+        ' each with its destination.
+        f.Cld.Execute("INSERT INTO artico (ar_codart, ar_descr) VALUES ('ART1', 'Articolo')")
+        Try
+            Dim ds As DataSet = Nothing
+            Assert.True(cld.PreparaDatatableListini("DITTA1", 1, 5, 0, dtGiugno, 1D, " ", 0, 0, "", ds))
+            Assert.Equal("1:0 3:0 4:2", String.Join(" ", ds.Tables("LISTINI").Select("", "lc_progr").Select(Function(r) r("lc_progr") & ":" & r("lc_coddest"))))
+        Finally
+            f.Cld.Execute("DELETE FROM artico WHERE ar_codart = 'ART1'")
+        End Try
     End Sub
 
     <Fact>

@@ -182,7 +182,7 @@ Partial Public Class CLDLBMENU
 
             ' Loads into table LISTINI the price rows valid for the document date and the absolute
             ' quantity.
-            sSql = "SELECT DISTINCT lc_progr, lc_codart, lc_conto, lc_codvalu, lc_codtpro, lc_listino, lc_datagg, lc_tipo, lc_prezzo, lc_datscad, " & _
+            sSql = "SELECT DISTINCT lc_progr, lc_codart, lc_conto, lc_coddest, lc_codvalu, lc_codtpro, lc_listino, lc_datagg, lc_tipo, lc_prezzo, lc_datscad, " & _
                    " lc_daquant, lc_aquant, lc_perqta, lc_unmis, lc_note, lc_netto, lc_fase, lc_ultagg, lc_codlavo FROM busvw_listini " & _
                    " INNER JOIN artico ON artico.codditt = busvw_listini.codditt AND artico.ar_codart = busvw_listini.ar_codart "
             ' Only whether lListaSel is nonzero matters here. The join keeps just the articles
