@@ -204,7 +204,7 @@ Public Class LbmenuJobsTests
     <Fact>
     Public Sub ScontiPerData()
         Sql("DELETE FROM sconti")
-        Dim strTrattaScE As String = f.App.oGvar.strTrattaScE
+        Dim strTrattaScE As String = f.App.oGvar.strTrattaScE, strPriorSconti As String = f.App.oGvar.strPriorSconti
         Try
             Assert.True(cld.ScriviSconto("DITTA1", "SCART", 0, 5, 0, 0, 0, 0D, 9999D, New Date(2024, 1, 1), Date.MinValue, "PZ", 10D, 0D, 0D, 0D, 0D, 0D, False, 0))
             Assert.True(cld.ScriviSconto("DITTA1", "SCART", 0, 5, 0, 0, 0, 0D, 9999D, New Date(2024, 7, 1), Date.MinValue, "PZ", 15D, 5D, 0D, 0D, 0D, 0D, False, 0))
@@ -234,8 +234,13 @@ Public Class LbmenuJobsTests
                           End Function
             Assert.Equal("10E", Livelli("S"))
             Assert.Equal("0 ", Livelli("N"))
+            ' in "ACBDFE" order F is the level before E: asked for F alone, E does not run
+            f.App.oGvar.strPriorSconti = "ACBDFE"
+            oCond.Input.strTipoval = "F"
+            Assert.Equal("0 ", Livelli("S"))
         Finally
             f.App.oGvar.strTrattaScE = strTrattaScE
+            f.App.oGvar.strPriorSconti = strPriorSconti
             Sql("DELETE FROM sconti", "DELETE FROM anagra WHERE an_conto = 5")
         End Try
     End Sub

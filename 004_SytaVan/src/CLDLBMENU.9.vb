@@ -303,6 +303,10 @@ Partial Public Class CLDLBMENU
                     End If
                 End If
 
+                If .Input.strTipoval = "F" Then Return True
+
+                If oCondCommerciali.OutputSconti.strTipoval <> " " AndAlso Not bCumulativi Then Return True
+
                 If oApp.oGvar.strPriorSconti = "ACBDFE" Then
                     Return CercaCondCommerciali_CercaSconti_EseguiE(oCondCommerciali, dttSconti, bCumulativi)
                 Else
