@@ -154,6 +154,20 @@ Partial Public Class SbsMenuTests
     End Sub
 
     <Fact>
+    Public Sub ValoreVietatoNellaGriglia()
+        ' a rule that forbids "Nuova" in the description column: a row changed to that very value does not pass
+        f.Cld.Execute("INSERT INTO uiconf (ui_child, ui_form, ui_ctrltype, ui_ctrlname, ui_gridcol, ui_comboitem, ui_nomprop, ui_valprop, ui_script) VALUES ('SBS.Tests', 'FRMSBSALB', 'SytaVan.NTSGridView', 'grvRighe', 'xx_descr', ' ', 'OUTNOTEQUAL', 'Nuova', '')", CLE__APP.DBTIPO.DBPRC)
+        Try
+            Dim frm As FRMSBSALB = ApriAlbero()
+            frm.dttRighe.Rows(1)!xx_descr = "Nuova"
+            Assert.False(frm.GctlControllaOutNotEqual("grvRighe"))
+            Assert.Contains("Nella colonna 'Descrizione' il valore deve essere diverso", String.Join("", lstPush))
+        Finally
+            f.Cld.Execute("DELETE FROM uiconf", CLE__APP.DBTIPO.DBPRC)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FattoreDelComboEBottoneDellaData()
         Dim frm As FRMSBSALB = ApriAlbero()
         ' entering a combo box with no items leaves the interface factor as it was

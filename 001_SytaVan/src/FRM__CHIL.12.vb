@@ -90,7 +90,7 @@ Partial Public Class FRM__CHIL
                             If CType(grvCtrl.Columns(dtrCtrl(intIndex)("ui_gridcol").ToString.ToLower), NTSGridColumn).strTipo <> "N" And strValoreCtrlNew = "" Then
                                 strValoreCtrlNew = "null"
                             End If
-                            If strValoreAttuale.ToLower = strValoreCtrlNew Then
+                            If strValoreAttuale.ToLower = strValoreCtrlNew.ToLower Then
                                 ' A forbidden value of "null" is shown as an empty string in the
                                 ' message.
                                 oApp.MsgBoxErr(CType(Me.FindForm, FRM__CHIL).oApp.Tr(Me, 127791222128281250, "Nella colonna '|" & grvCtrl.Columns(dtrCtrl(intIndex)("ui_gridcol").ToString.ToLower).Caption & "|' il valore deve essere diverso da '|" & IIf(strValoreAttuale = "null", "", strValoreAttuale).ToString & "|'"))
