@@ -168,6 +168,12 @@ Partial Public Class SbsMenuTests
     End Sub
 
     <Fact>
+    Public Sub ElementiScelti()
+        ' the items selected in a bound list box are marked in the layout
+        Assert.Contains("LIITEM:Uno|" & vbCrLf & "LIITEM:Dueç|" & vbCrLf & "LIITEM:Tre|", Controllo(Richiesta("UI:BNSBSTST.FRMSBSALB"), "liScelte"))
+    End Sub
+
+    <Fact>
     Public Sub FattoreDelComboEBottoneDellaData()
         Dim frm As FRMSBSALB = ApriAlbero()
         ' entering a combo box with no items leaves the interface factor as it was
@@ -188,7 +194,7 @@ Partial Public Class SbsMenuTests
     End Sub
 End Class
 
-''' <summary>The child program of these tests: a grid on a DataTable, a tree, a memo box, a rich text box, a button that opens the memo form, buttons that add, remove and select a node, one that closes the form; its Init applies the user's settings (GctlSetRoules) as a child program does.</summary>
+''' <summary>The child program of these tests: a grid on a DataTable, a tree, a memo box, a rich text box, a list box with one item selected, a button that opens the memo form, buttons that add, remove and select a node, one that closes the form; its Init applies the user's settings (GctlSetRoules) as a child program does.</summary>
 Public Class FRMSBSALB
     Inherits FRM__CHIL
 
@@ -204,6 +210,7 @@ Public Class FRMSBSALB
     Public WithEvents cmdTogli As New NTSButton With {.Name = "cmdTogli", .Text = "Togli", .Location = New Point(190, 250)}
     Public WithEvents cmdSeleziona As New NTSButton With {.Name = "cmdSeleziona", .Text = "Seleziona", .Location = New Point(280, 250)}
     Public WithEvents cmdChiudi As New NTSButton With {.Name = "cmdChiudi", .Text = "Chiudi", .Location = New Point(370, 250)}
+    Public liScelte As New NTSListBox With {.Name = "liScelte", .Location = New Point(430, 140), .Size = New Size(100, 60), .SelectionMode = SelectionMode.MultiSimple}
     Public dttRighe As New DataTable
     Public strMemo As String = "", strNodoSel As String = "", strNodoClick As String = "", nClickNote As Integer = 0
 
@@ -214,7 +221,7 @@ Public Class FRMSBSALB
         grRighe.MainView = grvRighe
         grRighe.ViewCollection.Add(grvRighe)
         grvRighe.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {xx_codice, xx_descr})
-        Controls.AddRange(New Control() {grRighe, trAlbero, edNote, edTesto, cmdMemo, cmdNodo, cmdTogli, cmdSeleziona, cmdChiudi})
+        Controls.AddRange(New Control() {grRighe, trAlbero, edNote, edTesto, cmdMemo, cmdNodo, cmdTogli, cmdSeleziona, cmdChiudi, liScelte})
         dttRighe.Columns.Add("xx_codice", GetType(String))
         dttRighe.Columns.Add("xx_descr", GetType(String))
         dttRighe.Rows.Add("R1", "Prima")
@@ -225,6 +232,16 @@ Public Class FRMSBSALB
         xx_descr.NTSSetParamSTR(oMenu, "Descrizione", 40)
         grRighe.DataSource = New BindingSource With {.DataSource = dttRighe}
         edNote.NTSSetParam(oMenu, "Note", 0)
+        Dim dttScelte As New DataTable
+        dttScelte.Columns.Add("cod", GetType(String))
+        dttScelte.Columns.Add("val", GetType(String))
+        For Each strVal As String In {"Uno", "Due", "Tre"}
+            dttScelte.Rows.Add(strVal.Substring(0, 1), strVal)
+        Next
+        liScelte.DataSource = dttScelte
+        liScelte.DisplayMember = "val"
+        liScelte.ClearSelected()
+        liScelte.SetSelected(1, True)
         trAlbero.Nodes.Add("A1", "Radice").Nodes.Add("B1", "Figlio")
         GctlSetRoules()
         Return True

@@ -401,7 +401,7 @@ Partial Public Class FRM__CHIL
 								' marks a selected item.
 								sb.Append("LIITEM:" & dtt.Rows(c)("val").ToString)
 								For c2 = 0 To CType(oCtrl, NTSListBox).SelectedIndices.Count - 1
-									If CType(oCtrl, NTSListBox).GetItemText(CType(oCtrl, NTSListBox).SelectedIndices(c2).ToString()) = dtt.Rows(c)("val") Then
+									If CType(oCtrl, NTSListBox).SelectedIndices(c2) = c Then
 										sb.Append("ç")
 									End If
 								Next
