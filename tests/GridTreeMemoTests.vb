@@ -138,6 +138,10 @@ Partial Public Class SbsMenuTests
             ' the sort as query text
             frm.xx_codice.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending
             Assert.Equal("xx_codice ASC", grv.NTSGetSortQuery.Trim)
+            ' by two columns, the clauses of an ORDER BY
+            frm.xx_descr.SortOrder = DevExpress.Data.ColumnSortOrder.Descending
+            Assert.Equal("xx_codice ASC , xx_descr DESC", grv.NTSGetSortQuery.Trim)
+            frm.xx_descr.SortOrder = DevExpress.Data.ColumnSortOrder.None
             ' the selection list holds the items the filtered grid shows
             CType(frm.grRighe.DataSource, BindingSource).Filter = "xx_codice = 'R2'"
             grv.FocusedRowHandle = 0

@@ -414,12 +414,12 @@ Partial Public Class NTSGridView
 							strSort &= " DESC "
 						End If
 
-						strSort &= " AND "
+						strSort &= ", "
 					End If
 				Next
 			Next
-			' This removes the final " AND ", which is exactly 5 characters.
-			strSort = strSort.Substring(0, strSort.Length - 5)
+			' This removes the final ", ", which is exactly 2 characters.
+			strSort = strSort.Substring(0, strSort.Length - 2)
 		End If
 
 		Return strSort
