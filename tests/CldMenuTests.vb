@@ -1,4 +1,4 @@
-' CLD__MENU behind the licence check: the password rules of CheckOperatore and SaveOperatorePwd, the menu an operator sees (LegMenu through CLE__MENU.InitVociMenu), the rights on a selection list, the conversations under SBS.
+' CLD__MENU behind the licence check: the password rules of CheckOperatore and SaveOperatorePwd, the menu an operator sees (LegMenu through CLE__MENU.InitVociMenu), the rights on a selection list, the conversations under SBS; CLD__BASE: what a custom hook of SetTableDefaultValueFromDB is given.
 Imports SytaVan.CLE__APP
 
 <Collection("Db")>
@@ -128,4 +128,23 @@ Public Class CldMenuTests
             Sql("DELETE FROM emaildes", DBTIPO.DBAZI)
         End Try
     End Sub
+
+    ''' <summary>CLD__BASE: a custom hook of SetTableDefaultValueFromDB gets the DataTable name it was called with.</summary>
+    <Fact>
+    Public Sub HookSetTableDefaultValueFromDB()
+        Dim o As New HOOKBASE With {.CustomClass = True}
+        Dim ds As New DataSet
+        Assert.True(o.SetTableDefaultValueFromDB("artico", "ARTICOLI", ds))
+        Assert.Equal("artico ARTICOLI", o.strVisto)
+    End Sub
+End Class
+
+' A customised data class (its name must not begin with CLD, CLE or FRM) that handles the call itself.
+Public Class HOOKBASE
+    Inherits CLD__BASE
+    Public strVisto As String = ""
+    Public Overloads Function SetTableDefaultValueFromDB(ByVal strTableName As String, ByVal strDataTableName As String) As Boolean
+        strVisto = strTableName & " " & strDataTableName
+        Return True
+    End Function
 End Class

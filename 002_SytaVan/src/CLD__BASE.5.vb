@@ -171,7 +171,7 @@ Partial Public Class CLD__BASE
         Try
 
             Dim oOut As Object = Nothing
-            Dim objList As New ArrayList(New Object() {strTableName, strTableName, ds})
+            Dim objList As New ArrayList(New Object() {strTableName, strDataTableName, ds})
 
             ' When the custom hook handles the call, by-ref values are read back from objList by
             ' position (index 2 is ds) and the result comes from oOut. These positions must match
