@@ -1,6 +1,6 @@
 ' The form's state on the client, through SBS_MENU.ProcessMessage after LOGIN (behind the licence
 ' check): what the form's code changes reaches the reply, combo and focus events from the client,
-' the resume after a connection lost during a message box.
+' the resume after a connection lost during a message box, a date box in a month-first culture.
 
 Partial Public Class SbsMenuTests
 
@@ -77,6 +77,26 @@ Partial Public Class SbsMenuTests
         Richiesta("UI:BNSBSTST.FRMSBSBAR")
         ' on a WIN client the new item follows the three before it on the form's bar
         Assert.Contains("NAME:tlb4|" & vbCrLf & "LOCATION:0;120|", Richiesta("FRMSBSBAR.1.cmdAggiungi.Click."))
+    End Sub
+
+    <Fact>
+    Public Sub DataInCulturaColMesePrima()
+        Dim frm As FRMSBSSTA = ApriForm()
+        Dim ciPrima As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Dim edData As New NTSTextBoxData With {.Name = "edData"}
+            frm.Controls.Add(edData)
+            edData.NTSSetParam(f.Menu, "Data", False)
+            ' three digits without separators, then another field: the format message, the date stays
+            Richiesta("FRMSBSSTA.1.edData.Enter.")
+            Richiesta("FRMSBSSTA.1.edData.Leave.105")
+            Richiesta("FRMSBSSTA.1.edDescr.Enter.")
+            Assert.Contains("Inserire solo date reali nel formato M/d/yyyy", String.Join("", lstPush))
+            Assert.Equal("1/1/1900", edData.Text)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = ciPrima
+        End Try
     End Sub
 End Class
 

@@ -550,11 +550,12 @@ Public Class NTSTextBoxData
             End If
         End If
 
-        ' Digits with no separator are split from the right. If the last four start with "20",
-        ' they are a four-digit year. Otherwise the last two are the year.
+        ' Digits with no separator are split from the right. If there are at least four and the
+        ' last four start with "20", they are a four-digit year. Otherwise the last two are the
+        ' year.
         If Me.strDateFormat.Length < 10 Then
             If dtIn.IndexOf(Me.strDateSeparator) < 0 Then
-                If dtIn.Substring(dtIn.Length - 4, 2) = "20" Then
+                If dtIn.Length >= 4 AndAlso dtIn.Substring(dtIn.Length - 4, 2) = "20" Then
                     strTmp = Me.strDateSeparator & dtIn.Substring(dtIn.Length - 4)
                     dtIn = dtIn.Substring(0, dtIn.Length - 4)
                 Else
