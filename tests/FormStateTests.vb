@@ -94,6 +94,10 @@ Partial Public Class SbsMenuTests
             Richiesta("FRMSBSSTA.1.edDescr.Enter.")
             Assert.Contains("Inserire solo date reali nel formato M/d/yyyy", String.Join("", lstPush))
             Assert.Equal("1/1/1900", edData.Text)
+            ' D moves a February date to the next day
+            edData.Text = "2/15/2024"
+            edData.NTSTextBoxData_KeyDown(edData, New KeyEventArgs(Keys.D))
+            Assert.Equal("2/16/2024", edData.Text)
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = ciPrima
         End Try

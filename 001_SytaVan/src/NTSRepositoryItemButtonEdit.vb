@@ -49,7 +49,7 @@ Public Class NTSRepositoryItemButtonEdit
                     Else
                         ' Stepping back stops at 1 Jan 1900; the else branch pins the value there.
                         ' Stepping forward stops at 31 Dec 2099 in the same way.
-                        If CLN__STD.NTSCDate(DirectCast(sender, ButtonEdit).EditValue).ToShortDateString() > New Date(1900, 1, 1).ToShortDateString Then
+                        If CLN__STD.NTSCDate(DirectCast(sender, ButtonEdit).EditValue) > New Date(1900, 1, 1) Then
                             DirectCast(sender, ButtonEdit).EditValue = CLN__STD.NTSCDate(DirectCast(sender, ButtonEdit).EditValue).AddDays(-1)
                         Else
                             DirectCast(sender, ButtonEdit).EditValue = New Date(1900, 1, 1)
@@ -62,7 +62,7 @@ Public Class NTSRepositoryItemButtonEdit
                     If DirectCast(sender, ButtonEdit).EditValue.ToString().Trim() = "" Then
                         DirectCast(sender, ButtonEdit).EditValue = CLN__STD.NTSCDate(Date.Now.ToShortDateString()).AddDays(1)
                     Else
-                        If CLN__STD.NTSCDate(DirectCast(sender, ButtonEdit).EditValue).ToShortDateString() < New Date(2099, 12, 31).ToShortDateString Then
+                        If CLN__STD.NTSCDate(DirectCast(sender, ButtonEdit).EditValue) < New Date(2099, 12, 31) Then
                             DirectCast(sender, ButtonEdit).EditValue = CLN__STD.NTSCDate(DirectCast(sender, ButtonEdit).EditValue).AddDays(1)
                         Else
                             DirectCast(sender, ButtonEdit).EditValue = New Date(2099, 12, 31)

@@ -176,7 +176,7 @@ Public Class NTSTextBoxData
                     If Me.Text.Trim = "" Then
                         Me.NTSTextDB = CType(CLN__STD.NTSCDate(Date.Now.ToShortDateString).AddDays(-1), String)
                     Else
-                        If CLN__STD.NTSCDate(Me.Text).ToShortDateString > New Date(1900, 1, 1).ToShortDateString Then
+                        If CLN__STD.NTSCDate(Me.Text) > New Date(1900, 1, 1) Then
                             Me.NTSTextDB = CType(CLN__STD.NTSCDate(Me.Text).AddDays(-1), String)
                         Else
                             Me.NTSTextDB = CType(New Date(1900, 1, 1), String)
@@ -190,7 +190,7 @@ Public Class NTSTextBoxData
                         ' 2099-12-31 upper bound, not at dtValoreMax.
                         Me.NTSTextDB = CType(CLN__STD.NTSCDate(Date.Now.ToShortDateString).AddDays(1), String)
                     Else
-                        If CLN__STD.NTSCDate(Me.Text).ToShortDateString < New Date(2099, 12, 31).ToShortDateString Then
+                        If CLN__STD.NTSCDate(Me.Text) < New Date(2099, 12, 31) Then
                             Me.NTSTextDB = CType(CLN__STD.NTSCDate(Me.Text).AddDays(1), String)
                         Else
                             Me.NTSTextDB = CType(New Date(2099, 12, 31), String)
