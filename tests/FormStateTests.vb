@@ -1,6 +1,7 @@
 ' The form's state on the client, through SBS_MENU.ProcessMessage after LOGIN (behind the licence
 ' check): what the form's code changes reaches the reply, combo and focus events from the client,
-' the resume after a connection lost during a message box, a date box in a month-first culture.
+' the resume after a connection lost during a message box, a date box in a month-first culture,
+' the lookups of the autocompletion list.
 
 Partial Public Class SbsMenuTests
 
@@ -102,11 +103,27 @@ Partial Public Class SbsMenuTests
             Threading.Thread.CurrentThread.CurrentCulture = ciPrima
         End Try
     End Sub
+
+    <Fact>
+    Public Sub AutocompletamentoConUnTestoNuovo()
+        Dim frm As FRMSBSSTA = ApriForm()
+        ImpostaBis(False)
+        Try
+            ' "abcd" filters the rows found for "abc"; a pasted text that does not extend it is looked up
+            frm.AutocompleteShow(frm.edCodice, "ZOOMARTICO", "abc", 0, 0, 0, 0)
+            frm.AutocompleteShow(frm.edCodice, "ZOOMARTICO", "abcd", 0, 0, 0, 0)
+            frm.AutocompleteShow(frm.edCodice, "ZOOMARTICO", "xyzw", 0, 0, 0, 0)
+            Assert.Equal({"Autocompletamento:abc", "Autocompletamento:xyzw"}, frm.lstEventi)
+        Finally
+            ImpostaBis(True)
+            frm.frmAuto.Hide()
+        End Try
+    End Sub
 End Class
 
 ''' <summary>
 ''' A child program whose code changes its controls (cmdCambia), shows a message (cmdAvvisa) and
-''' records its focus and combo events in lstEventi.
+''' records its focus and combo events and its autocompletion lookups in lstEventi.
 ''' </summary>
 Public Class FRMSBSSTA
     Inherits FRM__CHIL
@@ -164,6 +181,15 @@ Public Class FRMSBSSTA
     Private Sub cbTipo_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cbTipo.SelectedIndexChanged
         lstEventi.Add("cbTipo.SelectedIndexChanged")
     End Sub
+
+    Public Overrides Function NTSGetDataAutocompletamento(ByVal strTabName As String, ByVal strDescr As String, ByVal IsCrmUser As Boolean, ByRef dsOut As DataSet) As Boolean
+        lstEventi.Add("Autocompletamento:" & strDescr)
+        dsOut = New DataSet
+        dsOut.Tables.Add(New DataTable)
+        dsOut.Tables(0).Columns.Add("tb_cod") : dsOut.Tables(0).Columns.Add("tb_desc")
+        dsOut.Tables(0).Rows.Add("A1", strDescr & " uno")
+        Return True
+    End Function
 End Class
 
 ''' <summary>A program with its own toolbar (items 1 to 3) and a button that adds item 4 to it.</summary>

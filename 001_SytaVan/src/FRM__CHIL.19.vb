@@ -48,15 +48,13 @@ Partial Public Class FRM__CHIL
                     frmAuto.dsData.Tables(0).Clear()
                 End If
             End If
-            ' Past three characters no new query normally runs and the cached rows are refiltered
-            ' in memory. A query runs only when the text extends the last queried text and the
-            ' cache holds no table or another table. For example, "abc" always queries and "abcd"
-            ' refilters. Text starting with "RECENT:" always queries.
+            ' Past three characters a text that extends the last queried text refilters the cached
+            ' rows in memory. A query runs when the text does not extend it or the cache holds no
+            ' table or another table. For example, "abc" always queries, "abcd" refilters and a
+            ' pasted "xyzw" queries. Text starting with "RECENT:" always queries.
             If strTesto.Length > 3 And Not strTesto.StartsWith("RECENT:") And Not frmAuto.bQuerySempreSuDb Then
                 If strTesto.StartsWith(frmAuto.strFiltroQueryIniziale, StringComparison.CurrentCultureIgnoreCase) Then
                     If Not frmAuto.dsData.Tables.Count = 0 AndAlso strTableName = frmAuto.dsData.Tables(0).TableName Then GoTo VisualizzaAuto
-                Else
-                    GoTo VisualizzaAuto
                 End If
             End If
             ' The CRM check is needed only for leads.
