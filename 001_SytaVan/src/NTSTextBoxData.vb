@@ -176,7 +176,7 @@ Public Class NTSTextBoxData
                     If Me.Text.Trim = "" Then
                         Me.NTSTextDB = CType(CLN__STD.NTSCDate(Date.Now.ToShortDateString).AddDays(-1), String)
                     Else
-                        If CLN__STD.NTSCDate(Me.Text).ToShortDateString > New Date(1900, 1, 1).ToShortDateString Then
+                        If CLN__STD.NTSCDate(Me.Text) > New Date(1900, 1, 1) Then
                             Me.NTSTextDB = CType(CLN__STD.NTSCDate(Me.Text).AddDays(-1), String)
                         Else
                             Me.NTSTextDB = CType(New Date(1900, 1, 1), String)
@@ -190,7 +190,7 @@ Public Class NTSTextBoxData
                         ' 2099-12-31 upper bound, not at dtValoreMax.
                         Me.NTSTextDB = CType(CLN__STD.NTSCDate(Date.Now.ToShortDateString).AddDays(1), String)
                     Else
-                        If CLN__STD.NTSCDate(Me.Text).ToShortDateString < New Date(2099, 12, 31).ToShortDateString Then
+                        If CLN__STD.NTSCDate(Me.Text) < New Date(2099, 12, 31) Then
                             Me.NTSTextDB = CType(CLN__STD.NTSCDate(Me.Text).AddDays(1), String)
                         Else
                             Me.NTSTextDB = CType(New Date(2099, 12, 31), String)
@@ -550,11 +550,12 @@ Public Class NTSTextBoxData
             End If
         End If
 
-        ' Digits with no separator are split from the right. If the last four start with "20",
-        ' they are a four-digit year. Otherwise the last two are the year.
+        ' Digits with no separator are split from the right. If there are at least four and the
+        ' last four start with "20", they are a four-digit year. Otherwise the last two are the
+        ' year.
         If Me.strDateFormat.Length < 10 Then
             If dtIn.IndexOf(Me.strDateSeparator) < 0 Then
-                If dtIn.Substring(dtIn.Length - 4, 2) = "20" Then
+                If dtIn.Length >= 4 AndAlso dtIn.Substring(dtIn.Length - 4, 2) = "20" Then
                     strTmp = Me.strDateSeparator & dtIn.Substring(dtIn.Length - 4)
                     dtIn = dtIn.Substring(0, dtIn.Length - 4)
                 Else
