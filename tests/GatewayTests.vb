@@ -8,22 +8,17 @@ Imports System.Text
 ''' </summary>
 Public Class GatewayTests
 
+    ''' <summary>The program's output folder, where the build puts Gateway.exe and SBS64.exe beside SBS.exe.</summary>
+    Private Shared ReadOnly strTests As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
+    Private Shared ReadOnly strDir As String = Path.GetFullPath(Path.Combine(strTests, "../../../../001_SytaVan/src/bin",
+        Path.GetFileName(Path.GetDirectoryName(strTests)), Path.GetFileName(strTests)))
+
     <Fact>
     Public Sub LoginRelayedToSbsEFileDellaCartellaWeb()
-        ' the program's output folder, where the build puts Gateway.exe and SBS64.exe beside SBS.exe
-        Dim strTests As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
-        Dim strDir As String = Path.GetFullPath(Path.Combine(strTests, "../../../../001_SytaVan/src/bin",
-            Path.GetFileName(Path.GetDirectoryName(strTests)), Path.GetFileName(strTests)))
-        DbFixture.CreaDb(strDir)
         Directory.CreateDirectory(Path.Combine(strDir, "web/docs"))
         File.WriteAllText(Path.Combine(strDir, "web/docs/prova.txt"), "pagina di prova")
-        Dim l As New TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start()
-        Dim nPorta As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port
-        l.Stop()
-        Dim psi As New ProcessStartInfo("mono", "Gateway.exe 127.0.0.1 " & nPorta & " web") With {.WorkingDirectory = strDir, .UseShellExecute = False}
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using gw As Process = Process.Start(psi)
+        Dim nPorta As Integer
+        Using gw As Process = AvviaGateway(nPorta)
             Try
                 ' a LOGIN starts an SBS, whose licence check answers through the gateway
                 Using c As TcpClient = Connetti(nPorta)
@@ -47,6 +42,42 @@ Public Class GatewayTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ClientConAggiornamentoSenzaLogin()
+        ' a newer client package: SBS answers 8| before it checks the password, and the session goes on
+        Dim strWin As String = Path.Combine(strDir, "busagg/SBC/Windows")
+        Directory.CreateDirectory(strWin)
+        File.WriteAllText(Path.Combine(strWin, "p.cs"), "[assembly: System.Reflection.AssemblyFileVersion(""2017.1.0.9"")] class P { static void Main() {} }")
+        DbFixture.Esegui("mcs", "-nologo -out:""" & Path.Combine(strWin, "SBCUPGRADE.EXE") & """ """ & Path.Combine(strWin, "p.cs") & """")
+        Dim strFile As String = Path.Combine(strDir, "caricato.txt")
+        File.WriteAllText(strFile, "originale")
+        Dim nPorta As Integer
+        Using gw As Process = AvviaGateway(nPorta)
+            Try
+                Using c As TcpClient = Connetti(nPorta)
+                    Assert.Equal("8|2017.1.0.9", Richiesta(c, "0|LOGIN|2017.1 SBC.EXE:2017.1.0.0§§§§§WIN-TEST|admin|altra|DEMO|AZIENDA|DITTA1"))
+                    ' an upload writes no file outside the web folder
+                    Richiesta(c, "FRMPROVA.1.edFile.Upload." & strFile & "?nuovo")
+                    Assert.Equal("originale", File.ReadAllText(strFile))
+                End Using
+            Finally
+                gw.Kill()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>Starts Gateway.exe in the program's folder on a free port, with the web folder "web".</summary>
+    Private Shared Function AvviaGateway(ByRef nPorta As Integer) As Process
+        DbFixture.CreaDb(strDir)
+        Dim l As New TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        nPorta = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+        Dim psi As New ProcessStartInfo("mono", "Gateway.exe 127.0.0.1 " & nPorta & " web") With {.WorkingDirectory = strDir, .UseShellExecute = False}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(psi)
+    End Function
 
     ''' <summary>A connection to the gateway once it listens.</summary>
     Private Shared Function Connetti(ByVal nPorta As Integer) As TcpClient

@@ -424,6 +424,8 @@ Partial Public Class SockClient
                             n = strMessaggio.IndexOf("?")
                             strPath = strMessaggio.Substring(0, n)
                             strMessaggio = strMessaggio.Substring(n + 1).Replace("*NTS1*", "|").Replace("*NTS2*", "§").Replace("*NTS0*", ControlChars.NullChar)
+                            ' only a file of the web folder: elsewhere nothing is written nor passed on to SBS
+                            If Not IsInsideWebRoot(strPath) Then Exit Do
 
                             Dim img As Byte() = New Byte(strMessaggio.Length - 1) {}
                             For nn = 0 To strMessaggio.Length - 1
