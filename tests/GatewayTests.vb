@@ -60,6 +60,8 @@ Public Class GatewayTests
                     ' an upload writes no file outside the web folder
                     Richiesta(c, "FRMPROVA.1.edFile.Upload." & strFile & "?nuovo")
                     Assert.Equal("originale", File.ReadAllText(strFile))
+                    ' no ADM command for the user of a LOGIN that did not succeed
+                    Assert.Contains("SOLO PER GLI UTENTI ADMIN", Richiesta(c, "FRM__MENU_X.1.edEseguiProg.Leave.ADM.1"))
                 End Using
             Finally
                 gw.Kill()

@@ -519,6 +519,8 @@ Partial Public Class SockClient
 
                             If Not SendMsg.StartsWith("0|OK|") Then
                                 sckListen.RimuoviConn(Me)
+                                ' the name was not authenticated: no ADM command for it
+                                strUser = ""
                                 ' SBS ends after a "9|" reply to a LOGIN: the check below sees it ended
                                 If SendMsg.StartsWith("9|") AndAlso Not bDebugMode Then pBusnet.WaitForExit(10000)
                             Else
