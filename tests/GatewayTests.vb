@@ -62,6 +62,11 @@ Public Class GatewayTests
                     Assert.Equal("originale", File.ReadAllText(strFile))
                     ' no ADM command for the user of a LOGIN that did not succeed
                     Assert.Contains("SOLO PER GLI UTENTI ADMIN", Richiesta(c, "FRM__MENU_X.1.edEseguiProg.Leave.ADM.1"))
+                    ' a client idle past the gateway's 15-second wait gets the reply to its next request
+                    Richiesta(c, "CAMBIA_SESSIONE_GETLAYOUT")
+                    Threading.Thread.Sleep(17000)
+                    c.ReceiveTimeout = 20000
+                    Assert.Equal("0|", Richiesta(c, "ELENCO_SESSIONI"))
                 End Using
             Finally
                 gw.Kill()

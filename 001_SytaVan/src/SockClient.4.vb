@@ -42,6 +42,9 @@ Partial Public Class SockClient
 
             If netStream.CanRead Then
                 netStream.ReadTimeout = 28800000
+                ' a read still pending on the same stream is waited on again, not issued anew
+                Dim arRead As IAsyncResult = Nothing
+                Dim nsRead As System.Net.Sockets.NetworkStream = Nothing
                 Do
                     Try
                         Do While bConnLost And Not bInResumeSession
@@ -56,8 +59,11 @@ Partial Public Class SockClient
                             Threading.Thread.Sleep(100)
                             If bStopThread Then Exit Sub
                         Loop
-                        ReDim arBuffer(nPartLen)
-                        Dim arRead As IAsyncResult = netStream.BeginRead(arBuffer, 0, arBuffer.Length, Nothing, Nothing)
+                        If arRead Is Nothing OrElse Not nsRead Is netStream Then
+                            ReDim arBuffer(nPartLen)
+                            nsRead = netStream
+                            arRead = netStream.BeginRead(arBuffer, 0, arBuffer.Length, Nothing, Nothing)
+                        End If
                         Dim waithandle As System.Threading.WaitHandle = arRead.AsyncWaitHandle
 
                         While Not waithandle.WaitOne(nTimeoutRead, False)
@@ -83,6 +89,7 @@ Partial Public Class SockClient
                                 End If
                             End If
                         End While
+                        arRead = Nothing
                         bInResumeSession = False
                         If bForceclose Then
                             Throw New System.Exception("Richiesta di chiusura sessione in modo forzato. Chiudo")
