@@ -424,6 +424,8 @@ Partial Public Class SockClient
                             n = strMessaggio.IndexOf("?")
                             strPath = strMessaggio.Substring(0, n)
                             strMessaggio = strMessaggio.Substring(n + 1).Replace("*NTS1*", "|").Replace("*NTS2*", "§").Replace("*NTS0*", ControlChars.NullChar)
+                            ' only a file of the web folder: elsewhere nothing is written nor passed on to SBS
+                            If Not IsInsideWebRoot(strPath) Then Exit Do
 
                             Dim img As Byte() = New Byte(strMessaggio.Length - 1) {}
                             For nn = 0 To strMessaggio.Length - 1
@@ -517,6 +519,8 @@ Partial Public Class SockClient
 
                             If Not SendMsg.StartsWith("0|OK|") Then
                                 sckListen.RimuoviConn(Me)
+                                ' the name was not authenticated: no ADM command for it
+                                strUser = ""
                                 ' SBS ends after a "9|" reply to a LOGIN: the check below sees it ended
                                 If SendMsg.StartsWith("9|") AndAlso Not bDebugMode Then pBusnet.WaitForExit(10000)
                             Else
