@@ -149,11 +149,17 @@ Public Class CleXxwmaiTests
             Assert.True(wm.SalvaBozze("mario@example.com - DITTA1", "anna@example.com; bob@example.com", "carla@example.com", "", "", "Buongiorno", New ArrayList, ""))
             f.Cld.Execute("UPDATE emails SET em_idmsgserver = 'ORIG_rfc822_" & wm.lBozza & "_0' WHERE em_id = " & wm.lBozza)
             Dim wm2 As CLEXXWMAI = NuovaWmai()
+            wm2.dsShared.Tables("EMAILS").Rows(0)("em_oggetto") = "Inoltro"
             wm2.strIdMsgSrvOrigine = "ORIG"
             wm2.lIdMailOrigine = wm.lBozza
             Assert.True(Invia(wm2, "dario@example.com", "", New ArrayList(New Object() {"EMAIL:Offerta"})), String.Join("|", lstEventi))
             Dim strMsg As String = File.ReadAllText(Directory.GetFiles(Path.Combine(strPosta, "new")).Single)
-            Assert.Contains("To: anna@example.com, bob@example.com", strMsg.Substring(strMsg.IndexOf("Content-Type: message/rfc822")))
+            Dim nInoltrata As Integer = strMsg.IndexOf("Content-Type: message/rfc822")
+            Assert.Contains("To: anna@example.com, bob@example.com", strMsg.Substring(nInoltrata))
+            ' each message keeps its own subject and text
+            Assert.Contains("Subject: Offerta", strMsg.Substring(nInoltrata))
+            Assert.Contains("Subject: Inoltro", strMsg.Substring(0, nInoltrata))
+            Assert.Contains("Buongiorno", strMsg.Substring(0, nInoltrata))
         Finally
             Ferma(srv)
         End Try

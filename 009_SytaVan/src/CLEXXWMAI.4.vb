@@ -34,7 +34,7 @@ Partial Public Class CLEXXWMAI
 
         Try
             ' Each placeholder key is added once per call, so the dictionary starts empty here;
-            ' the nested call for a forwarded e-mail clears it again.
+            ' the nested call for a forwarded e-mail clears it too, and the caller puts its own back.
             dicInvioSMTP.Clear()
 
             'Carico gli allegati su un datatable
@@ -366,11 +366,19 @@ Partial Public Class CLEXXWMAI
                             ' The nested call builds the forwarded e-mail with its original
                             ' subject. The title is cleared afterwards so later messages go back
                             ' to em_oggetto.
+                            Dim dicMessaggio As New Dictionary(Of String, String)(dicInvioSMTP)
                             strOtherTitle = NTSCStr(dsOriginale.Tables("EMAILS").Rows(0)("em_oggetto"))
                             CreaEmail(strDestAOrig, strDestCcOrig, strDestCcnOrig, strHtmlOrig, _
                                                         "", arAllegatiOrig, NTSCStr(dsOriginale.Tables("EMAILS").Rows(0)("em_meeting")), strEmailInoltrata)
 
                             strOtherTitle = ""
+                            ' This message's placeholders come back; the forwarded e-mail's take the
+                            ' row index ({{*SUBJECT*}} becomes {{*SUBJECT*i*}}), so neither replaces the other.
+                            For Each strKey As String In dicInvioSMTP.Keys
+                                strEmailInoltrata = strEmailInoltrata.Replace(strKey, strKey.Replace("*}}", "*" & i & "*}}"))
+                                dicMessaggio.Add(strKey.Replace("*}}", "*" & i & "*}}"), dicInvioSMTP(strKey))
+                            Next
+                            dicInvioSMTP = dicMessaggio
                             sbMessaggio.Append(strEmailInoltrata)
                         End If
 

@@ -510,17 +510,18 @@ Partial Public Class CLEXXWMAI
                 ' Conversione del Content in base64 '
                 For Each strKey As String In dicInvioSMTP.Keys
 
-                    ' The two body placeholders get a part header followed by the content. Every
-                    ' other key is replaced by its value, split into encoded words in this branch.
-                    Select Case strKey
+                    ' The two body placeholders (also a forwarded e-mail's, {{*TESTO*i*}}) get a part
+                    ' header followed by the content. Every other key is replaced by its value, split
+                    ' into encoded words in this branch.
+                    Select Case strKey.Split("*"c)(1)
 
-                        Case "{{*TESTO*}}"
+                        Case "TESTO"
 
                             estrBuilder = estrBuilder.Replace(strKey, "Content-Type: text/plain;" & vbCrLf & _
                                                   "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf + _
                                                   ConvertiInBase64(dicInvioSMTP(strKey)))
 
-                        Case "{{*HTML*}}"
+                        Case "HTML"
 
                             estrBuilder = estrBuilder.Replace(strKey, "Content-Type: text/html;" & vbCrLf & _
                                                   "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf + _
@@ -539,13 +540,13 @@ Partial Public Class CLEXXWMAI
                 ' Conversione del Content in testo '
                 For Each strKey As String In dicInvioSMTP.Keys
 
-                    Select Case strKey
+                    Select Case strKey.Split("*"c)(1)
 
-                        Case "{{*TESTO*}}"
+                        Case "TESTO"
 
                             estrBuilder = estrBuilder.Replace(strKey, "Content-Type: text/plain; charset=""UTF-8""" & vbCrLf + vbCrLf + dicInvioSMTP(strKey))
 
-                        Case "{{*HTML*}}"
+                        Case "HTML"
 
                             estrBuilder = estrBuilder.Replace(strKey, "Content-Type: text/html; charset=""UTF-8""" & vbCrLf + vbCrLf + dicInvioSMTP(strKey))
 
