@@ -40,6 +40,7 @@ Public Class CleXxwmaiTests
 
     Private Sub Evento(ByVal sender As Object, ByRef e As NTSEventArgs)
         If e.TipoEvento = "" Then lstEventi.Add(e.Message)   ' the messages for the user
+        If e.TipoEvento = "MSG_YESNO" Then e.RetValue = "YES"   ' the user goes on
     End Sub
 
     Private Sub Account(ByVal nPorta As Integer)
@@ -163,6 +164,17 @@ Public Class CleXxwmaiTests
         Finally
             Ferma(srv)
         End Try
+    End Sub
+
+    ''' <summary>An image of the HTML that is missing, sent without as the user chooses: no inline part for it, its reference left as it is.</summary>
+    <Fact>
+    Public Sub ImmagineMancante()
+        Dim wm As CLEXXWMAI = NuovaWmai()
+        Dim strHtml As String = "<p>Listino</p><img src=""file://" & Path.Combine(strDir, "manca.png") & """>"
+        Dim dttCid As New DataTable
+        Assert.True(wm.VerificaCid(strHtml, dttCid))
+        Assert.Equal(0, dttCid.Rows.Count)
+        Assert.Contains("manca.png", strHtml)
     End Sub
 
     ''' <summary>IndirizzoPresente: whether an address is among the (trimmed) entries of a list.</summary>

@@ -221,6 +221,13 @@ Partial Public Class CLEXXWMAI
                     Exit Function
                 End If
 
+                ' A missing file the user chose to send without (empty name) keeps its reference
+                ' and gets no CID row; the search goes on after it.
+                If strNomeFile = "" Then
+                    intInd = strCorpo.IndexOf("""file://", intInd + 1, StringComparison.CurrentCultureIgnoreCase)
+                    Continue Do
+                End If
+
                 ' Distinzione su file visibili e non '
                 strNomeImg = "image" & intInd & strNomeFile.Length & "." & strNomeFile.Split(".")(strNomeFile.Split(".").Length - 1)
 
