@@ -40,6 +40,7 @@ Public Class CleXxwmaiTests
 
     Private Sub Evento(ByVal sender As Object, ByRef e As NTSEventArgs)
         If e.TipoEvento = "" Then lstEventi.Add(e.Message)   ' the messages for the user
+        If e.TipoEvento = "MSG_YESNO" Then e.RetValue = "YES"   ' the user goes on
     End Sub
 
     Private Sub Account(ByVal nPorta As Integer)
@@ -149,14 +150,31 @@ Public Class CleXxwmaiTests
             Assert.True(wm.SalvaBozze("mario@example.com - DITTA1", "anna@example.com; bob@example.com", "carla@example.com", "", "", "Buongiorno", New ArrayList, ""))
             f.Cld.Execute("UPDATE emails SET em_idmsgserver = 'ORIG_rfc822_" & wm.lBozza & "_0' WHERE em_id = " & wm.lBozza)
             Dim wm2 As CLEXXWMAI = NuovaWmai()
+            wm2.dsShared.Tables("EMAILS").Rows(0)("em_oggetto") = "Inoltro"
             wm2.strIdMsgSrvOrigine = "ORIG"
             wm2.lIdMailOrigine = wm.lBozza
             Assert.True(Invia(wm2, "dario@example.com", "", New ArrayList(New Object() {"EMAIL:Offerta"})), String.Join("|", lstEventi))
             Dim strMsg As String = File.ReadAllText(Directory.GetFiles(Path.Combine(strPosta, "new")).Single)
-            Assert.Contains("To: anna@example.com, bob@example.com", strMsg.Substring(strMsg.IndexOf("Content-Type: message/rfc822")))
+            Dim nInoltrata As Integer = strMsg.IndexOf("Content-Type: message/rfc822")
+            Assert.Contains("To: anna@example.com, bob@example.com", strMsg.Substring(nInoltrata))
+            ' each message keeps its own subject and text
+            Assert.Contains("Subject: Offerta", strMsg.Substring(nInoltrata))
+            Assert.Contains("Subject: Inoltro", strMsg.Substring(0, nInoltrata))
+            Assert.Contains("Buongiorno", strMsg.Substring(0, nInoltrata))
         Finally
             Ferma(srv)
         End Try
+    End Sub
+
+    ''' <summary>An image of the HTML that is missing, sent without as the user chooses: no inline part for it, its reference left as it is.</summary>
+    <Fact>
+    Public Sub ImmagineMancante()
+        Dim wm As CLEXXWMAI = NuovaWmai()
+        Dim strHtml As String = "<p>Listino</p><img src=""file://" & Path.Combine(strDir, "manca.png") & """>"
+        Dim dttCid As New DataTable
+        Assert.True(wm.VerificaCid(strHtml, dttCid))
+        Assert.Equal(0, dttCid.Rows.Count)
+        Assert.Contains("manca.png", strHtml)
     End Sub
 
     ''' <summary>IndirizzoPresente: whether an address is among the (trimmed) entries of a list.</summary>
