@@ -35,7 +35,7 @@ echo "== LOGIN through the gateway: it starts an SBS, which stops at the licence
 connect; send "$(login WIN-EXAMPLE)"; exec 3<&-
 echo "== the same LOGIN gzipped"
 connect; send "$(login WIN-EXAMPLE)" gzip; exec 3<&-
-echo "== a client with an update to take: its session goes on, and its administrator lists the connections"
+echo "== a client with an update to take: its session goes on, but its LOGIN has not succeeded, so the administrator's list of connections is refused"
 upd=$out/busagg/SBC/Windows
 if [ ! -f "$upd/SBCUPGRADE.EXE" ]; then
   mkdir -p "$upd"
