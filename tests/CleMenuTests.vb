@@ -1,7 +1,11 @@
-' Part 007: CLE__GESC, the menu's registry of open child windows (as CLE__MENU.RunChild uses it), and CLE__BASN, the base of the entities.
+' Part 007: CLE__GESC, the menu's registry of open child windows (as CLE__MENU.RunChild uses it), CLE__BASN, the base of the entities, and GetVarGlobali over the profile's connect string.
 Imports System.IO
 
+<Collection("Db")>
 Public Class CleMenuTests
+
+    Public Sub New(ByVal fix As DbFixture)
+    End Sub
 
     ''' <summary>A child window: only the member the registry calls.</summary>
     Public Class Finestra
@@ -63,6 +67,25 @@ Public Class CleMenuTests
         Dim ev As New NTSEventArgs("MSGBOX", "Procedere?")
         oBasn.ThrowRemoteEvent(ev)
         Assert.Equal("YES", ev.RetValue)
+    End Sub
+
+    ' GetVarGlobali takes the procedures database's name from the profile's connect string: the Database entry may end it, or (SQLite) be absent.
+    <Fact>
+    Public Sub VarGlobaliNomeDelDbDiProcedura()
+        Dim strConn As String = CLN__STD.PrcConn   ' the fixture's "Data Source=<dir>/arcproc.db;Database=ARCPROC;"
+        Dim m As New CLE__MENU, app As New CLE__APP, strErr As String = ""
+        app.oMenu = m : m.oApp = app
+        app.InitParametri("admin", "admin", "AZIENDA", "DEMO", "", False, "", False)
+        Try
+            CLN__STD.PrcConn = strConn.TrimEnd(";"c)
+            Assert.True(m.GetVarGlobali(strErr), strErr)
+            Assert.Equal("ARCPROC", app.DbAp.Nome)
+            CLN__STD.PrcConn = strConn.Substring(0, strConn.IndexOf(";"))
+            Assert.True(m.GetVarGlobali(strErr), strErr)
+            Assert.Equal("", app.DbAp.Nome)
+        Finally
+            CLN__STD.PrcConn = strConn
+        End Try
     End Sub
 
 End Class

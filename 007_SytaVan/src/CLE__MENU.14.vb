@@ -178,10 +178,9 @@ Partial Public Class CLE__MENU
             strStatConn = ""
             bFixedStat = False
             ' Takes the database name from the connection string. For example,
-            ' "...;Database=Prova;..." yields "Prova". A ';' must follow the name, otherwise
-            ' Substring throws and the outer handler wraps the error.
-            s = strConn.Substring(strConn.ToUpper.IndexOf("DATABASE=") + 9)
-            s = s.Substring(0, s.IndexOf(";"))
+            ' "...;Database=Prova;..." or "...;Database=Prova" yields "Prova"; with no
+            ' Database entry (SQLite) the name is empty.
+            s = EstraiValoreConn(strConn, "DATABASE=")
             strConnDB = s
             strInstallType = "Full"
             CLN__STD.ArrDblTipo = GetSettingReg( _

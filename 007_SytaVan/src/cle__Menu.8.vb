@@ -366,10 +366,9 @@ Partial Public Class CLE__MENU
 
         If oApp.Db.Tipo = "SQLServer" Then
             strServerName = strDbConnectString
-            ' Same case-insensitive cut as for the server: 9 is the length of "DATABASE=". The
-            ' name ends at the next ';'.
-            strServerName = strServerName.Substring(strServerName.ToUpper.IndexOf("DATABASE=") + 9)
-            strServerName = strServerName.Substring(0, strServerName.IndexOf(";"))
+            ' Same case-insensitive cut as for the server. The name ends at the next ';' or at
+            ' the end of the string.
+            strServerName = EstraiValoreConn(strServerName, "DATABASE=")
             If strServerName.ToUpper <> strNomeDB.ToUpper Then
                 ' With IsBis a name mismatch is accepted with no message.
                 If CLN__STD.IsBis Then
