@@ -1,4 +1,4 @@
-' CLE__APP and MsgBoxResp (part 005): the folders the session derives, the web message box round trip with the client, the tax code check.
+' CLE__APP and MsgBoxResp (part 005): the folders the session derives, the web message box round trip with the client (also of several sessions at once), the tax code check.
 Imports System.IO
 Imports System.Threading
 
@@ -55,6 +55,31 @@ Public Class CleAppTests
         Dim dtt As DataTable = Nothing
         Assert.True(MsgBoxResp.GetClientConnected(dtt))
         Assert.Equal("admin", dtt.Select("SESSIONID = " & strId)(0)("USERNAME"))
+    End Sub
+
+    ' Several web sessions post, wait for and take their prompts at the same time, as MyMsgBox does.
+    <Fact>
+    Public Sub MessaggiWebDiPiuSessioniInsieme()
+        Dim oErr As Exception = Nothing
+        Dim ts As New List(Of Thread)
+        For n As Integer = 1 To 4
+            Dim strId As String = MsgBoxResp.GetClientID.ToString
+            ts.Add(New Thread(Sub()
+                                  Try
+                                      For i As Integer = 1 To 2000
+                                          Dim d As Date = Date.Now
+                                          MsgBoxResp.AddMessage(strId, d, "MSG_OK", "Fatto " & i, "")
+                                          Assert.Equal(d, MsgBoxResp.GetTimeMessage(strId))
+                                          Assert.Equal("", MsgBoxResp.GetMessage(strId))
+                                      Next
+                                  Catch ex As Exception
+                                      oErr = ex
+                                  End Try
+                              End Sub))
+        Next
+        ts.ForEach(Sub(t) t.Start())
+        ts.ForEach(Sub(t) t.Join())
+        Assert.Null(oErr)
     End Sub
 
     <Fact>

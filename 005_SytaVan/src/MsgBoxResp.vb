@@ -183,6 +183,7 @@ Public Class MsgBoxResp
     ''' ProcessRequest stores the answer.
     ''' </summary>
     Public Shared Sub AddMessage(ByVal strIDClient As String, ByVal dTime As Date, ByVal strType As String, ByVal strMsg As String, ByVal strDefault As String)
+        SyncLock dttMessage
         With dttMessage
             If .Columns.Count = 0 Then
                 .Columns.Add("SESSIONID", GetType(String))
@@ -198,22 +199,27 @@ Public Class MsgBoxResp
             .Rows.Add(strIDClient, strMsg, strType, strDefault, "", dTime)
             .AcceptChanges()
         End With
+        End SyncLock
     End Sub
 
     Public Shared Function GetTimeMessage(ByVal strIDClient As String) As Date
+        SyncLock dttMessage
         Dim Rows As DataRow() = dttMessage.Select("SESSIONID='" & Replace(strIDClient, "'", "''") & "'")
         If Rows.Length = 0 Then Return Date.MinValue
         Return CDate(Rows(0)("DTACCESS"))
+        End SyncLock
     End Function
 
     ''' <summary>
     ''' Returns the client's answer and removes the answered prompt.
     ''' </summary>
     Public Shared Function GetMessage(ByVal strIDClient As String) As String
+        SyncLock dttMessage
         Dim Rows As DataRow() = dttMessage.Select("SESSIONID='" & Replace(strIDClient, "'", "''") & "'")
         If Rows.Length = 0 Then Return ""
         GetMessage = Rows(0)("RETVALUE").ToString
         Rows(0).Delete()
         dttMessage.AcceptChanges()
+        End SyncLock
     End Function
 End Class
