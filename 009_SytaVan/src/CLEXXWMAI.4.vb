@@ -375,8 +375,9 @@ Partial Public Class CLEXXWMAI
                             ' This message's placeholders come back; the forwarded e-mail's take the
                             ' row index ({{*SUBJECT*}} becomes {{*SUBJECT*i*}}), so neither replaces the other.
                             For Each strKey As String In dicInvioSMTP.Keys
-                                strEmailInoltrata = strEmailInoltrata.Replace(strKey, strKey.Replace("*}}", "*" & i & "*}}"))
-                                dicMessaggio.Add(strKey.Replace("*}}", "*" & i & "*}}"), dicInvioSMTP(strKey))
+                                Dim strKeyInoltrata As String = strKey.Replace("*}}", "*" & i & "*}}")
+                                strEmailInoltrata = strEmailInoltrata.Replace(strKey, strKeyInoltrata)
+                                dicMessaggio.Add(strKeyInoltrata, dicInvioSMTP(strKey))
                             Next
                             dicInvioSMTP = dicMessaggio
                             sbMessaggio.Append(strEmailInoltrata)
