@@ -42,6 +42,15 @@ Public Class DbFixture
         Esegui("bash", """" & CreateSh() & """ """ & strDir & """")
     End Sub
 
+    ''' <summary>Puts a client package of version 2017.1.0.9 in the update folder (BusAggDir) under strDir; returns its Windows folder.</summary>
+    Public Shared Function CreaAggiornamentoClient(ByVal strDir As String) As String
+        Dim strWin As String = Path.Combine(strDir, "busagg/SBC/Windows")
+        Directory.CreateDirectory(strWin)
+        File.WriteAllText(Path.Combine(strWin, "p.cs"), "[assembly: System.Reflection.AssemblyFileVersion(""2017.1.0.9"")] class P { static void Main() {} }")
+        Esegui("mcs", "-nologo -out:""" & Path.Combine(strWin, "SBCUPGRADE.EXE") & """ """ & Path.Combine(strWin, "p.cs") & """")
+        Return strWin
+    End Function
+
     ''' <summary>Runs a command and gives back what it writes on standard output; throws when it fails.</summary>
     Public Shared Function Esegui(ByVal strComando As String, ByVal strArgomenti As String) As String
         Using pr As Process = Process.Start(New ProcessStartInfo(strComando, strArgomenti) With {.UseShellExecute = False, .RedirectStandardOutput = True})

@@ -46,10 +46,7 @@ Public Class GatewayTests
     <Fact>
     Public Sub ClientConAggiornamentoSenzaLogin()
         ' a newer client package: SBS answers 8| before it checks the password, and the session goes on
-        Dim strWin As String = Path.Combine(strDir, "busagg/SBC/Windows")
-        Directory.CreateDirectory(strWin)
-        File.WriteAllText(Path.Combine(strWin, "p.cs"), "[assembly: System.Reflection.AssemblyFileVersion(""2017.1.0.9"")] class P { static void Main() {} }")
-        DbFixture.Esegui("mcs", "-nologo -out:""" & Path.Combine(strWin, "SBCUPGRADE.EXE") & """ """ & Path.Combine(strWin, "p.cs") & """")
+        DbFixture.CreaAggiornamentoClient(strDir)
         Dim strFile As String = Path.Combine(strDir, "caricato.txt")
         File.WriteAllText(strFile, "originale")
         Dim nPorta As Integer

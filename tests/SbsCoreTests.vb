@@ -81,10 +81,7 @@ Public Class SbsCoreTests
 
     <Fact>
     Public Sub AggiornamentoClientEDownload()
-        Dim strWin As String = Path.Combine(SbsProcess.Dir, "busagg/SBC/Windows")
-        Directory.CreateDirectory(strWin)
-        File.WriteAllText(Path.Combine(strWin, "p.cs"), "[assembly: System.Reflection.AssemblyFileVersion(""2017.1.0.9"")] class P { static void Main() {} }")
-        DbFixture.Esegui("mcs", "-nologo -out:""" & Path.Combine(strWin, "SBCUPGRADE.EXE") & """ """ & Path.Combine(strWin, "p.cs") & """")
+        Dim strWin As String = DbFixture.CreaAggiornamentoClient(SbsProcess.Dir)
         File.WriteAllBytes(Path.Combine(strWin, "DATIUPGRADE.EXE"), New Byte() {65, 0, 124, 167, 66})
         Using s As New SbsProcess
             ' a newer package answers 8| before any database work, and the session goes on
