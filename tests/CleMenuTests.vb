@@ -1,10 +1,12 @@
-' Part 007: CLE__GESC, the menu's registry of open child windows (as CLE__MENU.RunChild uses it), CLE__BASN, the base of the entities, and GetVarGlobali over the profile's connect string.
+' Part 007: CLE__GESC, the menu's registry of open child windows (as CLE__MENU.RunChild uses it), CLE__BASN, the base of the entities, GetVarGlobali over the profile's connect string, and RiempiDalConf's built-in table definitions.
 Imports System.IO
 
 <Collection("Db")>
 Public Class CleMenuTests
+    Private ReadOnly f As DbFixture
 
     Public Sub New(ByVal fix As DbFixture)
+        f = fix
     End Sub
 
     ''' <summary>A child window: only the member the registry calls.</summary>
@@ -86,6 +88,15 @@ Public Class CleMenuTests
         Finally
             CLN__STD.PrcConn = strConn
         End Try
+    End Sub
+
+    ' A built-in DALCONF row's order (description) field is a column of its table: here one of its key fields, which LeggiTabellaSemplice and ValCodiceDb then read.
+    <Fact>
+    Public Sub DalConfCampoOrdinamentoDellaTabella()
+        For Each strNome As String In New String() {"MOVDICHI"}
+            Dim dtr As DataRow = f.App.DbAp.dttDalconf.Select("dl_nome = '" & strNome & "'")(0)
+            Assert.Contains(dtr("dl_descampo").ToString, dtr("dl_campichiave").ToString.Split(";"c))
+        Next
     End Sub
 
 End Class

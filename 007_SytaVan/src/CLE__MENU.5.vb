@@ -725,7 +725,7 @@ Partial Public Class CLE__MENU
 				dtb.Rows.Add(New Object() {"TABTCDC", "tabtcdc", "N", "tb_", "tb_codtcdc", "N", "tb_destcdc", "D"})
 			End If
 			If dtb.[Select]("dl_nome = 'MOVDICHI'").Length = 0 Then
-				dtb.Rows.Add(New Object() {"MOVDICHI", "movdichi", "S", "mdc_", "mdc_coddb;mdc_riga;mdc_codchia;mdc_valchia", "S;N;S;S", "mdc_valchia;", "D"})
+				dtb.Rows.Add(New Object() {"MOVDICHI", "movdichi", "S", "mdc_", "mdc_coddb;mdc_riga;mdc_codchia;mdc_valchia", "S;N;S;S", "mdc_valchia", "D"})
 			End If
 			If dtb.[Select]("dl_nome = 'CICLICHI'").Length = 0 Then
 				dtb.Rows.Add(New Object() {"CICLICHI", "ciclichi", "S", "ddc_", "ddc_coddb;ddc_riga;ddc_codchia;ddc_valchia", "S;N;S;S", "ddc_valchia", "D"})
