@@ -93,7 +93,7 @@ Public Class CleMenuTests
     ' A built-in DALCONF row's order (description) field is a column of its table: here one of its key fields, which LeggiTabellaSemplice and ValCodiceDb then read.
     <Fact>
     Public Sub DalConfCampoOrdinamentoDellaTabella()
-        For Each strNome As String In New String() {"MOVDICHI"}
+        For Each strNome As String In New String() {"MOVDICHI", "SALDIC"}
             Dim dtr As DataRow = f.App.DbAp.dttDalconf.Select("dl_nome = '" & strNome & "'")(0)
             Assert.Contains(dtr("dl_descampo").ToString, dtr("dl_campichiave").ToString.Split(";"c))
         Next

@@ -191,7 +191,7 @@ Partial Public Class CLE__MENU
 				dtb.Rows.Add(New Object() {"TABTRIB", "tabtrib", "N", "tb_", "tb_codtrib", "S", "tb_destrib", "D"})
 			End If
 			If dtb.[Select]("dl_nome = 'SALDIC'").Length = 0 Then
-				dtb.Rows.Add(New Object() {"SALDIC", "saldic", "S", "sa_", "sa_numbil;sa_sezbil;sa_segnogruppo;sa_gruppo;sa_classe;sa_mastro;sa_sotcon", "N;N;S;N;N;N;N", "tb_destrib", "D"})
+				dtb.Rows.Add(New Object() {"SALDIC", "saldic", "S", "sa_", "sa_numbil;sa_sezbil;sa_segnogruppo;sa_gruppo;sa_classe;sa_mastro;sa_sotcon", "N;N;S;N;N;N;N", "sa_numbil", "D"})
 			End If
 			If dtb.[Select]("dl_nome = 'ANAGPC'").Length = 0 Then
 				dtb.Rows.Add(New Object() {"ANAGPC", "anagpc", "N", "pc_", "pc_conto;pc_codpcon", "N;S", "pc_descr1", "D"})
