@@ -1,4 +1,4 @@
-' Part 007: CLE__GESC, the menu's registry of open child windows (as CLE__MENU.RunChild uses it), CLE__BASN, the base of the entities, GetVarGlobali over the profile's connect string, and RiempiDalConf's built-in table definitions.
+' Part 007: CLE__GESC, the menu's registry of open child windows (as CLE__MENU.RunChild uses it), CLE__BASN, the base of the entities, GetVarGlobali over the profile's connect string, and the built-in table definitions of RiempiDalConf read through LeggiTabellaSemplice.
 Imports System.IO
 
 <Collection("Db")>
@@ -90,12 +90,14 @@ Public Class CleMenuTests
         End Try
     End Sub
 
-    ' A built-in DALCONF row's order (description) field is a column of its table: here one of its key fields, which LeggiTabellaSemplice and ValCodiceDb then read.
+    ' The built-in DALCONF rows of MOVDICHI and SALDIC name a column of their own table as description, so a read of keys and description runs.
     <Fact>
-    Public Sub DalConfCampoOrdinamentoDellaTabella()
+    Public Sub DalConfCampoDescrizioneDellaTabella()
+        f.Cld.Execute("CREATE TABLE IF NOT EXISTS movdichi (codditt TEXT, mdc_coddb TEXT, mdc_riga INTEGER, mdc_codchia TEXT, mdc_valchia TEXT)", CLE__APP.DBTIPO.DBAZI)
+        f.Cld.Execute("CREATE TABLE IF NOT EXISTS saldic (codditt TEXT, sa_numbil INTEGER, sa_sezbil INTEGER, sa_segnogruppo TEXT, sa_gruppo INTEGER, sa_classe INTEGER, sa_mastro INTEGER, sa_sotcon INTEGER)", CLE__APP.DBTIPO.DBAZI)
         For Each strNome As String In New String() {"MOVDICHI", "SALDIC"}
-            Dim dtr As DataRow = f.App.DbAp.dttDalconf.Select("dl_nome = '" & strNome & "'")(0)
-            Assert.Contains(dtr("dl_descampo").ToString, dtr("dl_campichiave").ToString.Split(";"c))
+            Dim ds As DataSet = Nothing
+            Assert.True(f.Cld.LeggiTabellaSemplice("DITTA1", strNome, ds, True, ""))
         Next
     End Sub
 
