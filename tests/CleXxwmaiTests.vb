@@ -166,7 +166,7 @@ Public Class CleXxwmaiTests
         End Try
     End Sub
 
-    ''' <summary>An image of the HTML that is missing, sent without as the user chooses: no inline part for it, its reference left as it is.</summary>
+    ''' <summary>An image of the HTML that is missing, sent without as the user chooses: no inline part for it, its reference left as it is; and the width and height each image's style gives.</summary>
     <Fact>
     Public Sub ImmagineMancante()
         Dim wm As CLEXXWMAI = NuovaWmai()
@@ -175,6 +175,12 @@ Public Class CleXxwmaiTests
         Assert.True(wm.VerificaCid(strHtml, dttCid))
         Assert.Equal(0, dttCid.Rows.Count)
         Assert.Contains("manca.png", strHtml)
+
+        ' Sizes from each image's own style: one setting only its height keeps its tag as it is.
+        strHtml = "<p>Listino</p><img src=""http://example.com/logo.png"" style=""height:40px;width:120px""><p>Prodotti del mese</p><img src=""http://example.com/foto.png"" style=""height:30px"">"
+        Assert.True(wm.VerificaCid(strHtml, dttCid))
+        Assert.Contains("<img src=""http://example.com/logo.png"" style=""height:40px;width:120px"" width=120 height=40>", strHtml)
+        Assert.Contains("<img src=""http://example.com/foto.png"" style=""height:30px"">", strHtml)
     End Sub
 
     ''' <summary>IndirizzoPresente: whether an address is among the (trimmed) entries of a list.</summary>

@@ -269,6 +269,10 @@ Partial Public Class CLEXXWMAI
                     ' strFileCod keeps the untouched tag text so the rewritten tag can replace it
                     ' in the body.
                     strFileCod = strImmagineCorpo
+                    ' Each image starts with no size, so a height or width its style does not set
+                    ' is not taken from an earlier image.
+                    intAltezza = 0
+                    intLarghezza = 0
 
                     intInd2 = strImmagineCorpo.IndexOf("style=""", StringComparison.CurrentCultureIgnoreCase)
 
