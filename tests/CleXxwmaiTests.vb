@@ -288,12 +288,17 @@ Public Class CleXxwmaiTests
             f.Cld.Execute("UPDATE emailconf SET em_useimap = 'S', em_nomeserv = '127.0.0.1', em_portaserv = " & nImap & ", em_securec = 'N', em_pwdmail = " & CLN__STD.CStrSQL(strPwd))
             f.Cld.SaveSettingBusDitt("DITTA1", "BSEMGMAI", "OPZIONI", ".", "ImapPostaInviata_mario@example.com", "Sent", " ", "NNN", "NNN", "NNN")
             Dim wm As CLEXXWMAI = NuovaWmai()
-            Assert.True(Invia(wm, "anna@example.com", "", Allegato()), String.Join("|", lstEventi))
+            wm.dsShared.Tables("EMAILS").Rows(0)("em_oggetto") = "Offerta di qualità"
+            Assert.True(Invia(wm, "anna@example.com", "", Allegato(), "Buongiorno, ecco il listino più recente"), String.Join("|", lstEventi))
             Assert.Equal(2, wm.lFineThread)
             Assert.Empty(lstEventi)
-            Dim strCopia As String = File.ReadAllText(Directory.GetFiles(strImap & "-mario@example.com/Maildir/.Sent/cur").Single)
+            Dim strFileCopia As String = Directory.GetFiles(strImap & "-mario@example.com/Maildir/.Sent/cur").Single
+            Dim strCopia As String = File.ReadAllText(strFileCopia)
             Assert.Contains("X-BNETCodditt: DITTA1", strCopia)
             Assert.Equal(bytAllegato, AllegatoRicevuto(strCopia))
+            ' The copy's accented subject and text (in Base64) as a mail reader decodes them by the charset they name.
+            Assert.Equal("'Offerta di qualit\xe0'" & vbLf & "'Buongiorno, ecco il listino pi\xf9 recente'",
+                         DbFixture.Esegui(strPython, "-c ""import sys,email,email.policy as p; m=email.message_from_binary_file(open(sys.argv[1],'rb'),policy=p.default); print(ascii(m['subject'])); print(ascii(m.get_body(('plain',)).get_content().strip()))"" """ & strFileCopia & """").Trim)
             Assert.Equal(0, f.Cld.OpenRecordset("SELECT em_id FROM emails WHERE em_id = " & wm.lBozza).Rows.Count)
         Finally
             Ferma(srv)
@@ -305,8 +310,8 @@ Public Class CleXxwmaiTests
     End Sub
 
     ''' <summary>SpedisciEmail as the mail form calls it, without its thread; at most 60 s.</summary>
-    Private Function Invia(ByVal wm As CLEXXWMAI, ByVal strA As String, ByVal strCcn As String, ByVal arAllegati As ArrayList) As Boolean
-        Dim t As Task(Of Boolean) = Task.Run(Function() wm.SpedisciEmail("mario@example.com - DITTA1", strA, "", strCcn, "", "Buongiorno", arAllegati, "", True))
+    Private Function Invia(ByVal wm As CLEXXWMAI, ByVal strA As String, ByVal strCcn As String, ByVal arAllegati As ArrayList, Optional ByVal strTesto As String = "Buongiorno") As Boolean
+        Dim t As Task(Of Boolean) = Task.Run(Function() wm.SpedisciEmail("mario@example.com - DITTA1", strA, "", strCcn, "", strTesto, arAllegati, "", True))
         Assert.True(t.Wait(60000), "SMTP dialogue hung")
         Return t.Result
     End Function

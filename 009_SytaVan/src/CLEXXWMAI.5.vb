@@ -481,12 +481,12 @@ Partial Public Class CLEXXWMAI
             ' Conversione del testo in blocchi base64 '
             For i = 0 To strTesto.Length - 1 - ins Step ins
                 ' Each 20-character chunk becomes its own encoded word, preceded by a space.
-                strRet += " =?UTF-7?B?" + ConvertiInBase64(strTesto.Substring(i, ins)) & "?="
+                strRet += " =?ISO-8859-1?B?" + ConvertiInBase64(strTesto.Substring(i, ins)) & "?="
             Next
 
             ' Example: 45 characters give words for 0-19, 20-39 and a tail from 40. Empty text
             ' still yields one empty encoded word.
-            strRet += " =?UTF-7?B?" + ConvertiInBase64(strTesto.Substring(i)) & "?="
+            strRet += " =?ISO-8859-1?B?" + ConvertiInBase64(strTesto.Substring(i)) & "?="
 
         Catch ex As Exception
 
@@ -528,13 +528,13 @@ Partial Public Class CLEXXWMAI
 
                         Case "TESTO"
 
-                            estrBuilder = estrBuilder.Replace(strKey, "Content-Type: text/plain;" & vbCrLf & _
+                            estrBuilder = estrBuilder.Replace(strKey, "Content-Type: text/plain; charset=""ISO-8859-1""" & vbCrLf & _
                                                   "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf + _
                                                   ConvertiInBase64(dicInvioSMTP(strKey)))
 
                         Case "HTML"
 
-                            estrBuilder = estrBuilder.Replace(strKey, "Content-Type: text/html;" & vbCrLf & _
+                            estrBuilder = estrBuilder.Replace(strKey, "Content-Type: text/html; charset=""ISO-8859-1""" & vbCrLf & _
                                                   "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf + _
                                                   ConvertiInBase64(dicInvioSMTP(strKey)))
 
