@@ -29,6 +29,14 @@ Public Class GatewayTests
                     c.ReceiveTimeout = 10000
                     Assert.Equal(0, c.GetStream.Read(New Byte(0) {}, 0, 1))
                 End Using
+                ' a client that closes before the announced length has arrived: the gateway closes its end
+                Using c As TcpClient = Connetti(nPorta)
+                    Dim b As Byte() = Encoding.ASCII.GetBytes("5000|0|LOGIN|")
+                    c.GetStream.Write(b, 0, b.Length)
+                    c.Client.Shutdown(SocketShutdown.Send)
+                    c.ReceiveTimeout = 10000
+                    Assert.Equal(0, c.GetStream.Read(New Byte(0) {}, 0, 1))
+                End Using
                 ' a file in a subfolder of the web folder, and the connection closed after it
                 Using c As TcpClient = Connetti(nPorta)
                     Dim b As Byte() = Encoding.ASCII.GetBytes("GET /docs/prova.txt HTTP/1.1" & vbCrLf & "Host: 127.0.0.1" & vbCrLf & vbCrLf)

@@ -217,6 +217,7 @@ Partial Public Class SockClient
                 Do While nAllLenMsg < nByteToReceive
                     ReDim arBuffer(nPartLen)
                     nOffSet = netStream.Read(arBuffer, 0, arBuffer.Length)
+                    If nOffSet = 0 Then Throw New System.Exception("Connessione interrotta")
                     For nCar = 0 To nOffSet - 1
                         If nCar + nAllLenMsg = nByteToReceive Then Exit For
                         arAllBuffer(nAllLenMsg + nCar) = arBuffer(nCar)
