@@ -505,6 +505,11 @@ Partial Public Class SockClient
                                     Else
                                         lLen = pBusnet.StandardOutput.Read(buffer, 0, buffer.Length)
                                     End If
+                                    ' SBS closed its output before the whole reply: the check below sees it ended
+                                    If lLen = 0 Then
+                                        pBusnet.WaitForExit(10000)
+                                        Exit Do
+                                    End If
                                     sbReply.Append(buffer, 0, lLen)
                                 Loop
                                 SendMsg = sbReply.ToString
