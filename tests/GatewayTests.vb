@@ -29,6 +29,10 @@ Public Class GatewayTests
                     c.ReceiveTimeout = 10000
                     Assert.Equal(0, c.GetStream.Read(New Byte(0) {}, 0, 1))
                 End Using
+                ' the length and the request in two writes: the request reaches SBS whole
+                Using c As TcpClient = Connetti(nPorta)
+                    Assert.Contains("non abilitato", Richiesta(c, "0|LOGIN|2017.1 WIN-TEST|admin|admin|DEMO|AZIENDA|DITTA1", True))
+                End Using
                 ' a client that closes before the announced length has arrived: the gateway closes its end
                 Using c As TcpClient = Connetti(nPorta)
                     Dim b As Byte() = Encoding.ASCII.GetBytes("5000|0|LOGIN|")
@@ -103,10 +107,18 @@ Public Class GatewayTests
         Throw New TimeoutException("the gateway does not listen on " & nPorta)
     End Function
 
-    ''' <summary>Sends "&lt;bytes&gt;|&lt;payload&gt;" in one write and returns the payload of the reply.</summary>
-    Private Shared Function Richiesta(ByVal c As TcpClient, ByVal strRichiesta As String) As String
+    ''' <summary>Sends "&lt;bytes&gt;|&lt;payload&gt;" in one write (with bInDueParti, the payload half a second after the
+    ''' length) and returns the payload of the reply.</summary>
+    Private Shared Function Richiesta(ByVal c As TcpClient, ByVal strRichiesta As String, Optional ByVal bInDueParti As Boolean = False) As String
         Dim b As Byte() = Encoding.UTF8.GetBytes(Encoding.UTF8.GetByteCount(strRichiesta) & "|" & strRichiesta)
-        c.GetStream.Write(b, 0, b.Length)
+        If bInDueParti Then
+            Dim n As Integer = Array.IndexOf(b, CByte(AscW("|"c))) + 1
+            c.GetStream.Write(b, 0, n)
+            Threading.Thread.Sleep(500)
+            c.GetStream.Write(b, n, b.Length - n)
+        Else
+            c.GetStream.Write(b, 0, b.Length)
+        End If
         Dim br As New BinaryReader(c.GetStream)
         Dim strLen As String = ""
         Dim bt As Byte = br.ReadByte()

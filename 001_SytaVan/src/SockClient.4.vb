@@ -89,6 +89,12 @@ Partial Public Class SockClient
                                 End If
                             End If
                         End While
+                        ' the bytes the read brought; one that failed brought none and leaves arBuffer empty
+                        Try
+                            nOffSet = nsRead.EndRead(arRead)
+                        Catch
+                            nOffSet = 0
+                        End Try
                         arRead = Nothing
                         bInResumeSession = False
                         If bForceclose Then
@@ -208,7 +214,7 @@ Partial Public Class SockClient
 
                 'Se non ci mettiamo +1 ci perdiamo l'ultimo carattere, e abbiamo una stringa di meno
                 ReDim arAllBuffer(nByteToReceive + nPartLen)
-                For ncar = nmsg To arBuffer.Length - 1
+                For ncar = nmsg To nOffSet - 1
                     If ncar - nmsg = nByteToReceive Then Exit For
                     arAllBuffer(ncar - nmsg) = arBuffer(ncar)
                 Next ncar
