@@ -525,14 +525,16 @@ Roll_back:
             'Scopo di questo comando è, invece, determinare la lista delle sessioni attualmente richieste e rimaste attive in caso di richiesta
             '   di cambio sessione.
             strRespond = "0|"
-            For Each dr As System.Data.DataRow In sckListen.arConn.Select("ResetSessPrec = 'N'")
-                If CType(dr("SckCli"), SockClient).strUser = Me.strUser And
-                CType(dr("SckCli"), SockClient).strDeviceName = Me.strDeviceName And
-                CType(dr("SckCli"), SockClient).strParams = Me.strParams And
-                CType(dr("SckCli"), SockClient).bConnLost Then
-                    strRespond &= CType(dr("SckCli"), SockClient).nSessionID & ";"
-                End If
-            Next
+            SyncLock sckListen.arConn
+                For Each dr As System.Data.DataRow In sckListen.arConn.Select("ResetSessPrec = 'N'")
+                    If CType(dr("SckCli"), SockClient).strUser = Me.strUser And
+                    CType(dr("SckCli"), SockClient).strDeviceName = Me.strDeviceName And
+                    CType(dr("SckCli"), SockClient).strParams = Me.strParams And
+                    CType(dr("SckCli"), SockClient).bConnLost Then
+                        strRespond &= CType(dr("SckCli"), SockClient).nSessionID & ";"
+                    End If
+                Next
+            End SyncLock
             Return True
 
         Catch ex As Exception
@@ -549,29 +551,31 @@ Roll_back:
         Try
             'Riceve: CAMBIA_SESSIONE_GETLAYOUT|nSessionID
             Dim nNewSess As Integer = CType(strRequest.Split("|"c)(1), Integer)
-            For idr As Integer = 0 To sckListen.arConn.Rows.Count - 1
-                If CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).strUser = Me.strUser And
-                CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).strDeviceName = Me.strDeviceName And
-                CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).strParams = Me.strParams And
-                CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).nSessionID = nNewSess Then
-                    'Attenzione: la socket lato client per il momento è diversa da quella originale per cui
-                    'Qui visto che la stanno riagganciando, mi devo agganciare da lato server a quella ultimissima appena arrivata!
-                    CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).sockCli = Me.sockCli
-                    Try
-                        SbsLogClose()
-                        Me.pBusnet.Kill()
-                    Catch ex As Exception
-                        'Catturo perchè se il processo non è in ascolto, genera un'eccezione e blocca il transito all'Attendi()
-                    End Try
-                    Me.pBusnet = CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).pBusnet
-                    CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).netStream = Me.netStream
-                    CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).bConnLost = False
-                    'Valori da restituire che non dovrebbero cambiare.
-                    strRespond = "0|OK|" & CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).nSessionID & "|" & strRespond
-                    Close(True) 'la connessione che "non serve più" perché sostituita da un'altra... 
-                    Exit For
-                End If
-            Next
+            SyncLock sckListen.arConn
+                For idr As Integer = 0 To sckListen.arConn.Rows.Count - 1
+                    If CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).strUser = Me.strUser And
+                    CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).strDeviceName = Me.strDeviceName And
+                    CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).strParams = Me.strParams And
+                    CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).nSessionID = nNewSess Then
+                        'Attenzione: la socket lato client per il momento è diversa da quella originale per cui
+                        'Qui visto che la stanno riagganciando, mi devo agganciare da lato server a quella ultimissima appena arrivata!
+                        CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).sockCli = Me.sockCli
+                        Try
+                            SbsLogClose()
+                            Me.pBusnet.Kill()
+                        Catch ex As Exception
+                            'Catturo perchè se il processo non è in ascolto, genera un'eccezione e blocca il transito all'Attendi()
+                        End Try
+                        Me.pBusnet = CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).pBusnet
+                        CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).netStream = Me.netStream
+                        CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).bConnLost = False
+                        'Valori da restituire che non dovrebbero cambiare.
+                        strRespond = "0|OK|" & CType(sckListen.arConn.Rows.Item(idr).Item("SckCli"), SockClient).nSessionID & "|" & strRespond
+                        Close(True) 'la connessione che "non serve più" perché sostituita da un'altra... 
+                        Exit For
+                    End If
+                Next
+            End SyncLock
             If strRespond = "" Then strRespond = "9|Sessione non trovata lato server"
             Return True
         Catch ex As Exception

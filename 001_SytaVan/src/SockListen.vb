@@ -84,8 +84,8 @@ Public Class SockListen
 
     ''' <summary>
     ''' Removes the rows of a connection from arConn. The threads of the connections add and remove
-    ''' rows, and a LOGIN reads them, while holding the lock of arConn; the administrator's ADM 5, 6
-    ''' and 8, ElencaSessioni and CambiaSessione read the table without it.
+    ''' rows, and a LOGIN, ElencaSessioni and CambiaSessione read them, while holding the lock of
+    ''' arConn; the administrator's ADM 5, 6 and 8 read the table without it.
     ''' </summary>
     Public Sub RimuoviConn(ByVal oCli As SockClient)
         SyncLock arConn
