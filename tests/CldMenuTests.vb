@@ -1,4 +1,4 @@
-' CLD__MENU behind the licence check: the password rules of CheckOperatore and SaveOperatorePwd, the menu an operator sees (LegMenu through CLE__MENU.InitVociMenu), the rights on a selection list, the conversations under SBS; CLD__BASE: what a custom hook of SetTableDefaultValueFromDB is given.
+' CLD__MENU behind the licence check: the password rules of CheckOperatore and SaveOperatorePwd, the menu an operator sees (LegMenu through CLE__MENU.InitVociMenu), the rights on a selection list, the conversations under SBS; CLD__BASE: what a custom hook of SetTableDefaultValueFromDB is given, and that the data dictionary of a table lets its reader and connection go.
 Imports SytaVan.CLE__APP
 
 <Collection("Db")>
@@ -136,6 +136,37 @@ Public Class CldMenuTests
         Dim ds As New DataSet
         Assert.True(o.SetTableDefaultValueFromDB("artico", "ARTICOLI", ds))
         Assert.Equal("artico ARTICOLI", o.strVisto)
+    End Sub
+
+    ''' <summary>CLD__BASE.GetTableDataDictionary: one schema row per column; the reader and the connection it opens are closed, after an error too (SQLiteConnection.Changed, on this thread).</summary>
+    <Fact>
+    Public Sub DizionarioDatiChiudeLettoreEConnessione()
+        Dim dtt As DataTable = Nothing
+        Dim aperte As New HashSet(Of Object)
+        Dim nLettori As Integer = 0
+        Dim nThread As Integer = Threading.Thread.CurrentThread.ManagedThreadId
+        Dim Cambio As Action(Of Object, EventArgs) = Sub(sender As Object, e As EventArgs)
+                                                         If Threading.Thread.CurrentThread.ManagedThreadId <> nThread Then Exit Sub
+                                                         Select Case CallByName(e, "EventType", CallType.Get).ToString
+                                                             Case "Opened" : aperte.Add(sender)
+                                                             Case "Closed" : aperte.Remove(sender)
+                                                             Case "NewDataReader" : nLettori += 1
+                                                             Case "ClosingDataReader" : nLettori -= 1
+                                                         End Select
+                                                     End Sub
+        Dim ev As Reflection.EventInfo = Reflection.Assembly.LoadFrom("System.Data.SQLite.dll").GetType("System.Data.SQLite.SQLiteConnection").GetEvent("Changed")
+        Dim h As [Delegate] = [Delegate].CreateDelegate(ev.EventHandlerType, Cambio.Target, Cambio.Method)
+        ev.AddEventHandler(Nothing, h)
+        Try
+            Assert.True(c.GetTableDataDictionary("tabumis", False, dtt))
+            Assert.Contains("tb_codumis", dtt.Rows.Cast(Of DataRow).Select(Function(r) r("ColumnName").ToString.ToLower))
+            Assert.Equal(0, nLettori)
+            Assert.Empty(aperte)
+            Assert.Throws(Of NTSException)(Function() c.GetTableDataDictionary("nontabella", False, dtt))
+            Assert.Empty(aperte)
+        Finally
+            ev.RemoveEventHandler(Nothing, h)
+        End Try
     End Sub
 End Class
 

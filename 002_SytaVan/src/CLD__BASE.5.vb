@@ -286,13 +286,14 @@ Partial Public Class CLD__BASE
             dttOut = dbRead.GetSchemaTable
             dttOut.TableName = "TABLE_STRUCT"
 
-            'chiudo la connection
-            dbConn.Close()
-
             Return True
 
         Catch ex As Exception
             Throw New NTSException(GestError(ex, Me, strQuery, oApp.InfoError))
+        Finally
+            'chiudo il reader e la connection, anche in caso di errore
+            If dbRead IsNot Nothing Then dbRead.Close()
+            If dbConn IsNot Nothing Then dbConn.Close()
         End Try
 
     End Function
