@@ -122,6 +122,13 @@ Public Class CldlbbaseTests
         Dim strUnica As String = ""
         Assert.False(c.IsDbMultiDitta(strUnica))
         Assert.Equal("DITTA1", strUnica)
+        ' a failed check gives the database's own error
+        c.Execute("ALTER TABLE tabanaz RENAME TO tabanazha", DBTIPO.DBAZI)
+        Try
+            Assert.Contains("no such table: tabanaz", Assert.Throws(Of NTSException)(Function() c.IsDbMultiDitta(strUnica)).Message)
+        Finally
+            c.Execute("ALTER TABLE tabanazha RENAME TO tabanaz", DBTIPO.DBAZI)
+        End Try
         Dim strSQL As String = ""
         c.TraduciWhere("isnull(ar_descr, '') = 'Art2'", strSQL)
         Assert.Equal(1, Leggi("SELECT * FROM artico WHERE " & strSQL).Rows.Count)

@@ -320,7 +320,7 @@ Partial Public Class CLD__BASE
             Return oLbBase.IsDbMultiDitta(strCoddittaunica)
 
         Catch ex As Exception
-            Throw New ArgumentException()
+            Throw New NTSException(GestError(ex,     Me, , oApp_P.InfoError))
         End Try
 
     End Function
