@@ -104,6 +104,29 @@ Partial Public Class SbsMenuTests
     End Sub
 
     <Fact>
+    Public Sub ComboDellaColonnaImpostatoDiNuovo()
+        Dim frm As FRMSBSALB = ApriAlbero()
+        Dim dtt As New DataTable
+        dtt.Columns.Add("cod") : dtt.Columns.Add("val")
+        dtt.Rows.Add("A", "Alfa") : dtt.Rows.Add("B", "Beta")
+        ' the setup again with the same list, as to refresh it: the list keeps its items
+        Dim xx_tipo As New NTSGridColumn With {.Name = "xx_tipo", .Visible = True}
+        frm.grvRighe.Columns.Add(xx_tipo)
+        xx_tipo.NTSSetParamCMB(frm.oMenu, "Tipo", dtt, "val", "cod")
+        xx_tipo.NTSSetParamCMB(frm.oMenu, "Tipo", dtt, "val", "cod")
+        Assert.Same(dtt, xx_tipo.NTSRepositoryComboBox.DataSource)
+        Assert.Equal(2, dtt.Rows.Count)
+        ' and so does a list given through a BindingSource
+        Dim bsTipo As New BindingSource With {.DataSource = dtt}
+        Dim xx_stato As New NTSGridColumn With {.Name = "xx_stato", .Visible = True}
+        frm.grvRighe.Columns.Add(xx_stato)
+        xx_stato.NTSSetParamCMB(frm.oMenu, "Stato", bsTipo, "val", "cod")
+        xx_stato.NTSSetParamCMB(frm.oMenu, "Stato", bsTipo, "val", "cod")
+        Assert.Same(bsTipo, xx_stato.NTSRepositoryComboBox.DataSource)
+        Assert.Equal(2, dtt.Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ImpostazioniDellaGrigliaAOgniChiusura()
         ' each close replaces the grid's settings the last one saved; a sort the client sends before a close comes back at each later open
         For n As Integer = 1 To 2

@@ -784,8 +784,8 @@ Public Class NTSGridColumn
     End Sub
 
     ''' <summary>
-    ''' Reuses the combo editor. Clear empties the rows of the table bound by the previous call, so
-    ''' passing the same DataTable object again binds it empty.
+    ''' Reuses the combo editor. Clear empties the rows of the table bound by the previous call,
+    ''' unless the same DataTable object is passed again, which keeps its rows.
     ''' </summary>
     Public Sub NTSSetParamCMB(ByRef Menu As CLE__MENU, ByVal NomeCampo As String, ByVal dttValue As DataTable, ByVal strColDisplay As String, ByVal strColValue As String)
         Dim bNew As Boolean
@@ -805,7 +805,7 @@ Public Class NTSGridColumn
         NTSRepositoryComboBox.ShowDropDown = ShowDropDown.SingleClick
         NTSRepositoryComboBox.DropDownRows = 30
         If Not NTSRepositoryComboBox.DataSource Is Nothing Then
-            DirectCast(NTSRepositoryComboBox.DataSource, DataTable).Clear()
+            If Not NTSRepositoryComboBox.DataSource Is dttValue Then DirectCast(NTSRepositoryComboBox.DataSource, DataTable).Clear()
             NTSRepositoryComboBox.DataSource = Nothing
             NTSRepositoryComboBox.DisplayMember = ""
             NTSRepositoryComboBox.ValueMember = ""
@@ -851,7 +851,7 @@ Public Class NTSGridColumn
         NTSRepositoryComboBox.ShowDropDown = ShowDropDown.Never
         NTSRepositoryComboBox.DropDownRows = 30
         If Not NTSRepositoryComboBox.DataSource Is Nothing Then
-            DirectCast(NTSRepositoryComboBox.DataSource, BindingSource).Clear()
+            If Not NTSRepositoryComboBox.DataSource Is dttValue Then DirectCast(NTSRepositoryComboBox.DataSource, BindingSource).Clear()
             NTSRepositoryComboBox.DataSource = Nothing
             NTSRepositoryComboBox.DisplayMember = ""
             NTSRepositoryComboBox.ValueMember = ""
