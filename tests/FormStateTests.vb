@@ -65,6 +65,30 @@ Partial Public Class SbsMenuTests
     End Sub
 
     <Fact>
+    Public Sub MenuDelTastoDestro()
+        Dim frm As FRMSBSSTA = ApriForm()
+        Dim mnuCtx As New NTSBarSubItem With {.Name = "mnuCtx"}
+        mnuCtx.ItemLinks.Add(New NTSBarButtonItem With {.Name = "mnuUno", .Caption = "Uno"})
+        mnuCtx.ItemLinks.Add(New NTSBarButtonItem With {.Name = "mnuDue", .Caption = "Due"})
+        Dim fldPopup As Func(Of Type, Object, NTSPopupMenu) = Function(t, o) CType(t.GetField("mnuPopup", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(o), NTSPopupMenu)
+        ' a right-click on a picture box shows the items of its context item
+        Dim pbFoto As New NTSPictureBox With {.Name = "pbFoto", .NTSContextMenu = mnuCtx}
+        frm.Controls.Add(pbFoto)
+        pbFoto.NTSPictureBox_MouseDown(pbFoto, New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0))
+        Assert.Equal(2, fldPopup(GetType(NTSPictureBox), pbFoto).ItemLinks.Count)
+        ' and so does one on a button, in form editing
+        frm.cmdCambia.NTSContextMenu = mnuCtx
+        Dim fldEditing As Reflection.FieldInfo = GetType(FRM__CHIL).GetField("bInEditingForm", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        fldEditing.SetValue(frm, True)
+        Try
+            frm.cmdCambia.NTSButton_MouseDown(frm.cmdCambia, New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0))
+        Finally
+            fldEditing.SetValue(frm, False)
+        End Try
+        Assert.Equal(2, fldPopup(GetType(NTSButton), frm.cmdCambia).ItemLinks.Count)
+    End Sub
+
+    <Fact>
     Public Sub RadiceAggiuntaDalProgramma()
         Dim frm As FRMSBSALB = ApriAlbero()
         Richiesta("FRMSBSALB.1.trAlbero.GetTreeViewNode.")

@@ -423,6 +423,7 @@ Public Class NTSPictureBox
             If Not Value Is Nothing Then
                 mnuPopup = New NTSPopupMenu
                 mnuPopup.Manager = Value.Manager
+                mnuPopup.NTSSubMenuItem = Value
             End If
             mnuContext = Value
         End Set

@@ -64,6 +64,7 @@ Public Class NTSButton
             If Not value Is Nothing Then
                 mnuPopup = New NTSPopupMenu
                 mnuPopup.Manager = value.Manager
+                mnuPopup.NTSSubMenuItem = value
                 mnuContext = value
             End If
         End Set
