@@ -33,6 +33,22 @@ Partial Public Class SbsMenuTests
         Richiesta("FRMSBSSTA.1.cbTipo.SelectedIndexChanged.Beta")
         Assert.Equal("B", frm.cbTipo.SelectedValue)
         Assert.Equal({"cbTipo.SelectedIndexChanged"}, frm.lstEventi)
+        ' a click near the top of the second row of the floating list selects that row
+        frm.cbTipo.SelectedIndex = 0
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim frmList As Form = CType(GetType(NTSComboBox).GetField("frmList", flags).GetValue(frm.cbTipo), Form)
+        Dim liList As ListBox = CType(GetType(NTSComboBox).GetField("liList", flags).GetValue(frm.cbTipo), ListBox)
+        liList.DataSource = frm.cbTipo.DataSource
+        liList.DisplayMember = "val"
+        frmList.Bounds = New Rectangle(100, 100, 120, 80)
+        frmList.Show()
+        Try
+            Cursor.Position = liList.PointToScreen(liList.GetItemRectangle(1).Location + New Size(5, 1))
+            GetType(NTSComboBox).GetMethod("MainForm_Deactivate", flags).Invoke(frm.cbTipo, New Object() {frm, EventArgs.Empty})
+            Assert.Equal(1, frm.cbTipo.SelectedIndex)
+        Finally
+            frmList.Hide()
+        End Try
     End Sub
 
     <Fact>

@@ -701,11 +701,11 @@ End Sub
 	
 	Private Sub MainForm_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs)
 		' Clicking the floating list deactivates the host form, so the row under the cursor is
-		' selected here. Example: ItemHeight 13, cursor 40 px below the top gives CInt(40/13 - 1)
-		' = 2. Negative results become 0.
+		' selected here. Example: ItemHeight 13, cursor 40 px below the top of the first row gives
+		' row 3 (0-based, 39 to 51 px). A point on no row gives -1, which becomes 0.
 		If Not bInVisfList And Not frmList Is Nothing Then
 			If (System.Windows.Forms.Cursor.Position.X > frmList.Left And System.Windows.Forms.Cursor.Position.X < frmList.Left + frmList.Width) And System.Windows.Forms.Cursor.Position.Y > frmList.Top And System.Windows.Forms.Cursor.Position.Y < frmList.Top + frmList.Height And frmList.Visible Then
-				Dim idx As Integer = CInt((System.Windows.Forms.Cursor.Position.Y - frmList.Top) / liList.ItemHeight - 1)
+				Dim idx As Integer = liList.IndexFromPoint(liList.PointToClient(System.Windows.Forms.Cursor.Position))
 				If idx < 0 Then
 					idx = 0
 				End If
