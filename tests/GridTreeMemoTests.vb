@@ -209,6 +209,10 @@ Partial Public Class SbsMenuTests
             Dim cb As New NTSComboBox
             cb.NTSComboBox_Enter(cb, EventArgs.Empty)
             Assert.Equal(1.25D, CLN__STD.dMoltiplicatoreInterfaccia)
+            ' disposing the combo box closes and disposes its floating list
+            Dim frmList As Form = CType(GetType(NTSComboBox).GetField("frmList", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(cb), Form)
+            cb.Dispose()
+            Assert.True(frmList.IsDisposed)
         Finally
             CLN__STD.dMoltiplicatoreInterfaccia = 1
         End Try

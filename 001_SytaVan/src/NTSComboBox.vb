@@ -750,7 +750,6 @@ End Sub
             RemoveHandler Me.MouseLeave, AddressOf NTSComboBox_MouseLeave
             RemoveHandler Me.SelectedIndexChanged, AddressOf NTSComboBox_SelectedIndexChanged
             RemoveHandler Me.SelectedValueChanged, AddressOf NTSComboBox_SelectedValueChanged
-            RemoveHandler Me.Disposed, AddressOf NTSComboBox_Disposed
             RemoveHandler Me.EnabledChanged, AddressOf NTSComboBox_EnabledChanged
             If Not frmBase Is Nothing Then
                 RemoveHandler frmBase.Resize, AddressOf MainForm_Resize
@@ -762,6 +761,8 @@ End Sub
         End If
 
         MyBase.Dispose(disposing)
+        ' Detached only once the base has raised Disposed, so NTSComboBox_Disposed still runs.
+        RemoveHandler Me.Disposed, AddressOf NTSComboBox_Disposed
     End Sub
 	
 	
