@@ -97,7 +97,18 @@ Partial Public Class SbsMenuTests
             f.Cld.Execute("INSERT INTO uiconf (ui_child, ui_form, ui_opnome, ui_ctrltype, ui_ctrlname, ui_nomprop, ui_gridcol, ui_valprop) VALUES ('SBS.Tests', 'FRMSBSALB', " & CLN__STD.CStrSQL(f.App.User.Nome) & ", 'SytaVan.NTSGridView', 'grvRighe', 'F2ZORDER', " & strCol & ")", CLE__APP.DBTIPO.DBPRC)
         Next
         Try
-            Assert.Equal(0, ApriAlbero().xx_descr.VisibleIndex)
+            Dim frm As FRMSBSALB = ApriAlbero()
+            Assert.Equal(0, frm.xx_descr.VisibleIndex)
+            ' the user then moves the code back in front: the column before the description is the code
+            frm.xx_codice.VisibleIndex = 0
+            frm.grvRighe.FocusedColumn = frm.xx_descr
+            frm.grvRighe.NTSMovePreviousColunn()
+            Assert.Same(frm.xx_codice, frm.grvRighe.FocusedColumn)
+            ' with a hidden column, the one after the last shown is the first shown
+            frm.grvRighe.Columns.Add(New NTSGridColumn With {.Name = "xx_nascosta", .Visible = False})
+            frm.grvRighe.FocusedColumn = frm.xx_descr
+            frm.grvRighe.NTSMoveNextColunn()
+            Assert.Same(frm.xx_codice, frm.grvRighe.FocusedColumn)
         Finally
             f.Cld.Execute("DELETE FROM uiconf", CLE__APP.DBTIPO.DBPRC)
         End Try

@@ -479,7 +479,7 @@ Partial Public Class NTSGridView
 
 		For i = 0 To Me.Columns.Count - 1
 			' The next column is the one at visible index + 1. If there is none and the index is
-			' past the column count, focus wraps to the first column.
+			' past the visible column count, focus wraps to the first column.
 			If Me.Columns(i).VisibleIndex = (nCurrent + nStep) And Me.Columns(i).Visible Then
 				Me.FocusedColumn = Me.Columns(i)
 				Exit Sub
@@ -487,7 +487,7 @@ Partial Public Class NTSGridView
 		Next
 
 		'sono nell'ultima colonna, lo faccio ricominciare
-		If nCurrent + nStep > Me.Columns.Count - 1 Then
+		If nCurrent + nStep > Me.VisibleColumns.Count - 1 Then
 			Call NTSMoveFirstColunn()
 		Else
 			If Me.FocusedColumn.VisibleIndex = nCurrent Then nStep += 1
@@ -504,7 +504,7 @@ Partial Public Class NTSGridView
 		nCurrent = Me.FocusedColumn.VisibleIndex
 		If nCurrent < 0 Then Exit Sub
 
-		If Me.Columns(nCurrent).VisibleIndex = 0 Then
+		If Me.FocusedColumn.VisibleIndex = 0 Then
 			Exit Sub
 		End If
 
