@@ -33,6 +33,22 @@ Partial Public Class SbsMenuTests
         Richiesta("FRMSBSSTA.1.cbTipo.SelectedIndexChanged.Beta")
         Assert.Equal("B", frm.cbTipo.SelectedValue)
         Assert.Equal({"cbTipo.SelectedIndexChanged"}, frm.lstEventi)
+        ' a click near the top of the second row of the floating list selects that row
+        frm.cbTipo.SelectedIndex = 0
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim frmList As Form = CType(GetType(NTSComboBox).GetField("frmList", flags).GetValue(frm.cbTipo), Form)
+        Dim liList As ListBox = CType(GetType(NTSComboBox).GetField("liList", flags).GetValue(frm.cbTipo), ListBox)
+        liList.DataSource = frm.cbTipo.DataSource
+        liList.DisplayMember = "val"
+        frmList.Bounds = New Rectangle(100, 100, 120, 80)
+        frmList.Show()
+        Try
+            Cursor.Position = liList.PointToScreen(liList.GetItemRectangle(1).Location + New Size(5, 1))
+            GetType(NTSComboBox).GetMethod("MainForm_Deactivate", flags).Invoke(frm.cbTipo, New Object() {frm, EventArgs.Empty})
+            Assert.Equal(1, frm.cbTipo.SelectedIndex)
+        Finally
+            frmList.Hide()
+        End Try
     End Sub
 
     <Fact>
@@ -62,6 +78,30 @@ Partial Public Class SbsMenuTests
         ApriForm()
         ' a later value replaces the label's earlier one, first in the reply and then last; each entry keeps its one "§"
         Assert.Equal("§FRMSBSSTA.1|edDescr|TEXT|nota§FRMSBSSTA.1|lbStato|TEXT|terzo", Richiesta("FRMSBSSTA.1.cmdTesti.Click."))
+    End Sub
+
+    <Fact>
+    Public Sub MenuDelTastoDestro()
+        Dim frm As FRMSBSSTA = ApriForm()
+        Dim mnuCtx As New NTSBarSubItem With {.Name = "mnuCtx"}
+        mnuCtx.ItemLinks.Add(New NTSBarButtonItem With {.Name = "mnuUno", .Caption = "Uno"})
+        mnuCtx.ItemLinks.Add(New NTSBarButtonItem With {.Name = "mnuDue", .Caption = "Due"})
+        Dim fldPopup As Func(Of Type, Object, NTSPopupMenu) = Function(t, o) CType(t.GetField("mnuPopup", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(o), NTSPopupMenu)
+        ' a right-click on a picture box shows the items of its context item
+        Dim pbFoto As New NTSPictureBox With {.Name = "pbFoto", .NTSContextMenu = mnuCtx}
+        frm.Controls.Add(pbFoto)
+        pbFoto.NTSPictureBox_MouseDown(pbFoto, New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0))
+        Assert.Equal(2, fldPopup(GetType(NTSPictureBox), pbFoto).ItemLinks.Count)
+        ' and so does one on a button, in form editing
+        frm.cmdCambia.NTSContextMenu = mnuCtx
+        Dim fldEditing As Reflection.FieldInfo = GetType(FRM__CHIL).GetField("bInEditingForm", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        fldEditing.SetValue(frm, True)
+        Try
+            frm.cmdCambia.NTSButton_MouseDown(frm.cmdCambia, New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0))
+        Finally
+            fldEditing.SetValue(frm, False)
+        End Try
+        Assert.Equal(2, fldPopup(GetType(NTSButton), frm.cmdCambia).ItemLinks.Count)
     End Sub
 
     <Fact>

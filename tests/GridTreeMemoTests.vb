@@ -97,10 +97,44 @@ Partial Public Class SbsMenuTests
             f.Cld.Execute("INSERT INTO uiconf (ui_child, ui_form, ui_opnome, ui_ctrltype, ui_ctrlname, ui_nomprop, ui_gridcol, ui_valprop) VALUES ('SBS.Tests', 'FRMSBSALB', " & CLN__STD.CStrSQL(f.App.User.Nome) & ", 'SytaVan.NTSGridView', 'grvRighe', 'F2ZORDER', " & strCol & ")", CLE__APP.DBTIPO.DBPRC)
         Next
         Try
-            Assert.Equal(0, ApriAlbero().xx_descr.VisibleIndex)
+            Dim frm As FRMSBSALB = ApriAlbero()
+            Assert.Equal(0, frm.xx_descr.VisibleIndex)
+            ' the user then moves the code back in front: the column before the description is the code
+            frm.xx_codice.VisibleIndex = 0
+            frm.grvRighe.FocusedColumn = frm.xx_descr
+            frm.grvRighe.NTSMovePreviousColunn()
+            Assert.Same(frm.xx_codice, frm.grvRighe.FocusedColumn)
+            ' with a hidden column, the one after the last shown is the first shown
+            frm.grvRighe.Columns.Add(New NTSGridColumn With {.Name = "xx_nascosta", .Visible = False})
+            frm.grvRighe.FocusedColumn = frm.xx_descr
+            frm.grvRighe.NTSMoveNextColunn()
+            Assert.Same(frm.xx_codice, frm.grvRighe.FocusedColumn)
         Finally
             f.Cld.Execute("DELETE FROM uiconf", CLE__APP.DBTIPO.DBPRC)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub ComboDellaColonnaImpostatoDiNuovo()
+        Dim frm As FRMSBSALB = ApriAlbero()
+        Dim dtt As New DataTable
+        dtt.Columns.Add("cod") : dtt.Columns.Add("val")
+        dtt.Rows.Add("A", "Alfa") : dtt.Rows.Add("B", "Beta")
+        ' the setup again with the same list, as to refresh it: the list keeps its items
+        Dim xx_tipo As New NTSGridColumn With {.Name = "xx_tipo", .Visible = True}
+        frm.grvRighe.Columns.Add(xx_tipo)
+        xx_tipo.NTSSetParamCMB(frm.oMenu, "Tipo", dtt, "val", "cod")
+        xx_tipo.NTSSetParamCMB(frm.oMenu, "Tipo", dtt, "val", "cod")
+        Assert.Same(dtt, xx_tipo.NTSRepositoryComboBox.DataSource)
+        Assert.Equal(2, dtt.Rows.Count)
+        ' and so does a list given through a BindingSource
+        Dim bsTipo As New BindingSource With {.DataSource = dtt}
+        Dim xx_stato As New NTSGridColumn With {.Name = "xx_stato", .Visible = True}
+        frm.grvRighe.Columns.Add(xx_stato)
+        xx_stato.NTSSetParamCMB(frm.oMenu, "Stato", bsTipo, "val", "cod")
+        xx_stato.NTSSetParamCMB(frm.oMenu, "Stato", bsTipo, "val", "cod")
+        Assert.Same(bsTipo, xx_stato.NTSRepositoryComboBox.DataSource)
+        Assert.Equal(2, dtt.Rows.Count)
     End Sub
 
     <Fact>
@@ -186,6 +220,10 @@ Partial Public Class SbsMenuTests
             Dim cb As New NTSComboBox
             cb.NTSComboBox_Enter(cb, EventArgs.Empty)
             Assert.Equal(1.25D, CLN__STD.dMoltiplicatoreInterfaccia)
+            ' disposing the combo box closes and disposes its floating list
+            Dim frmList As Form = CType(GetType(NTSComboBox).GetField("frmList", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(cb), Form)
+            cb.Dispose()
+            Assert.True(frmList.IsDisposed)
         Finally
             CLN__STD.dMoltiplicatoreInterfaccia = 1
         End Try
